@@ -1,0 +1,293 @@
+Imports Microsoft.VisualBasic
+Imports Jayrock.Json
+Imports System
+Imports System.Web
+Imports System.Web.Services
+Imports System.Web.Script.Serialization
+Imports System.Collections.Generic
+Imports System.Data.SqlClient
+Imports System.Math
+Imports System.IO
+Imports System.Management
+Imports System.Drawing.Drawing2D
+Imports System.Drawing.Imaging
+Imports System.Drawing.Rectangle
+Imports System.Random
+Imports System.AppDomain
+Imports System.Web.UI.WebControls
+Imports System.Security.Cryptography
+Imports System.IO.StringReader
+Imports System.Web.UI
+
+Partial Public Class AOAjax
+    Implements System.Web.IHttpHandler, System.Web.SessionState.IRequiresSessionState
+    ReadOnly Property IsReusable() As Boolean Implements System.Web.IHttpHandler.IsReusable
+        Get
+            Return False
+        End Get
+    End Property
+    Private Function fp_GetNewProjectNumber(ByRef pProjectNumber As String) As String
+        Dim lsSql As String
+        Dim lrs As DataTable
+        Dim lsProjectNumber As String
+        Dim lnPrefId As Guid
+
+        Try
+
+            lsSql = ""
+            If mdlData.gf_ExecuteQueryScalar(
+                "SELECT ISNULL(flag_internal,0) FROM Project WHERE Project_Number='" & Replace(pProjectNumber, "'", "''") & "';",
+                HttpContext.Current.Session("cnGlobal")) = "1" Then
+                fp_GetNewProjectNumber = ""
+                Exit Function
+            End If
+
+            If CInt(mdlData.gf_ExecuteQueryScalar("SELECT ISNULL(flag_rfp,0) FROM Project WHERE Project_Number='" & Replace(pProjectNumber, "'", "''") & "';", HttpContext.Current.Session("cnGlobal"))) = 0 Then
+                lsSql = "SELECT pref_id,project_number FROM preferences WHERE ol_client_id='" & HttpContext.Current.Session("gs_ol_client") & "';"
+            Else
+                lsSql = "SELECT pref_id,rfp_number as project_number FROM preferences WHERE ol_client_id='" & HttpContext.Current.Session("gs_ol_client") & "';"
+            End If
+
+            lsProjectNumber = String.Empty
+            lrs = New DataTable
+            lrs = mdlData.gf_GetDataTable2(HttpContext.Current.Session("cnGlobal"), lsSql)
+            lsProjectNumber = lrs.Rows(0).Item("project_number").ToString()
+            lnPrefId = lrs.Rows(0).Item("pref_id")
+
+            fp_GetNewProjectNumber = lsProjectNumber
+
+        Catch ex As Exception
+
+        End Try
+    End Function
+    Private Sub SaveDashboardState(ByVal paramValue As String)
+        Dim lsUserId As String = HttpContext.Current.Session("gs_user_id")
+        Dim lsSettingType As String = "DashboardState"
+        mdlGlobalFunctions.gf_GetSettings(lsUserId, lsSettingType, "", "String")
+        mdlGlobalFunctions.gf_WriteSettings(lsUserId, "DashboardState", paramValue)
+    End Sub
+    Private Function fp_DownloadAttachmentsToClient() As String
+        Try
+
+            Dim lsFiles As String
+            fp_DownloadAttachmentsToClient = ""
+            If Not (System.IO.Directory.Exists(HttpContext.Current.Server.MapPath("../Sync/Landings"))) Then
+                fp_DownloadAttachmentsToClient = ""
+                Exit Function
+            End If
+            Dim folder As String = HttpContext.Current.Server.MapPath("../Sync/Landings")
+
+            Dim fname As String
+            For Each fname In System.IO.Directory.GetFiles(folder)
+                lsFiles = lsFiles & fname.Substring(fname.LastIndexOf("\") + 1) & ","
+            Next
+            If lsFiles <> "" Then
+                If lsFiles.IndexOf(",") > -1 Then
+                    lsFiles = lsFiles.Remove(lsFiles.LastIndexOf(","))
+                End If
+            End If
+            fp_DownloadAttachmentsToClient = lsFiles
+        Catch ex As Exception
+
+        End Try
+    End Function
+    Private Function fp_SaveUploadedFile(ByRef pInputStr As Stream, pFileNamePath As String) As String
+        Dim lnFileSize As Long
+        Dim lbFileData() As Byte
+        Dim lsFileNamePath As String
+        Try
+
+
+            lnFileSize = pInputStr.Length
+            If lnFileSize > 0 Then
+                ReDim lbFileData(lnFileSize - 1)
+                pInputStr.Read(lbFileData, 0, lnFileSize)
+                pInputStr.Close()
+                pFileNamePath = pFileNamePath.Replace("/", "\")
+
+                lsFileNamePath = ""
+                For lnFolderLayer = 0 To pFileNamePath.Split("\").Length - 2
+                    If lnFolderLayer = 0 Then Continue For
+                    lsFileNamePath = lsFileNamePath & "\" & pFileNamePath.Split("\")(lnFolderLayer)
+                    Try
+                        If Not System.IO.Directory.Exists(lsFileNamePath) Then
+                            MkDir(lsFileNamePath)
+                        End If
+                    Catch ex As Exception
+
+                    End Try
+
+                Next
+                Dim MyFileStream As System.IO.FileStream = New System.IO.FileStream(pFileNamePath, System.IO.FileMode.Create)
+                MyFileStream.Write(lbFileData, 0, lbFileData.Length)
+                MyFileStream.Close()
+
+            End If
+
+
+        Catch ex As Exception
+            fp_LogSyncError(ex, "fp_SaveUploadedFile", "", "", "")
+        End Try
+
+    End Function
+    Private Function fp_SetDifferenceVariable(ByRef pClientCurrentTime As String) As Double
+        Dim pClientTime As DateTime
+        Dim lnHoursDiff As Double
+
+        Try
+
+
+            fp_SetDifferenceVariable = 0
+            pClientTime = Nothing
+            If IsDate(pClientCurrentTime) Then
+                pClientTime = CDate(pClientCurrentTime)
+                lnHoursDiff = DateDiff(DateInterval.Second, pClientTime, System.DateTime.Now)
+                fp_SetDifferenceVariable = -lnHoursDiff
+            End If
+
+
+        Catch ex As Exception
+
+        End Try
+
+    End Function
+    Private Function fp_MakeClientSpecficDateTime(ByRef pDateTimeField As String, ByRef pDateDiffInSec As Double) As String
+        Try
+
+
+        fp_MakeClientSpecficDateTime = "DateAdd(""S""," & pDateDiffInSec & "," & pDateTimeField & ")"
+
+    Catch ex As Exception
+
+    End Try
+    End Function
+
+    Private Function fp_CheckSyncRequirements() As String
+        Try
+            Dim lrsSyncSystem As DataTable = TypeHelper.gf_GetDataTable("SELECT * " & " FROM [user_sync_options] WHERE user_id = '" & HttpContext.Current.Session("gs_user_id").ToString.Trim & "';")
+            If Not (lrsSyncSystem Is Nothing) Then
+                If lrsSyncSystem.Rows.Count > 0 Then
+
+                    If (lrsSyncSystem(0).Item("use_sync_flag") & "") <> "1" Then
+                        Return "You have turned off Sync for the current User in Preferences.""Sync cannot continue."
+                    End If
+
+                    If (lrsSyncSystem(0).Item("sync_folder") & "") = "" Then
+                    End If
+
+                    If (lrsSyncSystem(0).Item("mac_contacts_client") & "") = "" Then
+                        Return "You have not specified what Mac App to use for Contact Sync in Preferences. " & vbCrLf & "Sync cannot continue."
+                    End If
+
+                    If (lrsSyncSystem(0).Item("mac_events_client") & "") = "" Then
+                        Return "You have not specified what Mac App to use for Event Sync in Preferences. " & vbCrLf & "Sync cannot continue."
+                    End If
+
+                    If (lrsSyncSystem(0).Item("mac_email_client") & "") = "" Then
+                        Return "You have not specified what Mac App to use for Mail Sync in Preferences. " & vbCrLf & "Sync cannot continue."
+                    End If
+
+                End If
+            End If
+        Catch ex As Exception
+            fp_LogSyncError(ex, "fp_CheckSyncRequirements", "", "", "")
+        End Try
+    End Function
+    Private Sub SaveDashboardSettings(ByVal chk_id As String, ByVal flag_checked As Integer)
+        Dim lsHomeValue As String = ""
+
+        Dim lsSql2 As String
+        Select Case chk_id
+            Case "chkTE"
+                lsHomeValue = "TimeExpense"
+            Case "chkAandM"
+                lsHomeValue = "Appointments"
+            Case "chkToDo"
+                lsHomeValue = "ToDo"
+            Case "chkNews"
+                lsHomeValue = "News"
+            Case "chkContacts"
+                lsHomeValue = "Contacts"
+            Case "chkProjects"
+                lsHomeValue = "Projects"
+            Case "chkInvoicing"
+                lsHomeValue = "Invoicing"
+            Case "chkProfitability"
+                lsHomeValue = "Profitability"
+            Case "chkAR"
+                lsHomeValue = "AccountsRecievable"
+            Case "chkRealization"
+                lsHomeValue = "Realization"
+            Case "chkTEChart"
+                lsHomeValue = "TEChart"
+            Case "chkHours"
+                lsHomeValue = "Hours"
+            Case "chkProjectsPerformance"
+                lsHomeValue = "ProjecctPerformance"
+            Case "chkConnectedUsers"
+                lsHomeValue = "Connected Users"
+            Case "chkPayments"
+                lsHomeValue = "Payments"
+        End Select
+        lsSql2 = "UPDATE home set flag_system=" & flag_checked & " WHERE user_id='" &
+          HttpContext.Current.Session("gs_user_id") & "'" &
+          " AND ol_client_id=1 AND home_name='" & lsHomeValue & "';"
+
+        mdlData.gf_ExecuteQuery(HttpContext.Current.Session("cnGlobal"), lsSql2)
+    End Sub
+
+    Private Sub GetDashboardFilters(ByVal context As System.Web.HttpContext, ByVal pChart_id As String, ByVal pForm_name As String)
+        Dim lsSql As Object
+        Dim lrs As Object
+        Dim currGuid As Guid
+
+        currGuid = Guid.Parse(pChart_id)
+        lsSql = "SELECT dateFrom, dateTo, userfilter, flagExcludeCurMonth, departmentfilter,flagActiveProjects,filter_range, isnull(ChargeStatus,2) as ChargeStatus,isnull(reimbStatus,2) as reimbStatus, leaderFilter " & " FROM ChartFilters" &
+        " WHERE chart_id = '" & currGuid.ToString & "'" &
+        " AND user_id = '" & HttpContext.Current.Session("gs_user_id") & "'" &
+        " AND form_name = 'Dashboard'"
+
+        lrs = TypeHelper.gf_GetDataTable(lsSql)
+
+
+        If Not lrs Is Nothing Then
+            If lrs.Rows.Count > 0 Then
+                If lrs.Rows(0).Item("filter_range") & "" <> "" Then
+                    If lrs.Rows(0).Item("filter_range") & "" <> "Custom" Then
+                        If lrs.Rows(0).Item("filter_range") & "" <> "-None-" Then
+
+                            Dim lsBegDate As Date
+                            Dim lsEndDate As Date
+
+                            mdlGlobalProcs.gp_selStaticDate(lrs.Rows(0).Item("filter_range") & "", lsBegDate, lsEndDate)
+                            lrs.Rows(0).Item("dateFrom") = lsBegDate
+                            lrs.Rows(0).Item("dateTo") = lsEndDate
+
+                        End If
+                    End If
+                End If
+
+                lrs.TableName = "DashboardChartFilters"
+                Dim js As New JavaScriptSerializer
+                Dim rows As Dictionary(Of String, Object) = JSONHelper.DataTableToJson(lrs)
+                context.Response.Write(js.Serialize(rows))
+                Exit Sub
+            End If
+        End If
+
+        context.Response.Write("0")
+
+    End Sub
+    Private Function lf_buildSQL(ByVal context As System.Web.HttpContext) As String
+        Dim tableName As String = context.Request.QueryString("tableName").ToString
+        Dim textFld As String = context.Request.QueryString("textFld").ToString
+        Dim valueFld As String = context.Request.QueryString("valueFld").ToString
+        Dim maxRowDisplayCount As String
+        If Not context.Request.QueryString("maxRowDisplayCount") Is Nothing Then
+            maxRowDisplayCount = "TOP " & context.Request.QueryString("maxRowDisplayCount") & " "
+        End If
+        Return "SELECT distinct " & maxRowDisplayCount & textFld & " as text ," & valueFld & "  as value From " & tableName
+
+    End Function
+
+End Class

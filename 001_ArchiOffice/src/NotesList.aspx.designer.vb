@@ -1,0 +1,96 @@
+Option Strict On
+Option Explicit On
+
+
+Partial Public Class NotesList
+
+    '''<summary>
+    '''form1 control.
+    '''</summary>
+    '''<remarks>
+    '''Auto-generated field.
+    '''To modify move field declaration from designer file to code-behind file.
+    '''</remarks>
+    Protected WithEvents form1 As Global.System.Web.UI.HtmlControls.HtmlForm
+
+    '''<summary>
+    '''txtFind control.
+    '''</summary>
+    '''<remarks>
+    '''Auto-generated field.
+    '''To modify move field declaration from designer file to code-behind file.
+    '''</remarks>
+    Protected WithEvents txtFind As Global.System.Web.UI.WebControls.TextBox
+
+    '''<summary>
+    '''cmdFind control.
+    '''</summary>
+    '''<remarks>
+    '''Auto-generated field.
+    '''To modify move field declaration from designer file to code-behind file.
+    '''</remarks>
+    Protected WithEvents cmdFind As Global.System.Web.UI.WebControls.ImageButton
+
+    '''<summary>
+    '''lnkPrint control.
+    '''</summary>
+    '''<remarks>
+    '''Auto-generated field.
+    '''To modify move field declaration from designer file to code-behind file.
+    '''</remarks>
+    Protected WithEvents lnkPrint As Global.System.Web.UI.WebControls.LinkButton
+
+    '''<summary>
+    '''lnk_return control.
+    '''</summary>
+    '''<remarks>
+    '''Auto-generated field.
+    '''To modify move field declaration from designer file to code-behind file.
+    '''</remarks>
+    Protected WithEvents lnk_return As Global.System.Web.UI.WebControls.LinkButton
+
+    '''<summary>
+    '''notesListFindLink control.
+    '''</summary>
+    '''<remarks>
+    '''Auto-generated field.
+    '''To modify move field declaration from designer file to code-behind file.
+    '''</remarks>
+    Protected WithEvents notesListFindLink As Global.System.Web.UI.HtmlControls.HtmlAnchor
+
+    '''<summary>
+    '''notesListReFindLink control.
+    '''</summary>
+    '''<remarks>
+    '''Auto-generated field.
+    '''To modify move field declaration from designer file to code-behind file.
+    '''</remarks>
+    Protected WithEvents notesListReFindLink As Global.System.Web.UI.HtmlControls.HtmlAnchor
+
+    '''<summary>
+    '''lnkbtnFindAll control.
+    '''</summary>
+    '''<remarks>
+    '''Auto-generated field.
+    '''To modify move field declaration from designer file to code-behind file.
+    '''</remarks>
+    Protected WithEvents lnkbtnFindAll As Global.System.Web.UI.WebControls.LinkButton
+
+    '''<summary>
+    '''lnkPrintNotelist control.
+    '''</summary>
+    '''<remarks>
+    '''Auto-generated field.
+    '''To modify move field declaration from designer file to code-behind file.
+    '''</remarks>
+    Protected WithEvents lnkPrintNotelist As Global.System.Web.UI.WebControls.LinkButton
+
+    '''<summary>
+    '''GrdNotesList control.
+    '''</summary>
+    '''<remarks>
+    '''Auto-generated field.
+    '''To modify move field declaration from designer file to code-behind file.
+    '''</remarks>
+    Protected WithEvents GrdNotesList As Global.System.Web.UI.WebControls.GridView
+End Class

@@ -1,0 +1,4 @@
+Partial Public Class TEList
+    Inherits System.Web.UI.Page
+
+End Class

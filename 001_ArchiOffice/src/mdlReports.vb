@@ -1,0 +1,210 @@
+Imports Microsoft.VisualBasic
+Imports System.Data.SqlClient
+Imports System.Web.UI
+
+Public Module mdlReports
+    Public g_ReportObject As New ArrayList
+
+    ' Open Report 
+    Public Sub gp_OpenReport(ByVal ReportName As String, _
+                        ByVal Session As System.Web.SessionState.HttpSessionState, _
+                        ByVal Page1 As System.Web.UI.Page, _
+                        Optional ByVal ChangePath As Boolean = False, _
+                        Optional ByVal FiltersEnabled As Boolean = False)
+
+        If ReportName.ToUpper <> "IR" AndAlso ReportName.ToUpper <> "BR" Then
+            Session("CalledFrom") = Nothing
+            Session("TempCalledFrom") = Nothing
+        End If
+
+        Dim currentReportName As String
+        Dim g As Guid
+        Dim scriptString(), strOpenWindowScript() As String
+
+        System.Web.HttpContext.Current.Session("currentReport") = Nothing
+        Session("Report_Name") = ReportName
+        g = Guid.NewGuid
+        ReportName = ReportName & g.ToString
+        If FiltersEnabled = True Then
+            Session("ReportFromNavigator") = False
+        Else
+            Session("ReportFromNavigator") = True
+        End If
+
+        While InStr(ReportName, " ", CompareMethod.Binary) <> 0 Or InStr(ReportName, "(", CompareMethod.Binary) <> 0 Or InStr(ReportName, ")", CompareMethod.Binary) <> 0 Or InStr(ReportName, "-", CompareMethod.Binary) <> 0 Or InStr(ReportName, ",", CompareMethod.Binary) <> 0
+            ReportName = Replace(ReportName, " ", "")
+            ReportName = Replace(ReportName, "(", "")
+            ReportName = Replace(ReportName, ")", "")
+            ReportName = Replace(ReportName, "-", "")
+            ReportName = Replace(ReportName, ",", "")
+            ReportName = Replace(ReportName, "-", "")
+            ReportName = Replace(ReportName, "&", "")
+            ReportName = Replace(ReportName, "+", "")
+        End While
+
+        ReDim scriptString(0)
+        ReDim strOpenWindowScript(0)
+
+        Dim strpath As String
+        If ChangePath = True Then
+            strpath = "../ReportCenter/ReportView.aspx"
+        Else
+            strpath = "ReportCenter/ReportView.aspx"
+        End If
+        Dim NewReportName As String
+
+        NewReportName = "Reports"
+
+        Page1.ClientScript.RegisterClientScriptBlock(GetType(System.Web.UI.Page), "MyWin", "<script language=Javascript> var RptWnd=window.open('" & strpath & "','" & NewReportName & "','status=0,top=20,left=70,toolbar=0,height=800,scrollbars=1,resizable=1, width=900');RptWnd.focus();</script>")
+
+    End Sub
+
+    ''*****************************************************************************************
+    'gp_LaunchReportCenterApplication 
+    'This function is for liking the report via pagedhistory to ReportCenter pages
+    'and Dash Board
+    ''*****************************************************************************************
+    '   This function is used to redirect currently selected report from reports navigator to ReportCenter application
+    Public Function gp_LaunchReportCenterApplication(Optional ByVal isContextReport As Boolean = False) As String
+        Dim ReportContent As String = ""
+        If (Not String.IsNullOrWhiteSpace(System.Web.HttpContext.Current.Request.QueryString("LoadApp"))) Then
+            If (System.Web.HttpContext.Current.Request.QueryString("LoadApp").ToUpper() = "REPORTCENTER") Then
+                ReportContent = gf_BuildReportCenterLandingPageURL(LandingModule.ReportCenter)
+            ElseIf (System.Web.HttpContext.Current.Request.QueryString("LoadApp").ToUpper() = "CONTEXTREPORT") Then
+                ReportContent = gf_BuildReportCenterLandingPageURL(LandingModule.ContextReport)
+            ElseIf (System.Web.HttpContext.Current.Request.QueryString("LoadApp").ToUpper() = "INVOICE") Then
+                ReportContent = gf_BuildReportCenterLandingPageURL(LandingModule.Invoice)
+            ElseIf (System.Web.HttpContext.Current.Request.QueryString("LoadApp").ToUpper() = "BULKINVOICE") Then
+                ReportContent = gf_BuildReportCenterLandingPageURL(LandingModule.BulkInvoice)
+            ElseIf (System.Web.HttpContext.Current.Request.QueryString("LoadApp").ToUpper() = "CUSTOMINVOICE") Then
+                ReportContent = gf_BuildReportCenterLandingPageURL(LandingModule.CustomInvoice)
+            ElseIf (System.Web.HttpContext.Current.Request.QueryString("LoadApp").ToUpper() = "CUSTOMREPORT") Then
+                ReportContent = gf_BuildReportCenterLandingPageURL(LandingModule.CustomReport)
+            End If
+        Else
+            If (isContextReport) Then
+                ReportContent = gf_BuildReportCenterLandingPageURL(LandingModule.ContextReport)
+            End If
+        End If
+        Return ReportContent
+    End Function
+
+    'This function is used to build the report landingpage URL to ReportCenter
+    Public Function gf_BuildReportCenterLandingPageURL(pLandingModule As LandingModule) As String
+        Dim ReportCenterURL As String = ""
+        ReportCenterURL = gf_GetReportCenterAppURL()
+        Dim ReportContent As String
+        Dim db As String = ""
+        db = System.Web.HttpUtility.UrlEncode(DoEncryptSafeMode(System.Web.HttpContext.Current.Session("gs_ConnectString")))
+        ReportContent = "&DBConString=" & db & "&UserID=" & System.Web.HttpContext.Current.Session("gs_user_id") & "&PFFullName=" & System.Web.HttpContext.Current.Session("ProdFlavorFullName") & "&DBEMsg=" & System.Web.HttpContext.Current.Session("DashBoardEvalMessage") & "&PMode=" & System.Web.HttpContext.Current.Session("ProductMode")
+        ReportContent = DoEncryptSafeMode(ReportContent)
+        ReportContent = System.Web.HttpUtility.UrlEncode(ReportContent)
+        Dim ReportURL As String = String.Empty
+        If pLandingModule = LandingModule.ReportCenter Then
+            If System.Web.HttpContext.Current.Session("Mode") = "HOST" Then
+                ReportURL = ReportCenterURL & "?LoadApp=ReportCenter&" & System.Web.HttpContext.Current.Session("HostQueryString")
+            Else
+                ReportURL = ReportCenterURL & "?LoadApp=ReportCenter"
+            End If
+        ElseIf pLandingModule = LandingModule.ContextReport Then
+            If System.Web.HttpContext.Current.Session("Mode") = "HOST" Then
+                ReportURL = ReportCenterURL & "?LoadApp=ContextReport&" & System.Web.HttpContext.Current.Session("HostQueryString")
+            Else
+                ReportURL = ReportCenterURL & "?LoadApp=ContextReport"
+            End If
+            ReportURL = ReportURL & "&ReportCenterReportInfo=" & System.Web.HttpUtility.UrlEncode(DoEncryptSafeMode("&SessionName=" & Web.HttpContext.Current.Request.QueryString("SessionName") & "&sort=" & Web.HttpContext.Current.Request.QueryString("sort") & "&SelectionFormula=" & Web.HttpContext.Current.Request.QueryString("SelectionFormula")))
+        ElseIf pLandingModule = LandingModule.Invoice Then
+            If System.Web.HttpContext.Current.Session("Mode") = "HOST" Then
+                ReportURL = ReportCenterURL & "?LoadApp=INVOICE&" & System.Web.HttpContext.Current.Session("HostQueryString")
+            Else
+                ReportURL = ReportCenterURL & "?LoadApp=INVOICE"
+            End If
+            ReportURL = ReportURL & "&ReportCenterReportInfo=" & System.Web.HttpUtility.UrlEncode(DoEncryptSafeMode("&InvoiceNo=" & Web.HttpContext.Current.Request.QueryString("InvoiceNo") & "&IsEmail=" & Web.HttpContext.Current.Request.QueryString("IsEmail") & "&AttachIntoSingle=" & Web.HttpContext.Current.Request.QueryString("AttachIntoSingle") & "&UniqueKeyInvoice=" & Web.HttpContext.Current.Request.QueryString("UniqueKeyInvoice") & "&EmailString=" & System.Web.HttpUtility.UrlEncode(Web.HttpContext.Current.Request.QueryString("EmailString"))))
+        ElseIf pLandingModule = LandingModule.BulkInvoice Then
+            If System.Web.HttpContext.Current.Session("Mode") = "HOST" Then
+                ReportURL = ReportCenterURL & "?LoadApp=BULKINVOICE&PAGECALLEDFROM=" & Web.HttpContext.Current.Request.QueryString("PAGECALLEDFROM") & "&" & System.Web.HttpContext.Current.Session("HostQueryString")
+            Else
+                ReportURL = ReportCenterURL & "?LoadApp=BULKINVOICE&PAGECALLEDFROM=" & Web.HttpContext.Current.Request.QueryString("PAGECALLEDFROM") & ""
+            End If
+            ReportURL = ReportURL & "&ReportCenterReportInfo=" & System.Web.HttpUtility.UrlEncode(DoEncryptSafeMode("&InvoiceNos=" & System.Web.HttpContext.Current.Request.QueryString("InvoiceNos")))
+        ElseIf pLandingModule = LandingModule.CustomInvoice Then
+            If System.Web.HttpContext.Current.Session("Mode") = "HOST" Then
+                ReportURL = ReportCenterURL & "?LoadApp=CUSTOMINVOICE&" & System.Web.HttpContext.Current.Session("HostQueryString")
+            Else
+                ReportURL = ReportCenterURL & "?LoadApp=CUSTOMINVOICE"
+            End If
+        ElseIf pLandingModule = LandingModule.CustomReport Then
+            If System.Web.HttpContext.Current.Session("Mode") = "HOST" Then
+                ReportURL = ReportCenterURL & "?LoadApp=CUSTOMREPORT&" & System.Web.HttpContext.Current.Session("HostQueryString")
+            Else
+                ReportURL = ReportCenterURL & "?LoadApp=CUSTOMREPORT"
+            End If
+        End If
+        ReportURL = ReportURL & "&ReportCenterConfigInfo=" & ReportContent
+        'adding bug 95361
+        gf_WriteSettings("", "CLIENTDATE", System.Web.HttpContext.Current.Session("ClientDate").Date)
+        'end of adding bug 95361
+        Return ReportURL
+    End Function
+
+    'This function is used build ReportCente AppURL from server settings
+    Public Function gf_GetReportCenterAppURL() As String
+        Dim ReportCenterAppURL As String = String.Empty
+        ''get reportcenterURL from server settingsxml
+        If (System.Web.HttpContext.Current.Session("Mode") = "HOST") Then
+            System.Web.HttpContext.Current.Session("ReportCenterURL") = gf_GetSettings("", "REPORTCENTER_URL", ReportCenterAppURL, "String")
+            If (System.Web.HttpContext.Current.Session("ReportCenterURL") = "") Then
+                Dim LandingPage As String = Nothing
+                LandingPage = ff_GetSettings("APPSETTINGS", "ReportCenterAppURL", System.Web.HttpContext.Current.Session("gs_SettingPath"))
+                If (LandingPage.Trim() <> "") Then
+                    ReportCenterAppURL = LandingPage
+                Else
+                    Dim objRequest = System.Web.HttpContext.Current.Request
+                    Dim appPath = System.Web.HttpRuntime.AppDomainAppVirtualPath
+                    If (String.IsNullOrWhiteSpace(appPath)) Then
+                        appPath &= "/"
+                    End If
+                    ReportCenterAppURL = String.Format("{0}://{1}{2}", objRequest.Url.Scheme, objRequest.Url.Authority, appPath) & "/ReportCenter/Default.aspx"
+                End If
+            Else
+                ReportCenterAppURL = System.Web.HttpContext.Current.Session("ReportCenterURL")
+            End If
+        Else
+            Try
+                Dim objRequest = System.Web.HttpContext.Current.Request
+                Dim appPath = System.Web.HttpRuntime.AppDomainAppVirtualPath
+                If (String.IsNullOrWhiteSpace(appPath)) Then
+                    appPath &= "/"
+                End If
+                ReportCenterAppURL = String.Format("{0}://{1}{2}", objRequest.Url.Scheme, objRequest.Url.Authority, appPath) & "/ReportCenter/Default.aspx"
+            Catch ex As Exception
+            End Try
+            System.Web.HttpContext.Current.Session("ReportCenterURL") = gf_GetSettings("", "REPORTCENTER_URL", ReportCenterAppURL, "String")
+            If (System.Web.HttpContext.Current.Session("ReportCenterURL") = "") Then
+                Dim LandingPage As String = Nothing
+                LandingPage = ff_GetSettings("APPSETTINGS", "ReportCenterAppURL", System.Web.HttpContext.Current.Session("gs_SettingPath"))
+                If (LandingPage.Trim() <> "") Then
+                    ReportCenterAppURL = LandingPage
+                Else
+                    Dim objRequest = System.Web.HttpContext.Current.Request
+                    Dim appPath = System.Web.HttpRuntime.AppDomainAppVirtualPath
+                    If (String.IsNullOrWhiteSpace(appPath)) Then
+                        appPath &= "/"
+                    End If
+                    ReportCenterAppURL = String.Format("{0}://{1}{2}", objRequest.Url.Scheme, objRequest.Url.Authority, appPath) & "/ReportCenter/Default.aspx"
+                End If
+            Else
+                ReportCenterAppURL = System.Web.HttpContext.Current.Session("ReportCenterURL")
+            End If
+        End If
+        Return ReportCenterAppURL
+    End Function
+    Public Enum LandingModule
+        ContextReport
+        ReportCenter
+        Invoice
+        BulkInvoice
+        CustomInvoice
+        CustomReport
+    End Enum
+End Module
