@@ -1,0 +1,30 @@
+#!/bin/bash
+# Starts everything on 127.0.0.1: PostgreSQL, the SQL Server stand-in, the database (made from
+# the shipped scripts on the first start), the mail sink, and the three web applications on
+# Mono's FastCGI server behind nginx: 001 at /, 002 at /ReportCenter, 005 at /Admin.
+set -e
+. "$(dirname "$0")/env.sh"
+cd "$ROOT"
+mkdir -p "$AO_RUN"
+wait_port() { for _ in $(seq 1 120); do (exec 3<>"/dev/tcp/127.0.0.1/$1") 2>/dev/null && return 0; sleep 0.5; done; echo "port $1 did not open" >&2; return 1; }
+
+pg_ctlcluster 15 main start 2>/dev/null || true
+su postgres -c "psql -qc \"ALTER USER postgres PASSWORD 'postgres'\"" >/dev/null
+
+nohup dotnet stubs/TdsServer/bin/Release/net10.0/TdsServer.dll --port "$AO_TDS_PORT" > "$AO_RUN/tds.log" 2>&1 &
+echo $! > "$AO_RUN/tds.pid"
+wait_port "$AO_TDS_PORT"
+
+(cd run && mono MakeDatabase.exe "127.0.0.1,$AO_TDS_PORT" "$AO_DATABASE" "$AO_DB_USER" "$AO_DB_PASSWORD" \
+    "$ROOT/005_ArchiOfficeAdmin/src/Database_SQLScripts") | tee "$AO_RUN/makedb.log"
+
+apps="/:$ROOT/001_ArchiOffice/src,/ReportCenter:$ROOT/002_GalnoRix/src,/Admin:$ROOT/005_ArchiOfficeAdmin/src"
+nohup fastcgi-mono-server4 /applications="$apps" /socket="tcp:127.0.0.1:$AO_FCGI_PORT" > "$AO_RUN/fastcgi.log" 2>&1 &
+echo $! > "$AO_RUN/fastcgi.pid"
+wait_port "$AO_FCGI_PORT"
+
+sed -e "s#@RUN@#$AO_RUN#g" -e "s#@ROOT@#$ROOT#g" -e "s#@WEB_PORT@#$AO_WEB_PORT#g" -e "s#@FCGI_PORT@#$AO_FCGI_PORT#g" \
+    run/nginx.conf > "$AO_RUN/nginx.conf"
+nginx -c "$AO_RUN/nginx.conf"
+wait_port "$AO_WEB_PORT"
+echo "started: http://127.0.0.1:$AO_WEB_PORT/Default.aspx"
