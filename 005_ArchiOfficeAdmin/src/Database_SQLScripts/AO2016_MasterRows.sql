@@ -1,0 +1,140 @@
+-- Master rows for a new data file, run after AO2016_CreateTables.sql, batch by batch like it.
+-- Only the rows the code names by fixed id or reads as the firm's single settings row; the rest
+-- of the master data file cannot be read on this machine. minor_version 56 is the last schema
+-- patch the create-tables script already holds, so DeployDatabaseChanges runs none of them.
+INSERT INTO [ol_client] ([id], [ol_client_id], [company_name], [eo_version], [major_version], [minor_version], [flag_secure_login]) VALUES ('5A0C3B1E-7D2F-4C61-9E48-2B7F0D6A1C93', 1, N'', 0, 2016, 56, 0)
+GO
+INSERT INTO [user_table] ([user_id], [user_logon], [user_password], [is_active], [status], [is_licensed], [ol_client_id]) VALUES ('C1A5E2D4-3B6F-4A87-8D19-6E0F2B4C7A15', 'Admin', 'Admin', 1, 'Active', 1, 1)
+GO
+INSERT INTO [security_group] ([security_group_id], [name], [is_default], [ol_client_id], [sort_order]) VALUES ('00000001-0000-0000-0000-000000000000', N'Administrators', 0, 1, 1)
+GO
+INSERT INTO [security_group] ([security_group_id], [name], [is_default], [ol_client_id], [sort_order]) VALUES ('00000002-0000-0000-0000-000000000000', N'Standard Users', 1, 1, 2)
+GO
+INSERT INTO [security_group] ([security_group_id], [name], [is_default], [ol_client_id], [sort_order]) VALUES ('00000003-0000-0000-0000-000000000000', N'Limited Users', 0, 1, 3)
+GO
+INSERT INTO [security_privilege_category] ([security_privilege_category_id], [name]) VALUES ('00000001-0000-0000-0000-000000000000', N'System')
+GO
+INSERT INTO [security_privilege_category] ([security_privilege_category_id], [name]) VALUES ('00000002-0000-0000-0000-000000000000', N'Contacts')
+GO
+INSERT INTO [security_privilege_category] ([security_privilege_category_id], [name]) VALUES ('00000003-0000-0000-0000-000000000000', N'Documents')
+GO
+INSERT INTO [security_privilege_category] ([security_privilege_category_id], [name]) VALUES ('00000004-0000-0000-0000-000000000000', N'Calendar')
+GO
+INSERT INTO [security_privilege_category] ([security_privilege_category_id], [name]) VALUES ('00000005-0000-0000-0000-000000000000', N'Notes')
+GO
+INSERT INTO [security_privilege_category] ([security_privilege_category_id], [name]) VALUES ('00000006-0000-0000-0000-000000000000', N'Projects')
+GO
+INSERT INTO [security_privilege_category] ([security_privilege_category_id], [name]) VALUES ('00000007-0000-0000-0000-000000000000', N'Project Tasks')
+GO
+INSERT INTO [security_privilege_category] ([security_privilege_category_id], [name]) VALUES ('00000008-0000-0000-0000-000000000000', N'Billing & Payments')
+GO
+INSERT INTO [security_privilege_category] ([security_privilege_category_id], [name]) VALUES ('00000009-0000-0000-0000-000000000000', N'Reports')
+GO
+INSERT INTO [security_privilege_category] ([security_privilege_category_id], [name]) VALUES ('0000000A-0000-0000-0000-000000000000', N'Time & Expense')
+GO
+INSERT INTO [security_privilege_category] ([security_privilege_category_id], [name]) VALUES ('0000000B-0000-0000-0000-000000000000', N'RFIs')
+GO
+INSERT INTO [security_privilege_category] ([security_privilege_category_id], [name]) VALUES ('0000000C-0000-0000-0000-000000000000', N'Submittals')
+GO
+INSERT INTO [security_privilege_category] ([security_privilege_category_id], [name]) VALUES ('0000000D-0000-0000-0000-000000000000', N'Drawings')
+GO
+INSERT INTO [security_privilege_category] ([security_privilege_category_id], [name]) VALUES ('0000000E-0000-0000-0000-000000000000', N'Charts')
+GO
+INSERT INTO [security_privilege_category] ([security_privilege_category_id], [name]) VALUES ('0000000F-0000-0000-0000-000000000000', N'Preferances')
+GO
+INSERT INTO [event_type] ([event_type_id], [name], [sort_order]) VALUES ('00000001-0000-0000-0000-000000000000', N'Milestone', 1)
+GO
+INSERT INTO [event_type] ([event_type_id], [name], [sort_order]) VALUES ('00000002-0000-0000-0000-000000000000', N'Task', 2)
+GO
+INSERT INTO [event_type] ([event_type_id], [name], [sort_order]) VALUES ('00000003-0000-0000-0000-000000000000', N'Appointment', 3)
+GO
+INSERT INTO [event_type] ([event_type_id], [name], [sort_order]) VALUES ('00000004-0000-0000-0000-000000000000', N'Submittal', 4)
+GO
+INSERT INTO [event_type] ([event_type_id], [name], [sort_order]) VALUES ('00000005-0000-0000-0000-000000000000', N'RFI', 5)
+GO
+INSERT INTO [pref_project_types] ([pref_project_types_id], [description], [ol_client_id]) VALUES ('00000001-0000-0000-0000-000000000000', N'Billable', 1)
+GO
+INSERT INTO [pref_project_types] ([pref_project_types_id], [description], [ol_client_id]) VALUES ('00000002-0000-0000-0000-000000000000', N'RFP', 1)
+GO
+INSERT INTO [pref_document_type] ([pref_document_type_id], [ext_type]) VALUES ('00000008-0000-0000-0000-000000000000', NULL)
+GO
+INSERT INTO [pref_document_type] ([pref_document_type_id], [ext_type]) VALUES ('00000016-0000-0000-0000-000000000000', N'folder')
+GO
+INSERT INTO [pref_document_type] ([pref_document_type_id], [ext_type]) VALUES ('00000017-0000-0000-0000-000000000000', NULL)
+GO
+INSERT INTO [pref_communication_types] ([communication_type_id], [description], [system_type_id], [is_system_type], [addflag], [ol_client_id], [sort_order]) VALUES ('00000002-0000-0000-0000-000000000000', N'E-mail', 2, 1, 1, 1, 1)
+GO
+INSERT INTO [value_lists] ([vl_id], [ol_client_id], [description]) VALUES (3, 1, NULL)
+GO
+INSERT INTO [value_lists] ([vl_id], [ol_client_id], [description]) VALUES (4, 1, NULL)
+GO
+INSERT INTO [value_lists] ([vl_id], [ol_client_id], [description]) VALUES (5, 1, NULL)
+GO
+INSERT INTO [value_lists] ([vl_id], [ol_client_id], [description]) VALUES (6, 1, NULL)
+GO
+INSERT INTO [value_lists] ([vl_id], [ol_client_id], [description]) VALUES (7, 1, NULL)
+GO
+INSERT INTO [value_lists] ([vl_id], [ol_client_id], [description]) VALUES (11, 1, NULL)
+GO
+INSERT INTO [value_lists] ([vl_id], [ol_client_id], [description]) VALUES (12, 1, NULL)
+GO
+INSERT INTO [value_lists] ([vl_id], [ol_client_id], [description]) VALUES (14, 1, NULL)
+GO
+INSERT INTO [value_lists] ([vl_id], [ol_client_id], [description]) VALUES (15, 1, NULL)
+GO
+INSERT INTO [value_lists] ([vl_id], [ol_client_id], [description]) VALUES (16, 1, NULL)
+GO
+INSERT INTO [value_lists] ([vl_id], [ol_client_id], [description]) VALUES (17, 1, NULL)
+GO
+INSERT INTO [value_lists] ([vl_id], [ol_client_id], [description]) VALUES (19, 1, NULL)
+GO
+INSERT INTO [value_lists] ([vl_id], [ol_client_id], [description]) VALUES (20, 1, NULL)
+GO
+INSERT INTO [value_lists] ([vl_id], [ol_client_id], [description]) VALUES (21, 1, NULL)
+GO
+INSERT INTO [value_lists] ([vl_id], [ol_client_id], [description]) VALUES (22, 1, NULL)
+GO
+INSERT INTO [value_lists] ([vl_id], [ol_client_id], [description]) VALUES (23, 1, NULL)
+GO
+INSERT INTO [value_lists] ([vl_id], [ol_client_id], [description]) VALUES (24, 1, NULL)
+GO
+INSERT INTO [value_lists] ([vl_id], [ol_client_id], [description]) VALUES (27, 1, 'RFI Status')
+GO
+INSERT INTO [value_lists_values] ([vl_values_id], [sort_order], [description], [ol_client_id], [vl_id]) VALUES ('E3B0A6C2-1F4D-4B7A-9C58-0D2E6F8A4B11', 1, 'Open', 1, 27)
+GO
+INSERT INTO [value_lists_values] ([vl_values_id], [sort_order], [description], [ol_client_id], [vl_id]) VALUES ('E3B0A6C2-1F4D-4B7A-9C58-0D2E6F8A4B12', 2, 'Closed', 1, 27)
+GO
+INSERT INTO [chart] ([chart_id], [chart_name]) VALUES ('1987C174-A270-481B-851C-950A984BC779', N'Realisation')
+GO
+INSERT INTO [chart] ([chart_id], [chart_name]) VALUES ('281CD783-2A42-4F31-ADAB-7F29CC6C61CA', N'Time & Expense')
+GO
+INSERT INTO [chart] ([chart_id], [chart_name]) VALUES ('3B3B98B5-875A-40C0-8699-CFB5E29BA0A7', N'Accounts Receivable')
+GO
+INSERT INTO [chart] ([chart_id], [chart_name]) VALUES ('8F517A2F-664D-493F-8126-39B14DEEB9BE', N'Human Resources')
+GO
+INSERT INTO [chart] ([chart_id], [chart_name]) VALUES ('969EA518-5D3C-4FC1-AAF7-629D435A1206', N'Profitability')
+GO
+INSERT INTO [chart] ([chart_id], [chart_name]) VALUES ('DE8315BC-5331-4B88-BAF3-D5A51A4C8D3D', N'Invoicing')
+GO
+INSERT INTO [chart] ([chart_id], [chart_name]) VALUES ('C369D719-AC6D-4004-96A3-5DE1B76E67B6', N'Payments')
+GO
+INSERT INTO [home_master] ([home_master_id], [form_name], [description]) VALUES ('7B2E4D10-0000-4000-8000-000000000001', N'Dashboard', N'Dashboard')
+GO
+INSERT INTO [home_master] ([home_master_id], [form_name], [description]) VALUES ('7B2E4D10-0000-4000-8000-000000000002', N'News', N'News')
+GO
+INSERT INTO [home_master] ([home_master_id], [form_name], [description]) VALUES ('7B2E4D10-0000-4000-8000-000000000003', N'TimeExpense', N'TimeExpense')
+GO
+INSERT INTO [home_master] ([home_master_id], [form_name], [description]) VALUES ('7B2E4D10-0000-4000-8000-000000000004', N'Appointments', N'Appointments')
+GO
+INSERT INTO [home_master] ([home_master_id], [form_name], [description]) VALUES ('7B2E4D10-0000-4000-8000-000000000005', N'ToDo', N'ToDo')
+GO
+INSERT INTO [home_master] ([home_master_id], [form_name], [description]) VALUES ('7B2E4D10-0000-4000-8000-000000000006', N'Invoicing', N'Invoicing')
+GO
+INSERT INTO [home_master] ([home_master_id], [form_name], [description]) VALUES ('7B2E4D10-0000-4000-8000-000000000007', N'Profitability', N'Profitability')
+GO
+INSERT INTO [preferences_locale] ([preferences_locale_id], [ol_client_id], [currency_locale], [date_format], [time_format], [contact_name_display_format], [user_name_display_format], [flag_use_no_phone_format], [flag_show_currency_to_right]) VALUES ('2D8F6A31-5C47-4E29-B0D3-8A1F7C6E5B24', 1, 'en-US', 'MM/dd/yyyy', 'hh:mm tt', N'{firstname} {lastname}', N'{firstname} {lastname}', 1, 0)
+GO
+INSERT INTO [preferences] ([pref_id], [ol_client_id], [preferences_locale_id]) VALUES ('6F1C9E47-2A83-4D5B-9E06-C4B7A2D81F35', 1, '2D8F6A31-5C47-4E29-B0D3-8A1F7C6E5B24')
+GO
+INSERT INTO [invoice_defaults] ([invoice_defaults_id], [ol_client_id]) VALUES ('9A4D2C68-E1B5-4F73-8A20-5D6C3B9E0F47', 1)
+GO
