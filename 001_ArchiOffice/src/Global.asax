@@ -1,0 +1,1 @@
+<%@ Application Inherits="ArchiOffice.Global_asax" %>
