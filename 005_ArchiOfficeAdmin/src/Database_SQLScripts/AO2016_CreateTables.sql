@@ -1,7 +1,7 @@
 -- Create-tables script for a new data file. frmNewdatabase (005) runs it through
 -- AONewDB.gf_CreateTables (006), which splits it into batches on the lines between them and runs
 -- each batch in order. Every table and column that the code reads or writes, with the types the
--- code implies; keys as the code uses them. The event_temp batch runs only in conversion mode.
+-- code implies; keys as the code uses them. The batch of the event copy table runs only in conversion mode.
 -- The procedures at the end are the ones the code calls by name.
 CREATE TABLE [dbo].[account_code] (
 	[account_code_id] uniqueidentifier NOT NULL,

@@ -1,0 +1,506 @@
+// SQL Server stand-in for this machine: rewrites one T-SQL statement into PostgreSQL.
+using System.Text;
+
+namespace TdsServer;
+
+class Rewriter
+{
+    public Func<string, string> VarRef = v => throw new Exception("Must declare the scalar variable \"" + v + "\".");
+    public List<string> After = new();                      // statements to run after the main one (COMMENT ON ...)
+    public Dictionary<string, string> Aliases = new();      // lower -> alias as written
+
+    static readonly HashSet<string> Hints = new(StringComparer.OrdinalIgnoreCase)
+    { "NOLOCK", "HOLDLOCK", "TABLOCKX", "TABLOCK", "ROWLOCK", "UPDLOCK", "READPAST", "PAGLOCK", "XLOCK", "READUNCOMMITTED", "READCOMMITTED", "SERIALIZABLE", "REPEATABLEREAD", "NOWAIT", "INDEX" };
+    static readonly HashSet<string> NotAlias = new(StringComparer.OrdinalIgnoreCase)
+    { "INNER", "LEFT", "RIGHT", "FULL", "OUTER", "CROSS", "JOIN", "ON", "WHERE", "WITH", "GROUP", "ORDER", "HAVING", "UNION", "SET", "AS" };
+
+    // ---------------- statement level ----------------
+    public string Statement(List<Tok> t)
+    {
+        t = StripDbo(t);
+        if (t.Count == 0) return "";
+        var w0 = t[0];
+        if (w0.Is("CREATE") && t.Count > 2 && t[1].Is("TABLE")) return CreateTable(t);
+        if (w0.Is("CREATE") && t.Exists(x => x.Is("INDEX"))) return CreateIndex(t);
+        if (w0.Is("ALTER") && t.Count > 2 && t[1].Is("TABLE")) return AlterTable(t);
+        if (w0.Is("DROP") && t.Count > 2 && t[1].Is("INDEX"))
+        {
+            // DROP INDEX name ON table | DROP INDEX table.name
+            string name = t.Count > 4 && t[3].K == TK.Dot && !t[3 - 1].Is("ON") ? t[4].T : t[2].T;
+            return "DROP INDEX IF EXISTS " + Ident(name);
+        }
+        if (w0.Is("UPDATE")) return Update(t);
+        if (w0.Is("DELETE")) return Delete(t);
+        if (w0.Is("INSERT") && t.Count > 1 && !t[1].Is("INTO")) { t = new List<Tok>(t); t.Insert(1, new Tok(TK.Word, "INTO")); }
+        if (w0.Is("WITH") && t.Count > 1 && !t[1].Is("RECURSIVE"))
+        {
+            // a CTE that names itself in its body needs RECURSIVE
+            string name = t[1].T;
+            bool rec = false;
+            for (int i = 2; i < t.Count; i++)
+                if (t[i].K == TK.Group && i > 0 && (t[i - 1].Is("AS")) && Mentions(t[i].Kids, name)) rec = true;
+            if (rec) return "WITH RECURSIVE " + Emit(t.GetRange(1, t.Count - 1));
+        }
+        return Emit(t);
+    }
+
+    static bool Mentions(List<Tok> ts, string name)
+    {
+        foreach (var x in ts)
+        {
+            if (x.IsIdent && x.T.Equals(name, StringComparison.OrdinalIgnoreCase)) return true;
+            if (x.K == TK.Group && Mentions(x.Kids, name)) return true;
+        }
+        return false;
+    }
+
+    static List<Tok> StripDbo(List<Tok> t)
+    {
+        var r = new List<Tok>();
+        for (int i = 0; i < t.Count; i++)
+        {
+            if (t[i].IsIdent && t[i].T.Equals("dbo", StringComparison.OrdinalIgnoreCase) && i + 1 < t.Count && t[i + 1].K == TK.Dot) { i++; continue; }
+            if (t[i].K == TK.Group) { r.Add(Tok.Grp(StripDbo(t[i].Kids))); continue; }
+            r.Add(t[i]);
+        }
+        return r;
+    }
+
+    public static string Ident(string name)
+    {
+        name = name.ToLowerInvariant();
+        bool plain = name.Length > 0 && (char.IsLetter(name[0]) || name[0] == '_') && name.All(c => char.IsLetterOrDigit(c) || c == '_');
+        return plain && !Reserved.Contains(name) ? name : "\"" + name.Replace("\"", "\"\"") + "\"";
+    }
+
+    static readonly HashSet<string> Reserved = new(StringComparer.OrdinalIgnoreCase)
+    {
+        "all","analyse","analyze","and","any","array","as","asc","asymmetric","both","case","cast","check","collate","column","constraint","create",
+        "current_catalog","current_date","current_role","current_time","current_timestamp","current_user","default","deferrable","desc","distinct","do",
+        "else","end","except","false","fetch","for","foreign","from","grant","group","having","in","initially","intersect","into","lateral","leading",
+        "limit","localtime","localtimestamp","not","null","offset","on","only","or","order","placing","primary","references","returning","select",
+        "session_user","some","symmetric","table","then","to","trailing","true","union","unique","user","using","variadic","when","where","window","with",
+        "authorization","binary","collation","concurrently","cross","freeze","full","ilike","inner","is","isnull","join","left","like","natural","notnull",
+        "outer","overlaps","right","similar","tablesample","verbose"
+    };
+
+    // ---------------- types ----------------
+    /// <summary>Maps a T-SQL type at t[i] (word plus optional arg group) to (PostgreSQL type, declared T-SQL type).</summary>
+    public static (string pg, string decl) MapType(List<Tok> t, ref int i)
+    {
+        string name = t[i].T.ToLowerInvariant(); i++;
+        string args = "";
+        if (i < t.Count && t[i].K == TK.Group) { args = string.Join("", t[i].Kids.Select(k => k.T.ToLowerInvariant())); i++; }
+        string decl = args.Length > 0 ? name + "(" + args + ")" : name;
+        string pg = name switch
+        {
+            "uniqueidentifier" => "uuid",
+            "nvarchar" or "varchar" or "nchar" or "char" or "sysname" or "ntext" or "text" or "xml" or "character" => "citext",
+            "int" or "integer" => "integer",
+            "bigint" => "bigint",
+            "smallint" or "tinyint" or "bit" => "smallint",
+            "float" => args.Length > 0 && int.TryParse(args, out var fp) && fp <= 24 ? "real" : "double precision",
+            "real" => "real",
+            "decimal" or "numeric" => args.Length > 0 ? "numeric(" + args + ")" : "numeric(18,0)",
+            "money" => "numeric(19,4)",
+            "smallmoney" => "numeric(10,4)",
+            "datetime" or "smalldatetime" or "datetime2" or "datetimeoffset" => "timestamp(3)",
+            "date" => "date",
+            "time" => "time",
+            "image" or "varbinary" or "binary" or "timestamp" or "rowversion" => "bytea",
+            _ => "text"
+        };
+        return (pg, decl);
+    }
+
+    // ---------------- DDL ----------------
+    string CreateTable(List<Tok> t)
+    {
+        // CREATE TABLE name ( defs ) [ON x] [TEXTIMAGE_ON x]
+        int gi = t.FindIndex(x => x.K == TK.Group);
+        string table = IdentOf(t.GetRange(2, gi - 2));
+        var defs = Split(t[gi].Kids);
+        var outDefs = new List<string>();
+        foreach (var d in defs)
+        {
+            if (d.Count == 0) continue;
+            if (d[0].Is("CONSTRAINT") || d[0].Is("PRIMARY") || d[0].Is("UNIQUE") || d[0].Is("FOREIGN") || d[0].Is("CHECK"))
+                outDefs.Add(Constraint(d));
+            else
+                outDefs.Add(ColumnDef(table, d));
+        }
+        return "CREATE TABLE " + table + " (" + string.Join(", ", outDefs) + ")";
+    }
+
+    string IdentOf(List<Tok> t) => string.Join(".", t.Where(x => x.IsIdent).Select(x => Ident(x.T)));
+
+    string ColumnDef(string table, List<Tok> d)
+    {
+        string col = Ident(d[0].T);
+        int i = 1;
+        string pg = "text", decl = "text";
+        if (i < d.Count && d[i].IsIdent && !d[i].Is("AS")) (pg, decl) = MapType(d, ref i);
+        var sb = new StringBuilder(col + " " + pg);
+        var rest = new List<Tok>();
+        for (; i < d.Count; i++)
+        {
+            var x = d[i];
+            if (x.Is("IDENTITY")) { if (i + 1 < d.Count && d[i + 1].K == TK.Group) i++; rest.Add(Tok.Raw("GENERATED BY DEFAULT AS IDENTITY")); decl += " identity"; continue; }
+            if (x.Is("ROWGUIDCOL") || x.Is("SPARSE") || x.Is("CLUSTERED") || x.Is("NONCLUSTERED")) continue;
+            if (x.Is("COLLATE")) { i++; continue; }
+            if (x.Is("NOT") && i + 2 < d.Count && d[i + 1].Is("FOR") && d[i + 2].Is("REPLICATION")) { i += 2; continue; }
+            rest.Add(x);
+        }
+        if (rest.Count > 0) sb.Append(' ').Append(Emit(rest));
+        After.Add("COMMENT ON COLUMN " + table + "." + col + " IS '" + (decl + "|" + d[0].T).Replace("'", "''") + "'");
+        return sb.ToString();
+    }
+
+    string Constraint(List<Tok> d)
+    {
+        var r = new List<Tok>();
+        for (int i = 0; i < d.Count; i++)
+        {
+            var x = d[i];
+            if (x.Is("CLUSTERED") || x.Is("NONCLUSTERED")) continue;
+            if (x.Is("WITH") && i + 1 < d.Count && d[i + 1].K == TK.Group) { i++; continue; }
+            if (x.Is("ON") && i + 1 < d.Count && !d[i + 1].Is("DELETE") && !d[i + 1].Is("UPDATE")) { i++; continue; }
+            if (x.Is("NOT") && i + 2 < d.Count && d[i + 1].Is("FOR")) { i += 2; continue; }
+            if (x.K == TK.Group && r.Count > 0 && (r[^1].Is("KEY") || r[^1].Is("UNIQUE")))
+            { r.Add(Tok.Grp(x.Kids.Where(k => !k.Is("ASC") && !k.Is("DESC")).ToList())); continue; }
+            r.Add(x);
+        }
+        return Emit(r);
+    }
+
+    static List<List<Tok>> Split(List<Tok> t)
+    {
+        var r = new List<List<Tok>> { new List<Tok>() };
+        foreach (var x in t) { if (x.K == TK.Comma) r.Add(new List<Tok>()); else r[^1].Add(x); }
+        return r;
+    }
+
+    string CreateIndex(List<Tok> t)
+    {
+        var r = new List<Tok>();
+        for (int i = 0; i < t.Count; i++)
+        {
+            var x = t[i];
+            if (x.Is("CLUSTERED") || x.Is("NONCLUSTERED")) continue;
+            if (x.Is("WITH") && i + 1 < t.Count && t[i + 1].K == TK.Group) { i++; continue; }
+            if (x.Is("INCLUDE") && i + 1 < t.Count && t[i + 1].K == TK.Group) { i++; continue; }
+            if (x.Is("ON") && r.Exists(y => y.K == TK.Group)) { i++; continue; }
+            if (x.K == TK.Group) { r.Add(Tok.Grp(x.Kids.Where(k => !k.Is("ASC")).ToList())); continue; }
+            r.Add(x);
+        }
+        return Emit(r);
+    }
+
+    string AlterTable(List<Tok> t)
+    {
+        int i = 2;
+        var nameToks = new List<Tok>();
+        while (i < t.Count && (t[i].IsIdent || t[i].K == TK.Dot) && !t[i].Is("ADD") && !t[i].Is("DROP") && !t[i].Is("ALTER") && !t[i].Is("WITH") && !t[i].Is("CHECK") && !t[i].Is("NOCHECK"))
+            nameToks.Add(t[i++]);
+        string table = IdentOf(nameToks);
+        if (i < t.Count && t[i].Is("WITH")) i += 2;              // WITH CHECK / WITH NOCHECK
+        if (i < t.Count && (t[i].Is("CHECK") || t[i].Is("NOCHECK"))) return "";
+        if (i >= t.Count) return "";
+        var rest = t.GetRange(i + 1, t.Count - i - 1);
+        if (t[i].Is("ADD"))
+        {
+            var parts = new List<string>();
+            foreach (var d in Split(rest))
+            {
+                if (d.Count == 0) continue;
+                if (d[0].Is("CONSTRAINT") && d.Count > 2 && d[2].Is("DEFAULT"))
+                {
+                    // CONSTRAINT [DF_x] DEFAULT (v) FOR [col]
+                    int f = d.FindIndex(x => x.Is("FOR"));
+                    parts.Add("ALTER COLUMN " + Ident(d[f + 1].T) + " SET DEFAULT " + Emit(d.GetRange(3, f - 3)));
+                }
+                else if (d[0].Is("CONSTRAINT") || d[0].Is("PRIMARY") || d[0].Is("UNIQUE") || d[0].Is("FOREIGN") || d[0].Is("CHECK"))
+                    parts.Add("ADD " + Constraint(d));
+                else
+                    parts.Add("ADD COLUMN " + ColumnDef(table, d));
+            }
+            return "ALTER TABLE " + table + " " + string.Join(", ", parts);
+        }
+        if (t[i].Is("ALTER") && rest.Count > 1 && rest[0].Is("COLUMN"))
+        {
+            int j = 2;
+            string col = Ident(rest[1].T);
+            var (pg, decl) = MapType(rest, ref j);
+            bool notNull = rest.Skip(j).Any(x => x.Is("NOT"));
+            After.Add("COMMENT ON COLUMN " + table + "." + col + " IS '" + decl + "'");
+            return "ALTER TABLE " + table + " ALTER COLUMN " + col + " TYPE " + pg + " USING " + col + "::" + pg + ", ALTER COLUMN " + col + (notNull ? " SET NOT NULL" : " DROP NOT NULL");
+        }
+        if (t[i].Is("DROP"))
+        {
+            var d = rest.Where(x => !x.Is("COLUMN") && !x.Is("CONSTRAINT")).ToList();
+            bool constraint = rest.Count > 0 && rest[0].Is("CONSTRAINT");
+            return "ALTER TABLE " + table + " " + string.Join(", ", Split(d).Where(x => x.Count > 0).Select(x => (constraint ? "DROP CONSTRAINT IF EXISTS " : "DROP COLUMN ") + Ident(x[0].T)));
+        }
+        return "ALTER TABLE " + table + " " + Emit(t.GetRange(i, t.Count - i));
+    }
+
+    // ---------------- UPDATE / DELETE with FROM ----------------
+    string Update(List<Tok> t)
+    {
+        int s = t.FindIndex(x => x.Is("SET"));
+        if (s < 0) return Emit(t);
+        int f = IndexAt(t, "FROM", s), w = IndexAt(t, "WHERE", s);
+        if (f >= 0 && w >= 0 && w < f) f = -1;
+        string target = t[1].T;
+        var setToks = t.GetRange(s + 1, (f >= 0 ? f : w >= 0 ? w : t.Count) - s - 1);
+        var sets = Split(setToks).Select(a =>
+        {
+            int eq = a.FindIndex(x => x.K == TK.Op && x.T == "=");
+            if (eq <= 0) return Emit(a);
+            var lhs = a.GetRange(0, eq);
+            string col = Ident(lhs.Last(x => x.IsIdent).T);
+            return col + " = " + Emit(a.GetRange(eq + 1, a.Count - eq - 1));
+        });
+        string setSql = string.Join(", ", sets);
+        string where = w >= 0 ? Emit(t.GetRange(w + 1, t.Count - w - 1)) : null;
+        if (f < 0)
+            return "UPDATE " + Emit(t.GetRange(1, s - 1)) + " SET " + setSql + (where != null ? " WHERE " + where : "");
+        var from = t.GetRange(f + 1, (w >= 0 ? w : t.Count) - f - 1);
+        var (real, refName) = FindTarget(from, target);
+        if (real == null)
+            return "UPDATE " + Emit(t.GetRange(1, s - 1)) + " SET " + setSql + " FROM " + Emit(from) + (where != null ? " WHERE " + where : "");
+        var flat = FlattenInner(from, target);
+        if (flat != null)
+        {
+            var (head, rest, conds) = flat.Value;
+            if (where != null) conds.Add("(" + where + ")");
+            return "UPDATE " + head + " SET " + setSql + (rest.Length > 0 ? " FROM " + rest : "") + (conds.Count > 0 ? " WHERE " + string.Join(" AND ", conds) : "");
+        }
+        return "UPDATE " + Ident(real) + " AS tds_u SET " + setSql + " FROM " + Emit(from) + " WHERE " + (where != null ? "(" + where + ") AND " : "") + "tds_u.ctid = " + Ident(refName) + ".ctid";
+    }
+
+    string Delete(List<Tok> t)
+    {
+        int i = 1;
+        if (i < t.Count && t[i].Is("FROM")) i++;
+        string target = t[i].T;
+        int f = IndexAt(t, "FROM", i + 1), w = IndexAt(t, "WHERE", i + 1);
+        if (f >= 0 && w >= 0 && w < f) f = -1;
+        string where = w >= 0 ? Emit(t.GetRange(w + 1, t.Count - w - 1)) : null;
+        if (f < 0)
+            return "DELETE FROM " + Emit(t.GetRange(i, (w >= 0 ? w : t.Count) - i)) + (where != null ? " WHERE " + where : "");
+        var from = t.GetRange(f + 1, (w >= 0 ? w : t.Count) - f - 1);
+        var (real, refName) = FindTarget(from, target);
+        if (real == null) real = refName = target;
+        var flat = FlattenInner(from, target);
+        if (flat != null)
+        {
+            var (head, rest, conds) = flat.Value;
+            if (where != null) conds.Add("(" + where + ")");
+            return "DELETE FROM " + head + (rest.Length > 0 ? " USING " + rest : "") + (conds.Count > 0 ? " WHERE " + string.Join(" AND ", conds) : "");
+        }
+        return "DELETE FROM " + Ident(real) + " AS tds_u USING " + Emit(from) + " WHERE " + (where != null ? "(" + where + ") AND " : "") + "tds_u.ctid = " + Ident(refName) + ".ctid";
+    }
+
+    /// <summary>FROM target [alias] {INNER JOIN x ON c | , x}... as (target [AS alias], "x, y", [c...]); null when another join kind is used.</summary>
+    (string head, string rest, List<string> conds)? FlattenInner(List<Tok> from, string target)
+    {
+        var items = new List<List<Tok>> { new() };
+        var conds = new List<string>();
+        List<Tok> cond = null;
+        for (int i = 0; i < from.Count; i++)
+        {
+            var x = from[i];
+            if (x.Is("LEFT") || x.Is("RIGHT") || x.Is("FULL") || x.Is("CROSS") || x.Is("OUTER") || x.Is("APPLY")) return null;
+            if (x.Is("INNER")) continue;
+            if (x.Is("JOIN") || x.K == TK.Comma) { if (cond != null) conds.Add("(" + Emit(cond) + ")"); cond = null; items.Add(new List<Tok>()); continue; }
+            if (x.Is("ON") && cond == null) { cond = new List<Tok>(); continue; }
+            if (cond != null) cond.Add(x); else items[^1].Add(x);
+        }
+        if (cond != null) conds.Add("(" + Emit(cond) + ")");
+        var first = items[0].Where(x => !x.Is("AS") && !x.Is("WITH") && x.K != TK.Group).ToList();
+        if (first.Count == 0 || !first[0].IsIdent) return null;
+        bool isTarget = first[0].T.Equals(target, StringComparison.OrdinalIgnoreCase) || (first.Count > 1 && first[1].T.Equals(target, StringComparison.OrdinalIgnoreCase));
+        if (!isTarget) return null;
+        string head = Ident(first[0].T) + (first.Count > 1 ? " AS " + Ident(first[1].T) : "");
+        return (head, string.Join(", ", items.Skip(1).Select(Emit)), conds);
+    }
+
+    static int IndexAt(List<Tok> t, string word, int start)
+    {
+        for (int i = start; i < t.Count; i++) if (t[i].Is(word)) return i;
+        return -1;
+    }
+
+    static (string real, string refName) FindTarget(List<Tok> from, string target)
+    {
+        bool itemStart = true;
+        for (int i = 0; i < from.Count; i++)
+        {
+            var x = from[i];
+            if (x.K == TK.Comma || x.Is("JOIN")) { itemStart = true; continue; }
+            if (!itemStart) continue;
+            itemStart = false;
+            if (!x.IsIdent) continue;
+            string name = x.T; int j = i + 1;
+            if (j < from.Count && from[j].Is("AS")) j++;
+            string alias = null;
+            if (j < from.Count && from[j].IsIdent && !NotAlias.Contains(from[j].T)) alias = from[j].T;
+            if (name.Equals(target, StringComparison.OrdinalIgnoreCase) || (alias != null && alias.Equals(target, StringComparison.OrdinalIgnoreCase)))
+                return (name, alias ?? name);
+        }
+        return (null, null);
+    }
+
+    // ---------------- expressions ----------------
+    public string Emit(List<Tok> t)
+    {
+        var o = new List<string>();
+        string pendingLimit = null;
+        bool selectList = false;
+        for (int i = 0; i < t.Count; i++)
+        {
+            var x = t[i];
+            var next = i + 1 < t.Count ? t[i + 1] : null;
+            switch (x.K)
+            {
+                case TK.Word:
+                    {
+                        string lw = x.Lower;
+                        if (lw == "select")
+                        {
+                            o.Add("select"); selectList = true;
+                            if (next != null && (next.Is("DISTINCT") || next.Is("ALL"))) { o.Add(next.Lower); i++; next = i + 1 < t.Count ? t[i + 1] : null; }
+                            if (next != null && next.Is("TOP") && i + 2 < t.Count)
+                            {
+                                var n = t[i + 2];
+                                pendingLimit = n.K == TK.Group ? Emit(n.Kids) : n.K == TK.Var ? VarRef(n.T) : n.T;
+                                i += 2;
+                                if (i + 1 < t.Count && t[i + 1].Is("PERCENT")) i++;
+                            }
+                            continue;
+                        }
+                        if (lw is "from" or "where" or "into" or "group" or "order" or "having") selectList = false;
+                        if (lw is "union" or "except" or "intersect")
+                        {
+                            if (pendingLimit != null) { o.Add("limit " + pendingLimit); pendingLimit = null; }
+                            o.Add(lw); continue;
+                        }
+                        if (lw == "with" && next != null && next.K == TK.Group && next.Kids.Count > 0 && Hints.Contains(next.Kids[0].T)) { i++; continue; }
+                        if (lw == "as" && next != null && (next.K == TK.Str || next.IsIdent))
+                        {
+                            if (selectList || next.K == TK.Str) Aliases[next.T.ToLowerInvariant()] = next.T;
+                            o.Add("as"); o.Add(Ident(next.T)); i++; continue;
+                        }
+                        if (next != null && next.K == TK.Group)
+                        {
+                            var fn = Func(lw, next.Kids, t, ref i);
+                            if (fn != null) { o.Add(fn); continue; }
+                        }
+                        o.Add(lw == "dbo" ? "public" : Reserved.Contains(lw) || !IsPlain(lw) ? lw : lw);
+                        continue;
+                    }
+                case TK.QIdent: o.Add("\"" + x.T.ToLowerInvariant().Replace("\"", "\"\"") + "\""); continue;
+                case TK.Str:
+                    {
+                        var prev = i > 0 ? t[i - 1] : null;
+                        bool aliasPos = selectList && prev != null && !(i > 1 && t[i - 2].Is("TOP")) && (next == null || next.K == TK.Comma || next.Is("FROM") || next.Is("INTO"))
+                            && (prev.K == TK.QIdent || prev.K == TK.Group || prev.K == TK.Num || (prev.K == TK.Word && (prev.Is("END") || !Reserved.Contains(prev.T) && !prev.Is("SELECT") && !prev.Is("DISTINCT") && !prev.Is("THEN") && !prev.Is("ELSE") && !prev.Is("WHEN"))));
+                        if (aliasPos) { Aliases[x.T.ToLowerInvariant()] = x.T; o.Add(Ident(x.T)); continue; }
+                        o.Add("'" + x.T.Replace("'", "''") + "'"); continue;
+                    }
+                case TK.Var:
+                    {
+                        string lv = x.T.ToLowerInvariant();
+                        if (lv == "@@identity") { o.Add("lastval()"); continue; }
+                        if (lv == "@@rowcount" || lv == "@@error" || lv == "@@trancount") { o.Add(VarRef(lv)); continue; }
+                        o.Add(VarRef(x.T)); continue;
+                    }
+                case TK.Group: o.Add("(" + Emit(x.Kids) + ")"); continue;
+                case TK.Dot:
+                    if (o.Count > 0 && next != null) { o[^1] += "." + (next.K == TK.QIdent ? "\"" + next.T.ToLowerInvariant() + "\"" : next.K == TK.Word ? next.Lower : next.T); i++; continue; }
+                    o.Add("."); continue;
+                case TK.Semi: continue;
+                default: o.Add(x.T); continue;
+            }
+        }
+        if (pendingLimit != null) o.Add("limit " + pendingLimit);
+        return string.Join(" ", o);
+    }
+
+    static bool IsPlain(string s) => s.All(c => char.IsLetterOrDigit(c) || c == '_');
+
+    static string DatePart(Tok p) => "'" + p.T.ToLowerInvariant().Replace("'", "") + "'";
+
+    string DateArg(List<Tok> a) => a.Count == 1 && a[0].K == TK.Num && a[0].T == "0" ? "'1900-01-01'::timestamp" : a.Count == 1 && a[0].K == TK.Str ? "tsql_todatetime(" + Emit(a) + ", 0)" : Emit(a);
+
+    /// <summary>T-SQL functions whose syntax or meaning PostgreSQL lacks; null = emit as written.</summary>
+    string Func(string name, List<Tok> kids, List<Tok> t, ref int i)
+    {
+        var args = Split(kids);
+        switch (name)
+        {
+            case "isnull":
+                i++;
+                if (args.Count == 2 && args[1].Count == 1 && args[1][0].K == TK.Str && args[1][0].T == "")
+                    return "coalesce(" + Emit(args[0]) + ", tsql_blank(" + Emit(args[0]) + "))";
+                return "coalesce(" + Emit(kids) + ")";
+            case "getdate": case "getutcdate": case "sysdatetime": i++; return name == "getutcdate" ? "(getdate() at time zone 'UTC')" : "getdate()";
+            case "scope_identity": i++; return "lastval()";
+            case "newid": i++; return "gen_random_uuid()";
+            case "dateadd": i++; return "tsql_dateadd(" + DatePart(args[0][0]) + ", " + Emit(args[1]) + ", " + DateArg(args[2]) + ")";
+            case "datediff": i++; return "tsql_datediff(" + DatePart(args[0][0]) + ", " + DateArg(args[1]) + ", " + DateArg(args[2]) + ")";
+            case "datepart": i++; return "tsql_datepart(" + DatePart(args[0][0]) + ", " + DateArg(args[1]) + ")";
+            case "datename": i++; return "tsql_datename(" + DatePart(args[0][0]) + ", " + DateArg(args[1]) + ")";
+            case "count":
+                {
+                    i++;
+                    string s = "count(" + Emit(kids) + ")";
+                    if (i + 2 < t.Count && t[i + 1].Is("OVER") && t[i + 2].K == TK.Group) { s += " over (" + Emit(t[i + 2].Kids) + ")"; i += 2; }
+                    return "(" + s + ")::int";
+                }
+            case "convert":
+                {
+                    i++;
+                    int j = 0;
+                    var typeToks = args[0];
+                    string style = args.Count > 2 ? Emit(args[2]) : "0";
+                    return Conv(typeToks, ref j, Emit(args[1]), style);
+                }
+            case "cast":
+                {
+                    i++;
+                    int a = kids.FindLastIndex(k => k.Is("AS"));
+                    int j = a + 1;
+                    return Conv(kids, ref j, Emit(kids.GetRange(0, a)), "0");
+                }
+        }
+        return null;
+    }
+
+    string Conv(List<Tok> typeToks, ref int j, string expr, string style)
+    {
+        string tname = typeToks[j].T.ToLowerInvariant();
+        string targ = j + 1 < typeToks.Count && typeToks[j + 1].K == TK.Group ? string.Join("", typeToks[j + 1].Kids.Select(k => k.T.ToLowerInvariant())) : null;
+        var (pg, _) = MapType(typeToks, ref j);
+        switch (tname)
+        {
+            case "varchar": case "nvarchar": case "char": case "nchar": case "text": case "ntext": case "sysname":
+                {
+                    string s = "tsql_tochar(" + expr + ", " + style + ")";
+                    if (targ == null && tname is "varchar" or "nvarchar" or "char" or "nchar") targ = "30";
+                    if (targ != null && targ != "max") s = "left(" + s + ", " + targ + ")";
+                    return "(" + s + ")::citext";
+                }
+            case "datetime": case "smalldatetime": case "datetime2":
+                return "tsql_todatetime(" + expr + ", " + style + ")";
+            case "date":
+                return "tsql_todatetime(" + expr + ", " + style + ")::date";
+            case "bit":
+                return "((" + expr + ")::int <> 0)";
+            case "int": case "integer": case "bigint": case "smallint": case "tinyint":
+                return "tsql_toint(" + expr + ")::" + pg;
+        }
+        return "CAST(" + expr + " AS " + pg + ")";
+    }
+}
