@@ -21,7 +21,7 @@ static class MakeDatabase
         string conn = "User ID=" + db.gs_UserName + ";Pwd=" + db.gs_Password + ";Data Source=" + db.gs_ServerName + ";database=" + db.gs_DatabaseName + ";";
         try
         {
-            using (var cn = new SqlConnection(conn))
+            using (var cn = new SqlConnection(conn + "Pooling=false;"))
             {
                 cn.Open();
                 new SqlCommand("SELECT COUNT(*) FROM ol_client", cn).ExecuteScalar();

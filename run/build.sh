@@ -9,3 +9,4 @@ dotnet build -c Release stubs/SmtpSink -v q -nologo
 dotnet build AO.sln -v q -nologo
 mcs -nologo -out:"$ROOT/run/MakeDatabase.exe" -r:System.Data -r:"$ROOT/006_MLibCommon/src/bin/Debug/net48/_MLibCommon.dll" run/MakeDatabase.cs
 cp 006_MLibCommon/src/bin/Debug/net48/_MLibCommon.dll run/
+cp run/host.exe.config run/MakeDatabase.exe.config

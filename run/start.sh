@@ -22,8 +22,12 @@ nohup dotnet stubs/SmtpSink/bin/Release/net10.0/SmtpSink.dll --port "$AO_SMTP_PO
 echo $! > "$AO_RUN/smtp.pid"
 wait_port "$AO_SMTP_PORT"
 
+# the FastCGI server runs from a copy beside its settings (run/host.exe.config)
+mkdir -p "$AO_RUN/fastcgi"
+cp /usr/lib/mono/4.5/fastcgi-mono-server4.exe "$AO_RUN/fastcgi/"
+cp run/host.exe.config "$AO_RUN/fastcgi/fastcgi-mono-server4.exe.config"
 apps="/:$ROOT/001_ArchiOffice/src,/ReportCenter:$ROOT/002_GalnoRix/src,/Admin:$ROOT/005_ArchiOfficeAdmin/src"
-nohup fastcgi-mono-server4 /applications="$apps" /socket="tcp:127.0.0.1:$AO_FCGI_PORT" > "$AO_RUN/fastcgi.log" 2>&1 &
+nohup mono "$AO_RUN/fastcgi/fastcgi-mono-server4.exe" /applications="$apps" /socket="tcp:127.0.0.1:$AO_FCGI_PORT" > "$AO_RUN/fastcgi.log" 2>&1 &
 echo $! > "$AO_RUN/fastcgi.pid"
 wait_port "$AO_FCGI_PORT"
 

@@ -6,5 +6,5 @@ for p in fastcgi smtp tds; do
     [ -f "$AO_RUN/$p.pid" ] && kill "$(cat "$AO_RUN/$p.pid")" 2>/dev/null
     rm -f "$AO_RUN/$p.pid"
 done
-pkill -f "fastcgi-mono-server4.*$AO_FCGI_PORT" 2>/dev/null
+pkill -f "fastcgi-mono-server4.exe.*$AO_FCGI_PORT" 2>/dev/null
 true

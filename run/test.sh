@@ -7,7 +7,10 @@ cd "$ROOT"
 run/build.sh
 run/start.sh
 trap 'run/stop.sh' EXIT
-runner=$(cat tests/bin/Debug/net48/runner.txt)
+# the console runner runs from a copy beside the hosts' settings (run/host.exe.config)
+rm -rf "$AO_RUN/xunit" && cp -r "$(dirname "$(cat tests/bin/Debug/net48/runner.txt)")" "$AO_RUN/xunit"
+cp run/host.exe.config "$AO_RUN/xunit/xunit.console.exe.config"
+runner="$AO_RUN/xunit/xunit.console.exe"
 set +e
 mono "$runner" tests/bin/Debug/net48/Tests.dll -noshadow -parallel none "$@" | tee "$AO_RUN/tests.log"
 rc=${PIPESTATUS[0]}

@@ -13,7 +13,7 @@
 
 static char *unix_path(const char *p)
 {
-    char *s = strdup(p), *c;
+    char *s = strdup(p ? p : ""), *c;
     for (c = s; *c; c++)
         if (*c == '\\') *c = '/';
     return s;

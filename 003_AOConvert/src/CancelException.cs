@@ -1,0 +1,11 @@
+using System;
+
+namespace AOConvert
+{
+    public class CancelException : Exception
+    {
+        public CancelException(string message) : base(message)
+        {
+        }
+    }
+}
