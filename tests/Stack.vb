@@ -1,0 +1,90 @@
+Imports System.Net
+Imports System.Net.Http
+Imports System.Text.RegularExpressions
+
+''' <summary>
+''' The programs as run/start.sh starts them: the SQL Server stand-in, the database it made and
+''' the web applications on 127.0.0.1 (ports from run/env.sh).
+''' </summary>
+Public Module Stack
+
+    Public ReadOnly Root As String = FindRoot()
+
+    Public ReadOnly Property TdsServer As String
+        Get
+            Return "127.0.0.1," & (If(Environment.GetEnvironmentVariable("AO_TDS_PORT"), "14330"))
+        End Get
+    End Property
+
+    Public ReadOnly Property WebBase As String
+        Get
+            Return "http://127.0.0.1:" & (If(Environment.GetEnvironmentVariable("AO_WEB_PORT"), "8080"))
+        End Get
+    End Property
+
+    Public Function ConnectionString(Optional database As String = "AO2016") As String
+        Return "Data Source=" & TdsServer & ";Initial Catalog=" & database & ";User ID=sa;Password=sa;"
+    End Function
+
+    Public Function Scalar(sql As String, Optional database As String = "AO2016") As Object
+        Using cn As New SqlConnection(ConnectionString(database))
+            cn.Open()
+            Return New SqlCommand(sql, cn).ExecuteScalar()
+        End Using
+    End Function
+
+    Private Function FindRoot() As String
+        Dim d = AppDomain.CurrentDomain.BaseDirectory
+        While d IsNot Nothing AndAlso Not File.Exists(Path.Combine(d, "AO.sln"))
+            d = Path.GetDirectoryName(d.TrimEnd(Path.DirectorySeparatorChar))
+        End While
+        Return d
+    End Function
+
+End Module
+
+''' <summary>
+''' A browser's part in a WebForms exchange: keeps the cookies (the session), follows redirects,
+''' and posts a page back with its hidden fields, the fields a user fills and the button pressed.
+''' </summary>
+Public Class WebUser
+    Private ReadOnly _client As HttpClient
+    Public Property Html As String = ""
+    Public Property Url As Uri
+
+    Public Sub New()
+        _client = New HttpClient(New HttpClientHandler With {.CookieContainer = New CookieContainer(), .AllowAutoRedirect = True})
+        _client.Timeout = TimeSpan.FromSeconds(90)
+    End Sub
+
+    Public Function [Get](path As String) As String
+        Return Take(_client.GetAsync(Stack.WebBase & path).Result)
+    End Function
+
+    ''' <summary>Posts the current page back. An ImageButton is pressed as name.x / name.y.</summary>
+    Public Function Post(fields As IDictionary(Of String, String), Optional button As String = Nothing, Optional imageButton As String = Nothing) As String
+        Dim form As New List(Of KeyValuePair(Of String, String))
+        For Each m As Match In Regex.Matches(Html, "<input[^>]*type=""hidden""[^>]*>", RegexOptions.IgnoreCase)
+            Dim name = Regex.Match(m.Value, "name=""([^""]*)""").Groups(1).Value
+            If name <> "" AndAlso Not fields.ContainsKey(name) Then
+                form.Add(New KeyValuePair(Of String, String)(name, WebUtility.HtmlDecode(Regex.Match(m.Value, "value=""([^""]*)""").Groups(1).Value)))
+            End If
+        Next
+        form.AddRange(fields)
+        If button IsNot Nothing Then
+            Dim value = Regex.Match(Html, "name=""" & Regex.Escape(button) & """[^>]*value=""([^""]*)""").Groups(1).Value
+            form.Add(New KeyValuePair(Of String, String)(button, value))
+        End If
+        If imageButton IsNot Nothing Then
+            form.Add(New KeyValuePair(Of String, String)(imageButton & ".x", "1"))
+            form.Add(New KeyValuePair(Of String, String)(imageButton & ".y", "1"))
+        End If
+        Return Take(_client.PostAsync(Url, New FormUrlEncodedContent(form)).Result)
+    End Function
+
+    Private Function Take(response As HttpResponseMessage) As String
+        Url = response.RequestMessage.RequestUri
+        Html = response.Content.ReadAsStringAsync().Result
+        Return Html
+    End Function
+End Class
