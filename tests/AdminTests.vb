@@ -1,0 +1,87 @@
+''' <summary>
+''' 005's frmNewdatabase through HTTP, as the admin link opens it (?Mode=...&amp;DataProviderType=SQL):
+''' open an existing database, make a new one, the checks before either.
+''' </summary>
+Public Class AdminTests
+
+    Private Shared ReadOnly SettingFile As String = Path.Combine(Stack.Root, "005_ArchiOfficeAdmin", "src", "Setting", "AO2016Setting.ini")
+
+    ''' <summary>Opens the page in the mode and posts its form with the database and company name filled.</summary>
+    Private Shared Function Submit(mode As String, database As String, Optional company As String = "") As WebUser
+        Dim user As New WebUser()
+        user.Get("/Admin/frmNewdatabase.aspx?Mode=" & mode & "&DataProviderType=SQL")
+        Dim fields As New Dictionary(Of String, String) From {
+            {"txtDatabaseName", database}, {"txtSQLServerName", Stack.TdsServer},
+            {"txtSQLUserID", "sa"}, {"txtSQLPassword", "sa"}, {"chkAuthenticationMode", "0"}}
+        If mode = "NEW" Then fields.Add("txtCompanyName", company)
+        user.Post(fields, "cmdOK")
+        Return user
+    End Function
+
+    <Fact>
+    Public Sub OpenOfThisVersionGoesOnToFolderSettings()
+        Dim kept = File.ReadAllText(SettingFile)
+        Try
+            Dim user = Submit("OPEN", "AO2016")
+
+            Assert.EndsWith("frmOtherSettings.aspx?requestfrom=frmnewdatabase&mode=open", user.Url.PathAndQuery)
+            Assert.Matches("value=""[^""]*Templates2016[^""]*"" name=""txtTemplateLocation""", user.Html)
+            Assert.Contains("AO2016", ArchiOfficeAdmin.TimeLockRegLic.ff_GetSettings("APPSETTINGS", "InitialCatalog", SettingFile))
+        Finally
+            File.WriteAllText(SettingFile, kept)
+        End Try
+    End Sub
+
+    <Fact>
+    Public Sub NewMakesTheTablesAndShowsTheMasterFileError()
+        Dim name = "aotest_" & Guid.NewGuid().ToString("N").Substring(0, 8)
+        Dim kept = File.ReadAllText(SettingFile)
+        Try
+            Dim user = Submit("NEW", name, "Test Office")
+
+            Assert.Contains("An error occurred while creating a new data base", user.Html)
+            Assert.Contains("OleDb", user.Html)
+            Assert.Equal(NewDatabaseTests.ScriptTables(), CInt(Stack.Scalar("SELECT COUNT(*) FROM sys.tables", name)))
+            Assert.Equal(kept, File.ReadAllText(SettingFile))
+        Finally
+            File.WriteAllText(SettingFile, kept)
+            NewDatabaseTests.DropDatabase(name)
+        End Try
+    End Sub
+
+    <Fact>
+    Public Sub OpenOfAnotherVersionIsRefused()
+        Dim name = "aotest_" & Guid.NewGuid().ToString("N").Substring(0, 8)
+        Dim kept = File.ReadAllText(SettingFile)
+        Stack.Scalar("CREATE DATABASE [" & name & "]", "master")
+        Try
+            Stack.Scalar("CREATE TABLE ol_client (id nvarchar(50), major_version nvarchar(10))", name)
+            Using cn As New SqlConnection(Stack.ConnectionString(name))
+                cn.Open()
+                Dim cmd As New SqlCommand("INSERT INTO ol_client (id, major_version) VALUES (@id, @version)", cn)
+                cmd.Parameters.AddWithValue("@id", Guid.NewGuid().ToString())
+                cmd.Parameters.AddWithValue("@version", "2015")
+                cmd.ExecuteNonQuery()
+            End Using
+
+            Dim user = Submit("OPEN", name)
+
+            Assert.Contains("frmNewdatabase.aspx", user.Url.PathAndQuery)
+            Assert.Contains("needs to be updated to the current version", user.Html)
+            Assert.Equal(kept, File.ReadAllText(SettingFile))
+        Finally
+            File.WriteAllText(SettingFile, kept)
+            NewDatabaseTests.DropDatabase(name)
+        End Try
+    End Sub
+
+    <Fact>
+    Public Sub NewWithoutACompanyNameAsksForIt()
+        Dim name = "aotest_" & Guid.NewGuid().ToString("N").Substring(0, 8)
+        Dim user = Submit("NEW", name)
+
+        Assert.Contains("Company Name is required to create the data file.", user.Html)
+        Assert.Throws(Of SqlException)(Function() Stack.Scalar("SELECT 1", name))
+    End Sub
+
+End Class
