@@ -270,7 +270,11 @@ partial class Session
                 if (declTypes.TryGetValue(name, out var pgt) && v.Type == NpgsqlDbType.Unknown) v.PgType = null;
                 _vars[name] = v;
             }
+            // SET options made inside sp_executesql last only until it returns, as on SQL Server
+            // (the client's key-information request for a parameterised select ends with FMTONLY ON)
+            bool fmtOnly = _fmtOnly, noBrowse = _noBrowse;
             ok = RunBatch(sql);
+            _fmtOnly = fmtOnly; _noBrowse = noBrowse;
         }
         else
         {
