@@ -559,7 +559,7 @@ Partial Public Class AOAjax
                                     objEvent.Event_Title = Left(lstr, 100)
 
                                     If IsDate(ConvertToUSDateFormat(ArrList(10))) Then
-                                        objEvent.EventDate = DateTime.ParseExact(ArrList(10), GetDateFormatterArray(ArrList(10)), New System.Globalization.CultureInfo("en-US"), Globalization.DateTimeStyles.None)
+                                        objEvent.EventDate = DateTime.ParseExact(ArrList(10), GetDateFormatterArray(ArrList(10)), New System.Globalization.CultureInfo("en-US"), System.Globalization.DateTimeStyles.None)
                                         objEvent.StartDate = objEvent.EventDate
                                         objEvent.EventStartTime = DateTime.Parse(objEvent.StartDate).TimeOfDay.ToString
                                     Else
@@ -568,7 +568,7 @@ Partial Public Class AOAjax
                                         objEvent.EventStartTime = Nothing
                                     End If
                                     If IsDate(ConvertToUSDateFormat(ArrList(11))) Then
-                                        objEvent.EndDate = DateTime.ParseExact(ArrList(11), GetDateFormatterArray(ArrList(11)), New System.Globalization.CultureInfo("en-US"), Globalization.DateTimeStyles.None)
+                                        objEvent.EndDate = DateTime.ParseExact(ArrList(11), GetDateFormatterArray(ArrList(11)), New System.Globalization.CultureInfo("en-US"), System.Globalization.DateTimeStyles.None)
                                         objEvent.EventEndTime = DateTime.Parse(objEvent.EndDate).TimeOfDay.ToString
                                     Else
                                         objEvent.EndDate = Nothing

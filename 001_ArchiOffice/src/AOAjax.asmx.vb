@@ -16,14 +16,14 @@ Partial Public Class AOAjax
     ''' This is the format for LAST_SYNC_DATE after the time shift, and it must be set before
     ''' PrepAppleScriptControlFile runs.
     ''' </summary>
-    Private formatterWithTimeMeridian As String
+    Private formatterWithTimeMeridian As String = "MM/dd/yyyy h:mm:ss tt"
 
     ''' <summary>
     ''' fp_UpdateContactTable writes through this adapter, so it must be configured before that
     ''' call.
     ''' </summary>
     Private fAdap_Contact As SqlDataAdapter
-    Private dsSync As DataSet
+    Private dsSync As New DataSet
 
     ''' <summary>
     ''' Formates the name of the contact according to format specified in preference.

@@ -26,6 +26,13 @@ Partial Public Class AOAjax
             Return False
         End Get
     End Property
+    ''' <summary>
+    ''' The requests that the helpers below serve are not routed yet: every request is answered
+    ''' with 400 until the page markup that calls this handler is written.
+    ''' </summary>
+    Public Sub ProcessRequest(ByVal context As HttpContext) Implements System.Web.IHttpHandler.ProcessRequest
+        context.Response.StatusCode = 400
+    End Sub
     Private Function fp_GetNewProjectNumber(ByRef pProjectNumber As String) As String
         Dim lsSql As String
         Dim lrs As DataTable
@@ -63,8 +70,8 @@ Partial Public Class AOAjax
     Private Sub SaveDashboardState(ByVal paramValue As String)
         Dim lsUserId As String = HttpContext.Current.Session("gs_user_id")
         Dim lsSettingType As String = "DashboardState"
-        mdlGlobalFunctions.gf_GetSettings(lsUserId, lsSettingType, "", "String")
-        mdlGlobalFunctions.gf_WriteSettings(lsUserId, "DashboardState", paramValue)
+        gf_GetSettings(lsUserId, lsSettingType, "", "String")
+        gf_WriteSettings(lsUserId, "DashboardState", paramValue)
     End Sub
     Private Function fp_DownloadAttachmentsToClient() As String
         Try

@@ -67,7 +67,7 @@ Public Class AccountsReceivable
             _morethan_ninety.LegendText = "61-90"
             _morethan_ninety.Color = ColorTranslator.FromHtml("#E46E17")
             _morethan_ninety.ChartType = UI.DataVisualization.Charting.SeriesChartType.StackedColumn
-            _morethan_ninety.BackSecondaryColor = Drawing.Color.SandyBrown
+            _morethan_ninety.BackSecondaryColor = System.Drawing.Color.SandyBrown
             _morethan_ninety.BackGradientStyle = UI.DataVisualization.Charting.GradientStyle.TopBottom
 
             _morethan_TotaltoLastNinety.LegendText = ">90"

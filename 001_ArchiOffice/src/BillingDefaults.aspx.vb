@@ -3,6 +3,7 @@ Imports System.Management
 Imports System.Data.SqlClient
 Imports System.Web
 Imports System.Web.UI
+Imports ArchiOffice.AOCulture
 Public Partial Class BillingDefaults
     Inherits System.Web.UI.Page
 

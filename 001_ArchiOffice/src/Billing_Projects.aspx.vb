@@ -5,6 +5,7 @@ Imports System.Web.UI
 Imports System.Web.UI.WebControls
 Imports System.Data.SqlClient
 Imports System.Linq
+Imports ArchiOffice.AOCulture
 Public Class Billing_Projects
     Inherits System.Web.UI.Page
     Dim lst_PID As List(Of Guid)

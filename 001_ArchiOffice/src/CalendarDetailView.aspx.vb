@@ -1,4 +1,5 @@
 Imports System.Data.SqlClient
+Imports ArchiOffice.AOCulture
 
 Public Class CalendarDetailView
     Inherits System.Web.UI.Page

@@ -98,7 +98,7 @@ Public Class CalendarEventSearch
                 Else
                     dtPrevResult = CType(Session("dtPreviousSearchTableCal"), DataTable)
                 End If
-                dtSearchedResult = objSearch.SearchResultSet(Me, gs_SQL, "event", , , strSQLQuery, "EXTEND")
+                dtSearchedResult = objSearch.SearchResultSet(Me, gs_SQL, "event", "", "", strSQLQuery, "EXTEND")
                 If dtSearchedResult IsNot Nothing Then
                     Session("PreviousSearchQueryCal") = strSQLQuery
                     dtSearchedResult.Merge(dtPrevResult)
@@ -117,7 +117,7 @@ Public Class CalendarEventSearch
                     dtSearchedOnPrevResult = CType(Session("dtPreviousSearchTableCal"), DataTable).DefaultView.ToTable(True)
 
                 End If
-                dtSearchedResult = objSearch.SearchResultSet(Me, gs_SQL, "event", , , strSQLQuery, "REDUCE")
+                dtSearchedResult = objSearch.SearchResultSet(Me, gs_SQL, "event", "", "", strSQLQuery, "REDUCE")
                 If dtSearchedResult IsNot Nothing Then
                     Session("PreviousSearchQueryCal") = strSQLQuery
                     Dim dtReducedSearch As DataTable = Nothing
@@ -139,7 +139,7 @@ Public Class CalendarEventSearch
                 End If
             ElseIf pSearchType = "NEW" Then
                 Session("PreviousSearchQueryCal") = Nothing
-                dtSearchedResult = objSearch.SearchResultSet(Me, gs_SQL, "event", , , , "")
+                dtSearchedResult = objSearch.SearchResultSet(Me, gs_SQL, "event", "", "", , "")
                 Session("PreviousSearchQueryCal") = strSQLQuery
                 Session("dtPreviousSearchTableCal") = Nothing
                 Search.SearchedDataTable = dtSearchedResult

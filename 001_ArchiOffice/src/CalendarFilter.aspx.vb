@@ -1,6 +1,7 @@
 Imports System.Data.SqlClient
 Imports System.Web
 Imports System.Web.UI.WebControls
+Imports ArchiOffice.AOCulture
 Public Class CalendarFilter
     Inherits System.Web.UI.Page
 
@@ -187,7 +188,7 @@ Public Class CalendarFilter
                 For i As Integer = 0 To dt.Rows.Count - 1
                     If Not String.IsNullOrEmpty(Convert.ToString(dt.Rows(i).Item("start_datetime"))) Then
                         dt_converted = TimeZoneInfo.ConvertTimeFromUtc(dt.Rows(i).Item("start_datetime"), Session("TimeZone"))
-                        dt.Rows(i).Item("Event_date") = Format(CDate(dt_converted.ToString), "d")
+                        dt.Rows(i).Item("Event_date") = Strings.Format(CDate(dt_converted.ToString), "d")
                     End If
                     If Not String.IsNullOrEmpty(Convert.ToString(dt.Rows(i).Item("start_datetime"))) Then
                         dt_converted = TimeZoneInfo.ConvertTimeFromUtc(dt.Rows(i).Item("start_datetime"), Session("TimeZone"))

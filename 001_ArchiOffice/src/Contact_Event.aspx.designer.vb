@@ -215,4 +215,13 @@ Partial Public Class Contact_Event
     '''To modify move field declaration from designer file to code-behind file.
     '''</remarks>
     Protected WithEvents grid_event As Global.System.Web.UI.WebControls.GridView
+
+    '''<summary>
+    '''AOPageControl control.
+    '''</summary>
+    '''<remarks>
+    '''Auto-generated field.
+    '''To modify move field declaration from designer file to code-behind file.
+    '''</remarks>
+    Protected WithEvents AOPageControl As Global.System.Web.UI.WebControls.Panel
 End Class

@@ -1013,7 +1013,7 @@ Public Class Contact_Log
 
         classList = columnChangeIndexList & "|" & ViewState("sortByDrawing")
 
-        mdlGlobalFunctions.gf_WriteSettings("", primaryKey, classList)
+        gf_WriteSettings("", primaryKey, classList)
 
         If grid_Drawings.DataSource Is Nothing Then
             fp_fillgrid(grid_Drawings)
@@ -1076,7 +1076,7 @@ Public Class Contact_Log
 
         classList = columnChangeIndexList & "|" & ViewState("sortByNotes")
 
-        mdlGlobalFunctions.gf_WriteSettings("", primaryKey, classList)
+        gf_WriteSettings("", primaryKey, classList)
 
         table = TryCast(grid_notes.DataSource, DataTable)
         If table IsNot Nothing Then
@@ -1135,7 +1135,7 @@ Public Class Contact_Log
 
         classList = columnChangeIndexList & "|" & ViewState("sortByRfi")
 
-        mdlGlobalFunctions.gf_WriteSettings("", primaryKey, classList)
+        gf_WriteSettings("", primaryKey, classList)
 
         table = TryCast(grid_RFI.DataSource, DataTable)
         If table IsNot Nothing Then
@@ -1193,7 +1193,7 @@ Public Class Contact_Log
 
         classList = columnChangeIndexList & "|" & ViewState("sortBySubmittal")
 
-        mdlGlobalFunctions.gf_WriteSettings("", primaryKey, classList)
+        gf_WriteSettings("", primaryKey, classList)
 
         table = TryCast(grid_Submittals.DataSource, DataTable)
         If table IsNot Nothing Then
@@ -1271,7 +1271,7 @@ Public Class Contact_Log
             Dim ls_param As String = ""
 
             ls_user = pParam & "|" + Session("gs_user_Id")
-            ls_Grid_SortOrder = mdlGlobalFunctions.gf_GetSettings(ls_param, ls_user, "", "String")
+            ls_Grid_SortOrder = gf_GetSettings(ls_param, ls_user, "", "String")
 
             Select Case pParam
                 Case "ContactNotesSortOrder"

@@ -2,6 +2,7 @@ Imports System.Web.UI
 Imports System.Web.UI.WebControls
 Imports System.Data.SqlClient
 Imports System.IO
+Imports ArchiOffice.AOCulture
 
 Public Class Contact_Miscellaneous : Inherits System.Web.UI.Page
     Dim sqlnative As SQLNative

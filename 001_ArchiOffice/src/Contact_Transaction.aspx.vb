@@ -3,6 +3,7 @@ Imports System.Drawing.Color
 Imports System.Data
 Imports System.Web.UI
 Imports System.Web.UI.WebControls
+Imports ArchiOffice.AOCulture
 Public Class Contact_Transaction
     Inherits System.Web.UI.Page
 
@@ -24,7 +25,7 @@ Public Class Contact_Transaction
         JS.RegisterHiddenField("hdnMode", gs_ProductMode)
 
         If Session("ContactId") IsNot Nothing Then
-            Dim fdec_ContactTotalPaid As Decimal = gf_ContactTotalPaid(New Guid(Session("ContactId").ToString), 1)
+            Dim fdec_ContactTotalPaid As Decimal = Contact.gf_ContactTotalPaid(New Guid(Session("ContactId").ToString), 1)
             Dim fd_total_amount_paid As Double = Val(gf_ExecuteQueryScalar("SELECT  SUM(ROUND(isnull( I.invoice_amount,0),2))   FROM 	invoice I  WHERE  I.contact_id ='" & Session("ContactId").ToString & "' AND I.flag_finalized =1", Session("cnGlobal")) & "")
 
             fd_Acct_Balance = (fd_total_amount_paid - fdec_ContactTotalPaid)
@@ -49,7 +50,7 @@ Public Class Contact_Transaction
             End If
         End If
         hdnrefundamount.Value = fd_Acct_Balance
-        If Session("ContactId") IsNot Nothing AndAlso gf_CheckForUnpaidInvoicesForContact(New Guid(Session("ContactId").ToString)) = True Then
+        If Session("ContactId") IsNot Nothing AndAlso Invoice.gf_CheckForUnpaidInvoicesForContact(New Guid(Session("ContactId").ToString)) = True Then
             hdnrefunmsg.Value = 1
         Else
             hdnrefunmsg.Value = 0

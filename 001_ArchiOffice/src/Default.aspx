@@ -2,9 +2,9 @@
 <html>
 <head><title>Login</title></head>
 <body>
-<form id="form" runat="server">
+<form runat="server"><%-- the designer's field "form" is left unbound: under Mono its ID would clash with Page.Form --%>
   <div id="info" runat="server"><asp:Label ID="lblPatchUpdateMessage" runat="server" /></div>
-  <div id="divSessionExpired" runat="server">Your session has expired. Please log in again.</div>
+  <div id="divSessionExpired" runat="server" visible="false">Your session has expired. Please log in again.</div>
   <asp:Label ID="lblCompanyName" runat="server" />
   <asp:Label ID="lblCurrentVersion" runat="server" />
   <p>User name <asp:TextBox ID="txtUserName" runat="server" /></p>

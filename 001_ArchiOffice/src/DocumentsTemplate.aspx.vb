@@ -62,7 +62,7 @@ Partial Public Class DocumentsTemplate
         End Try
         If Not IsPostBack Then
             'Save state of User page count
-            gf_SaveUserPageView(Me, SecModules.Preferances, "Template:DocumentsTemplate", "")
+            AOCulture.gf_SaveUserPageView(Me, SecModules.Preferances, "Template:DocumentsTemplate", "")
         End If
 
     End Sub

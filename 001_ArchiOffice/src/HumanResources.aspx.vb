@@ -1,5 +1,6 @@
 Imports System.Web.UI
 Imports System.Web.UI.DataVisualization.Charting
+Imports ArchiOffice.AOCulture
 ''' <summary>
 ''' Builds the staff-hours column chart from series queries stored in the chart tables. Each query
 ''' is rewritten with the saved filters before it runs.
@@ -83,7 +84,7 @@ Public Class HumanResources
                         End If
                         If filters.listUsers IsNot Nothing Then
                             Dim str = ""
-                            For Each user In filters.listUsers
+                            For Each user As String In filters.listUsers
                                 If str = "" Then
                                     ' Single quotes are doubled so each value stays inside its own
                                     ' string literal.

@@ -83,7 +83,7 @@ Partial Public Class Invoice
                 'ASSIGN TO TEMP OBJECTS BECAUSE ARITHMETIC OPERATIONS CANNOT BE DONE IN DATEDIFF OF VB.NET
                 ldt_invFrom = ldt_invoiceDate
                 ''# of days starting from the last issued invoice
-                int_invTerms = DateDiff(DateInterval.Day, ldt_invFrom, objinv.invoice_date)
+                int_invTerms = DateDiff(DateInterval.Day, ldt_invFrom, objinv.invoice_date.Value)
                 'at this point, ld_interest has only the value of the last
                 'past due interest since this is the start of the loop
                 ld_interestCompoundEXTRA = ld_interestCompoundEXTRA + ld_interest

@@ -1,5 +1,6 @@
 Imports System.Web.UI
 Imports System.Web.UI.DataVisualization.Charting
+Imports ArchiOffice.AOCulture
 Partial Public Class Invoicing
     Inherits System.Web.UI.Page
     Private sqlNative As SQLNative

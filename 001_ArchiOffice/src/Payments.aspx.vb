@@ -3,6 +3,7 @@ Imports System.Data.SqlClient
 Imports System.Drawing
 Imports System.Web.UI.DataVisualization.Charting
 Imports System.Web.UI
+Imports ArchiOffice.AOCulture
 
 Public Class Payments
     Inherits System.Web.UI.Page

@@ -8,6 +8,7 @@ Imports System.Web.UI.WebControls
 Imports System.Data.Sql
 Imports System.Data.SqlClient
 Imports System.Web.UI.DataVisualization.Charting
+Imports ArchiOffice.AOCulture
 Public Class Profitability
     Inherits System.Web.UI.Page
 

@@ -132,6 +132,78 @@ Partial Public Class ProjectAddress
     End Sub
 
 
+    ''' <summary>
+    ''' Fills the form from the project of the session: details, key people, billing client and the
+    ''' project address (whose id is kept in ViewState("prj_address_id") for fp_UpdateProject).
+    ''' </summary>
+    Private Sub BindData()
+        Try
+            Dim cmd As New SqlCommand("SELECT p.project_name, p.project_number, p.project_type_id, p.department, p.status, p.flag_billable, p.flag_rfp, p.flag_internal, " & _
+                "p.contact_id, p.originator_id, p.principle_id, p.project_leader_id, o.clc_user_name AS originator_name, pr.clc_user_name AS principal_name, " & _
+                "l.clc_user_name AS leader_name, c.contact_name, a.project_address_id, a.project_address1, a.project_address2, a.project_city, a.project_state, " & _
+                "a.project_zip, a.project_country FROM project p LEFT JOIN user_table o ON o.user_id = p.originator_id " & _
+                "LEFT JOIN user_table pr ON pr.user_id = p.principle_id LEFT JOIN user_table l ON l.user_id = p.project_leader_id " & _
+                "LEFT JOIN contact c ON c.contact_id = p.contact_id LEFT JOIN project_address a ON a.project_id = p.project_id " & _
+                "WHERE p.project_id = @project_id", CType(HttpContext.Current.Session("cnGlobal"), SqlConnection))
+            cmd.Parameters.Add(New SqlParameter("@project_id", SqlDbType.UniqueIdentifier)).Value = Guid.Parse(Session("pid").ToString)
+            Dim dt As New DataTable
+            Dim da As New SqlDataAdapter(cmd)
+            da.Fill(dt)
+            If dt.Rows.Count = 0 Then Exit Sub
+            Dim dr As DataRow = dt.Rows(0)
+
+            txtPrjName.Text = dr("project_name") & ""
+            txtPrjNo.Text = dr("project_number") & ""
+            If ddPrjType.Items.FindByValue(dr("project_type_id").ToString) IsNot Nothing Then ddPrjType.SelectedValue = dr("project_type_id").ToString
+            hdnProjectTypeId.Value = dr("project_type_id").ToString
+            txtDepartment.Text = dr("department") & ""
+            If ddPrjStatus.Items.FindByText(dr("status") & "") IsNot Nothing Then
+                ddPrjStatus.ClearSelection()
+                ddPrjStatus.Items.FindByText(dr("status") & "").Selected = True
+            End If
+            radBillable.Checked = (dr("flag_billable") & "" = "1")
+            radRFP.Checked = (dr("flag_rfp") & "" = "1")
+            radInternal.Checked = (dr("flag_internal") & "" = "1")
+            hdnProjectType.Value = If(radRFP.Checked, "RFP", If(radInternal.Checked, "Internal", If(radBillable.Checked, "Billable", "")))
+
+            HiddenOriginator.Value = dr("originator_id").ToString
+            txtOriginator.Text = dr("originator_name") & ""
+            HiddenPrincipal.Value = dr("principle_id").ToString
+            txtPrincipal.Text = dr("principal_name") & ""
+            HiddenProjectLeader.Value = dr("project_leader_id").ToString
+            txtProjectLeader.Text = dr("leader_name") & ""
+            ViewState("contactId") = dr("contact_id").ToString
+            txtBillClient.Text = dr("contact_name") & ""
+
+            ViewState("prj_address_id") = dr("project_address_id").ToString
+            txtAddress1.Text = dr("project_address1") & ""
+            txtAddress2.Text = dr("project_address2") & ""
+            txtCity.Text = dr("project_city") & ""
+            txtState.Text = dr("project_state") & ""
+            txtZip.Text = dr("project_zip") & ""
+            txtCountry.Text = dr("project_country") & ""
+        Catch ex As Exception
+        End Try
+    End Sub
+
+    ''' <summary>
+    ''' Binds the project team: one row per project_member of the session's project, in sort order.
+    ''' </summary>
+    Protected Sub bindGrid()
+        Try
+            Dim cmd As New SqlCommand("SELECT pm.project_member_id, u.clc_user_name, pm.user_id, pm.member_role, pm.sort_order, pm.bill_rate, pm.flag_active, pm.flag_approve_slips " & _
+                "FROM project_member pm INNER JOIN user_table u ON u.user_id = pm.user_id WHERE pm.project_id = @project_id ORDER BY pm.sort_order", _
+                CType(HttpContext.Current.Session("cnGlobal"), SqlConnection))
+            cmd.Parameters.Add(New SqlParameter("@project_id", SqlDbType.UniqueIdentifier)).Value = Guid.Parse(Session("pid").ToString)
+            Dim dt As New DataTable
+            Dim da As New SqlDataAdapter(cmd)
+            da.Fill(dt)
+            grid.DataSource = dt
+            grid.DataBind()
+        Catch ex As Exception
+        End Try
+    End Sub
+
     Private Sub fp_UpdateProjectFolder()
         Try
             Dim objProject As New Project()

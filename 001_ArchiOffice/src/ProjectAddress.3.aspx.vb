@@ -1,6 +1,7 @@
 Imports System.Data.SqlClient
 Imports System.Web
 Imports System.Web.UI.WebControls
+Imports ArchiOffice.AOCulture
 
 Partial Public Class ProjectAddress
     Inherits System.Web.UI.Page
@@ -468,6 +469,47 @@ Partial Public Class ProjectAddress
     ''' <summary>
     ''' Loads a node's children only when it is first expanded.
     ''' </summary>
+    Private Sub fp_PopulateRootLevel()
+        Try
+            ' Only phases of this project with no parent form the root level; childnodecount feeds
+            ' PopulateOnDemand.
+            Dim cmd As New SqlCommand("SELECT project_phase_id, phase_name, (SELECT COUNT(*) FROM project_phase WHERE parent_id = PP.project_phase_id) childnodecount " & _
+                "FROM project_phase PP WHERE PP.parent_id IS NULL AND PP.project_id = @project_id ORDER BY sort_order ASC", _
+                CType(HttpContext.Current.Session("cnGlobal"), SqlConnection))
+            cmd.Parameters.Add(New SqlParameter("@project_id", SqlDbType.UniqueIdentifier)).Value = Guid.Parse(Session("pid").ToString)
+            fp_PopulatePhaseNodes(cmd, treeviewPhases.Nodes)
+        Catch ex As Exception
+        End Try
+    End Sub
+
+    Private Sub fp_PopulateSubLevel(ByVal pParent_id As String, ByVal pParentNode As TreeNode)
+        Try
+            Dim cmd As New SqlCommand("SELECT project_phase_id, phase_name, (SELECT COUNT(*) FROM project_phase WHERE parent_id = PP.project_phase_id) childnodecount " & _
+                "FROM project_phase PP WHERE PP.parent_id = @parent_id ORDER BY sort_order ASC", _
+                CType(HttpContext.Current.Session("cnGlobal"), SqlConnection))
+            cmd.Parameters.Add(New SqlParameter("@parent_id", SqlDbType.UniqueIdentifier)).Value = Guid.Parse(pParent_id)
+            fp_PopulatePhaseNodes(cmd, pParentNode.ChildNodes)
+        Catch ex As Exception
+        End Try
+    End Sub
+
+    ''' <summary>
+    ''' Adds one node per phase the command returns: text the phase name, value its id.
+    ''' </summary>
+    Private Sub fp_PopulatePhaseNodes(ByVal cmd As SqlCommand, ByVal nodes As TreeNodeCollection)
+        Dim dt As New DataTable
+        Dim da As New SqlDataAdapter(cmd)
+        da.Fill(dt)
+        For Each dr As DataRow In dt.Rows
+            Dim tn As New TreeNode
+            tn.Text = dr("phase_name").ToString()
+            tn.Value = dr("project_phase_id").ToString()
+            tn.SelectAction = TreeNodeSelectAction.SelectExpand
+            nodes.Add(tn)
+            tn.PopulateOnDemand = (CInt(dr("childnodecount")) > 0)
+        Next
+    End Sub
+
     Private Sub TreeView1_TreeNodePopulate(ByVal sender As Object, ByVal e As System.Web.UI.WebControls.TreeNodeEventArgs)
 
         fp_PopulateSubLevel(e.Node.Value, e.Node)

@@ -286,7 +286,7 @@ Partial Public Class ProjectAddress
                         If dt2.Rows.Count > 0 Then
 
                             Dim objParentPhase As New project_phase
-                            gf_FillObjectProperties(objParentPhase, dt2.Rows(0))
+                            TypeHelper.gf_FillObjectProperties(objParentPhase, dt2.Rows(0))
 
                             ' Keep the new id, name and parent so the copy updates the new child
                             ' and not the parent. Dates are cleared so the child starts undated.
@@ -328,6 +328,30 @@ Partial Public Class ProjectAddress
             End If
         Catch ex As Exception
 
+        End Try
+    End Sub
+
+    ''' <summary>
+    ''' Copies the billing client's billing address (the address tab with billing_flag 1) into the
+    ''' project address fields; nothing changes when the client has none.
+    ''' </summary>
+    Private Sub fp_Billing_Client_Address()
+        Try
+            If ViewState("contactId") & "" = "" Then Exit Sub
+            Dim cmd As New SqlCommand("SELECT address1, address2, city, state, zip, country FROM address WHERE contact_id = @contact_id AND billing_flag = 1", _
+                CType(HttpContext.Current.Session("cnGlobal"), SqlConnection))
+            cmd.Parameters.Add(New SqlParameter("@contact_id", SqlDbType.UniqueIdentifier)).Value = Guid.Parse(ViewState("contactId").ToString)
+            Dim dt As New DataTable
+            Dim da As New SqlDataAdapter(cmd)
+            da.Fill(dt)
+            If dt.Rows.Count = 0 Then Exit Sub
+            txtAddress1.Text = dt.Rows(0)("address1") & ""
+            txtAddress2.Text = dt.Rows(0)("address2") & ""
+            txtCity.Text = dt.Rows(0)("city") & ""
+            txtState.Text = dt.Rows(0)("state") & ""
+            txtZip.Text = dt.Rows(0)("zip") & ""
+            txtCountry.Text = dt.Rows(0)("country") & ""
+        Catch ex As Exception
         End Try
     End Sub
 

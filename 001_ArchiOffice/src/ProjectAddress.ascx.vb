@@ -99,6 +99,32 @@ Partial Class ProjectAddress
 
 
 
+    ''' <summary>
+    ''' Checks the job code nodes linked to the selected phase and unchecks the others, down
+    ''' through the expanded sub-codes.
+    ''' </summary>
+    Protected Sub fp_fillCheckList()
+        Try
+            If treeviewPhases.SelectedNode Is Nothing Then Exit Sub
+            Dim cmd As New SqlCommand("SELECT (CASE WHEN PPJ.project_phase_job_code_id IS NULL THEN 0 ELSE 1 END) AS assigned_flag, PJC.project_job_code_id " & _
+                "FROM project_job_code PJC LEFT JOIN project_phase_job_code PPJ ON PPJ.project_job_code_id = PJC.project_job_code_id AND PPJ.project_phase_id = @project_phase_id " & _
+                "WHERE PJC.project_id = @project_id", CType(HttpContext.Current.Session("cnGlobal"), SqlConnection))
+            cmd.Parameters.Add(New SqlParameter("@project_phase_id", SqlDbType.UniqueIdentifier)).Value = Guid.Parse(treeviewPhases.SelectedNode.Value)
+            cmd.Parameters.Add(New SqlParameter("@project_id", SqlDbType.UniqueIdentifier)).Value = Guid.Parse(Session("pid").ToString)
+            Dim dt As New DataTable
+            Dim da As New SqlDataAdapter(cmd)
+            da.Fill(dt)
+            For Each drRow As DataRow In dt.Rows
+                Dim tn As TreeNode = treeviewJobCodes.FindNode(drRow("project_job_code_id").ToString())
+                If tn IsNot Nothing Then
+                    tn.Checked = (CInt(drRow("assigned_flag")) = 1)
+                    If tn.ChildNodes.Count > 0 Then fp_SetChildCheck(tn, dt)
+                End If
+            Next
+        Catch ex As Exception
+        End Try
+    End Sub
+
     Private Sub PopulateJobCodeRootLevel()
         Try
             Dim lspid As String

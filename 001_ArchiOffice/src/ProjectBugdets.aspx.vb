@@ -1,6 +1,7 @@
 Imports System.Web
 Imports System.Web.UI
 Imports System.Web.UI.WebControls
+Imports ArchiOffice.AOCulture
 
 Public Class ProjectBugdets
     Inherits System.Web.UI.Page

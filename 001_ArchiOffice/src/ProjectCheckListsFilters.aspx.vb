@@ -11,7 +11,7 @@ Partial Public Class ProjectCheckListsFilters
             Response.Write(gs_SessionExpireMessageRoot)
             Response.End()
         End If
-        JS.RegisterHiddenField("hdnFlavor", WELLEZA.Web.Common.TimeLockRegLic.gs_ProdFlavorFullName)
+        JS.RegisterHiddenField("hdnFlavor", TimeLockRegLic.gs_ProdFlavorFullName)
         JS.RegisterHiddenField("hdnMode", gs_ProductMode)
 
         Try
@@ -88,7 +88,7 @@ Partial Public Class ProjectCheckListsFilters
 
     Private Shared Function fs_SqlNumber(ByVal pValue As String) As String
         If IsNumeric(pValue) Then
-            Return CDbl(pValue).ToString(Globalization.CultureInfo.InvariantCulture)
+            Return CDbl(pValue).ToString(System.Globalization.CultureInfo.InvariantCulture)
         End If
         Return "NULL"
     End Function

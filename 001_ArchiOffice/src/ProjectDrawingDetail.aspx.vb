@@ -4,6 +4,7 @@ Imports System.Data.SqlClient
 Imports System.Web
 Imports System.Web.UI
 Imports System.Web.UI.WebControls
+Imports ArchiOffice.AOCulture
 
 Partial Public Class ProjectDrawingDetail
     Inherits System.Web.UI.Page

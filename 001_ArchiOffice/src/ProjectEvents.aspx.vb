@@ -3,6 +3,7 @@ Imports System.Web
 Imports System.Web.UI.Page
 Imports System.Web.UI
 Imports System.Web.UI.WebControls
+Imports ArchiOffice.AOCulture
 Partial Public Class ProjectEvents
     Inherits System.Web.UI.Page
     Protected Sub Page_Load(ByVal sender As Object, ByVal e As System.EventArgs) Handles Me.Load

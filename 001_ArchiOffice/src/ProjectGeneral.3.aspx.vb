@@ -1,6 +1,7 @@
 Imports System.IO
 Imports System.Web.UI
 Imports System.Web.UI.WebControls
+Imports ArchiOffice.AOCulture
 
 Partial Public Class ProjectGeneral
     Inherits System.Web.UI.Page

@@ -1,4 +1,5 @@
 Imports System.Web.UI.WebControls
+Imports ArchiOffice.AOCulture
 #Region " Imports "
 Imports System
 Imports System.Collections

@@ -1011,7 +1011,7 @@ Public Class ProjectLogs
 
             If Not DirectCast(e.Item.FindControl("lblOverdue"), Label).Text = "" Then
                 If CDbl(DirectCast(e.Item.FindControl("lblOverdue"), Label).Text) < 0 Then
-                    DirectCast(e.Item.FindControl("lblOverdue"), Label).ForeColor = Drawing.Color.Red
+                    DirectCast(e.Item.FindControl("lblOverdue"), Label).ForeColor = System.Drawing.Color.Red
                 End If
             End If
         End If

@@ -215,7 +215,7 @@ Partial Public Class ProjectOptions
 			End If
 
 			Dim tblTax As DataTable 'This tax table gets the label from the tax table instead of project bills
-			tblTax = tax.Get_Tax(Global.tax.TaxFrom.TaxTable, "") 'Blank taxid because fresh selection each time
+			tblTax = tax.Get_Tax(tax.TaxFrom.TaxTable, "") 'Blank taxid because fresh selection each time
 			' With no tax table row, the labels fall back to PST, GST, Time and Expense.
 			If tblTax IsNot Nothing AndAlso tblTax.Rows.Count > 0 Then
 				lblCstmTaxPST.Text = tblTax.Rows(0).Item("tax_label1").ToString()

@@ -299,14 +299,14 @@ Partial Public Class ProjectOptions
             End If
             'Adjustment amt control end
             'invoice details writing in settings
-            mdlGlobalFunctions.gf_WriteSettings("", "INVOICEDATE", AOCulture.gf_ConvertToSystemDate(hdninvoicedate.Value))
-            mdlGlobalFunctions.gf_WriteSettings("", "CUTOFENDDATE", AOCulture.gf_ConvertToSystemDate(hdncutofenddate.Value))
+            gf_WriteSettings("", "INVOICEDATE", AOCulture.gf_ConvertToSystemDate(hdninvoicedate.Value))
+            gf_WriteSettings("", "CUTOFENDDATE", AOCulture.gf_ConvertToSystemDate(hdncutofenddate.Value))
             ' An empty start date is written as an empty string without date conversion. The
             ' invoice and cutoff end dates are always converted.
             If hdncutofstartdate.Value <> "" Then
-                mdlGlobalFunctions.gf_WriteSettings("", "CUTOFSTARTDATE", AOCulture.gf_ConvertToSystemDate(hdncutofstartdate.Value))
+                gf_WriteSettings("", "CUTOFSTARTDATE", AOCulture.gf_ConvertToSystemDate(hdncutofstartdate.Value))
             Else
-                mdlGlobalFunctions.gf_WriteSettings("", "CUTOFSTARTDATE", hdncutofstartdate.Value)
+                gf_WriteSettings("", "CUTOFSTARTDATE", hdncutofstartdate.Value)
             End If
             'invoice deatils writing in project_bill table
             With lvProjBill

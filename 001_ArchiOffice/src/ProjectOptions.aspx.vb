@@ -1,4 +1,5 @@
 Imports System.Data.SqlClient
+Imports ArchiOffice.AOCulture
 Partial Public Class ProjectOptions
     Inherits System.Web.UI.Page
 

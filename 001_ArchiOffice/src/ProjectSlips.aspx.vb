@@ -4,6 +4,7 @@ Imports System.Web.UI.WebControls
 Imports System.Web.UI.HtmlControls
 Imports System.Data
 Imports System.Math
+Imports ArchiOffice.AOCulture
 
 Partial Public Class ProjectSlips
     Inherits System.Web.UI.Page

@@ -1,5 +1,6 @@
 Imports System.Web.UI
 Imports System.Web.UI.WebControls
+Imports ArchiOffice.AOCulture
 
 Public Class ProjectSlipsFilters
     Inherits System.Web.UI.Page

@@ -3,6 +3,7 @@ Imports Foresight.Billing.Server.DB
 Imports Foresight.Billing.Server.DB.TypeHelper
 Imports System.Web.UI.WebControls
 Imports System.Math
+Imports ArchiOffice.AOCulture
 
 Public Class ProjectSummary
     Inherits System.Web.UI.Page

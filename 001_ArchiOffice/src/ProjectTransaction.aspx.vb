@@ -11,6 +11,7 @@ Imports System.Web.Script.Services
 Imports System.Drawing
 Imports System.Math
 Imports System.Diagnostics
+Imports ArchiOffice.AOCulture
 Public Class ProjectTransaction
     Inherits System.Web.UI.Page
 

@@ -402,6 +402,23 @@ Public Class Security
                     i = i + 1
                 Next
             End If
+        ElseIf sMod = "Notes" Then
+            ' One slot per NotePrivilege member in code order (0 to 11), then the slots named by
+            ' the SecModules note members (15 to 21), each a copy of its privilege's slot.
+            drs = HttpContext.Current.Session("dtSec").Select("name = '" & sMod & "'")
+            If drs.Length > 0 Then
+                sReturn = New String(SecModules.DeleteAssignedDoc) {}
+                For ki As Integer = 0 To drs.Length - 1
+                    sReturn(ki) = drs(ki).Item("is_allowed")
+                Next
+                sReturn(SecModules.AssignNoteContact) = sReturn(NotePrivilege.assign_contacts)
+                sReturn(SecModules.AssignNoteDoc) = sReturn(NotePrivilege.assign_docs)
+                sReturn(SecModules.DeleteNote) = sReturn(NotePrivilege.delete)
+                sReturn(SecModules.DeleteAllNote) = sReturn(NotePrivilege.delete_all)
+                sReturn(SecModules.EditNote) = sReturn(NotePrivilege.edit)
+                sReturn(SecModules.DeleteNoteContact) = sReturn(NotePrivilege.delete_contacts)
+                sReturn(SecModules.DeleteAssignedDoc) = sReturn(NotePrivilege.delete_docs)
+            End If
         ElseIf sMod = "Calendar" Then
             ' This gives 10 slots, one per CalendarPrivilege member.
             sReturn = New String(9) {}
@@ -467,6 +484,18 @@ Public Class Security
         Drawings
         Charts
         Preferances
+        ' The members below are not categories: each is the slot of one privilege in the array
+        ' that gf_getSecurity returns, Invoice in the Projects array (delete_invoice) and the
+        ' others in the Notes array, which repeats those privileges after its code-ordered slots.
+        ' Their values stay clear of the categories' values, so ToString still gives category names.
+        AssignNoteContact = 15
+        AssignNoteDoc
+        DeleteNote
+        DeleteAllNote
+        EditNote
+        DeleteNoteContact
+        DeleteAssignedDoc
+        Invoice = 73
     End Enum
     ''' <summary>
     ''' The member names of this and the following privilege enums are passed through ToString as

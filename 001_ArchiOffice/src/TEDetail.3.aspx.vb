@@ -3,6 +3,8 @@ Imports System.Web
 Imports System.Web.UI
 Imports System.Web.UI.WebControls
 Imports Microsoft.VisualBasic
+Imports ArchiOffice.AOCulture
+Imports ArchiOffice.TimeAndExpense
 Partial Public Class TEDetail
     Inherits System.Web.UI.Page
 
@@ -118,7 +120,7 @@ Partial Public Class TEDetail
             If IsNothing(Request.Form(postEventSourceID)) OrElse Request.Form(postEventSourceID).Trim() <> "selctrowid" Then
 
                 If Not _timeexpenseObj Is Nothing Then
-                    If _timeexpenseObj.State = BoState.Unchanged OrElse Me.Page.Request.QueryString("TENew") IsNot Nothing Then
+                    If _timeexpenseObj.State = BoState.Old OrElse Me.Page.Request.QueryString("TENew") IsNot Nothing Then
                         ' The slip ID is stored wrapped in single quotes. An unchanged slip, or a
                         ' TENew request, also drops the navigation list.
                         Session("CslipID") = "'" & _timeexpenseObj.time_expense_id.ToString & "'"

@@ -2,6 +2,7 @@ Imports System.IO
 Imports System.Linq
 Imports System.Web.UI
 Imports System.Web.UI.WebControls
+Imports ArchiOffice.AOCulture
 
 Partial Class TEDetail
   Inherits System.Web.UI.Page
@@ -20,7 +21,7 @@ Partial Class TEDetail
         _istime = True
       End If
 
-      If _timeexpenseObj.State = BoState.New_Renamed Then
+      If _timeexpenseObj.State = BoState.New Then
         _IsUpdate = False
         Guid.TryParse(Session("gs_user_id"), ParamDB_Obj.created_by_id)
         ParamFieldList.Add("created_by_id")
@@ -34,7 +35,7 @@ Partial Class TEDetail
       If gf_GetOneSecurity(SecModules.TimeExpense, "edit_all") _
        OrElse Session("gs_user_id").ToString() = HiddenEmpName.Value Then
 
-        If ParamDB_Obj.State = BoState.New_Renamed Then
+        If ParamDB_Obj.State = BoState.New Then
           ParamDB_Obj.time_expense_id = Guid.NewGuid()
           ParamFieldList.Add("time_expense_id")
         Else
@@ -484,7 +485,7 @@ Partial Class TEDetail
 
       Page.ClientScript.RegisterClientScriptBlock(GetType(ContactEdit), _
                          "Alert Message", "<script language=Javascript> gf_DisplayUpdateAddMessage('" & _
-                         If((_prestate = BoState.New_Renamed), " Time/Expense Saved Successfully.", " Time/Expense Updated Successfully.") & "','MID'); </script>")
+                         If((_prestate = BoState.New), " Time/Expense Saved Successfully.", " Time/Expense Updated Successfully.") & "','MID'); </script>")
 
       If IsApprovedTimeExpense AndAlso ParamDB_Obj.completion_image.Contains("slip_complete.png") AndAlso ParamDB_Obj.charge_status_id <> -1 Then
         pnlApprovedcontrols.Visible = True
@@ -597,7 +598,7 @@ Partial Class TEDetail
       txtGridDate.Text = CDate(Session("gridDate")).DayOfWeek.ToString.Substring(0, 3) & ", " & CDate(Session("gridDate")).Day & " " & CDate(Session("gridDate")).ToString("MMM") & ", " & CDate(Session("gridDate")).Year
 
       If Not (_timeexpenseObj Is Nothing) Then
-        If Not (_timeexpenseObj.State = BoState.New_Renamed) Then fp_InitilizeControl()
+        If Not (_timeexpenseObj.State = BoState.New) Then fp_InitilizeControl()
       End If
     Catch ex As Exception
 
@@ -610,7 +611,7 @@ Partial Class TEDetail
       fp_FillTEGrid("ALL")
       txtGridDate.Text = CDate(Session("gridDate")).DayOfWeek.ToString.Substring(0, 3) & ", " & CDate(Session("gridDate")).Day & " " & CDate(Session("gridDate")).ToString("MMM") & ", " & CDate(Session("gridDate")).Year
       If Not (_timeexpenseObj Is Nothing) Then
-        If Not (_timeexpenseObj.State = BoState.New_Renamed) Then fp_InitilizeControl()
+        If Not (_timeexpenseObj.State = BoState.New) Then fp_InitilizeControl()
       End If
     Catch ex As Exception
 

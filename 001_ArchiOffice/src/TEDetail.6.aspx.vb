@@ -205,7 +205,7 @@ Partial Public Class TEDetail
         End If
 
         ' A new record with no date defaults to today's server date.
-        If _timeexpenseObj.State = BOWC.RecordState.NewRecord AndAlso _timeexpenseObj.slip_date = Date.MinValue Then
+        If _timeexpenseObj.State = BoState.New AndAlso _timeexpenseObj.slip_date = Date.MinValue Then
             _timeexpenseObj.slip_date = Date.Now.Date
         End If
         Me.txtEmpName.Text = _timeexpenseObj.clc_display_user_name

@@ -316,7 +316,7 @@ Partial Public Class TEDetail
     Private Sub MarkSlipasBilled()
         Try
             _timeexpenseObj = CType(Session("_timeExpObj"), Time_Expense)
-            If _timeexpenseObj Is Nothing OrElse _timeexpenseObj.State = BoState.Add Then
+            If _timeexpenseObj Is Nothing OrElse _timeexpenseObj.State = BoState.New Then
                 Exit Sub
             End If
             Dim ListofParam As New ArrayList

@@ -267,7 +267,7 @@ Partial Public Class TEFilter
 
                     fnGetCheckedTEList()
 
-                    gf_Update(Me, PROJECT, UpdateParam, "", False)
+                    gf_Update(Me, UpdateType.PROJECT, UpdateParam, "", False)
 
                     fp_FillGrid(0)
                 End If

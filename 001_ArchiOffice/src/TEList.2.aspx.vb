@@ -29,7 +29,7 @@ Partial Public Class TEList
             ' The key combines the class name, the grid ID and the user ID, so each user keeps a
             ' separate saved page size for this grid.
             Dim sPKey As String = System.Reflection.MethodBase.GetCurrentMethod.DeclaringType.Name & "_" & gridTE.ID & "_" & Session("gs_user_Id")
-            ddlrowsno.SelectedValue = mdlGlobalFunctions.gf_GetSettings("", sPKey, "", "String")
+            ddlrowsno.SelectedValue = gf_GetSettings("", sPKey, "", "String")
         End If
 
         hdnAOMode.Value = Session("Mode") 'used by dialoganimator to fix when animating

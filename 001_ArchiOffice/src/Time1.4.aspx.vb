@@ -6,6 +6,7 @@ Imports System.Web.UI.HtmlControls
 Imports System.Data.SqlClient
 Imports Microsoft.VisualBasic
 Imports Microsoft.VisualBasic.DateAndTime
+Imports ArchiOffice.AOCulture
 
 Partial Public Class Time1
     Inherits System.Web.UI.Page

@@ -8,6 +8,7 @@ Imports System.Security.Cryptography
 Imports System.Web.UI
 Imports System.Web.UI.WebControls
 Imports System.DayOfWeek
+Imports ArchiOffice.TimeAndExpense
 
 Partial Public Class Time1
     Inherits System.Web.UI.Page

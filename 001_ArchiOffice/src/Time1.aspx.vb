@@ -57,7 +57,6 @@ Partial Class Time1
     Protected WithEvents Fri_Div1 As System.Web.UI.HtmlControls.HtmlGenericControl
     Protected WithEvents lblFriday As System.Web.UI.WebControls.Label
     Protected WithEvents Fri_Date As System.Web.UI.WebControls.Label
-    Dim dr As DataRow
     Protected WithEvents Sat_Div1 As System.Web.UI.HtmlControls.HtmlGenericControl
     Protected WithEvents lblSaturday As System.Web.UI.WebControls.Label
     Protected WithEvents Sat_Date As System.Web.UI.WebControls.Label

@@ -5,6 +5,7 @@ Imports System.Drawing
 Imports System.Web
 Imports System.Web.UI
 Imports System.Web.UI.DataVisualization.Charting
+Imports ArchiOffice.AOCulture
 ''' <summary>
 ''' A dashboard page that draws a monthly column chart of time and expense amounts from the stored
 ''' queries of one chart, narrowed by that chart's saved filters.
@@ -65,7 +66,7 @@ Public Class TimeExpense
                     series_Charge.BackGradientStyle = GradientStyle.TopBottom
 
                     series_NoCharge.LegendText = "No Charge"
-                    series_NoCharge.Color = Drawing.Color.Red
+                    series_NoCharge.Color = System.Drawing.Color.Red
                     series_NoCharge.ChartType = SeriesChartType.Column
 
                     series_Internal.LegendText = "Internal"

@@ -405,6 +405,24 @@ Public Module TimeLockRegLic
 
     End Function
     '=========================================================================
+    ''' <summary>
+    ''' True unless gf_CheckLicensing finds a stored key that the licence library accepts for
+    ''' this company and product (a key only counts when it set a number of paid users, so an
+    ''' error caught inside the check is no licence). pStatus returns the edition or "EVAL".
+    ''' </summary>
+    Public Function gf_IsInEvalMode(ByRef pMessage As String, ByRef pStatus As String) As Boolean
+        Dim lo_Session As SessionState.HttpSessionState = HttpContext.Current.Session
+        gvi_NumOfPaidUsers = 0
+        If gf_CheckLicensing(CType(lo_Session("cnGlobal"), SqlConnection), lo_Session("gs_Coname") & "", lo_Session("ProdCode") & "", lo_Session("gs_MyProductName") & "", gs_ProdAppendChars) = 0 AndAlso gvi_NumOfPaidUsers > 0 Then
+            pStatus = gs_ProdFlavor
+            Return False
+        End If
+        pStatus = "EVAL"
+        pMessage = lo_Session("gs_MyProductName") & " is running in evaluation mode: no valid license key was found."
+        Return True
+    End Function
+
+    '=========================================================================
     Public Sub fp_LoadWSSettings()
     End Sub
 

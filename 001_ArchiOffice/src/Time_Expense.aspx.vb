@@ -331,7 +331,7 @@ Public Class TimeAndExpense
         Finally
             ' On failure, a slip that is not Unchanged has its cached project name, number and
             ' approval flag cleared, and those fields are listed for update.
-            If bRetValue = False AndAlso _timeexpobj.State <> CRUDDOCState.Unchanged Then
+            If bRetValue = False AndAlso _timeexpobj.State <> BoState.Old Then
                 _timeexpobj.clc_project_name = Nothing
                 ParamFieldList.Add("clc_project_name")
                 _timeexpobj.clc_project_number = Nothing

@@ -1206,6 +1206,20 @@ Public Class Time_Expense
         Return String.Join(",", ids)
     End Function
 
+    ''' <summary>
+    ''' Fills this slip's tax fields from its project's billing settings; see TEDetail.ApplyTax.
+    ''' </summary>
+    Public Function ApplyTax() As Boolean
+        Return TEDetail.ApplyTax(Me)
+    End Function
+
+    ''' <summary>
+    ''' Sets this slip's total and total_with_tax from its rate, hours and tax; see TEDetail.SetTotals.
+    ''' </summary>
+    Public Sub SetTotals()
+        TEDetail.SetTotals(Me)
+    End Sub
+
     Public Shared Sub SetTotals(ByRef oTimeExpense As DataRow)
         'set total 
         Try

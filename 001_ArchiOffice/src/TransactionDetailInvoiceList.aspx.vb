@@ -267,7 +267,7 @@ Public Class TransactionDetailInvoiceList
 
                     ' A sub-cent residue such as 0.004 snaps to 0, so the invoice counts as paid
                     ' off.
-                    If Math.Round(_invoice.invoice_remaining, 2, MidpointRounding.AwayFromZero) = 0 Then
+                    If Math.Round(_invoice.invoice_remaining.Value, 2, MidpointRounding.AwayFromZero) = 0 Then
                         _invoice.invoice_remaining = 0
                     End If
                     _invoice.State = BoState.Dirty
@@ -386,8 +386,8 @@ Public Class TransactionDetailInvoiceList
 
                 '<!-- Added 042013 -->
                 If _transaction.clc_account_balance Is Nothing Then _transaction.clc_account_balance = 0
-                _transaction.clc_account_balance = Math.Round(_transaction.clc_account_balance, 2, MidpointRounding.AwayFromZero)
-                _hiddenretainerbalance.Value = Math.Round(_transaction.clc_retainer_balance, 2, MidpointRounding.AwayFromZero)
+                _transaction.clc_account_balance = Math.Round(_transaction.clc_account_balance.Value, 2, MidpointRounding.AwayFromZero)
+                _hiddenretainerbalance.Value = Math.Round(_transaction.clc_retainer_balance.Value, 2, MidpointRounding.AwayFromZero)
                 _hiddenprojectbalance.Value = _transaction.clc_account_balance
             End If
             '<!-- Added 042013 Above
@@ -453,8 +453,8 @@ Public Class TransactionDetailInvoiceList
                 If _transType.Value.ToUpper = "REFUNDRDO" Then
                     _transaction.clc_account_balance = _projectbalance
                 End If
-                _transaction.clc_account_balance = Math.Round(_transaction.clc_account_balance, 2, MidpointRounding.AwayFromZero)
-                _hiddenretainerbalance.Value = Math.Round(_transaction.clc_retainer_balance, 2, MidpointRounding.AwayFromZero)
+                _transaction.clc_account_balance = Math.Round(_transaction.clc_account_balance.Value, 2, MidpointRounding.AwayFromZero)
+                _hiddenretainerbalance.Value = Math.Round(_transaction.clc_retainer_balance.Value, 2, MidpointRounding.AwayFromZero)
                 _hiddenprojectbalance.Value = _transaction.clc_account_balance
                 '<!-- Added 042013 Above
             End If
@@ -642,7 +642,7 @@ Public Class TransactionDetailInvoiceList
                                 End If
 
                                 If _invc.invoice_remaining Is Nothing Then _invc.invoice_remaining = 0
-                                If Math.Round(_invc.invoice_remaining, 2, MidpointRounding.AwayFromZero) = 0 Then
+                                If Math.Round(_invc.invoice_remaining.Value, 2, MidpointRounding.AwayFromZero) = 0 Then
                                     _invc.invoice_remaining = 0
                                 End If
 

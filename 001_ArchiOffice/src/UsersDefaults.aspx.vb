@@ -1,3 +1,4 @@
+Imports ArchiOffice.AOCulture
 #Region "Imports"
 
 Imports System.Data.SqlClient

@@ -3,6 +3,7 @@ Imports System.Web.UI.WebControls
 Imports ArchiOffice.Alert
 Imports ArchiOffice.JS
 Imports ArchiOffice.CLofts
+Imports ArchiOffice.pref_User_functions
 
 Public Class UsersHR
     Inherits Page

@@ -366,7 +366,7 @@ Partial Public Class UsersSecurity
             If If(e.Item.Cells(5).Text, "") <> If(e.Item.Cells(4).Text, "") Then
                 lblMsg.Text = "Custom security settings based on Security Workgroup: " & CType(gridUser.SelectedItem.FindControl("ddGroup"), DropDownList).SelectedItem.Text
                 fb_ShowCustomSettingMsg = True
-                e.Item.Cells(2).BackColor = Drawing.Color.LightSeaGreen
+                e.Item.Cells(2).BackColor = System.Drawing.Color.LightSeaGreen
             End If
         End If
     End Sub

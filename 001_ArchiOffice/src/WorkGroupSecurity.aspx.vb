@@ -2,6 +2,7 @@ Imports System.Data.SqlClient
 Imports System.Web.UI
 Imports System.Web.UI.WebControls
 Imports System.Web
+Imports ArchiOffice.AOCulture
 Public Class WorkGroupSecurity
     Inherits System.Web.UI.Page
     Dim lsAddedRecord As String

@@ -412,7 +412,7 @@ Public Class contact_documents
         'Saving Settings to DB
         ls_ColName = "ContactDocumentSortOrder|" & Session("gs_user_Id").ToString
         ls_ColValue = ls_sortIndex + "|" & Me.ViewState("orderby")
-        mdlGlobalFunctions.gf_WriteSettings("", ls_ColName, ls_ColValue)
+        gf_WriteSettings("", ls_ColName, ls_ColValue)
 
         fp_GetContactDocuments()
 

@@ -6,6 +6,7 @@ Imports System.Web.UI.WebControls
 Imports System.Web.UI
 Imports System.Math
 Imports System.Management
+Imports ArchiOffice.AOCulture
 ''' <summary>
 ''' Lists the projects linked to the contact in Session("ContactId") within the current client. The
 ''' grid can be filtered by category and status, sorted with the order saved per user, and paged.

@@ -1,6 +1,7 @@
 Imports System.io
 Imports System.Data.SqlClient
 Imports System.Web
+Imports ArchiOffice.AOCulture
 ''' <summary>
 '''This page is used to display email information and attachments from  [Other Documents=>Emails=>Attachment] column.
 ''' It will also have the option to delete record.

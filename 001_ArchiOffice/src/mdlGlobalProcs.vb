@@ -512,7 +512,7 @@ Module mdlGlobalProcs
                 ldt_FiscalDate = CDate(HttpContext.Current.Session("gs_CoFYBeginDate"))
                 ld_StaticStartDate = ldt_FiscalDate
                 Dim li_IntervalMonth As Integer
-                li_IntervalMonth = DateDiff(DateInterval.Month, ldt_FiscalDate, Today, FirstOfWeek.Sunday, FirstWeekOfYear.Jan1)
+                li_IntervalMonth = DateDiff(DateInterval.Month, ldt_FiscalDate, Today, vbSunday, FirstWeekOfYear.Jan1)
                 If (li_IntervalMonth < 3) Then
                     ld_StaticStartDate = DateAdd(DateInterval.Month, -3, ldt_FiscalDate)
                     ld_StaticEndDate = DateAdd(DateInterval.Day, -1, ldt_FiscalDate)
@@ -531,7 +531,7 @@ Module mdlGlobalProcs
                 ldt_FiscalDate = CDate(HttpContext.Current.Session("gs_CoFYBeginDate"))
                 ld_StaticStartDate = ldt_FiscalDate
                 Dim li_IntervalMonth As Integer
-                li_IntervalMonth = DateDiff(DateInterval.Month, ldt_FiscalDate, Today, FirstOfWeek.Sunday, FirstWeekOfYear.Jan1)
+                li_IntervalMonth = DateDiff(DateInterval.Month, ldt_FiscalDate, Today, vbSunday, FirstWeekOfYear.Jan1)
                 If (li_IntervalMonth < 3) Then
                     ld_StaticStartDate = ldt_FiscalDate
                     ld_StaticEndDate = DateAdd(DateInterval.Day, -1, DateAdd(DateInterval.Month, 3, ldt_FiscalDate))

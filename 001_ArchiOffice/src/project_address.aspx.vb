@@ -17,6 +17,15 @@ Partial Public Class ProjectAddress
     Inherits System.Web.UI.Page
 
 #Region "Declaration"
+    ''' <summary>
+    ''' The session's connection, which the job code sorting below runs its queries on.
+    ''' </summary>
+    Private ReadOnly Property cnGlobal As SqlConnection
+        Get
+            Return CType(Session("cnGlobal"), SqlConnection)
+        End Get
+    End Property
+
 
 #End Region
 

@@ -12,7 +12,6 @@ Imports System.Collections
 Imports System.Text
 Imports System.Net.Mail
 
-Namespace Global.ElriTec
 Partial Public Class AOAjax
     Implements System.Web.IHttpHandler, IRequiresSessionState
 
@@ -427,4 +426,3 @@ Partial Public Class AOAjax
 #End Region
 
 End Class
-End Namespace

@@ -6,7 +6,6 @@ Imports System.IO
 Imports System.Web.UI
 Imports System.Web.UI.WebControls
 
-Namespace Global.ElriTec
 Public Class ContactAjax
     Implements System.Web.IHttpHandler, System.Web.SessionState.IRequiresSessionState
 
@@ -63,7 +62,7 @@ Public Class ContactAjax
 
             Dim ls_imageType As String = gf_ExecuteQueryScalar("Select item_image FROM pref_communication_types where communication_type_id='" & lf_SqlText(ls_newCommID) & "'", HttpContext.Current.Session("cnGlobal"))
 
-            Dim ls_imageSrc As String = "../images/" & [Enum].GetName(GetType([ElriTec].pref_communication_types.Image_Type_Vale), CInt(If(ls_imageType.Replace("&nbsp;", "") = "", 0, ls_imageType))).Replace("__", ".")
+            Dim ls_imageSrc As String = "../images/" & [Enum].GetName(GetType(pref_communication_types.Image_Type_Vale), CInt(If(ls_imageType.Replace("&nbsp;", "") = "", 0, ls_imageType))).Replace("__", ".")
 
             Dim ls_newCommSystemType As String = CType(HttpContext.Current.Session("CommunicationDD"), DataTable).Select("communication_type_id ='" & lf_SqlText(ls_newCommID) & "'")(0).
            Item("system_type_id").ToString()
@@ -416,4 +415,3 @@ Public Class ContactAjax
     End Property
 
 End Class
-End Namespace

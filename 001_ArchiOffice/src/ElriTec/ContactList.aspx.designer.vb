@@ -1,5 +1,4 @@
 Imports ArchiOffice
-Namespace Global.ElriTec
 Partial Public Class ContactList
 
     '''<summary>
@@ -191,4 +190,3 @@ Partial Public Class ContactList
     '''</remarks>
     Protected WithEvents hdnShowTotalRecordsSQL As Global.System.Web.UI.WebControls.HiddenField
 End Class
-End Namespace

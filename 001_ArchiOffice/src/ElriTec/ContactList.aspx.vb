@@ -8,8 +8,8 @@ Imports System.Data.DataTable
 Imports System.Web.UI
 Imports System.Text.RegularExpressions
 Imports System.Globalization
+Imports ArchiOffice.AOCulture
 
-Namespace Global.ElriTec
 Partial Public Class ContactList
     Inherits System.Web.UI.Page
     Public Shared gs_SQL As String = "SELECT DISTINCT contact.contact_id, contact.clc_flag_active, contact.clc_contact_name_display as contact_name,contact.created_by_id,contact.company_name, contact.job_title, contact.contact_type, contact.clc_flag_billing," & _
@@ -149,9 +149,9 @@ Partial Public Class ContactList
 
             Else
                 If bForceBind Then
-                    gf_BindGrid(Me, gridContacts, "contact", True, ls_strSQL, 26)
+                    Search.gf_BindGrid(Me, gridContacts, "contact", True, ls_strSQL, 26)
                 Else
-                    gf_BindGrid(Me, gridContacts, "contact", False, String.Empty, 26)
+                    Search.gf_BindGrid(Me, gridContacts, "contact", False, String.Empty, 26)
                     hdnShowTotalRecordsSQL.Value = TryCast(gridContacts.DataSource, DataTable).Rows.Count
                     hdnShowTotalRecordsSQL.Value = HttpUtility.UrlEncode(hdnShowTotalRecordsSQL.Value)
                 End If
@@ -744,4 +744,3 @@ lbl_skip:
     End Sub
 
 End Class
-End Namespace

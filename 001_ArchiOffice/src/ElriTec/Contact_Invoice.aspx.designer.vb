@@ -2,7 +2,6 @@ Option Strict On
 Option Explicit On
 
 Imports ArchiOffice
-Namespace Global.ElriTec
 Partial Public Class Contact_Invoice
 
     '''<summary>
@@ -158,4 +157,3 @@ Partial Public Class Contact_Invoice
     '''</remarks>
     Protected WithEvents hdnCanCreateInv As Global.System.Web.UI.WebControls.HiddenField
 End Class
-End Namespace

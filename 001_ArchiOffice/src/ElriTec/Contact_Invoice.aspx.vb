@@ -1,4 +1,5 @@
 Imports ArchiOffice
+Imports ArchiOffice.AOCulture
 #Region " Imports "
 Imports System
 Imports System.Data
@@ -11,7 +12,6 @@ Imports System.Web.UI.WebControls
 Imports System.Web.UI
 Imports System.Web.UI.HtmlControls
 #End Region
-Namespace Global.ElriTec
 Public Class Contact_Invoice
     Inherits System.Web.UI.Page
 
@@ -594,4 +594,3 @@ Continue_For:
         End Try
     End Function
 End Class
-End Namespace

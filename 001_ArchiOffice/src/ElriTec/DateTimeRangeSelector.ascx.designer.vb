@@ -2,7 +2,6 @@ Option Strict On
 Option Explicit On
 
 Imports ArchiOffice
-Namespace Global.ElriTec
 
 Partial Public Class DateTimeRangeSelector
 
@@ -51,4 +50,3 @@ Partial Public Class DateTimeRangeSelector
     '''</remarks>
     Protected WithEvents txtPostback As Global.System.Web.UI.WebControls.TextBox
 End Class
-End Namespace

@@ -1,5 +1,4 @@
 Imports ArchiOffice
-Namespace Global.ElriTec
 
 Partial Class DateTimeRangeSelector
     Inherits System.Web.UI.UserControl
@@ -134,4 +133,3 @@ Partial Class DateTimeRangeSelector
     End Sub
 
 End Class
-End Namespace

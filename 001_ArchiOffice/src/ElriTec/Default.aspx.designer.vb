@@ -3,7 +3,6 @@ Option Explicit On
 
 
 Imports ArchiOffice
-Namespace Global.ElriTec
 Partial Public Class ProjectPhasesJobCodes
 
     '''<summary>
@@ -834,4 +833,3 @@ Partial Public Class ProjectPhasesJobCodes
     '''</remarks>
     Protected WithEvents hdnBufferState As Global.System.Web.UI.WebControls.HiddenField
 End Class
-End Namespace

@@ -3,8 +3,8 @@ Imports System.Web
 Imports System.Web.UI
 Imports System.Data.SqlClient
 Imports System.Web.UI.WebControls
+Imports ArchiOffice.AOCulture
 
-Namespace Global.ElriTec
 Public Class ProjectPhasesJobCodes
     Inherits System.Web.UI.Page
 
@@ -1827,4 +1827,3 @@ Public Class ProjectPhasesJobCodes
 #End Region
 
 End Class
-End Namespace

@@ -3,7 +3,6 @@ Option Explicit On
 
 
 Imports ArchiOffice
-Namespace Global.ElriTec
 Partial Public Class DocumentsSearch
 
     '''<summary>
@@ -573,4 +572,3 @@ Partial Public Class DocumentsSearch
     '''</remarks>
     Protected WithEvents crInfocontainer As Global.System.Web.UI.WebControls.Panel
 End Class
-End Namespace

@@ -5,7 +5,6 @@ Imports System.Web.UI
 Imports System.Web.UI.WebControls
 Imports System.Web
 Imports BQTimeLock2016Netx64
-Namespace Global.ElriTec
 Partial Public Class DocumentsSearch
     Inherits System.Web.UI.Page
 
@@ -306,4 +305,3 @@ Partial Public Class DocumentsSearch
 
 
 End Class
-End Namespace

@@ -3,7 +3,6 @@ Option Explicit On
 
 
 Imports ArchiOffice
-Namespace Global.ElriTec
 Partial Public Class DrawingList
 
     '''<summary>
@@ -96,4 +95,3 @@ Partial Public Class DrawingList
     '''</remarks>
     Protected WithEvents grddring As Global.System.Web.UI.WebControls.GridView
 End Class
-End Namespace

@@ -3,7 +3,6 @@ Imports System.Web.UI.WebControls
 Imports System.Web.UI
 Imports System.Data
 
-Namespace Global.ElriTec
 Partial Public Class DrawingList
 
 
@@ -44,9 +43,9 @@ Partial Public Class DrawingList
         Dim rowCount As Single
 
         If _findAll Then
-            gf_BindGrid(Me, grddring, "Drawing", True, gs_SQL + " Drawing " + gs_JoinClaus, 15)
+            Search.gf_BindGrid(Me, grddring, "Drawing", True, gs_SQL + " Drawing " + gs_JoinClaus, 15)
         ElseIf Page.Request.QueryString("requestFromSearch") Is Nothing And pFind = False Then
-            gf_BindGrid(Me, grddring, "Drawing", True, gs_SQL + " Drawing " + gs_JoinClaus + lsFilter, 15)
+            Search.gf_BindGrid(Me, grddring, "Drawing", True, gs_SQL + " Drawing " + gs_JoinClaus + lsFilter, 15)
         Else
             If pFind Then
 
@@ -55,7 +54,7 @@ Partial Public Class DrawingList
                 grddring.DataSource = gf_QuickSearchTable(gs_SQL + " Drawing " + gs_JoinClaus, " Drawing", fields, txtFind.Text.Trim)
                 grddring.DataBind()
             Else
-                gf_BindGrid(Me, grddring, "Drawing", False, "", 15)
+                Search.gf_BindGrid(Me, grddring, "Drawing", False, "", 15)
             End If
 
         End If
@@ -240,7 +239,7 @@ Partial Public Class DrawingList
             Dim reportTitle As String = "ReportDocument_" & layout
 
             Dim rptname As String = layout
-            If PrintReport(rptname, 0, filename, Nothing, Nothing, Nothing, False, DrawingID, "") = String.Empty Then
+            If report.PrintReport(rptname, 0, filename, Nothing, Nothing, Nothing, False, DrawingID, "") = String.Empty Then
                 If Session(reportTitle) IsNot Nothing Then
                     Page.ClientScript.RegisterClientScriptBlock(Me.GetType(), "MyWin", "<script language=Javascript>" _
                                     & "window.open('../Main/ReportCenter.aspx?LoadApp=CONTEXTREPORT&SessionName=" & Server.UrlEncode(reportTitle) & "','_Blank','status=0,top=20,left=70,toolbar=0,height=800,scrollbars=1,resizable=1, width=900');" _
@@ -256,4 +255,3 @@ Partial Public Class DrawingList
 
 
 End Class
-End Namespace

@@ -7,25 +7,8 @@ Imports System.Web.UI.WebControls
 Imports System.Web.Services
 Imports System.Web.Script.Serialization
 
-Namespace Global.ElriTec
 Partial Public Class ProjectAddress
     Inherits System.Web.UI.Page
-    Protected WithEvents txtPhaseDetails As System.Web.UI.WebControls.TextBox
-    Protected WithEvents txtBudgetHrs As System.Web.UI.WebControls.TextBox
-    Protected WithEvents chkCap As System.Web.UI.WebControls.CheckBox
-    Protected WithEvents txtStartDate As System.Web.UI.WebControls.TextBox
-    Protected WithEvents txtEndDate As System.Web.UI.WebControls.TextBox
-    Protected WithEvents txtParentPhase As System.Web.UI.WebControls.TextBox
-    Protected WithEvents chkActive As System.Web.UI.WebControls.CheckBox
-    Protected WithEvents chkHourly As System.Web.UI.WebControls.CheckBox
-    Protected WithEvents treeviewPhases As System.Web.UI.WebControls.TreeView
-    Protected WithEvents treeviewJobCodes As System.Web.UI.WebControls.TreeView
-    Protected WithEvents hdnParentPhaseId As System.Web.UI.WebControls.HiddenField
-    Protected WithEvents hdn_EmpId As System.Web.UI.WebControls.HiddenField
-    Protected WithEvents hdn_TeamId As System.Web.UI.WebControls.HiddenField
-    Protected WithEvents hdnSelectedPhaseNodeSortOrder As System.Web.UI.WebControls.HiddenField
-    Protected WithEvents hdnpreVal As System.Web.UI.WebControls.HiddenField
-    Protected WithEvents hdnActiveInactive As System.Web.UI.WebControls.HiddenField
 
 
     Protected Sub treeviewPhases_SelectedNodeChanged(sender As Object, e As System.EventArgs)
@@ -475,4 +458,3 @@ FinalLine:      ScriptManager.RegisterStartupScript(Me, Me.GetType, "msg", "aler
     End Sub
 End Class
 
-End Namespace

@@ -10,31 +10,10 @@ Imports System.Drawing
 Imports BQTimeLock2016Netx64.TimeLock
 
 
-Namespace Global.ElriTec
 Partial Public Class ProjectGeneral
     Inherits System.Web.UI.Page
 
 
-    Protected WithEvents gridInfoprjcontacts As DataGrid
-    Protected WithEvents gridInfoprjMilestone As DataGrid
-    Protected WithEvents txtNotes As TextBox
-    Protected WithEvents GridCustomfield As DataGrid
-    Protected WithEvents txtDiscShort As TextBox
-    Protected WithEvents txtDiscLong As TextBox
-    Protected WithEvents gridTeam As DataGrid
-    Protected WithEvents txtDateStarted As TextBox
-    Protected WithEvents txtComplete As TextBox
-    Protected WithEvents txtConstrCost As TextBox
-    Protected WithEvents txtSiteArea As TextBox
-    Protected WithEvents txtSiteAreaUnits As TextBox
-    Protected WithEvents txtBuildArea As TextBox
-    Protected WithEvents txtBuildAreaUnits As TextBox
-    Protected WithEvents txtMisc As TextBox
-    Protected WithEvents gridPublications As DataGrid
-    Protected WithEvents gridAward As DataGrid
-    Protected WithEvents grid_active As DataGrid
-    Protected WithEvents hdnContactSortOrderFirst As HiddenField
-    Protected WithEvents hdnContactSortOrderSecond As HiddenField
 
 #Region "fills the Text boxes for project misc record"
 
@@ -607,4 +586,3 @@ Partial Public Class ProjectGeneral
 
 
 End Class
-End Namespace

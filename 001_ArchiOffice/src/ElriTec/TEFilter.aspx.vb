@@ -3,36 +3,10 @@ Imports System.Data.SqlClient
 Imports System.Web
 Imports System.Web.UI.WebControls
 
-Namespace Global.ElriTec
 Partial Public Class TEFilter
     Inherits System.Web.UI.Page
 
-    Protected WithEvents ddProject As DropDownList
-    Protected WithEvents ddProjectName As DropDownList
-    Protected WithEvents ddProjectPhase As DropDownList
-    Protected WithEvents ddProjectJobcode As DropDownList
-    Protected WithEvents ddStatus As DropDownList
-    Protected WithEvents ddType As DropDownList
-    Protected WithEvents ddEmployee As DropDownList
-    Protected WithEvents drSlipsDate As DateTimeRangeSelector
-    Protected WithEvents gridTimeExpense As GridView
-    Protected WithEvents lblhours As Label
-    Protected WithEvents txthours As TextBox
-    Protected WithEvents lblTime As Label
-    Protected WithEvents txttime As TextBox
-    Protected WithEvents lblExpense As Label
-    Protected WithEvents txtexpense As TextBox
-    Protected WithEvents hdnProjectID As HiddenField
-    Protected WithEvents hdnPhaseID As HiddenField
-    Protected WithEvents hdnTotalRecords As HiddenField
-    Protected WithEvents hdnSelectedPage As HiddenField
-    Protected WithEvents hdnPageSize As HiddenField
-    Protected WithEvents hdnShowTotalRecordsSQL As HiddenField
-    Protected WithEvents newPhaseID As HiddenField
 
-    Private time_agg_time_hours As Decimal?
-    Private time_agg_time_total As Decimal?
-    Private time_agg_exp_total As Decimal?
 
     Private Sub fp_FillGrid(Optional ByVal pPageIndex As Integer = 0)
         Dim str As String
@@ -98,9 +72,9 @@ Partial Public Class TEFilter
                 Session("TEFilter_ddlProjectJobcode") = ""
             End If
             If (ddType.SelectedValue <> "") Then
-                Dim slipTypeId As Integer = Integer.Parse(ddType.SelectedValue, Globalization.NumberStyles.Integer, Globalization.CultureInfo.InvariantCulture)
-                str += " slip_type_id=" & slipTypeId.ToString(Globalization.CultureInfo.InvariantCulture) & " And "
-                Condition += " slip_type_id=" & slipTypeId.ToString(Globalization.CultureInfo.InvariantCulture) & " And "
+                Dim slipTypeId As Integer = Integer.Parse(ddType.SelectedValue, System.Globalization.NumberStyles.Integer, System.Globalization.CultureInfo.InvariantCulture)
+                str += " slip_type_id=" & slipTypeId.ToString(System.Globalization.CultureInfo.InvariantCulture) & " And "
+                Condition += " slip_type_id=" & slipTypeId.ToString(System.Globalization.CultureInfo.InvariantCulture) & " And "
                 If ddType.SelectedValue = "2" Then
                     txtexpense.Visible = True
                     lblExpense.Visible = True
@@ -229,7 +203,7 @@ Partial Public Class TEFilter
             Session("TeFilerBY") = Condition
             Dim ProjectID = New List(Of String)()
             Dim PhaseID = New List(Of String)()
-            gf_SetSessionSlipsID(Me, dt, "TEID", True, ProjectID, PhaseID)
+            Time_Expense.gf_SetSessionSlipsID(Me, dt, "TEID", True, ProjectID, PhaseID)
 
             Session("SLISPIDLIST") = Session("slipsNavigationID")
             Session("slipsid") = Nothing
@@ -518,4 +492,3 @@ Partial Public Class TEFilter
 
 
 End Class
-End Namespace

@@ -7,17 +7,9 @@ Imports System.Globalization
 Imports System.Web.UI.DataVisualization.Charting
 Imports System.Drawing
 Imports System.Drawing.Color
-Namespace Global.ElriTec
 Partial Public Class TEList
     Inherits System.Web.UI.Page
 
-    Protected WithEvents ddlrowsno As Global.System.Web.UI.WebControls.DropDownList
-    Protected WithEvents gridTE As Global.System.Web.UI.WebControls.GridView
-    Protected WithEvents teselectedid As Global.System.Web.UI.WebControls.HiddenField
-    Protected WithEvents hndslipCount As Global.System.Web.UI.WebControls.HiddenField
-    Protected WithEvents hdnButtonFindValue As Global.System.Web.UI.WebControls.HiddenField
-    Protected WithEvents hdnButtonFindAllValue As Global.System.Web.UI.WebControls.HiddenField
-    Protected WithEvents hdnSortingValue As Global.System.Web.UI.WebControls.HiddenField
 
 #Region "Events"
     Private Sub btnDelete_Click(sender As Object, e As EventArgs) Handles btnDelete.Click
@@ -112,9 +104,8 @@ Partial Public Class TEList
         ' ID.
         Dim codePath As String = System.Reflection.MethodBase.GetCurrentMethod().DeclaringType.Name & "_" & gridTE.ID & "_" & Session("gs_user_Id")
         Dim vnPageSize As String = ddlrowsno.SelectedItem.Text
-        mdlGlobalFunctions.gf_WriteSettings("", codePath, vnPageSize)
+        gf_WriteSettings("", codePath, vnPageSize)
         ResetOptimizedGridLoading()
         BindGrid(hdnButtonFindAllValue.Value, hdnSortingValue.Value, hdnButtonFindValue.Value)
     End Sub
 End Class
-End Namespace

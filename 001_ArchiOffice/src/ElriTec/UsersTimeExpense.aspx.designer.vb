@@ -3,7 +3,6 @@ Option Explicit On
 
 
 Imports ArchiOffice
-Namespace Global.ElriTec
 Partial Public Class UsersTimeExpense
 
     '''<summary>
@@ -906,4 +905,3 @@ Partial Public Class UsersTimeExpense
     '''</remarks>
     Protected WithEvents hdnPasswordStrengthResult As Global.System.Web.UI.WebControls.HiddenField
 End Class
-End Namespace

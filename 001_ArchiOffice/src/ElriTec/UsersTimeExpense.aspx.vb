@@ -8,7 +8,6 @@ Imports System.Data.SqlClient
 Imports System.Convert
 Imports System.Web.HttpContext
 
-Namespace Global.ElriTec
 
 Public Class UsersTimeExpense
     Inherits System.Web.UI.Page
@@ -513,4 +512,3 @@ Public Class UsersTimeExpense
 #End Region
 
 End Class
-End Namespace

@@ -2,7 +2,6 @@ Imports ArchiOffice
 Imports System.Data
 Imports System.Data.SqlClient
 Imports System.Web
-Namespace Global.ElriTec
 ''' <summary>
 ''' One user's home screen. Its elements live in home_elements keyed by home_id. Delete_home does
 ''' not remove them; Delete_home_elements_by_home_id does.
@@ -214,4 +213,3 @@ Public Class home
         Return (New SQLNative).ExecuteSql(sql, False) <> 0
     End Function
 End Class
-End Namespace

@@ -2,7 +2,6 @@ Imports ArchiOffice
 Imports System.Data
 Imports System.Data.SqlClient
 Imports System.Web
-Namespace Global.ElriTec
 ''' <summary>
 ''' One element placed on a home screen. It is tied to its screen by home_id and to the catalog
 ''' through master_item_id. Unset properties are never written.
@@ -241,4 +240,3 @@ Public Class home_elements
         Return (New SQLNative).ExecuteSql(sql, False) <> 0
     End Function
 End Class
-End Namespace

@@ -2,7 +2,6 @@ Imports ArchiOffice
 Imports System.Data
 Imports System.Data.SqlClient
 Imports System.Web
-Namespace Global.ElriTec
 ''' <summary>
 ''' One catalog row of home_master_items. Properties left unset are skipped on insert and update, so
 ''' only the columns the caller assigned are written.
@@ -171,4 +170,3 @@ Public Class home_master_items
 
 
 End Class
-End Namespace

@@ -8,7 +8,6 @@ Imports System.Web.UI
 Imports System.Web.UI.WebControls
 
 
-Namespace Global.ElriTec
     Public Module mdlData
 
 #Region " Data Functions "
@@ -169,6 +168,25 @@ Namespace Global.ElriTec
                 adp.Dispose()
             End Try
 
+        End Function
+
+        ''' <summary>
+        ''' The one-argument form: the query runs on the program's connection string.
+        ''' </summary>
+        Public Function gf_GetDataTable(ByVal SQL As String) As DataTable
+            Return TypeHelper.gf_GetDataTable(SQL)
+        End Function
+
+        ''' <summary>
+        ''' All rows up to MaximumRecord (0: all); the grid that shows them pages them itself, so
+        ''' Obj_PageCntrl is not read. With cache the table read for page 0 is kept in the Session
+        ''' and used again for the later pages of the same query.
+        ''' </summary>
+        Public Function gf_GetDataTable(ByRef pcnGlobal As SqlConnection, ByVal SQL As String, ByVal pCurrentPage As Integer, ByVal Obj_PageCntrl As Object, ByVal MaximumRecord As Integer, ByVal cache As Boolean) As DataTable
+            Dim ls_Key As String = "gf_GetDataTable_" & SQL
+            If cache AndAlso pCurrentPage > 0 AndAlso TypeOf HttpContext.Current.Session(ls_Key) Is DataTable Then Return HttpContext.Current.Session(ls_Key)
+            gf_GetDataTable = gf_GetDataTable(pcnGlobal, SQL, pCurrentPage:=0, pPageSize:=0, maxRecords:=MaximumRecord, GetAllRows:=True)
+            If cache Then HttpContext.Current.Session(ls_Key) = gf_GetDataTable
         End Function
 
         Public Function gf_GetDataTable2(ByRef pcnGlobal As SqlConnection, ByVal SQL As String) As DataTable
@@ -923,4 +941,3 @@ Namespace Global.ElriTec
 
         End Sub
     End Module
-End Namespace

@@ -2,14 +2,12 @@ Imports ArchiOffice
 Imports Microsoft.VisualBasic
 Imports System
 Imports System.IO
-Imports System.IO.File
 Imports System.IO.Stream
 Imports System.Text.RegularExpressions
 Imports System.Data
 Imports System.Data.SqlClient
 Imports System.Web.HttpContext
 
-Namespace Global.ElriTec
 ''' <summary>
 ''' Fills &lt;&lt;...&gt;&gt; merge fields in an RTF file in place, using the project, document,
 ''' user and contact set in the properties below.
@@ -527,7 +525,7 @@ Public Class project_doc_mergefield
 
         ' One command serves every statement. All parameters are added once, and each statement
         ' uses only the ones it references.
-        sqlda = New SqlDataAdapter("", Current.Session("cnGlobal"))
+        sqlda = New SqlDataAdapter("", CType(Current.Session("cnGlobal"), SqlConnection))
         sqlda.SelectCommand.Parameters.AddWithValue("@ProjID", pProjID)
         sqlda.SelectCommand.Parameters.AddWithValue("@DocID", pDocID)
         sqlda.SelectCommand.Parameters.AddWithValue("@UserID", pUserID)
@@ -552,4 +550,3 @@ Public Class project_doc_mergefield
 
 
 End Class
-End Namespace

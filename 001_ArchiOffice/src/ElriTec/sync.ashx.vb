@@ -6,15 +6,12 @@ Imports System.Web.UI.WebControls
 Imports System.Globalization
 Imports System.Data.SqlClient
 
-Namespace Global.ElriTec
 Partial Public Class AOAjax
     Implements System.Web.IHttpHandler, System.Web.SessionState.IRequiresSessionState
 
 #Region " Class Members and functions "
 
 
-    Dim fAdap_Contact As SqlDataAdapter
-    Dim dsSync As New DataSet
 
 
     Dim m_ProjectControl As Boolean = False
@@ -34,7 +31,6 @@ Partial Public Class AOAjax
     Dim SnName As String = String.Empty
     Dim m_MaxRecords As Integer
 
-    Dim formatterWithTimeMeridian As String = "MM/dd/yyyy h:mm:ss tt"
 
     ''' <summary>
     ''' Each variant allows a one- or two-digit month and day. "h" without "tt" padding also accepts
@@ -83,4 +79,3 @@ Partial Public Class AOAjax
 
 End Class
 
-End Namespace

@@ -2,7 +2,6 @@ Imports ArchiOffice
 Imports System.Data
 Imports System.Data.SqlClient
 Imports System.Web
-Namespace Global.ElriTec
 ''' <summary>
 ''' One user's choice of a catalog item, linking home_master_item_id to user_id. Only assigned
 ''' properties are saved.
@@ -143,4 +142,3 @@ Public Class user_home_master_item
     End Function
 
 End Class
-End Namespace

@@ -1,0 +1,15 @@
+Imports System.Web.UI
+
+''' <summary>
+''' The document list page (ListForms/DocumentList.aspx). DocumentsSearch builds its queries from
+''' its shared SQL: gs_SQL &amp; "Document" &amp; gs_JoinClaus &amp; gs_WhereClaus.
+''' </summary>
+Public Class DocumentList
+    Inherits System.Web.UI.Page
+    Public Shared gs_SQL As String = "select distinct Document.document_id, Document.title, Document.file_name, Document.document_date, Document.document_status, Document.clc_file_type, user_table.clc_user_name, project.project_id, project.project_number, project.project_name from "
+    ' The search adds conditions on document_project, project and user_table, so each is joined
+    ' under its own name.
+    Public Shared gs_JoinClaus As String = " left outer join document_project on document_project.document_id = Document.document_id left outer join project on project.project_id = document_project.project_id left outer join user_table on user_table.user_id = Document.created_by_id "
+    ' Folders are not listed as documents.
+    Public Shared gs_WhereClaus As String = " WHERE ISNULL(Document.is_folder, 0) = 0"
+End Class
