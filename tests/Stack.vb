@@ -82,6 +82,12 @@ Public Class WebUser
         Return Take(_client.PostAsync(Url, New FormUrlEncodedContent(form)).Result)
     End Function
 
+    ''' <summary>Logs in on 001's login page; the session cookie stays with this user.</summary>
+    Public Function LogIn(Optional logon As String = "Admin", Optional password As String = "Admin") As String
+        [Get]("/Default.aspx")
+        Return Post(New Dictionary(Of String, String) From {{"txtUserName", logon}, {"txtPassword", password}}, imageButton:="ibOk")
+    End Function
+
     Private Function Take(response As HttpResponseMessage) As String
         Url = response.RequestMessage.RequestUri
         Html = response.Content.ReadAsStringAsync().Result

@@ -1,0 +1,27 @@
+''' <summary>
+''' 001's start: the login page (Default.aspx) checks the user against user_table and goes on to
+''' the dashboard; a wrong password stays on the login page with the login's message.
+''' </summary>
+Public Class LoginTests
+
+    <Fact>
+    Public Sub AdminLogsInAndReachesTheDashboard()
+        Dim user As New WebUser()
+        Assert.Contains("txtPassword", user.Get("/Default.aspx"))
+
+        user.LogIn()
+
+        Assert.Equal("/Main/Dashboard.aspx", user.Url.AbsolutePath)
+    End Sub
+
+    <Fact>
+    Public Sub WrongPasswordStaysOnTheLoginPage()
+        Dim user As New WebUser()
+
+        user.LogIn("Admin", "not the password")
+
+        Assert.Equal("/Default.aspx", user.Url.AbsolutePath)
+        Assert.Contains("Invalid user name or password.", user.Html)
+    End Sub
+
+End Class
