@@ -2,7 +2,8 @@
 -- AONewDB.gf_CreateTables (006), which splits it into batches on the lines between them and runs
 -- each batch in order. Every table and column that the code reads or writes, with the types the
 -- code implies; keys as the code uses them. The batch of the event copy table runs only in conversion mode.
--- The procedures at the end are the ones the code calls by name.
+-- The procedures at the end are the ones the code calls by name. Tables that classes read by
+-- position (SELECT * into LoadFromReader: contact, communications, contact_misc) keep that order.
 CREATE TABLE [dbo].[account_code] (
 	[account_code_id] uniqueidentifier NOT NULL,
 	[account_type] nvarchar(255) NULL,
@@ -121,38 +122,57 @@ CREATE TABLE [dbo].[chartfilters] (
 GO
 CREATE TABLE [dbo].[communications] (
 	[communication_id] uniqueidentifier NOT NULL,
-	[address_id] uniqueidentifier NULL,
-	[communication_type_id] uniqueidentifier NULL,
-	[contact_id] uniqueidentifier NULL,
+	[ol_client_id] int NULL,
 	[description] nvarchar(max) NULL,
 	[extension] nvarchar(255) NULL,
-	[ol_Client_ID] int NULL,
+	[communication_type_id] uniqueidentifier NULL,
 	[sort_order] int NULL,
-	[system_type_id] int NULL,
 	[shuffle] int NULL,
+	[address_id] uniqueidentifier NULL,
+	[contact_id] uniqueidentifier NULL,
+	[system_type_id] int NULL,
 	[qblinkid] nvarchar(255) NULL,
 	CONSTRAINT [PK_communications] PRIMARY KEY ([communication_id])
 )
 GO
 CREATE TABLE [dbo].[contact] (
-	[contact_id] uniqueidentifier NOT NULL,
-	[account_number] nvarchar(255) NULL,
-	[clc_account_balance] money NULL,
-	[clc_contact_name_display] nvarchar(255) NULL,
-	[clc_flag_active] float NULL,
-	[clc_flag_billing] nvarchar(max) NULL,
-	[company_name] nvarchar(255) NULL,
 	[contact_name] nvarchar(255) NULL,
-	[contact_type] nvarchar(255) NULL,
-	[created_by_id] uniqueidentifier NULL,
-	[first_name] nvarchar(255) NULL,
-	[job_title] nvarchar(255) NULL,
-	[last_name] nvarchar(255) NULL,
-	[middle_initial] nvarchar(255) NULL,
-	[misc_comments] nvarchar(max) NULL,
-	[modify_date] datetime NULL,
-	[terms] uniqueidentifier NULL,
+	[ol_client_id] int NULL,
+	[company_name] nvarchar(255) NULL,
+	[contact_id] uniqueidentifier NOT NULL,
+	[category] nvarchar(255) NULL,
 	[user_id] uniqueidentifier NULL,
+	[terms] uniqueidentifier NULL,
+	[account_number] nvarchar(255) NULL,
+	[job_title] nvarchar(255) NULL,
+	[clc_primarycommunication] nvarchar(255) NULL,
+	[first_name] nvarchar(255) NULL,
+	[last_name] nvarchar(255) NULL,
+	[salutation] nvarchar(255) NULL,
+	[name_suffix] nvarchar(255) NULL,
+	[middle_initial] nvarchar(255) NULL,
+	[clc_flag_active] int NULL,
+	[clc_flag_sync] int NULL,
+	[flag_lock] int NULL,
+	[clc_contact_name_display] nvarchar(255) NULL,
+	[clc_sync_method] nvarchar(255) NULL,
+	[misc_comments] nvarchar(max) NULL,
+	[misc_keywords] nvarchar(255) NULL,
+	[misc_referred] nvarchar(255) NULL,
+	[misc_assignedto] uniqueidentifier NULL,
+	[misc_image] nvarchar(255) NULL,
+	[create_date] datetime NULL,
+	[modify_date] datetime NULL,
+	[created_by_id] uniqueidentifier NULL,
+	[modified_by_id] uniqueidentifier NULL,
+	[clc_flag_billing] nvarchar(max) NULL,
+	[qb_id] nvarchar(255) NULL,
+	[clc_account_balance] float NULL,
+	[contact_type] nvarchar(255) NULL,
+	[old_fmp_id] uniqueidentifier NULL,
+	[qblinkid] nvarchar(255) NULL,
+	[clc_primary_communication] nvarchar(255) NULL,
+	[clc_retainer_balance] float NULL,
 	CONSTRAINT [PK_contact] PRIMARY KEY ([contact_id])
 )
 GO
@@ -169,9 +189,13 @@ CREATE TABLE [dbo].[contact_checkbox] (
 GO
 CREATE TABLE [dbo].[contact_misc] (
 	[contacts_misc_id] uniqueidentifier NOT NULL,
-	[contact_id] uniqueidentifier NULL,
 	[field_name] nvarchar(255) NULL,
 	[field_value] nvarchar(max) NULL,
+	[sort_order] int NULL,
+	[shuffle] int NULL,
+	[image] nvarchar(255) NULL,
+	[ol_client_id] int NULL,
+	[contact_id] uniqueidentifier NULL,
 	[notes_secure] nvarchar(max) NULL,
 	CONSTRAINT [PK_contact_misc] PRIMARY KEY ([contacts_misc_id])
 )
