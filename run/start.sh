@@ -22,6 +22,12 @@ nohup dotnet stubs/SmtpSink/bin/Release/net10.0/SmtpSink.dll --port "$AO_SMTP_PO
 echo $! > "$AO_RUN/smtp.pid"
 wait_port "$AO_SMTP_PORT"
 
+# the web host stand-in (stubs/WebHost) goes into each web application's bin
+[ -f stubs/WebHost/bin/Release/net48/WebHost.dll ] || dotnet build -c Release stubs/WebHost -v q -nologo
+for app in 001_ArchiOffice 002_GalnoRix 005_ArchiOfficeAdmin; do
+    mkdir -p "$app/src/bin" && cp stubs/WebHost/bin/Release/net48/WebHost.dll "$app/src/bin/"
+done
+
 # the FastCGI server runs from a copy beside its settings (run/host.exe.config)
 mkdir -p "$AO_RUN/fastcgi"
 cp /usr/lib/mono/4.5/fastcgi-mono-server4.exe "$AO_RUN/fastcgi/"
@@ -35,4 +41,9 @@ sed -e "s#@RUN@#$AO_RUN#g" -e "s#@ROOT@#$ROOT#g" -e "s#@WEB_PORT@#$AO_WEB_PORT#g
     run/nginx.conf > "$AO_RUN/nginx.conf"
 nginx -c "$AO_RUN/nginx.conf"
 wait_port "$AO_WEB_PORT"
+# the first request starts the application: wait until the login page answers
+for _ in $(seq 1 120); do
+    [ "$(curl -s -o /dev/null -w '%{http_code}' "http://127.0.0.1:$AO_WEB_PORT/Default.aspx")" = 200 ] && break
+    sleep 1
+done
 echo "started: http://127.0.0.1:$AO_WEB_PORT/Default.aspx"
