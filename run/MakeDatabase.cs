@@ -2,7 +2,9 @@
 // through 006's own AONewDB: CREATE DATABASE, logins, the create-tables script. Its master-file
 // step (MasterDB.cdb through OLE DB) fails on Mono and is reported; the master rows script
 // that ships beside the create-tables script then runs through the same AONewDB.gf_CreateTables.
-// Usage: mono MakeDatabase.exe server database user password scriptsFolder
+// The folders that 005's folder settings would save (templates, project and contact documents,
+// legacy invoices) are set to folders of this machine under documentsFolder.
+// Usage: mono MakeDatabase.exe server database user password scriptsFolder documentsFolder
 using System;
 using System.Data.SqlClient;
 using System.IO;
@@ -39,6 +41,17 @@ static class MakeDatabase
             Console.WriteLine("master rows: " + err);
             return 1;
         }
+        using (var cn = new SqlConnection(conn))
+        {
+            cn.Open();
+            var cmd = new SqlCommand("UPDATE preferences SET doc_storage_path_win = @templates, doc_link_path_win = @documents; UPDATE invoice_defaults SET invoices_path_pc = @invoices", cn);
+            cmd.Parameters.AddWithValue("@templates", Path.Combine(args[5], "Templates2016"));
+            cmd.Parameters.AddWithValue("@documents", args[5]);
+            cmd.Parameters.AddWithValue("@invoices", Path.Combine(args[5], "Invoices"));
+            cmd.ExecuteNonQuery();
+        }
+        foreach (var folder in new[] { "Templates2016", "Invoices" })
+            Directory.CreateDirectory(Path.Combine(args[5], folder));
         Console.WriteLine("database " + db.gs_DatabaseName + " made");
         return 0;
     }
