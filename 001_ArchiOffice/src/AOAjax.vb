@@ -27,11 +27,97 @@ Partial Public Class AOAjax
         End Get
     End Property
     ''' <summary>
-    ''' The requests that the helpers below serve are not routed yet: every request is answered
-    ''' with 400 until the page markup that calls this handler is written.
+    ''' Routes a request by its query-string item "action" to the helper that serves it; the
+    ''' other query-string items are the helper's arguments. An unknown action is answered with 400.
     ''' </summary>
     Public Sub ProcessRequest(ByVal context As HttpContext) Implements System.Web.IHttpHandler.ProcessRequest
-        context.Response.StatusCode = 400
+        Dim q As System.Collections.Specialized.NameValueCollection = context.Request.QueryString
+        Dim lsType As String = q("type") & ""
+        Dim lsApp As String = q("syncApp") & ""
+        Dim lsLastSync As String = q("lastSyncDate") & ""
+        Dim lsPath As String = q("path") & ""
+        Dim lsId As String = q("id") & ""
+        Dim lnDiff As Double = 0
+        If context.Session("cnGlobal") Is Nothing Then
+            context.Response.StatusCode = 403
+            Exit Sub
+        End If
+        If q("clientTime") IsNot Nothing Then lnDiff = fp_SetDifferenceVariable(q("clientTime"))
+        context.Response.ContentType = "text/plain"
+        Select Case (q("action") & "").ToUpper
+            Case "LOOKUP"
+                ' Autocomplete from a lookup table that a page left in Session("<name>_ajax"):
+                ' the "text |. id" entries that begin with the typed text, one a line.
+                SnName = q("sn") & "_ajax"
+                m_InputDataString = q("q") & ""
+                m_MaxRecords = If(IsNumeric(q("max")), CInt(q("max")), 20)
+                m_dt = TryCast(context.Session(SnName), DataTable)
+                If m_dt Is Nothing Then Exit Sub
+                m_DV = New DataView(m_dt)
+                m_DV.RowFilter = m_dt.Columns(0).ColumnName & " LIKE '" & m_InputDataString.Replace("'", "''").Replace("[", "[[]").Replace("*", "[*]").Replace("%", "[%]") & "*'"
+                For i As Integer = 0 To Math.Min(m_DV.Count, m_MaxRecords) - 1
+                    context.Response.Write(m_DV(i)(0).ToString & vbLf)
+                Next
+            Case "TABLELOOKUP"
+                Dim oNative As New SQLNative
+                oNative.AddParameter("@q", SqlDbType.NVarChar, (q("q") & "") & "%")
+                Dim ldt As DataTable = oNative.ExecuteSqlDatatable(lf_buildSQL(context) & " WHERE " & q("textFld") & " LIKE @q")
+                If ldt Is Nothing Then Exit Sub
+                For Each lRow As DataRow In ldt.Rows
+                    context.Response.Write(lRow("text").ToString & " |. " & lRow("value").ToString & vbLf)
+                Next
+            Case "NEWPROJECTNUMBER"
+                context.Response.Write(fp_GetNewProjectNumber(q("projectNumber") & ""))
+            Case "SAVEDASHBOARDSTATE"
+                SaveDashboardState(q("value") & "")
+            Case "SAVEDASHBOARDSETTINGS"
+                SaveDashboardSettings(q("chk_id") & "", If(q("checked") = "1" OrElse LCase(q("checked")) = "true", 1, 0))
+            Case "GETDASHBOARDFILTERS"
+                context.Response.ContentType = "application/json"
+                GetDashboardFilters(context, q("chart_id") & "", q("form_name") & "")
+            Case "RATETAX"
+                lf_getRateTax(context)
+            Case "TAXPREF"
+                ff_GetTaxPref(context, Val(q("from")))
+            Case "TAXPBILL"
+                ff_GetTaxPBill(context, Val(q("from")))
+            Case "TASKINUSE"
+                context.Response.Write(ff_TaskInUse(q("taskTypeId") & "").ToString)
+            Case "DELETETASKTYPE"
+                context.Response.Write(ff_DeleteTasksOfType(q("taskTypeId") & "").ToString)
+            Case "UPLOADFILE"
+                fp_SaveUploadedFile(context.Request.InputStream, lsPath)
+            Case "UPLOADEMAILATTACHMENT"
+                context.Response.Write(fp_SaveUploadedEmailAttachment(context.Request.InputStream, q("fileName") & "").ToString)
+            Case "ADDTODOWNLOADFOLDER"
+                fp_AddToDownloadFolder(q("emailId") & "", q("docId") & "", q("fileName") & "", q("attachmentId") & "", lsPath)
+            Case "DOWNLOADATTACHMENTS"
+                context.Response.Write(fp_DownloadAttachmentsToClient())
+            Case "CHECKSYNC"
+                context.Response.Write(fp_CheckSyncRequirements())
+            Case "CONTROLFILE"
+                context.Response.Write(PrepAppleScriptControlFile(lsType, lsLastSync, q("exportFolder") & "", q("attachmentFolder") & "", q("contactApp") & "", q("eventApp") & "", q("emailApp") & "", lnDiff))
+            Case "FINDCONTACTS"
+                context.Response.Write(fp_FindContactsToSync(lsApp, lsPath, lsLastSync, lsId, lnDiff))
+            Case "FINDEVENTS"
+                context.Response.Write(fp_FindEventsToSync(lsApp, lsPath, lsLastSync, lsId, lnDiff))
+            Case "FINDEMAILS"
+                context.Response.Write(fp_FindEmailsToSync(lsApp, lsPath, lsLastSync, lsId, q("attachments") & "", lnDiff))
+            Case "UPDATECONTACTS"
+                context.Response.Write(fp_UpdateContactTable(New StreamReader(context.Request.InputStream).ReadToEnd()))
+            Case "FINALIZESYNC"
+                context.Response.Write(fp_FinalizeSync(lsType, New StreamReader(context.Request.InputStream).ReadToEnd(), lsApp, q("moreEmailInfo") & ""))
+            Case "DELETEDITEMS"
+                context.Response.Write(fp_PrepDeletedItemsMERFileString(lsType, q("contactSyncId") & "", q("eventSyncId") & "", q("emailSyncId") & "", lsApp))
+            Case "CLEARDELETEDITEMS"
+                fp_Delete_DeletedItems(lsType, lsApp)
+            Case "UPDATELASTSYNCDATE"
+                fp_UpdateLastSyncDate(lsType)
+            Case "JNLP"
+                fp_GenerateJnlp(q("magicString") & "", q("mode") & "", q("baseURL") & "")
+            Case Else
+                context.Response.StatusCode = 400
+        End Select
     End Sub
     Private Function fp_GetNewProjectNumber(ByRef pProjectNumber As String) As String
         Dim lsSql As String

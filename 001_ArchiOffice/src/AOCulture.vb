@@ -125,7 +125,7 @@ Public Class AOCulture
     Private Shared Property _aoCultureInfo() As CultureInfo
         Get
             If System.Web.HttpContext.Current.Session(_AoCultureID) Is Nothing Then
-                System.Web.HttpContext.Current.Session(_AoCultureID) = New AOCulture
+                System.Web.HttpContext.Current.Session(_AoCultureID) = New CultureInfo(gf_GetAoCulture.Cultrue & "")
             End If
             Return System.Web.HttpContext.Current.Session(_AoCultureID)
         End Get

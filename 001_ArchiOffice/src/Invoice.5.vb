@@ -57,7 +57,7 @@ Partial Public Class Invoice
     Public Shared Function gf_GetProjBudDetails() As DataTable
         Dim strsql As String
         Dim dttable As New DataTable
-        strsql = "SELECT SUM(ISNULL(budget_percent,0)) As BudPer, SUM(ISNULL(invoice_bill_percent, 0)) As InvBillPer, SUM(ISNULL(clc_invoiced_percent,0)) "
+        strsql = "SELECT SUM(ISNULL(budget_percent,0)) As BudPer, SUM(ISNULL(project_phase.invoice_bill_percent, 0)) As InvBillPer, SUM(ISNULL(clc_invoiced_percent,0)) "
         strsql = strsql & "As PrevInvdAmt, SUM(ISNULL(budget_fees_fixed, 0)) As ssTotalBudFee, MAX(ISNULL(user_total_budget_fees, 0)) As TotalBudFee, MAX(flag_set_budget_by_percent) "
         strsql = strsql & "As BudByPerc FROM project_phase INNER JOIN project ON "
         strsql += "project_phase.project_id = project.project_id" &

@@ -10,4 +10,23 @@ Public Class InvoiceList
     ' joined here under its own name.
     Public Shared gs_SQL As String = "select distinct invoice.invoice_id, invoice.invoice_number, invoice.invoice_date, invoice.invoice_amount, invoice.flag_draft, invoice.flag_fully_paid, invoice.project_id, project.project_number, project.project_name from "
     Public Shared gs_JoinClaus As String = " left outer join project on project.project_id = invoice.project_id "
+
+    Protected WithEvents grdInvoices As Global.System.Web.UI.WebControls.GridView
+
+    ''' <summary>
+    ''' Lists the rows a search left (requestFromSearch), else all rows.
+    ''' </summary>
+    Protected Sub Page_Load(ByVal sender As Object, ByVal e As System.EventArgs) Handles Me.Load
+        If Session("ID") <> Session.SessionID Then
+            gp_DisplaySessionTimeOutMessage()
+            Response.Write(gs_SessionExpireMessageRoot)
+            Response.End()
+        End If
+        Search.gf_BindGrid(Me, grdInvoices, "Invoice", Request.QueryString("requestFromSearch") Is Nothing, gs_SQL & " invoice " & gs_JoinClaus)
+    End Sub
+
+    Private Sub grdInvoices_PageIndexChanging(ByVal sender As Object, ByVal e As System.Web.UI.WebControls.GridViewPageEventArgs) Handles grdInvoices.PageIndexChanging
+        grdInvoices.PageIndex = e.NewPageIndex
+        grdInvoices.DataBind()
+    End Sub
 End Class

@@ -357,7 +357,7 @@ Partial Public Class ProjectAddress
         End Try
     End Sub
 
-    Private Sub grid_DeleteCommand(ByVal source As Object, ByVal e As System.Web.UI.WebControls.DataGridCommandEventArgs)
+    Private Sub grid_DeleteCommand(ByVal source As Object, ByVal e As System.Web.UI.WebControls.DataGridCommandEventArgs) Handles grid.DeleteCommand
         Try
             Dim pid As String
             Dim objProjectMember As New Project_member
@@ -375,7 +375,7 @@ Partial Public Class ProjectAddress
         End Try
     End Sub
 
-    Private Sub grid_ItemCommand(ByVal source As Object, ByVal e As System.Web.UI.WebControls.DataGridCommandEventArgs)
+    Private Sub grid_ItemCommand(ByVal source As Object, ByVal e As System.Web.UI.WebControls.DataGridCommandEventArgs) Handles grid.ItemCommand
         Try
             If e.CommandName = "Update" Then
                 Dim objProjectMember As New Project_member
@@ -427,7 +427,7 @@ Partial Public Class ProjectAddress
         End Try
     End Sub
 
-    Private Sub grid_ItemDataBound(ByVal sender As Object, ByVal e As System.Web.UI.WebControls.DataGridItemEventArgs)
+    Private Sub grid_ItemDataBound(ByVal sender As Object, ByVal e As System.Web.UI.WebControls.DataGridItemEventArgs) Handles grid.ItemDataBound
         Try
             If e.Item.ItemType = ListItemType.AlternatingItem Or e.Item.ItemType = ListItemType.Item Or e.Item.ItemType = ListItemType.SelectedItem Then
 
@@ -456,7 +456,7 @@ Partial Public Class ProjectAddress
         End Try
     End Sub
 
-    Private Sub grid_PageIndexChanged(ByVal source As Object, ByVal e As System.Web.UI.WebControls.DataGridPageChangedEventArgs)
+    Private Sub grid_PageIndexChanged(ByVal source As Object, ByVal e As System.Web.UI.WebControls.DataGridPageChangedEventArgs) Handles grid.PageIndexChanged
 
         Try
             grid.CurrentPageIndex = e.NewPageIndex
@@ -495,7 +495,7 @@ Partial Public Class ProjectAddress
 
 #End Region
 
-    Protected Sub grid_SelectedIndexChanged(ByVal sender As System.Object, ByVal e As System.EventArgs)
+    Protected Sub grid_SelectedIndexChanged(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles grid.SelectedIndexChanged
 
     End Sub
 End Class

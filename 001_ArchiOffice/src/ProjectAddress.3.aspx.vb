@@ -6,7 +6,7 @@ Imports ArchiOffice.AOCulture
 Partial Public Class ProjectAddress
     Inherits System.Web.UI.Page
 
-    Private Sub Page_PreRender(ByVal sender As Object, ByVal e As System.EventArgs)
+    Private Sub Page_PreRender(ByVal sender As Object, ByVal e As System.EventArgs) Handles Me.PreRender
         gf_ApplyFormat(AOCulture.Format.AOCurrency, txtBillRate)
         gf_ApplyFormat(AOCulture.Format.AODate, Me.txtStartDate, Me.txtEndDate)
         Try
@@ -148,7 +148,7 @@ Partial Public Class ProjectAddress
         End Try
     End Sub
     ' Add Child Phase
-    Protected Sub cmdAddChild_Click(sender As Object, e As System.Web.UI.ImageClickEventArgs)
+    Protected Sub cmdAddChild_Click(sender As Object, e As System.Web.UI.ImageClickEventArgs) Handles cmdAddChild.Click
         Try
             If treeviewPhases.SelectedNode IsNot Nothing Then
 
@@ -218,7 +218,7 @@ Partial Public Class ProjectAddress
         End Try
     End Sub
 
-    Protected Sub cmdAddRoot_Click(sender As Object, e As System.Web.UI.ImageClickEventArgs)
+    Protected Sub cmdAddRoot_Click(sender As Object, e As System.Web.UI.ImageClickEventArgs) Handles cmdAddRoot.Click
         Try
 
             Dim dbPhase As New project_phase
@@ -252,7 +252,7 @@ Partial Public Class ProjectAddress
 
     End Sub
 
-    Protected Sub imgbtnSavePhases_Click(sender As Object, e As System.Web.UI.ImageClickEventArgs)
+    Protected Sub imgbtnSavePhases_Click(sender As Object, e As System.Web.UI.ImageClickEventArgs) Handles imgbtnSavePhases.Click
         update_Phases()
     End Sub
 
@@ -510,13 +510,13 @@ Partial Public Class ProjectAddress
         Next
     End Sub
 
-    Private Sub TreeView1_TreeNodePopulate(ByVal sender As Object, ByVal e As System.Web.UI.WebControls.TreeNodeEventArgs)
+    Private Sub TreeView1_TreeNodePopulate(ByVal sender As Object, ByVal e As System.Web.UI.WebControls.TreeNodeEventArgs) Handles treeviewPhases.TreeNodePopulate
 
         fp_PopulateSubLevel(e.Node.Value, e.Node)
 
     End Sub
 
-    Protected Sub imgbtnDeletePhases_Click(sender As Object, e As System.Web.UI.ImageClickEventArgs)
+    Protected Sub imgbtnDeletePhases_Click(sender As Object, e As System.Web.UI.ImageClickEventArgs) Handles imgbtnDeletePhases.Click
         delete_Phases()
     End Sub
 

@@ -6,7 +6,7 @@ Imports System.Web.UI
 Partial Class ProjectAddress
     Inherits System.Web.UI.Page
 
-    Protected Sub btnPhaseOk_Click(sender As Object, e As EventArgs)
+    Protected Sub btnPhaseOk_Click(sender As Object, e As EventArgs) Handles btnPhaseOk.Click
         Try
             Dim oProjectPhase As project_phase
             Dim strInsert As String
@@ -246,7 +246,7 @@ Partial Class ProjectAddress
 
     End Function
 
-    Protected Sub btnjobcodeOk_Click(sender As Object, e As EventArgs)
+    Protected Sub btnjobcodeOk_Click(sender As Object, e As EventArgs) Handles btnjobcodeOk.Click
         Try
             Dim oprojectJobcode As project_job_code
             Dim strselect As String

@@ -81,7 +81,7 @@ Partial Public Class ProjectAddress
         End Try
     End Sub
 
-    Protected Sub linkAddMainphase_Click(sender As Object, e As EventArgs)
+    Protected Sub linkAddMainphase_Click(sender As Object, e As EventArgs) Handles linkAddMainphase.Click
         Try
 
             Dim obj As New project_phase
@@ -120,7 +120,7 @@ Partial Public Class ProjectAddress
         End Try
     End Sub
 
-    Protected Sub linkAddChildPhase_Click(sender As Object, e As EventArgs)
+    Protected Sub linkAddChildPhase_Click(sender As Object, e As EventArgs) Handles linkAddChildPhase.Click
 
         Try
 
@@ -355,12 +355,12 @@ Partial Public Class ProjectAddress
         End Try
     End Sub
 
-    Protected Sub btnUseBillingClient_Click(sender As Object, e As EventArgs)
+    Protected Sub btnUseBillingClient_Click(sender As Object, e As EventArgs) Handles btnUseBillingClient.Click
         fp_Billing_Client_Address()
 
     End Sub
 
-    Private Sub linkAddChildJobcode_Click(sender As Object, e As EventArgs)
+    Private Sub linkAddChildJobcode_Click(sender As Object, e As EventArgs) Handles linkAddChildJobcode.Click
         cmdAddChildJobcode_Click()
 
     End Sub
@@ -368,7 +368,7 @@ Partial Public Class ProjectAddress
     ''' Turns the selected job code into a root code and updates the node_has_children flags on it
     ''' and on its old parent.
     ''' </summary>
-    Protected Sub cmdClearJobCodeParent_Click(sender As Object, e As ImageClickEventArgs)
+    Protected Sub cmdClearJobCodeParent_Click(sender As Object, e As ImageClickEventArgs) Handles cmdClearJobCodeParent.Click
         Try
             If txtJobcodeParent.Text = "" Then Exit Sub
             If treeviewJobCodes.SelectedNode Is Nothing Then Exit Sub
@@ -419,7 +419,7 @@ Partial Public Class ProjectAddress
 
     End Sub
 
-    Protected Sub linkAddMainJobcode_Click(sender As Object, e As EventArgs)
+    Protected Sub linkAddMainJobcode_Click(sender As Object, e As EventArgs) Handles linkAddMainJobcode.Click
         AddRootJobcodes()
     End Sub
 

@@ -162,34 +162,34 @@ lblRefresh:
     ''' <summary>
     ''' gets the selected node and updates the sort order. This move-up moves the selected above the previous row
     ''' </summary>
-    Protected Sub lnkPhaseMoveup_Click(ByVal sender As Object, ByVal e As System.EventArgs)
+    Protected Sub lnkPhaseMoveup_Click(ByVal sender As Object, ByVal e As System.EventArgs) Handles lnkPhaseMoveup.Click
         SetPhaseSortOrder(hdnSelectedPhaseNodeSortOrder.Value, treeviewPhases.SelectedNode, "MoveUp", Session("pid"))
     End Sub
 
     ''' <summary>
     ''' gets the selected node and updates the sort order. This move-down moves the selected below the succeeding row
     ''' </summary>
-    Protected Sub lnkPhaseMoveDown_Click(ByVal sender As Object, ByVal e As System.EventArgs)
+    Protected Sub lnkPhaseMoveDown_Click(ByVal sender As Object, ByVal e As System.EventArgs) Handles lnkPhaseMoveDown.Click
         SetPhaseSortOrder(hdnSelectedPhaseNodeSortOrder.Value, treeviewPhases.SelectedNode, "MoveDown", Session("pid"))
     End Sub
     ''' <summary>
     ''' gets the selected node and updates the sort order. This move-up moves the selected above the previous row
     ''' </summary>
-    Protected Sub lnkJobCodeMoveup_Click(ByVal sender As Object, ByVal e As System.EventArgs)
+    Protected Sub lnkJobCodeMoveup_Click(ByVal sender As Object, ByVal e As System.EventArgs) Handles lnkJobCodeMoveup.Click
         SetJobCodeSortOrder(hdnSelectedJobNodeSortOrder.Value, treeviewJobCodes.SelectedNode, "MoveUp", Session("pid"))
     End Sub
 
     ''' <summary>
     ''' gets the selected node and updates the sort order. This move-down moves the selected below the succeeding row
     ''' </summary>
-    Protected Sub lnkJobCodeMovedown_Click(ByVal sender As Object, ByVal e As System.EventArgs)
+    Protected Sub lnkJobCodeMovedown_Click(ByVal sender As Object, ByVal e As System.EventArgs) Handles lnkJobCodeMovedown.Click
         SetJobCodeSortOrder(hdnSelectedJobNodeSortOrder.Value, treeviewJobCodes.SelectedNode, "MoveDown", Session("pid"))
     End Sub
 
     ''' <summary>
     ''' updates the sort order. this sorts se a-z
     ''' </summary>
-    Protected Sub lnkPhaseSortAToZ_Click(ByVal sender As Object, ByVal e As System.EventArgs)
+    Protected Sub lnkPhaseSortAToZ_Click(ByVal sender As Object, ByVal e As System.EventArgs) Handles lnkPhaseSortAToZ.Click
         'UPDATE PHASE SORTORDER
         Dim sqlQuery As String
         Dim dsorder As New DataSet
@@ -216,7 +216,7 @@ lblRefresh:
     ''' <summary>
     ''' updates the sort order. this sorts se z-a
     ''' </summary>
-    Protected Sub lnkPhaseSortZToA_Click(ByVal sender As Object, ByVal e As System.EventArgs)
+    Protected Sub lnkPhaseSortZToA_Click(ByVal sender As Object, ByVal e As System.EventArgs) Handles lnkPhaseSortZToA.Click
         'UPdate order for all  labels
         Dim sqlQuery As String
         Dim dsorder As New DataSet
@@ -240,7 +240,7 @@ lblRefresh:
         treeviewPhases.Nodes.Clear()
         fp_PopulateRootLevel()
     End Sub
-    Protected Sub lnkSortTasksAToZ_Click(ByVal sender As Object, ByVal e As System.EventArgs)
+    Protected Sub lnkSortTasksAToZ_Click(ByVal sender As Object, ByVal e As System.EventArgs) Handles lnkSortTasksAToZ.Click
         'UPDATE JOB CODE SORTORDER
         Dim sqlQuery As String
         Dim dsorder As New DataSet
@@ -264,7 +264,7 @@ lblRefresh:
         treeviewJobCodes.Nodes.Clear()
         PopulateJobCodeRootLevel()
     End Sub
-    Protected Sub lnkSortTasksZToA_Click(ByVal sender As Object, ByVal e As System.EventArgs)
+    Protected Sub lnkSortTasksZToA_Click(ByVal sender As Object, ByVal e As System.EventArgs) Handles lnkSortTasksZToA.Click
         'UPDATE JOB CODE SORTORDER
         Dim sqlQuery As String
         Dim dsorder As New DataSet

@@ -22,7 +22,7 @@ Partial Public Class ProjectAddress
     ''' project. Only rows with slip_type_id 1 whose completion_image marks them neither billed nor
     ''' draft are changed.
     ''' </summary>
-    Protected Sub btnDialogCurrent_Click(sender As Object, e As EventArgs)
+    Protected Sub btnDialogCurrent_Click(sender As Object, e As EventArgs) Handles btnDialogCurrent.Click
         If Not strValues Is Nothing Then
             ' Expected order: 0 member id, 1 role description, 2 rate, 3 set-hours flag, 4
             ' set-expense flag, 5 user id, 6 approve, 7 active.
@@ -75,7 +75,7 @@ Partial Public Class ProjectAddress
     ''' <summary>
     ''' Saves the member only; existing time entries keep their old rate and role.
     ''' </summary>
-    Protected Sub btnDialogNone_Click(sender As Object, e As EventArgs)
+    Protected Sub btnDialogNone_Click(sender As Object, e As EventArgs) Handles btnDialogNone.Click
         If Not strValues Is Nothing Then
             Dim strParam As Array = strValues.Split(",")
             Dim EID As String = strParam(1)

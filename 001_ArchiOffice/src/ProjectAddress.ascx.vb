@@ -227,7 +227,7 @@ Partial Class ProjectAddress
 
 
     '_____________jobcode select change events _______
-    Protected Sub treeviewJobCodes_SelectedNodeChanged(ByVal sender As Object, ByVal e As System.EventArgs)
+    Protected Sub treeviewJobCodes_SelectedNodeChanged(ByVal sender As Object, ByVal e As System.EventArgs) Handles treeviewJobCodes.SelectedNodeChanged
         Try
             Dim lsSQL As String
             Dim ldtbJobCodes As DataTable
@@ -302,7 +302,7 @@ Partial Class ProjectAddress
 
     End Sub
 
-    Private Sub treeviewJobCodes_TreeNodeCheckChanged(ByVal sender As Object, ByVal e As TreeNodeEventArgs)
+    Private Sub treeviewJobCodes_TreeNodeCheckChanged(ByVal sender As Object, ByVal e As TreeNodeEventArgs) Handles treeviewJobCodes.TreeNodeCheckChanged
         Try
             ' A check change that arrives while the phases tree raised the post-back is ignored,
             ' so it never inserts or deletes phase links.
@@ -443,15 +443,15 @@ Partial Class ProjectAddress
     ''' <summary>
     ''' Expanding a node on demand loads only its direct children.
     ''' </summary>
-    Private Sub treeviewJobCodes_TreeNodePopulate(ByVal sender As Object, ByVal e As TreeNodeEventArgs)
+    Private Sub treeviewJobCodes_TreeNodePopulate(ByVal sender As Object, ByVal e As TreeNodeEventArgs) Handles treeviewJobCodes.TreeNodePopulate
         PopulateJobCodeSubLevel(e.Node.Value, e.Node)
     End Sub
 
-    Protected Sub cmdAddRootJobcode_Click(ByVal sender As Object, ByVal e As System.Web.UI.ImageClickEventArgs)
+    Protected Sub cmdAddRootJobcode_Click(ByVal sender As Object, ByVal e As System.Web.UI.ImageClickEventArgs) Handles cmdAddRootJobcode.Click
 
     End Sub
 
-    Protected Sub cmdAddChildJobcode_Click()
+    Protected Sub cmdAddChildJobcode_Click() Handles cmdAddChildJobcode.Click
 
         Try
             If treeviewJobCodes.SelectedNode Is Nothing Then Exit Sub
@@ -538,7 +538,7 @@ Partial Class ProjectAddress
 
 #Region "Jobcode Update Delete Events"
 
-    Protected Sub btnDeleteJobcodes_Click(ByVal sender As Object, ByVal e As System.Web.UI.ImageClickEventArgs)
+    Protected Sub btnDeleteJobcodes_Click(ByVal sender As Object, ByVal e As System.Web.UI.ImageClickEventArgs) Handles btnDeleteJobcodes.Click
         delete_JobCodes()
     End Sub
 
@@ -615,7 +615,7 @@ Partial Class ProjectAddress
         treeviewJobCodes.Nodes.Clear()
     End Sub
 
-    Protected Sub imgbtnSaveJobcodes_Click(ByVal sender As Object, ByVal e As System.Web.UI.ImageClickEventArgs)
+    Protected Sub imgbtnSaveJobcodes_Click(ByVal sender As Object, ByVal e As System.Web.UI.ImageClickEventArgs) Handles imgbtnSaveJobcodes.Click
         update_JobCodes()
     End Sub
 

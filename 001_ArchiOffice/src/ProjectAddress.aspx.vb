@@ -250,4 +250,23 @@ Partial Public Class ProjectAddress
     ''' </summary>
     Dim strOldProjectMemberId As String
 
+    Private Sub Page_Load(ByVal sender As Object, ByVal e As System.EventArgs) Handles Me.Load
+        If Session("ID") <> Session.SessionID Then
+            MaintainScrollPositionOnPostBack = False
+            gp_DisplaySessionTimeOutMessage()
+            Response.Write(gs_SessionExpireMessageRoot)
+            Response.End()
+        End If
+        If Not IsPostBack Then
+            fp_fillDropDown()
+            BindData()
+            fp_PopulateRootLevel()
+            PopulateJobCodeRootLevel()
+            bindGrid()
+            fp_fill_Employee_Dropdown()
+            fp_ValidateProjectNumber()
+            fillAjaxSessions()
+        End If
+    End Sub
+
 End Class

@@ -584,4 +584,84 @@ Partial Public Class ProjectOptions
 
     End Sub
   
+    ''' <summary>
+    ''' Continues past the invoice dialog: keeps its dates as the user settings and generates the
+    ''' project's draft invoice for that period; the draft actions are then shown.
+    ''' </summary>
+    Private Sub btnContinue_Click(sender As Object, e As EventArgs) Handles btnContinue.Click
+        Dim LinvNo As String
+        Dim beginBillingDate As Date = CDate("01/01/2000")
+        Dim endBillingDate As Date = Today.Date
+        Try
+            gf_WriteSettings("", "INVOICEDATE", CType(AOCulture.gf_ConvertToSystemDate(hdninvoicedate.Value), String))
+            gf_WriteSettings("", "CUTOFENDDATE", CType(AOCulture.gf_ConvertToSystemDate(hdncutofenddate.Value), String))
+            If hdncutofstartdate.Value <> "" Then
+                gf_WriteSettings("", "CUTOFSTARTDATE", CType(AOCulture.gf_ConvertToSystemDate(hdncutofstartdate.Value), String))
+            Else
+                gf_WriteSettings("", "CUTOFSTARTDATE", hdncutofstartdate.Value)
+            End If
+            fp_fillDates()
+            If cutofstartdateTxt.Text <> "" Then beginBillingDate = AOCulture.gf_ConvertToSystemDate(cutofstartdateTxt.Text)
+            If cutofenddateTxt.Text <> "" Then endBillingDate = AOCulture.gf_ConvertToSystemDate(cutofenddateTxt.Text)
+            LinvNo = Invoice.gf_GenerateInvoice(Session("pid").ToString, Me, AOCulture.gf_ConvertToSystemDate(hdninvoicedate.Value), beginBillingDate, endBillingDate, False, True, CBool(hdnPermitted.Value), hdnCustInvNo.Value)
+            If LinvNo = "4" OrElse LinvNo = "5" OrElse LinvNo = "6" OrElse LinvNo = "7" Then
+                Page.ClientScript.RegisterClientScriptBlock(Me.GetType(), "MyWin", "sDialog = " & LinvNo & ";", True)
+            ElseIf LinvNo <> "" Then
+                hdnCustInvNo.Value = ""
+                hdnPermitted.Value = "False"
+                hdnDraftExists.Value = 1
+                btnactionFinalize.Visible = True
+                lnkViewDraft.Visible = True
+                lnkDelDraft.Visible = True
+                lnkFinalizeDraft.Visible = True
+                lnkFinDraftAndPrint.Visible = True
+                lf_fillprojectPhase()
+            End If
+        Catch ex As Exception
+        End Try
+    End Sub
+
+    ''' <summary>
+    ''' Closes the tax dialog with the taxes applied: the options, taxes among them, are saved.
+    ''' </summary>
+    Private Sub btntaxdone_Click(sender As Object, e As EventArgs) Handles btntaxdone.Click
+        fp_SaveAll()
+    End Sub
+
+    ''' <summary>
+    ''' Deletes the project's draft invoice (its slips go back to unbilled) and hides the draft actions.
+    ''' </summary>
+    Private Sub lnkDelDraft_Click(sender As Object, e As EventArgs) Handles lnkDelDraft.Click
+        Dim strInvoiceId As String
+        strInvoiceId = gf_ExecuteQueryScalar("SELECT invoice_id from invoice WHERE project_id = '" & Replace(Session("pid").ToString, "'", "''") & "' AND flag_draft=1", HttpContext.Current.Session("cnGlobal")) & ""
+        If strInvoiceId <> "" AndAlso Invoice.deleteAnyInvoice(strInvoiceId, Session("pid").ToString, Session("gs_ol_client").ToString, True) Then
+            hdnDraftExists.Value = 0
+            btnactionFinalize.Visible = False
+            lnkViewDraft.Visible = False
+            lnkDelDraft.Visible = False
+            lnkFinalizeDraft.Visible = False
+            lnkFinDraftAndPrint.Visible = False
+            lnkFinRetDraft.Visible = False
+            lnkFinRetDraftAndPrint.Visible = False
+        End If
+        lf_fillprojectPhase()
+        fp_fillDates()
+    End Sub
+
+    ''' <summary>
+    ''' Shows the project's draft invoice in the report center.
+    ''' </summary>
+    Private Sub lnkViewDraft_Click(sender As Object, e As EventArgs) Handles lnkViewDraft.Click
+        Dim strInvoiceNumber As String
+        strInvoiceNumber = gf_ExecuteQueryScalar("SELECT invoice_number from invoice WHERE project_id = '" & Replace(Session("pid").ToString, "'", "''") & "' AND flag_draft=1", HttpContext.Current.Session("cnGlobal"))
+        Invoice.gf_PreviewInvoice(strInvoiceNumber, False, "", False, False)
+        If Session("AbortTemplateLoad") = True Then
+            Session("AbortTemplateLoad") = False
+            Exit Sub
+        End If
+        Page.ClientScript.RegisterClientScriptBlock(GetType(ProjectOptions), "MyWin", "<script language=" &
+                                                    "Javascript>window.open('../Main/ReportCenter.aspx?LoadApp=CONTEXTREPORT" &
+                                                    "&SessionName=""','Test','status=0,top=20,left=70,toolbar=0,height=800," &
+                                                    "scrollbars=1,resizable=1, width=900');</script>")
+    End Sub
 End Class

@@ -92,6 +92,20 @@ Public Class SQLNative
         End Try
     End Function
 
+    ''' <summary>Runs a stored procedure; its rows go into a table named pTableName.</summary>
+    Public Function ExecuteSPDataSet(ByVal pProcedureName As String, ByVal pTableName As String) As DataSet
+        Dim lCmd As SqlCommand = lf_Command(pProcedureName, CommandType.StoredProcedure)
+        Dim lDS As New DataSet
+        Try
+            Using lDA As New SqlDataAdapter(lCmd)
+                lDA.Fill(lDS, pTableName)
+            End Using
+            Return lDS
+        Finally
+            If AutoCloseConnection Then lp_Close()
+        End Try
+    End Function
+
     Public Function ExecuteSqlDatatable(ByVal pSQL As String) As DataTable
         Return ExecuteSqlDataSet(pSQL).Tables(0)
     End Function

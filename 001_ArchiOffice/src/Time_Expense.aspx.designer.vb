@@ -163,7 +163,7 @@ Partial Public Class TimeAndExpense
     '''Auto-generated field.
     '''To modify move field declaration from designer file to code-behind file.
     '''</remarks>
-    Protected WithEvents iframeTE As Global.System.Web.UI.HtmlControls.HtmlIframe
+    Protected WithEvents iframeTE As Global.System.Web.UI.HtmlControls.HtmlGenericControl
 
     '''<summary>
     '''hdnsec control.

@@ -108,7 +108,7 @@ Public Class UsersDetails
         If HttpContext.Current.Session("Mode") = "HOST" Then
             JS.RegisterHiddenField("IsOwner", HttpContext.Current.Session("IsOwner"))
         End If
-        If ScriptManager.IsInAsyncPostBack = True Then
+        If ScriptManager.GetCurrent(Me).IsInAsyncPostBack = True Then
             ScriptManager.RegisterStartupScript(Me.Page, Me.GetType, "", "javascript: RebindOnHover();", True)
         End If
         bFirstLoad = False

@@ -194,15 +194,15 @@ Public Class EmailInfo
         If Not attachmentTbl Is Nothing AndAlso attachmentTbl.Rows.Count > 0 Then
             attachMentRow = attachmentTbl(0)
         End If
-        doctype = doctype.Replace("/", "\") & "\"
+        doctype = doctype.Replace("\", "/") & "/"
         Dim filename As String
         Dim path = doctype
         If Not attachMentRow Is Nothing Then
             filename = attachMentRow("filepath")
             If Not String.IsNullOrEmpty(filename) Then
-                filename = filename.Replace("/", "\")
-                If Not filename.Trim().EndsWith("\") Then
-                    filename = filename + "\"
+                filename = filename.Replace("\", "/")
+                If Not filename.Trim().EndsWith("/") Then
+                    filename = filename + "/"
                 End If
                 If istypeContact Then
                     For Each item In dtDtype.Rows

@@ -1,7 +1,7 @@
 Imports System.Runtime.InteropServices
 Imports System.Globalization
 
-Module mdlGlobalDeclarations
+Public Module mdlGlobalDeclarations
 
     Public gs_SessionExpireMessage As String
     Public gs_SessionExpireMessageRoot As String

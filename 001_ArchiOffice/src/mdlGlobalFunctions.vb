@@ -108,6 +108,7 @@ Public Module mdlGlobalFunctions
             Return False
         End If
 
+        Current.Session("ID") = Current.Session.SessionID
         Current.Session("gs_user_id") = ldr("user_id").ToString
         Current.Session("gs_UserID") = ldr("user_logon").ToString
         Current.Session("gs_UserPassword") = ls_Password

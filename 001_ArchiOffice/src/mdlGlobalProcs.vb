@@ -23,7 +23,7 @@ Imports System.Reflection.MethodBase
 Imports System.Diagnostics.StackFrame
 Imports System.Diagnostics.StackTrace
 
-Module mdlGlobalProcs
+Public Module mdlGlobalProcs
     Public Function gf_GetHostQueryString() As String
         Dim ls_ReturnQueryString As String = String.Empty
 

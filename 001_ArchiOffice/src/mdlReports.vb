@@ -199,6 +199,33 @@ Public Module mdlReports
         End If
         Return ReportCenterAppURL
     End Function
+    'Subject (0), attachment name (1) and message (2) of a report mail; Nothing where the defaults stand
+    Public Function gf_BuildEmailElements(ByVal pReportType As String, ByVal pInvoiceNumber As String, ByVal pSelectionFormula As String) As String()
+        Dim lc_Elements(3) As String
+        If UCase(pReportType) = "INVOICE" AndAlso Trim(pInvoiceNumber) <> "" Then
+            Dim lc_Number As String = Trim(pInvoiceNumber).Replace("'", "").Replace("""", "")
+            lc_Elements(0) = "Invoice " & lc_Number & " from " & Trim(gf_ExecuteQueryScalar("SELECT company_name FROM ol_client;", System.Web.HttpContext.Current.Session("cnGlobal")) & "")
+            lc_Elements(1) = "Invoice No " & lc_Number
+        End If
+        Return lc_Elements
+    End Function
+
+    'Sends the report as an attachment through the mail server of Preferences > System > Email Settings
+    Public Sub gp_SendReportMail(ByVal pReport As CrystalDecisions.CrystalReports.Engine.ReportDocument, ByVal pFormat As String, ByVal pTo As String, ByVal pCC As String, ByVal pNumber As String, ByVal pReportType As String)
+        Dim lc_Elements() As String = gf_BuildEmailElements(pReportType, pNumber, "")
+        Dim lc_File As String = System.IO.Path.Combine(System.IO.Path.GetTempPath(), If(lc_Elements(1), "Report") & "." & LCase(pFormat))
+        pReport.ExportToDisk(CrystalDecisions.Shared.ExportFormatType.PortableDocFormat, lc_File)
+        Using message As New System.Net.Mail.MailMessage, smtp As New System.Net.Mail.SmtpClient(gf_GetSettings("", "SMTPOUTGOINGMAILSERVER", "", "String"))
+            If gf_GetSettings("", "SMTPPORTNO", "", "String") <> "" Then smtp.Port = CInt(gf_GetSettings("", "SMTPPORTNO", "", "String"))
+            message.From = New System.Net.Mail.MailAddress(gf_GetSettings("", "SMTP_EMAIL_FROM", "", "String"))
+            message.To.Add(pTo.Replace(";", ","))
+            If Trim(pCC) <> "" Then message.CC.Add(pCC.Replace(";", ","))
+            message.Subject = If(lc_Elements(0), "")
+            message.Attachments.Add(New System.Net.Mail.Attachment(lc_File))
+            smtp.Send(message)
+        End Using
+        System.IO.File.Delete(lc_File)
+    End Sub
     Public Enum LandingModule
         ContextReport
         ReportCenter

@@ -252,7 +252,7 @@ Partial Public Class ProjectAddress
         Catch ex As System.Exception
         End Try
     End Sub
-    Protected Sub btniInactive_Click(sender As Object, e As EventArgs)
+    Protected Sub btniInactive_Click(sender As Object, e As EventArgs) Handles btniInactive.Click
         fp_ActiveInactiveTeam("InActive")
     End Sub
 
@@ -360,7 +360,7 @@ Partial Public Class ProjectAddress
         End Try
     End Sub
 
-    Protected Sub btnDialogAll_Click(sender As Object, e As EventArgs)
+    Protected Sub btnDialogAll_Click(sender As Object, e As EventArgs) Handles btnDialogAll.Click
         ' strValues is a comma list: index 1 role description, 2 bill rate, 3 apply-rate flag, 5
         ' user id.
         Dim ArrString As Array = strValues.Split(","c)

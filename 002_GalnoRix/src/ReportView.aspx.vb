@@ -61,7 +61,7 @@ Partial Public Class ReportView
         CrystalReportViewer1.DisplayToolbar = True
         CrystalReportViewer1.HasPrintButton = True
         If Session("ReportSec") Is Nothing Then
-            Session("ReportSec") = Security.gf_getSecurity(Security.SecModules.Reports)
+            Session("ReportSec") = ArchiOffice.Security.gf_getSecurity(ArchiOffice.Security.SecModules.Reports)
         End If
 
         ' The export button is shown only when element 1 of the report security value is "1".

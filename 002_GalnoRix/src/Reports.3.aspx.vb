@@ -371,7 +371,7 @@ Partial Public Class Reports
                 fp_BindCustomReports()
             End If
             ' The node's value path is saved as the user's page view for the Reports module.
-            AOCulture.gf_SaveUserPageView(Me, Security.SecModules.Reports, tvStandardReports.SelectedNode.ValuePath, "")
+            AOCulture.gf_SaveUserPageView(Me, ArchiOffice.Security.SecModules.Reports, tvStandardReports.SelectedNode.ValuePath, "")
         Catch ex As Exception
             'do nothing
         End Try

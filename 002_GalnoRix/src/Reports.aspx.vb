@@ -69,7 +69,7 @@ Partial Public Class Reports
     ''' This field must be declared as this page-center DateTimeRangeSelector type, not as a general
     ''' control type, so that its members can be reached without a cast.
     ''' </summary>
-    Protected WithEvents drsstart_date_ft As Global.GalnoRix.DateTimeRangeSelector
+    Protected WithEvents drsstart_date_ft As DateTimeRangeSelector
     Protected WithEvents chkUseCurrentFoundSet As Global.System.Web.UI.WebControls.CheckBox
     Protected WithEvents btnSearch As Global.System.Web.UI.WebControls.Button
     Protected WithEvents lblRecordCount As Global.System.Web.UI.WebControls.Label

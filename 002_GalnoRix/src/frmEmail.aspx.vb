@@ -13,6 +13,7 @@ Imports CrystalDecisions.Web
 Partial Public Class frmEmail
     Inherits System.Web.UI.Page
     Dim f_EmailFormat As String
+    Dim f_ReportObj As ReportDocument
     Public f_AttachmentName As New System.Collections.ArrayList
 
     Protected Sub Page_Load(ByVal sender As Object, ByVal e As System.EventArgs) Handles Me.Load
@@ -37,7 +38,7 @@ Partial Public Class frmEmail
                 txtMessage.Text = gf_GetSettings("", UCase(Session("gs_UserID")) & "_EMAIL_MESSAGE", "", "String")
             End If
             If txtMessage.Text <> "" Then
-                txtMessage.Text = CRTF2Text(txtMessage.Text)
+                txtMessage.Text = New project_doc_mergefield().CRTF2Text(txtMessage.Text)
             End If
             txtMessage.Text = vbCr + gf_GetSettings("", "SMTP_DISCLAIMER", "", "String")
             lnkSend.Attributes.Add("onclick", "JavaScript:CheckBeforeSend();if (document.getElementById('txtTo').value=='' && document.getElementById('txtCC').value=='') return false")
@@ -417,7 +418,7 @@ Partial Public Class frmEmail
         End If
         lc_obj.ToolTip = pFilePath
         lc_obj.Checked = True
-        lc_obj.BackColor = Drawing.Color.AliceBlue
+        lc_obj.BackColor = System.Drawing.Color.AliceBlue
         If Session.Item("DynamicControls" & ViewState("UniqueKeyInvoice")) IsNot Nothing Then
             lc_obj.ID = "chk" & CType(Session.Item("DynamicControls" & ViewState("UniqueKeyInvoice")), ArrayList).Count.ToString
         Else

@@ -218,7 +218,7 @@ Module mdlReportCenterConnector
         ' Set the version number for viewing if needed
         HttpContext.Current.Session("ls_Version") = FileVersionInfo.GetVersionInfo(Assembly.GetExecutingAssembly.Location).FileVersion
 
-        Dim vSecurity As New Security(HttpContext.Current.Session("gs_User_ID"))
+        Dim vSecurity As New ArchiOffice.Security(HttpContext.Current.Session("gs_User_ID"))
 
         ' load report center apps directly from URL {V10018}
         If Not String.IsNullOrWhiteSpace(myRequest.QueryString("LoadApp")) AndAlso myRequest.QueryString("LoadApp").ToUpper = "REPORTCENTER" Then

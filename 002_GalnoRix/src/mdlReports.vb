@@ -129,6 +129,13 @@ Public Module mdlReports
 
     End Sub
 
+    ''' <summary>The folder of this session's report exports (mail attachments, uploads) under the site's ReportExport folder.</summary>
+    Public Function gf_GetReportExportsPhysicalFolderPath(ByVal pSessionFolder As Boolean) As String
+        Dim ls_Path As String = HttpContext.Current.Server.MapPath("~/ReportExport")
+        If pSessionFolder Then ls_Path = System.IO.Path.Combine(ls_Path, HttpContext.Current.Session.SessionID)
+        Return ls_Path
+    End Function
+
     ''' <summary>
     ''' The viewer page opens in a pop-up window named "Reports". Because the name is fixed,
     ''' later calls load into the same browser window instead of opening new ones. The report to

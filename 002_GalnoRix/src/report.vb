@@ -11,6 +11,7 @@ Imports GalnoRix.Security
 Partial Public Class report
 
     Private _dsViewReport As DataView
+    Private _rptDoc_view_report As CrystalDecisions.CrystalReports.Engine.ReportDocument
     Private _ReportPath As String
     Private _Type As Boolean
     Private _Totals As String

@@ -18,6 +18,9 @@ namespace CrystalDecisions.CrystalReports.Engine
         private DataSet _data = new DataSet();
 
         public string FileName { get; private set; } = "";
+        public string FilePath => FileName;
+        /// <summary>The report itself: a loaded report is its own source here.</summary>
+        public object ReportSource => this;
         public string RecordSelectionFormula { get => DataDefinition.RecordSelectionFormula; set => DataDefinition.RecordSelectionFormula = value; }
         public Database Database { get; } = new Database();
         public DataDefinition DataDefinition { get; } = new DataDefinition();
@@ -57,7 +60,7 @@ namespace CrystalDecisions.CrystalReports.Engine
             throw new NotSupportedException("This report engine stand-in exports to disk files only.");
         }
 
-        private string Render(ExportFormatType formatType)
+        internal string Render(ExportFormatType formatType)
         {
             var sb = new StringBuilder();
             bool csv = formatType == ExportFormatType.ExcelRecord || formatType == ExportFormatType.CharacterSeparatedValues;
@@ -211,7 +214,7 @@ namespace CrystalDecisions.ReportAppServer.ClientDoc
     using CrystalDecisions.ReportAppServer.DataDefModel;
 
     /// <summary>The report's client document: here a report declares no parameter fields.</summary>
-    public class ISCDReportClientDocument
+    public partial class ISCDReportClientDocument
     {
         public DataDefController DataDefController { get; } = new DataDefController();
     }

@@ -33,7 +33,7 @@ namespace CrystalDecisions.Shared
         public int topMargin;
     }
 
-    public enum ExportFormatType { NoFormat, PortableDocFormat, RichText, ExcelRecord, CharacterSeparatedValues }
+    public enum ExportFormatType { NoFormat, PortableDocFormat, RichText, ExcelRecord, CharacterSeparatedValues, Excel, WordForWindows }
 
     public enum ExportDestinationType { NoDestination, DiskFile, MicrosoftMail }
 
@@ -61,5 +61,8 @@ namespace CrystalDecisions.Shared
         public object FormatOptions { get; set; }
 
         public static DiskFileDestinationOptions CreateDiskFileDestinationOptions() => new DiskFileDestinationOptions();
+        public static object CreatePdfFormatOptions() => null;
+        public static object CreateExcelFormatOptions() => null;
+        public static object CreatePdfRtfWordFormatOptions() => null;
     }
 }

@@ -107,6 +107,14 @@ Partial Class DateTimeRangeSelector
 
     End Sub
 
+    ''' <summary>Fills the from and to dates from the selected range (gp_selStaticDate).</summary>
+    Public Sub fnPopulateDateRangeValues()
+        Dim ld_Start, ld_End As DateTime
+        gp_selStaticDate(ddRange, ld_Start, ld_End)
+        FromDate = ld_Start
+        ToDate = ld_End
+    End Sub
+
     Public Sub lf_SetTextBoxDate(ByVal datetype As DateType, ByVal value As String)
 
         Select Case datetype

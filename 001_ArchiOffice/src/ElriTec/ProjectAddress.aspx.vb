@@ -11,7 +11,7 @@ Partial Public Class ProjectAddress
     Inherits System.Web.UI.Page
 
 
-    Protected Sub treeviewPhases_SelectedNodeChanged(sender As Object, e As System.EventArgs)
+    Protected Sub treeviewPhases_SelectedNodeChanged(sender As Object, e As System.EventArgs) Handles treeviewPhases.SelectedNodeChanged
         Try
 
 
@@ -139,7 +139,7 @@ Partial Public Class ProjectAddress
         End Try
     End Sub
 
-    Protected Sub btnOk_Click(ByVal sender As Object, ByVal e As EventArgs)
+    Protected Sub btnOk_Click(ByVal sender As Object, ByVal e As EventArgs) Handles btnOk.Click
         Try
             Me.ViewState("EmpId") = hdn_EmpId.Value
 
@@ -227,7 +227,7 @@ Partial Public Class ProjectAddress
         End Try
     End Sub
 
-    Protected Sub btnTeamOk_Click(ByVal sender As Object, ByVal e As EventArgs)
+    Protected Sub btnTeamOk_Click(ByVal sender As Object, ByVal e As EventArgs) Handles btnTeamOk.Click
         Try
             Dim project_member As New Project_member
 
@@ -285,7 +285,7 @@ Partial Public Class ProjectAddress
         End Try
     End Sub
 
-    Protected Sub btnupdaterates_Click(ByVal sender As Object, ByVal e As EventArgs)
+    Protected Sub btnupdaterates_Click(ByVal sender As Object, ByVal e As EventArgs) Handles btnupdaterates.Click
         Try
             Dim strOlProjectId As Guid = Guid.Parse(Session("pid").ToString)
 
@@ -325,18 +325,18 @@ Partial Public Class ProjectAddress
         Catch ex As Exception
         End Try
     End Sub
-    Protected Sub btnBillingClient_Click(sender As Object, e As EventArgs)
+    Protected Sub btnBillingClient_Click(sender As Object, e As EventArgs) Handles btnBillingClient.Click
     End Sub
 
-    Protected Sub lnkSave_Click(sender As Object, e As EventArgs)
+    Protected Sub lnkSave_Click(sender As Object, e As EventArgs) Handles lnkSave.Click
         fp_UpdateProject()
     End Sub
 
-    Protected Sub btnActive_Click(sender As Object, e As EventArgs)
+    Protected Sub btnActive_Click(sender As Object, e As EventArgs) Handles btnActive.Click
         fp_ActiveInactiveTeam("Active")
     End Sub
 
-    Protected Sub lnkbtnSaveJobcodes_Click(sender As Object, e As EventArgs)
+    Protected Sub lnkbtnSaveJobcodes_Click(sender As Object, e As EventArgs) Handles lnkbtnSaveJobcodes.Click
         update_JobCodes()
     End Sub
 
@@ -373,11 +373,11 @@ Partial Public Class ProjectAddress
         End Try
     End Sub
 
-    Protected Sub lnkbtnSavePhases_Click(sender As Object, e As EventArgs)
+    Protected Sub lnkbtnSavePhases_Click(sender As Object, e As EventArgs) Handles lnkbtnSavePhases.Click
         update_Phases()
     End Sub
 
-    Protected Sub lnkbtnDeletePhases_Click(sender As Object, e As EventArgs)
+    Protected Sub lnkbtnDeletePhases_Click(sender As Object, e As EventArgs) Handles lnkbtnDeletePhases.Click
         Try
             If Me.treeviewPhases.SelectedNode Is Nothing Then
                 Exit Sub
@@ -407,7 +407,7 @@ Partial Public Class ProjectAddress
         Catch ex As Exception
         End Try
     End Sub
-    Protected Sub lnkbtnDeleteJobcodes_Click(sender As Object, e As EventArgs)
+    Protected Sub lnkbtnDeleteJobcodes_Click(sender As Object, e As EventArgs) Handles lnkbtnDeleteJobcodes.Click
 
         Try
             If Me.treeviewJobCodes.SelectedNode Is Nothing Then
@@ -453,7 +453,7 @@ FinalLine:      ScriptManager.RegisterStartupScript(Me, Me.GetType, "msg", "aler
         End Try
     End Sub
 
-    Protected Sub cmdClearPhaseParent_Click(sender As Object, e As ImageClickEventArgs)
+    Protected Sub cmdClearPhaseParent_Click(sender As Object, e As ImageClickEventArgs) Handles cmdClearPhaseParent.Click
         clear_Phase_Parent()
     End Sub
 End Class

@@ -2107,7 +2107,7 @@ CREATE TABLE [dbo].[time_expense] (
 	[flag_reimbursable] int NULL,
 	[flag_tax1] int NULL,
 	[flag_tax2] int NULL,
-	[Hours] float NULL,
+	[hours] float NULL,
 	[invoice_id] uniqueidentifier NULL,
 	[invoiced_amount] float NULL,
 	[job_code_id] uniqueidentifier NULL,

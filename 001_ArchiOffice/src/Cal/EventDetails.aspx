@@ -1,0 +1,83 @@
+<%@ Page AutoEventWireup="false" Inherits="ArchiOffice.EventDetails" %>
+<html>
+<head><title>EventDetails</title></head>
+<body>
+<form id="form1" runat="server">
+<asp:Panel ID="PnlMainPanel" runat="server" />
+<asp:Label ID="lblAppointment" runat="server" />
+<asp:Panel ID="pnlactionstrip" runat="server" />
+<asp:ImageButton ID="ImageBtnSave" runat="server" AlternateText="ImageBtnSave" />
+<asp:LinkButton ID="lnkSave" runat="server" Text="lnkSave" />
+<asp:Panel ID="PnlContainer" runat="server" />
+<asp:CheckBox ID="chkActiveOnly" runat="server" Text="chkActiveOnly" />
+<asp:HyperLink ID="lblProjectID" runat="server" Text="lblProjectID" />
+<asp:DropDownList ID="DDProjectID" runat="server" />
+<asp:DropDownList ID="ddProjectName" runat="server" />
+<asp:Label ID="lblEventID" runat="server" />
+<asp:TextBox ID="txtEventID" runat="server" />
+<asp:Label ID="lblType" runat="server" />
+<asp:DropDownList ID="DDType" runat="server" />
+<asp:Image ID="imgconflict" runat="server" />
+<asp:Label ID="lblDate" runat="server" />
+<asp:TextBox ID="txtDate" runat="server" />
+<asp:CheckBox ID="chkstatus" runat="server" Text="chkstatus" />
+<asp:LinkButton ID="lnkViewSubmittal" runat="server" Text="lnkViewSubmittal" />
+<asp:LinkButton ID="LnkRepeatEvent" runat="server" Text="LnkRepeatEvent" />
+<asp:CheckBox ID="chkOutlook" runat="server" Text="chkOutlook" />
+<asp:Label ID="lblStart" runat="server" />
+<asp:Label ID="lblEnd" runat="server" />
+<asp:CheckBox ID="ChkAllDay" runat="server" Text="ChkAllDay" />
+<asp:Label ID="lblHrs" runat="server" />
+<asp:TextBox ID="txtHrs" runat="server" />
+<asp:Label ID="lblNotes" runat="server" />
+<asp:TextBox ID="txtStartTime" runat="server" />
+<asp:TextBox ID="txtEndTime" runat="server" />
+<asp:Panel ID="panelDocContainer" runat="server" />
+<asp:LinkButton ID="lnkAssignDoc" runat="server" Text="lnkAssignDoc" />
+<table id="tbDocsGridHeader" runat="server"><tr><td></td></tr></table>
+<asp:DataGrid ID="grid_Documents" runat="server" />
+<asp:Panel ID="pnlNotes" runat="server" />
+<asp:TextBox ID="txtDescription" runat="server" />
+<asp:Panel ID="PnlContainer2" runat="server" />
+<asp:Panel ID="Panel1" runat="server" />
+<asp:DataGrid ID="gridEventAttendee" runat="server" />
+<asp:LinkButton ID="LnkAssignOthersC" runat="server" Text="LnkAssignOthersC" />
+<asp:Panel ID="PnlContainer3" runat="server" />
+<asp:Panel ID="Panel2" runat="server" />
+<asp:DataGrid ID="gridteam_projects" runat="server" />
+<asp:LinkButton ID="LnkCreateSlip" runat="server" Text="LnkCreateSlip" />
+<asp:LinkButton ID="LnkAssignTeam" runat="server" Text="LnkAssignTeam" />
+<asp:ImageButton ID="btnDeleteAttendeeTeam" runat="server" AlternateText="btnDeleteAttendeeTeam" />
+<asp:Panel ID="PnlContainer4" runat="server" />
+<asp:Panel ID="Panel3" runat="server" />
+<asp:DataGrid ID="gridProjectContacts" runat="server" />
+<asp:LinkButton ID="LnkAssignProjectContact" runat="server" Text="LnkAssignProjectContact" />
+<asp:ImageButton ID="btnDeleteAttendeeContact" runat="server" AlternateText="btnDeleteAttendeeContact" />
+<asp:HiddenField ID="HiddenFldChkDelete" runat="server" />
+<asp:HiddenField ID="hdnEventId" runat="server" />
+<asp:HiddenField ID="HiddenChkRept" runat="server" />
+<asp:HiddenField ID="hdnChkassignuser" runat="server" />
+<asp:HiddenField ID="hdnChkdeleteall" runat="server" />
+<asp:HiddenField ID="hdnuserid" runat="server" />
+<asp:HiddenField ID="hdndeleteEventothers" runat="server" />
+<asp:HiddenField ID="hdndeleteEvent" runat="server" />
+<asp:HiddenField ID="hdnchkflag" runat="server" />
+<asp:HiddenField ID="hdnSavedEvent_id" runat="server" />
+<asp:HiddenField ID="hdnRepeating" runat="server" />
+<asp:HiddenField ID="HiddenDeleteAttendee" runat="server" />
+<asp:HiddenField ID="hdnStoreDocPath" runat="server" />
+<asp:HiddenField ID="hdnBufferState" runat="server" />
+<asp:HiddenField ID="hdnAOMode" runat="server" />
+<asp:Panel ID="pnlCS" runat="server" />
+<asp:Button ID="cmdCancel" runat="server" Text="cmdCancel" />
+<asp:Button ID="cmdOne" runat="server" Text="cmdOne" />
+<asp:Button ID="cmdAll" runat="server" Text="cmdAll" />
+<div id="dvCopyDocPath" runat="server"></div>
+<asp:Label ID="Label1" runat="server" />
+<div id="pnlConver" runat="server"></div>
+<div id="pnlForHide" runat="server"></div>
+<asp:TextBox ID="txtDocPath" runat="server" />
+<asp:LinkButton ID="lnkClose" runat="server" Text="lnkClose" />
+</form>
+</body>
+</html>

@@ -1,0 +1,98 @@
+<%@ Page AutoEventWireup="false" Inherits="ArchiOffice.Contact_Log" %>
+<html>
+<head id="Head1" runat="server"><title>Contact_Log</title></head>
+<body>
+<form id="form1" runat="server">
+<div id="div_grid_notes" runat="server"></div>
+<div id="Div_Notes_filter" runat="server"></div>
+<asp:Label ID="Label1" runat="server" />
+<asp:TextBox ID="datefrom_notesflter" runat="server" />
+<asp:Label ID="Label2" runat="server" />
+<asp:TextBox ID="dateTo_Notesfilter" runat="server" />
+<asp:ImageButton ID="clr_filter" runat="server" AlternateText="clr_filter" />
+<asp:Label ID="Label3" runat="server" />
+<asp:DropDownList ID="dd_byfilter_notes" runat="server" />
+<asp:Label ID="Label4" runat="server" />
+<asp:DropDownList ID="dd_projectfilter_notes" runat="server" />
+<asp:Label ID="Label5" runat="server" />
+<asp:DropDownList ID="dd_typefilter_notes" runat="server" />
+<asp:Label ID="lblDate" runat="server" />
+<asp:TextBox ID="date_notes" runat="server" />
+<asp:Label ID="Label6" runat="server" />
+<asp:TextBox ID="txt_type_notes" runat="server" />
+<asp:Label ID="Label7" runat="server" />
+<asp:TextBox ID="txt_project_notes" runat="server" />
+<asp:TextBox ID="txt_Proj_Name_notes" runat="server" />
+<asp:Label ID="Label9" runat="server" />
+<asp:TextBox ID="txt_description_notes" runat="server" />
+<asp:Button ID="bt_add" runat="server" Text="bt_add" />
+<asp:GridView ID="grid_notes" runat="server" AutoGenerateColumns="false" AllowPaging="true" AllowSorting="true">
+<Columns>
+<asp:BoundField DataField="note_id" HeaderText="Note" />
+<asp:BoundField DataField="project_id" HeaderText="Project id" />
+<asp:BoundField DataField="create_date" HeaderText="Date" SortExpression="N.create_date" />
+<asp:BoundField DataField="clc_note_type" HeaderText="Type" SortExpression="N.clc_note_type" />
+<asp:BoundField DataField="note_description" HeaderText="Description" />
+<asp:BoundField DataField="created_by" HeaderText="Created by" />
+<asp:BoundField DataField="clc_user_name" HeaderText="By" SortExpression="U.clc_user_name" />
+<asp:BoundField DataField="project_number" HeaderText="Project" SortExpression="P.project_number" />
+<asp:TemplateField><ItemTemplate><asp:ImageButton ID="cmd_EditNote" runat="server" AlternateText="Edit" /><asp:ImageButton ID="cmd_delete" runat="server" AlternateText="Delete" CommandName="deleterow" CommandArgument='<%# Eval("note_id") %>' /></ItemTemplate></asp:TemplateField>
+</Columns>
+</asp:GridView>
+<div id="div_grid_submittals" runat="server"></div>
+<div id="Div_submittals_filter" runat="server"></div>
+<asp:Label ID="Label13" runat="server" />
+<asp:TextBox ID="dateFrom_filter_sub" runat="server" />
+<asp:Label ID="Label14" runat="server" />
+<asp:TextBox ID="dateto_filter_sub" runat="server" />
+<asp:ImageButton ID="clr_filter_submittals" runat="server" AlternateText="clr_filter_submittals" />
+<asp:Label ID="Label15" runat="server" />
+<asp:DropDownList ID="dd_project_filter_sub" runat="server" />
+<asp:Label ID="Label16" runat="server" />
+<asp:DropDownList ID="dd_Status_filter_sub" runat="server" />
+<asp:Label ID="Label17" runat="server" />
+<asp:DropDownList ID="dd_type_filter_sub" runat="server" />
+<asp:GridView ID="grid_Submittals" runat="server" />
+<div id="div_grid_drawings" runat="server"></div>
+<div id="Div_drawing_filter" runat="server"></div>
+<asp:Label ID="Label18" runat="server" />
+<asp:TextBox ID="datefrom_filter_drawing" runat="server" />
+<asp:Label ID="Label19" runat="server" />
+<asp:TextBox ID="dateto_filter_drawing" runat="server" />
+<asp:ImageButton ID="clr_filter_drawing" runat="server" AlternateText="clr_filter_drawing" />
+<asp:Label ID="Label20" runat="server" />
+<asp:DropDownList ID="dd_by_filter_drawing" runat="server" />
+<asp:Label ID="Label21" runat="server" />
+<asp:DropDownList ID="dd_project_filter_drawing" runat="server" />
+<asp:Label ID="Label22" runat="server" />
+<asp:DropDownList ID="dd_Status_filter_drawing" runat="server" />
+<asp:GridView ID="grid_Drawings" runat="server" />
+<div id="div_grid_RFI" runat="server"></div>
+<div id="Div_RFI_filter" runat="server"></div>
+<asp:Label ID="Label23" runat="server" />
+<asp:TextBox ID="datefrom_filter_RFI" runat="server" />
+<asp:Label ID="Label24" runat="server" />
+<asp:TextBox ID="dateto_filter_RFI" runat="server" />
+<asp:ImageButton ID="clr_filter_RFI" runat="server" AlternateText="clr_filter_RFI" />
+<asp:Label ID="Label25" runat="server" />
+<asp:DropDownList ID="dd_project_filter_RFI" runat="server" />
+<asp:DropDownList ID="ddlRfiStatus" runat="server" />
+<asp:GridView ID="grid_RFI" runat="server" />
+<asp:DropDownList ID="ddlAssignProject" runat="server" />
+<asp:Button ID="btnProjectOk" runat="server" Text="btnProjectOk" />
+<asp:Button ID="btnProjectCancel" runat="server" Text="btnProjectCancel" />
+<asp:HiddenField ID="Hidden_Type" runat="server" />
+<asp:HiddenField ID="Hidden_Proj_Name_notes" runat="server" />
+<asp:HiddenField ID="Hidden_project_notes" runat="server" />
+<asp:HiddenField ID="hdn_contact" runat="server" />
+<asp:HiddenField ID="hdnShowSelectedDiv" runat="server" />
+<asp:HiddenField ID="hdnActiveProjectId" runat="server" />
+<asp:HiddenField ID="Hidden_type_notes" runat="server" />
+<asp:HiddenField ID="hdn_project_Id" runat="server" />
+<asp:HiddenField ID="hdnCanCreateNotes" runat="server" />
+<asp:HiddenField ID="hdnCanCreateSub" runat="server" />
+<asp:HiddenField ID="hdnCanCreateDra" runat="server" />
+<asp:HiddenField ID="hdnCanCreateRFi" runat="server" />
+</form>
+</body>
+</html>

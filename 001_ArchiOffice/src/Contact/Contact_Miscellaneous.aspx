@@ -1,0 +1,45 @@
+<%@ Page AutoEventWireup="false" Inherits="ArchiOffice.Contact_Miscellaneous" %>
+<html>
+<head><title>Contact_Miscellaneous</title></head>
+<body>
+<form id="form1" runat="server">
+<asp:Panel ID="pnlTB" runat="server" />
+<asp:ImageButton ID="cmdSave" runat="server" AlternateText="cmdSave" />
+<asp:LinkButton ID="lnkSave" runat="server" Text="lnkSave" />
+<div id="DivMisc" runat="server"></div>
+<asp:Label ID="lblComments" runat="server" />
+<asp:TextBox ID="txt_Comments" runat="server" />
+<asp:Label ID="lblKeywords" runat="server" />
+<asp:TextBox ID="txt_Keywords" runat="server" />
+<asp:Label ID="lblReferred" runat="server" />
+<asp:TextBox ID="txt_Referred" runat="server" />
+<asp:Label ID="lblAcct" runat="server" />
+<asp:TextBox ID="txt_Acct" runat="server" />
+<asp:Label ID="lblAssignedTo" runat="server" />
+<asp:TextBox ID="txt_AssignedTo" runat="server" />
+<asp:Label ID="lblTerms" runat="server" />
+<asp:TextBox ID="txt_Terms" runat="server" />
+<asp:Label ID="lbl_Days" runat="server" />
+<asp:Panel ID="pnlLogo" runat="server" />
+<asp:Image ID="LogoPic" runat="server" />
+<asp:ImageButton ID="ImgAddMain" runat="server" AlternateText="ImgAddMain" />
+<asp:ImageButton ID="ImgDeleteMain" runat="server" AlternateText="ImgDeleteMain" />
+<asp:ImageButton ID="btnNew" runat="server" AlternateText="btnNew" />
+<asp:TextBox ID="txt_Title" runat="server" />
+<asp:TextBox ID="txt_Description" runat="server" />
+<asp:ImageButton ID="bnnSave" runat="server" AlternateText="bnnSave" />
+<asp:Image ID="ImgLineItemPic" runat="server" />
+<asp:ImageButton ID="ImgAddLineItem" runat="server" AlternateText="ImgAddLineItem" />
+<asp:Label ID="Label1" runat="server" />
+<asp:TextBox ID="txt_SecurityNotes" runat="server" />
+<div id="DivTitle" runat="server"></div>
+<asp:GridView ID="gridContactMiscellaneous" runat="server" />
+<asp:HiddenField ID="Hidden_Terms" runat="server" />
+<asp:FileUpload ID="fileUploaddocument" runat="server" />
+<asp:Button ID="btnCancel" runat="server" Text="btnCancel" />
+<asp:HiddenField ID="hdn_imgpath" runat="server" />
+<asp:HiddenField ID="hdnAssignedToID" runat="server" />
+<asp:HiddenField ID="hdnBufferState" runat="server" />
+</form>
+</body>
+</html>

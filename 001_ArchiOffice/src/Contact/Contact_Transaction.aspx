@@ -1,0 +1,33 @@
+<%@ Page AutoEventWireup="false" Inherits="ArchiOffice.Contact_Transaction" %>
+<html>
+<head><title>Contact_Transaction</title></head>
+<body>
+<form id="form1" runat="server">
+<div id="Div_Notes_filter" runat="server"></div>
+<asp:Label ID="Label1" runat="server" />
+<asp:TextBox ID="TransFilter_FromDate" runat="server" />
+<asp:Label ID="Label2" runat="server" />
+<asp:TextBox ID="TransFilter_ToDate" runat="server" />
+<asp:ImageButton ID="clr_filter" runat="server" AlternateText="clr_filter" />
+<asp:Label ID="Label3" runat="server" />
+<asp:DropDownList ID="dd_Transaction_projectfilter" runat="server" />
+<asp:LinkButton ID="lnkList" runat="server" Text="lnkList" />
+<asp:DataGrid ID="grid_Transaction" runat="server" />
+<asp:Label ID="lblAcctBalance" runat="server" />
+<asp:Label ID="lnkrefundAmount" runat="server" />
+<asp:LinkButton ID="lnkrefund" runat="server" Text="lnkrefund" />
+<asp:TextBox ID="txtPayment" runat="server" />
+<asp:TextBox ID="txtCredit" runat="server" />
+<asp:TextBox ID="txtRetainer" runat="server" />
+<asp:TextBox ID="txtRefund" runat="server" />
+<asp:DropDownList ID="ddlAssignProject" runat="server" />
+<asp:Button ID="btnProjectOk" runat="server" Text="btnProjectOk" />
+<asp:Button ID="btnProjectCancel" runat="server" Text="btnProjectCancel" />
+<asp:HiddenField ID="hdn_project_Id" runat="server" />
+<asp:HiddenField ID="hdnCanCreateTran" runat="server" />
+<asp:HiddenField ID="hdnrefunmsg" runat="server" />
+<asp:HiddenField ID="hdnrefundamount" runat="server" />
+<asp:HiddenField ID="hdncontactid" runat="server" />
+</form>
+</body>
+</html>

@@ -1,0 +1,29 @@
+<%@ Page AutoEventWireup="false" Inherits="ArchiOffice.contact_documents" %>
+<html>
+<head><title>contact_documents</title></head>
+<body>
+<form id="form1" runat="server">
+<asp:Panel ID="pnlactionstrip" runat="server" />
+<asp:Label ID="lblNamedocumenttype0" runat="server" />
+<asp:DropDownList ID="DDType" runat="server" />
+<asp:Label ID="lblNameproj" runat="server" />
+<asp:DropDownList ID="DDproj" runat="server" />
+<asp:Label ID="lblNamecreatedby" runat="server" />
+<asp:DropDownList ID="ddcreatedby" runat="server" />
+<asp:DataGrid ID="gridDocument" runat="server" />
+<asp:Panel ID="PanelDeletedocumentAlert" runat="server" />
+<asp:Label ID="lblTextDesc" runat="server" />
+<asp:Button ID="cmdPnlDeletedocumentcancel" runat="server" Text="cmdPnlDeletedocumentcancel" />
+<asp:Button ID="cmdPnlDeletedocumentlink" runat="server" Text="cmdPnlDeletedocumentlink" />
+<asp:Button ID="cmdDeletedocumentboth" runat="server" Text="cmdDeletedocumentboth" />
+<asp:Image ID="Image1" runat="server" />
+<asp:Image ID="Image2" runat="server" />
+<asp:Button ID="btnCancelDoc" runat="server" Text="btnCancelDoc" />
+<asp:Button ID="btnLinkDoc" runat="server" Text="btnLinkDoc" />
+<asp:Button ID="btnBothDoc" runat="server" Text="btnBothDoc" />
+<asp:HiddenField ID="hdnDocumentId" runat="server" />
+<asp:HiddenField ID="hdnProjectId" runat="server" />
+<asp:HiddenField ID="hdnStoreDocPath" runat="server" />
+</form>
+</body>
+</html>

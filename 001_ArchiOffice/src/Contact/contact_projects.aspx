@@ -1,0 +1,21 @@
+<%@ Page AutoEventWireup="false" Inherits="ArchiOffice.contact_projects" %>
+<html>
+<head id="Head1" runat="server"><title>contact_projects</title></head>
+<body>
+<form id="form1" runat="server">
+<asp:Label ID="lbl_category" runat="server" />
+<asp:DropDownList ID="DDcategory" runat="server" />
+<asp:Label ID="lbl_projstatus" runat="server" />
+<asp:DropDownList ID="DDproj_status" runat="server" />
+<asp:Label ID="lbl_proj" runat="server" />
+<asp:DropDownList ID="ddprjno" runat="server" />
+<asp:DropDownList ID="ddprjname" runat="server" />
+<asp:LinkButton ID="lnknew" runat="server" Text="lnknew" />
+<asp:LinkButton ID="cmd_addProject" runat="server" Text="cmd_addProject" />
+<asp:LinkButton ID="lnkcmd_mylist" runat="server" Text="lnkcmd_mylist" />
+<asp:LinkButton ID="lnkfind" runat="server" Text="lnkfind" />
+<asp:DataGrid ID="gridproject" runat="server" />
+<asp:HiddenField ID="hdnCanCreatePro" runat="server" />
+</form>
+</body>
+</html>

@@ -1,0 +1,2 @@
+<%@ Control AutoEventWireup="false" Inherits="ArchiOffice.FileUploader" %>
+<asp:FileUpload ID="gcFileUpload" runat="server" />
