@@ -1,5 +1,5 @@
 <%@ Page AutoEventWireup="false" Inherits="ArchiOffice.ProjectDrawingDetailView" %>
-<%@ Register TagPrefix="uc" TagName="DateTimeRangeSelector" Src="DateTimeRangeSelector.ascx" %>
+<%@ Register TagPrefix="uc" TagName="DateTimeRangeSelector" Src="~/DateTimeRangeSelector.ascx" %>
 <html>
 <head id="Head1" runat="server"><title></title></head>
 <body>
