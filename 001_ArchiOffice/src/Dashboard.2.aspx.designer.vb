@@ -53,7 +53,7 @@ Partial Public Class Dashboard
     '''Auto-generated field.
     '''To modify move field declaration from designer file to code-behind file.
     '''</remarks>
-    Protected WithEvents frameProfitability As Global.System.Web.UI.HtmlControls.HtmlIframe
+    Protected WithEvents frameProfitability As Global.System.Web.UI.HtmlControls.HtmlGenericControl
 
     '''<summary>
     '''Label9 control.
@@ -71,7 +71,7 @@ Partial Public Class Dashboard
     '''Auto-generated field.
     '''To modify move field declaration from designer file to code-behind file.
     '''</remarks>
-    Protected WithEvents frameRealization As Global.System.Web.UI.HtmlControls.HtmlIframe
+    Protected WithEvents frameRealization As Global.System.Web.UI.HtmlControls.HtmlGenericControl
 
     '''<summary>
     '''chkbxProjectPerformaceCash control.
@@ -242,7 +242,7 @@ Partial Public Class Dashboard
     '''Auto-generated field.
     '''To modify move field declaration from designer file to code-behind file.
     '''</remarks>
-    Protected WithEvents frmPayments As Global.System.Web.UI.HtmlControls.HtmlIframe
+    Protected WithEvents frmPayments As Global.System.Web.UI.HtmlControls.HtmlGenericControl
 
     '''<summary>
     '''Div13 control.

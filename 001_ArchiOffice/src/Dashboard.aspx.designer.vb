@@ -323,7 +323,7 @@ Partial Public Class Dashboard
     '''Auto-generated field.
     '''To modify move field declaration from designer file to code-behind file.
     '''</remarks>
-    Protected WithEvents frameInv As Global.System.Web.UI.HtmlControls.HtmlIframe
+    Protected WithEvents frameInv As Global.System.Web.UI.HtmlControls.HtmlGenericControl
 
     '''<summary>
     '''Label6 control.
@@ -341,7 +341,7 @@ Partial Public Class Dashboard
     '''Auto-generated field.
     '''To modify move field declaration from designer file to code-behind file.
     '''</remarks>
-    Protected WithEvents frameAR As Global.System.Web.UI.HtmlControls.HtmlIframe
+    Protected WithEvents frameAR As Global.System.Web.UI.HtmlControls.HtmlGenericControl
 
     '''<summary>
     '''Label11 control.
@@ -359,7 +359,7 @@ Partial Public Class Dashboard
     '''Auto-generated field.
     '''To modify move field declaration from designer file to code-behind file.
     '''</remarks>
-    Protected WithEvents frameHR As Global.System.Web.UI.HtmlControls.HtmlIframe
+    Protected WithEvents frameHR As Global.System.Web.UI.HtmlControls.HtmlGenericControl
 
     '''<summary>
     '''Label12 control.
@@ -377,7 +377,7 @@ Partial Public Class Dashboard
     '''Auto-generated field.
     '''To modify move field declaration from designer file to code-behind file.
     '''</remarks>
-    Protected WithEvents frameTE As Global.System.Web.UI.HtmlControls.HtmlIframe
+    Protected WithEvents frameTE As Global.System.Web.UI.HtmlControls.HtmlGenericControl
 
     '''<summary>
     '''txt_TEDate control.

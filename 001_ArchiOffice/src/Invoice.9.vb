@@ -157,7 +157,7 @@ Partial Public Class Invoice
             Dim cmd As SqlClient.SqlCommand = fp_CreateCommand(ls_Sql)
             cmd.Parameters.AddWithValue("@ol_client_id", ol_client_id)
             cmd.Parameters.AddWithValue("@project_id", "{" & ls_ProjectID & "}")
-            Dim Templates As String = cmd.ExecuteScalar()
+            Dim Templates As String = Convert.ToString(cmd.ExecuteScalar())
 
             If String.IsNullOrEmpty(Templates) Then
                 Return 0

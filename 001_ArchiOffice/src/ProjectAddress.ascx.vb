@@ -228,6 +228,7 @@ Partial Class ProjectAddress
 
     '_____________jobcode select change events _______
     Protected Sub treeviewJobCodes_SelectedNodeChanged(ByVal sender As Object, ByVal e As System.EventArgs) Handles treeviewJobCodes.SelectedNodeChanged
+        If tvSkip(e) Then Exit Sub
         Try
             Dim lsSQL As String
             Dim ldtbJobCodes As DataTable
@@ -303,6 +304,7 @@ Partial Class ProjectAddress
     End Sub
 
     Private Sub treeviewJobCodes_TreeNodeCheckChanged(ByVal sender As Object, ByVal e As TreeNodeEventArgs) Handles treeviewJobCodes.TreeNodeCheckChanged
+        If tvSkip(e) Then Exit Sub
         Try
             ' A check change that arrives while the phases tree raised the post-back is ignored,
             ' so it never inserts or deletes phase links.

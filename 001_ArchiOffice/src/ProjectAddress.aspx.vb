@@ -269,4 +269,28 @@ Partial Public Class ProjectAddress
         End If
     End Sub
 
+    ''' <summary>
+    ''' Mono's TreeView raises SelectedNodeChanged and TreeNodeCheckChanged whenever code sets a
+    ''' node's Selected or Checked, .NET only for the user's click or check box. tvUser lets one
+    ''' raised event through while the post data loads or a tree's post-back event is raised; the
+    ''' handlers skip the others (direct calls pass Nothing and always run).
+    ''' </summary>
+    Dim tvUser As Boolean = True
+
+    Protected Overrides Sub OnPreLoad(e As EventArgs)
+        tvUser = False
+        MyBase.OnPreLoad(e)
+    End Sub
+
+    Protected Overrides Sub RaisePostBackEvent(sourceControl As IPostBackEventHandler, eventArgument As String)
+        tvUser = TypeOf sourceControl Is TreeView
+        MyBase.RaisePostBackEvent(sourceControl, eventArgument)
+    End Sub
+
+    Private Function tvSkip(e As EventArgs) As Boolean
+        If e Is Nothing Then Return False
+        tvSkip = Not tvUser
+        tvUser = False
+    End Function
+
 End Class

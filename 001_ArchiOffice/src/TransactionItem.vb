@@ -7,7 +7,7 @@ Imports System.Data.SqlClient
 ''' </summary>
 Public Class TransactionItem
 
-    Public Property transaction_item_id As Guid
+    Public Property transaction_item_id As Guid = Guid.NewGuid()
     Public Property trans_id As Guid
     Public Property account_code As String
     Public Property account_text As String

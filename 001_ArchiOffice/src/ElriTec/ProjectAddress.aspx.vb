@@ -12,6 +12,7 @@ Partial Public Class ProjectAddress
 
 
     Protected Sub treeviewPhases_SelectedNodeChanged(sender As Object, e As System.EventArgs) Handles treeviewPhases.SelectedNodeChanged
+        If tvSkip(e) Then Exit Sub
         Try
 
 

@@ -20,24 +20,30 @@
   <asp:CheckBox ID="chkShowBillingHeaderFooter" runat="server" Text="chkShowBillingHeaderFooter" />
   <asp:Label ID="Label4" runat="server" />
   <asp:Panel ID="Panel2" runat="server" />
-  <asp:RadioButton ID="optShowProjectBalance" runat="server" Text="optShowProjectBalance" />
-  <asp:RadioButton ID="optShowInvoiceTotal" runat="server" Text="optShowInvoiceTotal" />
+  <asp:RadioButton ID="optShowProjectBalance" runat="server" GroupName="BalanceDue" Text="optShowProjectBalance" />
+  <asp:RadioButton ID="optShowInvoiceTotal" runat="server" GroupName="BalanceDue" Text="optShowInvoiceTotal" />
   <asp:Label ID="Label5" runat="server" />
   <asp:TextBox ID="txtExpenseMarkup" runat="server" />
   <asp:Label ID="Label6" runat="server" />
   <asp:TextBox ID="txtTimerRound" runat="server" />
-  <asp:DropDownList ID="ddExpenseMarkup" runat="server" />
+  <asp:DropDownList ID="ddExpenseMarkup" runat="server">
+    <asp:ListItem Value="1" Text="%" />
+    <asp:ListItem Value="0" Text="Amount" />
+  </asp:DropDownList>
   <asp:Label ID="Label7" runat="server" />
   <asp:TextBox ID="txtBillingEfficiency" runat="server" />
   <asp:Label ID="Label8" runat="server" />
-  <asp:DropDownList ID="ddBillingPeriod" runat="server" />
+  <asp:DropDownList ID="ddBillingPeriod" runat="server">
+    <asp:ListItem Value="Monthly" Text="Monthly" />
+    <asp:ListItem Value="Weekly" Text="Weekly" />
+  </asp:DropDownList>
   <asp:Label ID="Label9" runat="server" />
   <asp:DropDownList ID="ddInvoiceTemplate" runat="server" />
   <asp:Label ID="Label10" runat="server" />
   <asp:Panel ID="Panel4" runat="server" />
-  <asp:RadioButton ID="optViewer" runat="server" Text="optViewer" />
-  <asp:RadioButton ID="optPDF" runat="server" Text="optPDF" />
-  <asp:RadioButton ID="optRTF" runat="server" Text="optRTF" />
+  <asp:RadioButton ID="optViewer" runat="server" GroupName="InvoiceOutput" Text="optViewer" />
+  <asp:RadioButton ID="optPDF" runat="server" GroupName="InvoiceOutput" Text="optPDF" />
+  <asp:RadioButton ID="optRTF" runat="server" GroupName="InvoiceOutput" Text="optRTF" />
   <asp:Label ID="Label11" runat="server" />
   <asp:ImageButton ID="ImgPC" runat="server" AlternateText="ImgPC" />
   <asp:TextBox ID="txtInvoicePathPC" runat="server" />

@@ -114,7 +114,7 @@
   <asp:HiddenField ID="hdnUserDetails" runat="server" />
   <asp:HiddenField ID="hdnType" runat="server" />
   <asp:HiddenField ID="hdnProjectSelected" runat="server" />
-  <asp:HiddenField ID="hdngridUserUpdated" runat="server" />
+  <asp:HiddenField ID="hdngridUserUpdated" runat="server" Value="False" />
   <asp:HiddenField ID="hdnBufferState" runat="server" />
   <asp:HiddenField ID="hdnUserID" runat="server" />
   <asp:HiddenField ID="phone_format" runat="server" />

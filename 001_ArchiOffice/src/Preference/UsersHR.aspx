@@ -53,7 +53,11 @@
   <asp:TextBox ID="txtSDate" runat="server" />
   <asp:TextBox ID="txtEDate" runat="server" />
   <asp:TextBox ID="txtSSN" runat="server" />
-  <asp:DropDownList ID="ddStatus" runat="server" />
+  <asp:DropDownList ID="ddStatus" runat="server">
+    <asp:ListItem Value="Active" Text="Active" />
+    <asp:ListItem Value="On Leave" Text="On Leave" />
+    <asp:ListItem Value="Terminated" Text="Terminated" />
+  </asp:DropDownList>
   <asp:TextBox ID="txtBDate" runat="server" />
   <asp:TextBox ID="txtAge" runat="server" />
   <asp:Label ID="lblSDate" runat="server" />
@@ -106,7 +110,7 @@
   <asp:HiddenField ID="hdnSecChk" runat="server" />
   <asp:HiddenField ID="hdnUserDetails" runat="server" />
   <asp:HiddenField ID="hdnSelRowId" runat="server" />
-  <asp:HiddenField ID="hdngridUserUpdated" runat="server" />
+  <asp:HiddenField ID="hdngridUserUpdated" runat="server" Value="False" />
   <asp:HiddenField ID="hdnBufferState" runat="server" />
   <asp:HiddenField ID="hdnIsLinked" runat="server" />
   <asp:HiddenField ID="hdnUserDetailsOnline" runat="server" />

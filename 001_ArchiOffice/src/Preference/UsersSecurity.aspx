@@ -42,10 +42,19 @@
   <asp:Label ID="Label13" runat="server" />
   <asp:Label ID="Label14" runat="server" />
   <asp:Label ID="lblPrivileges" runat="server" />
-  <asp:DropDownList ID="ddType" runat="server" />
+  <asp:DropDownList ID="ddType" runat="server" AutoPostBack="true" />
   <asp:ImageButton ID="cmdSave" runat="server" AlternateText="cmdSave" />
   <asp:LinkButton ID="lnkSave" runat="server" Text="lnkSave" />
-  <asp:DataGrid ID="gridPrivilege" runat="server" />
+  <asp:DataGrid ID="gridPrivilege" runat="server" AutoGenerateColumns="false">
+    <Columns>
+      <asp:BoundColumn DataField="user_security_privilege_id" Visible="false" />
+      <asp:BoundColumn DataField="name" />
+      <asp:TemplateColumn><ItemTemplate><asp:CheckBox ID="chkAllowed" runat="server" Checked='<%# Convert.ToBoolean(Eval("is_allowed")) %>' /></ItemTemplate></asp:TemplateColumn>
+      <asp:BoundColumn DataField="is_custom" Visible="false" />
+      <asp:BoundColumn DataField="is_allowed" Visible="false" />
+      <asp:BoundColumn DataField="group_is_allowed" Visible="false" />
+    </Columns>
+  </asp:DataGrid>
   <asp:Label ID="lblMsg" runat="server" />
   <asp:LinkButton ID="lnkResetPassword" runat="server" Text="lnkResetPassword" />
   <asp:LinkButton ID="lnkChangeUserName" runat="server" Text="lnkChangeUserName" />
@@ -86,7 +95,7 @@
   <asp:HiddenField ID="hdnSecChk" runat="server" />
   <asp:HiddenField ID="hdnUserDetails" runat="server" />
   <asp:HiddenField ID="hdnSelRowId" runat="server" />
-  <asp:HiddenField ID="hdngridUserUpdated" runat="server" />
+  <asp:HiddenField ID="hdngridUserUpdated" runat="server" Value="False" />
   <asp:HiddenField ID="hdnBufferState" runat="server" />
   <asp:HiddenField ID="hdnIsLinked" runat="server" />
   <asp:HiddenField ID="hdnUserDetailsOnline" runat="server" />

@@ -116,7 +116,7 @@
   <asp:HiddenField ID="hdnSecChk" runat="server" />
   <asp:HiddenField ID="hdnUserDetails" runat="server" />
   <asp:HiddenField ID="hdnSelRowId" runat="server" />
-  <asp:HiddenField ID="hdngridUserUpdated" runat="server" />
+  <asp:HiddenField ID="hdngridUserUpdated" runat="server" Value="False" />
   <asp:HiddenField ID="hdnBufferState" runat="server" />
   <asp:HiddenField ID="hdnIsLinked" runat="server" />
   <asp:HiddenField ID="hdnUserDetailsOnline" runat="server" />

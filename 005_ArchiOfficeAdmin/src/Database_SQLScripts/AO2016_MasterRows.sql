@@ -104,6 +104,12 @@ INSERT INTO [value_lists_values] ([vl_values_id], [sort_order], [description], [
 GO
 INSERT INTO [value_lists_values] ([vl_values_id], [sort_order], [description], [ol_client_id], [vl_id]) VALUES ('E3B0A6C2-1F4D-4B7A-9C58-0D2E6F8A4B12', 2, 'Closed', 1, 27)
 GO
+INSERT INTO [value_lists_values] ([vl_values_id], [sort_order], [description], [ol_client_id], [vl_id]) VALUES ('6B2E9D41-7C3A-4F58-9E12-0A4D8C6F2B01', 1, '15', 1, 6)
+GO
+INSERT INTO [value_lists_values] ([vl_values_id], [sort_order], [description], [ol_client_id], [vl_id]) VALUES ('6B2E9D41-7C3A-4F58-9E12-0A4D8C6F2B02', 2, '30', 1, 6)
+GO
+INSERT INTO [value_lists_values] ([vl_values_id], [sort_order], [description], [ol_client_id], [vl_id]) VALUES ('6B2E9D41-7C3A-4F58-9E12-0A4D8C6F2B03', 3, '60', 1, 6)
+GO
 INSERT INTO [chart] ([chart_id], [chart_name]) VALUES ('1987C174-A270-481B-851C-950A984BC779', N'Realisation')
 GO
 INSERT INTO [chart] ([chart_id], [chart_name]) VALUES ('281CD783-2A42-4F31-ADAB-7F29CC6C61CA', N'Time & Expense')
@@ -136,7 +142,7 @@ INSERT INTO [preferences_locale] ([preferences_locale_id], [ol_client_id], [curr
 GO
 INSERT INTO [preferences] ([pref_id], [ol_client_id], [preferences_locale_id]) VALUES ('6F1C9E47-2A83-4D5B-9E06-C4B7A2D81F35', 1, '2D8F6A31-5C47-4E29-B0D3-8A1F7C6E5B24')
 GO
-INSERT INTO [invoice_defaults] ([invoice_defaults_id], [ol_client_id]) VALUES ('9A4D2C68-E1B5-4F73-8A20-5D6C3B9E0F47', 1)
+INSERT INTO [invoice_defaults] ([invoice_defaults_id], [ol_client_id], [flag_show_header_footer], [invoice_balance_due]) VALUES ('9A4D2C68-E1B5-4F73-8A20-5D6C3B9E0F47', 1, 0, 0)
 GO
 -- Security privileges: one row for each privilege code the Security enums name, in its category;
 -- every security group and every user is allowed each, as DeployDatabaseChanges adds a new privilege.

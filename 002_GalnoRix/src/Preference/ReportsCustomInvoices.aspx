@@ -1,0 +1,2 @@
+<%@ Page AutoEventWireup="false" %>
+<html><head><title>ReportsCustomInvoices</title></head><body></body></html>
