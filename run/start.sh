@@ -9,6 +9,12 @@ mkdir -p "$AO_RUN"
 wait_port() { for _ in $(seq 1 120); do (exec 3<>"/dev/tcp/127.0.0.1/$1") 2>/dev/null && return 0; sleep 0.5; done; echo "port $1 did not open" >&2; return 1; }
 
 pg_ctlcluster 15 main start 2>/dev/null || true
+# each signed-in session of 001 keeps its own connection open (Session("cnGlobal")), and each
+# connection to the SQL Server stand-in is one PostgreSQL connection: allow more than 100
+if [ "$(su postgres -c "psql -tAc 'SHOW max_connections'")" -lt 1000 ]; then
+    su postgres -c "psql -qc 'ALTER SYSTEM SET max_connections = 1000'"
+    pg_ctlcluster 15 main restart
+fi
 su postgres -c "psql -qc \"ALTER USER postgres PASSWORD 'postgres'\"" >/dev/null
 
 nohup dotnet stubs/TdsServer/bin/Release/net10.0/TdsServer.dll --port "$AO_TDS_PORT" > "$AO_RUN/tds.log" 2>&1 &

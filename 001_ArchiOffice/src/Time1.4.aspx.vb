@@ -48,7 +48,7 @@ Partial Public Class Time1
                        " ,case when LEN( pt.task)>0 then " & _
                        " pt.task + case when description is null then '' else ' / ' end +ISNULL( Description ,'')" & _
                        " else Description " & _
-                       " end as Description, Description as tedesc , time_expense.task_id,pt.task as  clc_display_taskname, case when charge_status_id is  null or charge_status_id= -1 or charge_status_id= 0 then 0  else 1 end   AS Charge    ,Hours,"
+                       " end as Description, Description as tedesc , task_id,pt.task as  clc_display_taskname, case when charge_status_id is  null or charge_status_id= -1 or charge_status_id= 0 then 0  else 1 end   AS Charge    ,Hours,"
             ls_SQL += "REPLACE(REPLACE (Completion_Image,'media:///','../AO_Images/'),'IMAGE_PATH',@imagePath) AS Completion_Image,Time_Expense.bill_rate,tax1,tax2  "
 
             ls_SQL += " ,Time_Expense.user_id,User_Table.initials,ISNULL(flag_use_tasks_for_time, 0) As FUTFT " &

@@ -1942,7 +1942,7 @@ Public Class Time_Expense
                     .CommandText = "select top(1) time_expense_id, time_expense.ol_client_id, time_expense.modified_by_id, time_expense.created_by_id, user_table.user_id, time_expense.phase_id, " & _
                                     "slip_date, slip_type_id, role_id, hours, rate_type_id, " & _
                                    "   charge_status_id, description, notes, tax1, tax2, tax_type_id, start_time, end_time, flag_markup, markup, flag_reimbursable,  " & _
-                                    " flag_employee_reimbursable, time_expense.task_id, task_percent_complete, time_expense.project_id, job_code_id, time_expense.create_date, time_expense.modify_date, completion_image, time_expense.bill_rate, total,  " & _
+                                    " flag_employee_reimbursable, task_id, task_percent_complete, time_expense.project_id, job_code_id, time_expense.create_date, time_expense.modify_date, completion_image, time_expense.bill_rate, total,  " & _
                                      "  total_with_tax, account_code_id, flag_approved, approved_by_id, approved_date, cost_rate, clc_project_principle, clc_project_status, clc_project_type, " & _
                                      "   p.project_name as clc_project_name, p.project_number as clc_project_number, clc_invoice_number, invoice_id, clc_project_requires_approval, clc_total, clc_slip_code, flag_tax1, flag_tax2, " & _
                                      "   clc_time_hours, clc_time_total, clc_exp_total, pp.phase_name as clc_display_phasename, pjc.job_code_name as clc_display_jobcodename , pt.task as  clc_display_taskname, clc_completion_image, " & _
@@ -2714,7 +2714,7 @@ Public Class Time_Expense
 		cmdAdmins.CommandText = "select time_expense_id, time_expense.ol_client_id, time_expense.modified_by_id, time_expense.created_by_id, user_table.user_id, time_expense.phase_id, " & _
 								"slip_date, slip_type_id, role_id, hours, rate_type_id, " & _
 								"   charge_status_id, description, notes, tax1, tax2, tax_type_id, start_time, end_time, flag_markup, markup, flag_reimbursable,  " & _
-								" flag_employee_reimbursable, time_expense.task_id, task_percent_complete, time_expense.project_id, job_code_id, time_expense.create_date, time_expense.modify_date, completion_image, time_expense.bill_rate, total,  " & _
+								" flag_employee_reimbursable, task_id, task_percent_complete, time_expense.project_id, job_code_id, time_expense.create_date, time_expense.modify_date, completion_image, time_expense.bill_rate, total,  " & _
 								"  total_with_tax, account_code_id, flag_approved, approved_by_id, approved_date, cost_rate, clc_project_principle, clc_project_status, clc_project_type, " & _
 								"   p.project_name as clc_project_name, p.project_number as clc_project_number, invoice.invoice_number as clc_invoice_number, time_expense.invoice_id, clc_project_requires_approval, clc_total, clc_slip_code, flag_tax1, flag_tax2, " & _
 								"   clc_time_hours, clc_time_total, clc_exp_total, pp.phase_name as clc_display_phasename, pjc.job_code_name as clc_display_jobcodename , pt.task as  clc_display_taskname, clc_completion_image, " & _
@@ -2747,7 +2747,7 @@ Public Class Time_Expense
 		cmdAdmins.CommandText = "select time_expense_id, time_expense.ol_client_id, time_expense.modified_by_id, time_expense.created_by_id, user_table.user_id, time_expense.phase_id, " & _
 								"slip_date, slip_type_id, role_id, hours, rate_type_id, " & _
 							   "   charge_status_id, description, notes, tax1, tax2, tax_type_id, start_time, end_time, flag_markup, markup, flag_reimbursable,  " & _
-								" flag_employee_reimbursable, time_expense.task_id, task_percent_complete, time_expense.project_id, job_code_id, time_expense.create_date, time_expense.modify_date, completion_image, time_expense.bill_rate, total,  " & _
+								" flag_employee_reimbursable, task_id, task_percent_complete, time_expense.project_id, job_code_id, time_expense.create_date, time_expense.modify_date, completion_image, time_expense.bill_rate, total,  " & _
 								"  total_with_tax, account_code_id, flag_approved, approved_by_id, approved_date, cost_rate, clc_project_principle, clc_project_status, clc_project_type, " & _
 								"   p.project_name as clc_project_name, p.project_number as clc_project_number, invoice.invoice_number as clc_invoice_number, time_expense.invoice_id, clc_project_requires_approval, clc_total, clc_slip_code, flag_tax1, flag_tax2, " & _
 								"   clc_time_hours, clc_time_total, clc_exp_total, pp.phase_name as clc_display_phasename, pjc.job_code_name as clc_display_jobcodename , pt.task as  clc_display_taskname, clc_completion_image, " & _

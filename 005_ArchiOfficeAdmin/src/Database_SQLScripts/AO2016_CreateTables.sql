@@ -1726,7 +1726,6 @@ CREATE TABLE [dbo].[project_task] (
 	[status] nvarchar(255) NULL,
 	[task] nvarchar(255) NULL,
 	[task_comment] nvarchar(max) NULL,
-	[task_id] uniqueidentifier NULL,
 	CONSTRAINT [PK_project_task] PRIMARY KEY ([project_task_id])
 )
 GO
