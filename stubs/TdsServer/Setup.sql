@@ -195,10 +195,21 @@ CREATE OR REPLACE FUNCTION tsql_uuid_like(a uuid, b text) RETURNS boolean LANGUA
 CREATE OR REPLACE FUNCTION tsql_uuid_notlike(a uuid, b text) RETURNS boolean LANGUAGE sql IMMUTABLE AS 'SELECT NOT (upper(a::text) ILIKE b)';
 CREATE OR REPLACE FUNCTION tsql_concat_tu(a text, b uuid) RETURNS text LANGUAGE sql IMMUTABLE AS 'SELECT a || upper(b::text)';
 CREATE OR REPLACE FUNCTION tsql_concat_ut(a uuid, b text) RETURNS text LANGUAGE sql IMMUTABLE AS 'SELECT upper(a::text) || b';
+-- uniqueidentifier compared with text (e.g. CONVERT(CHAR(40), id)): SQL Server converts the text
+CREATE OR REPLACE FUNCTION tsql_uuid_eq_t(a uuid, b citext) RETURNS boolean LANGUAGE sql IMMUTABLE AS 'SELECT upper(a::text) = upper(trim(b::text))';
+CREATE OR REPLACE FUNCTION tsql_t_eq_uuid(a citext, b uuid) RETURNS boolean LANGUAGE sql IMMUTABLE AS 'SELECT upper(trim(a::text)) = upper(b::text)';
+CREATE OR REPLACE FUNCTION tsql_uuid_ne_t(a uuid, b citext) RETURNS boolean LANGUAGE sql IMMUTABLE AS 'SELECT upper(a::text) <> upper(trim(b::text))';
+CREATE OR REPLACE FUNCTION tsql_t_ne_uuid(a citext, b uuid) RETURNS boolean LANGUAGE sql IMMUTABLE AS 'SELECT upper(trim(a::text)) <> upper(b::text)';
 DO $$ BEGIN
   IF NOT EXISTS (SELECT 1 FROM pg_operator WHERE oprname = '~~' AND oprleft = 'uuid'::regtype) THEN
     CREATE OPERATOR ~~ (LEFTARG = uuid, RIGHTARG = text, FUNCTION = tsql_uuid_like);
     CREATE OPERATOR !~~ (LEFTARG = uuid, RIGHTARG = text, FUNCTION = tsql_uuid_notlike);
+  END IF;
+  IF NOT EXISTS (SELECT 1 FROM pg_operator WHERE oprname = '=' AND oprleft = 'uuid'::regtype AND oprright = 'citext'::regtype) THEN
+    CREATE OPERATOR = (LEFTARG = uuid, RIGHTARG = citext, FUNCTION = tsql_uuid_eq_t);
+    CREATE OPERATOR = (LEFTARG = citext, RIGHTARG = uuid, FUNCTION = tsql_t_eq_uuid);
+    CREATE OPERATOR <> (LEFTARG = uuid, RIGHTARG = citext, FUNCTION = tsql_uuid_ne_t);
+    CREATE OPERATOR <> (LEFTARG = citext, RIGHTARG = uuid, FUNCTION = tsql_t_ne_uuid);
   END IF;
   IF NOT EXISTS (SELECT 1 FROM pg_operator WHERE oprname = '+' AND oprleft = 'text'::regtype AND oprright = 'uuid'::regtype) THEN
     CREATE OPERATOR + (LEFTARG = text, RIGHTARG = uuid, FUNCTION = tsql_concat_tu);
