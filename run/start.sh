@@ -8,16 +8,20 @@ cd "$ROOT"
 mkdir -p "$AO_RUN"
 wait_port() { for _ in $(seq 1 120); do (exec 3<>"/dev/tcp/127.0.0.1/$1") 2>/dev/null && return 0; sleep 0.5; done; echo "port $1 did not open" >&2; return 1; }
 
-pg_ctlcluster 15 main start 2>/dev/null || true
+# the PostgreSQL cluster behind the stand-in (run/env.sh: AO_PG_CLUSTER, made when missing)
+pg_lsclusters -h | awk '{print $2}' | grep -qx "$AO_PG_CLUSTER" || pg_createcluster 15 "$AO_PG_CLUSTER" -p "$AO_PG_PORT" >/dev/null
+pg_ctlcluster 15 "$AO_PG_CLUSTER" start 2>/dev/null || true
+psql_() { su postgres -c "psql -p $AO_PG_PORT $*"; }
 # each signed-in session of 001 keeps its own connection open (Session("cnGlobal")), and each
 # connection to the SQL Server stand-in is one PostgreSQL connection: allow more than 100
-if [ "$(su postgres -c "psql -tAc 'SHOW max_connections'")" -lt 1000 ]; then
-    su postgres -c "psql -qc 'ALTER SYSTEM SET max_connections = 1000'"
-    pg_ctlcluster 15 main restart
+if [ "$(psql_ "-tAc 'SHOW max_connections'")" -lt 1000 ]; then
+    psql_ "-qc 'ALTER SYSTEM SET max_connections = 1000'"
+    pg_ctlcluster 15 "$AO_PG_CLUSTER" restart
 fi
-su postgres -c "psql -qc \"ALTER USER postgres PASSWORD 'postgres'\"" >/dev/null
+psql_ "-qc \"ALTER USER postgres PASSWORD 'postgres'\"" >/dev/null
 
-nohup dotnet stubs/TdsServer/bin/Release/net10.0/TdsServer.dll --port "$AO_TDS_PORT" > "$AO_RUN/tds.log" 2>&1 &
+nohup dotnet stubs/TdsServer/bin/Release/net10.0/TdsServer.dll --port "$AO_TDS_PORT" \
+    --pg "Host=127.0.0.1;Port=$AO_PG_PORT;Username=postgres;Password=postgres" > "$AO_RUN/tds.log" 2>&1 &
 echo $! > "$AO_RUN/tds.pid"
 wait_port "$AO_TDS_PORT"
 

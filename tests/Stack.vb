@@ -49,11 +49,19 @@ End Module
 ''' </summary>
 Public Class WebUser
     Private ReadOnly _client As HttpClient
+    Private ReadOnly _cookies As New CookieContainer()
     Public Property Html As String = ""
     Public Property Url As Uri
 
+    ''' <summary>
+    ''' The session of each user that logged in: 001 keeps a database connection open for every
+    ''' session (Session("cnGlobal")), so the tests sign in again on the same session rather than
+    ''' opening a new one each time, as one person in one browser does.
+    ''' </summary>
+    Private Shared ReadOnly Sessions As New Dictionary(Of String, String)
+
     Public Sub New()
-        _client = New HttpClient(New HttpClientHandler With {.CookieContainer = New CookieContainer(), .AllowAutoRedirect = True})
+        _client = New HttpClient(New HttpClientHandler With {.CookieContainer = _cookies, .AllowAutoRedirect = True})
         _client.Timeout = TimeSpan.FromSeconds(90)
     End Sub
 
@@ -79,13 +87,21 @@ Public Class WebUser
             form.Add(New KeyValuePair(Of String, String)(imageButton & ".x", "1"))
             form.Add(New KeyValuePair(Of String, String)(imageButton & ".y", "1"))
         End If
-        Return Take(_client.PostAsync(Url, New FormUrlEncodedContent(form)).Result)
+        ' encoded here: FormUrlEncodedContent refuses values as long as a big page's view state
+        Dim body = String.Join("&", form.Select(Function(f) WebUtility.UrlEncode(f.Key) & "=" & WebUtility.UrlEncode(f.Value)))
+        Return Take(_client.PostAsync(Url, New StringContent(body, Text.Encoding.UTF8, "application/x-www-form-urlencoded")).Result)
     End Function
 
     ''' <summary>Logs in on 001's login page; the session cookie stays with this user.</summary>
     Public Function LogIn(Optional logon As String = "Admin", Optional password As String = "Admin") As String
+        Dim site As New Uri(Stack.WebBase)
+        Dim session As String = Nothing
+        If Sessions.TryGetValue(logon, session) Then _cookies.Add(site, New Cookie("ASP.NET_SessionId", session, "/"))
         [Get]("/Default.aspx")
-        Return Post(New Dictionary(Of String, String) From {{"txtUserName", logon}, {"txtPassword", password}}, imageButton:="ibOk")
+        Post(New Dictionary(Of String, String) From {{"txtUserName", logon}, {"txtPassword", password}}, imageButton:="ibOk")
+        Dim cookie = _cookies.GetCookies(site)("ASP.NET_SessionId")
+        If cookie IsNot Nothing Then Sessions(logon) = cookie.Value
+        Return Html
     End Function
 
     Private Function Take(response As HttpResponseMessage) As String
