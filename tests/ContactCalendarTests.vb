@@ -1,31 +1,71 @@
+Imports System.Net.Http
+Imports System.Reflection
+Imports System.Text.RegularExpressions
+
 ''' <summary>
-''' The contact record (Contact/ContactEdit.aspx) and its tabs through HTTP: a note and an event
-''' added from the tabs, and the check the event tab makes before it adds one (an event needs a type).
+''' Contacts and the calendar through HTTP: the contact record (Contact/ContactEdit.aspx) and its
+''' tabs, the contact handler (Contact/ContactAjax.ashx), the contact list (Contact/ContactList.aspx),
+''' and the calendar (Cal/CalendarDetailView.aspx with Cal/EventDetails.aspx, Cal/CalendarFilter.aspx,
+''' Cal/CalendarEventSearch.aspx).
 ''' </summary>
 Public Class ContactCalendarTests
 
-    ''' <summary>Puts a contact in AO2016 with a unique name and returns its id.</summary>
-    Private Shared Function NewContact(name As String) As Guid
-        Dim id = Guid.NewGuid()
-        Using cn As New SqlConnection(Stack.ConnectionString())
-            cn.Open()
-            Dim cmd As New SqlCommand("INSERT INTO contact (contact_id, contact_name, last_name, clc_flag_active) VALUES (@id, @name, @name, 1)", cn)
-            cmd.Parameters.AddWithValue("@id", id)
-            cmd.Parameters.AddWithValue("@name", name)
-            cmd.ExecuteNonQuery()
-        End Using
-        Return id
-    End Function
+    Const AdminId As String = "c1a5e2d4-3b6f-4a87-8d19-6e0f2b4c7a15"
+    Const AppointmentType As String = "00000003-0000-0000-0000-000000000000"
+    Const ToDoType As String = "00000002-0000-0000-0000-000000000000"
 
-    Private Shared Function Count(sql As String, id As Object, text As String) As Integer
+    ' ---- test data, put in through the SQL Server stand-in ----
+
+    Private Shared Function Exec(sql As String, ParamArray values() As Object) As Object
         Using cn As New SqlConnection(Stack.ConnectionString())
             cn.Open()
             Dim cmd As New SqlCommand(sql, cn)
-            cmd.Parameters.AddWithValue("@id", id)
-            cmd.Parameters.AddWithValue("@text", text)
-            Return CInt(cmd.ExecuteScalar())
+            For i = 0 To values.Length - 1
+                cmd.Parameters.AddWithValue("@p" & i, values(i))
+            Next
+            Return cmd.ExecuteScalar()
         End Using
     End Function
+
+    Private Shared Function Count(sql As String, ParamArray values() As Object) As Integer
+        Return CInt(Exec(sql, values))
+    End Function
+
+    ''' <summary>A contact with a unique name, dated as the program dates the contacts it makes; returns its id.</summary>
+    Private Shared Function NewContact(name As String) As Guid
+        Dim id = Guid.NewGuid()
+        Exec("INSERT INTO contact (contact_id, contact_name, clc_contact_name_display, last_name, ol_client_id, clc_flag_active, create_date, modify_date) VALUES (@p0, @p1, @p1, @p1, 1, 1, @p2, @p2)",
+             id, name, Date.Now)
+        Return id
+    End Function
+
+    ''' <summary>An active project with the contact as its client and Admin as a member; returns its id.</summary>
+    Private Shared Function NewProject(number As String, client As Guid) As Guid
+        Dim id = Guid.NewGuid()
+        Exec("INSERT INTO project (project_id, project_number, project_name, status, ol_client_id, contact_id) VALUES (@p0, @p1, @p2, 'Active', 1, @p3)",
+             id, number, "Name " & number, client)
+        Exec("INSERT INTO project_contact (project_contact_id, project_id, contact_id, contact_role, is_active, is_default, ol_client_id, sort_order) VALUES (@p0, @p1, @p2, 'Client', 1, 1, 1, 1)",
+             Guid.NewGuid(), id, client)
+        Exec("INSERT INTO project_member (project_member_id, project_id, user_id, member_role, flag_active, ol_client_id) VALUES (@p0, @p1, @p2, 'Leader', 1, 1)",
+             Guid.NewGuid(), id, New Guid(AdminId))
+        Return id
+    End Function
+
+    ''' <summary>A daily series of appointments for Admin (what a synced recurring meeting leaves); returns the event ids.</summary>
+    Private Shared Function NewSeries(name As String, days As Integer) As List(Of Integer)
+        Dim series = Guid.NewGuid()
+        Exec("INSERT INTO event_recurrence (event_recurrence_id, pattern, frequency, range_type, number_of_occurrences) VALUES (@p0, 'Daily', '1', '2', @p1)", series, days.ToString())
+        Dim ids As New List(Of Integer)
+        For d = 0 To days - 1
+            Dim start = New Date(2026, 3, 2, 9, 0, 0).AddDays(d)
+            ids.Add(CInt(Exec("INSERT INTO event (name, event_type, event_type_id, event_date, start_datetime, end_datetime, event_recurrence_id, flag_repeating_event, ol_client_id, created_by_id, create_date, modify_date) " &
+                              "VALUES (@p0, 'Appointment', @p1, @p2, @p2, @p3, @p4, 1, 1, @p5, @p2, @p2); SELECT @@IDENTITY",
+                              name, New Guid(AppointmentType), start, start.AddHours(1), series, New Guid(AdminId))))
+        Next
+        Return ids
+    End Function
+
+    ' ---- the browser's side ----
 
     ''' <summary>Logs in and opens the contact's record, which hands the contact to its tabs.</summary>
     Private Shared Function OpenContact(id As Guid) As WebUser
@@ -35,43 +75,301 @@ Public Class ContactCalendarTests
         Return user
     End Function
 
+    ''' <summary>Logs in and opens an event (or a new one) the way the calendar's frame does.</summary>
+    Private Shared Function OpenEvent(Optional eventId As String = "", Optional query As String = "") As WebUser
+        Dim user As New WebUser()
+        user.LogIn()
+        user.Get("/Cal/CalendarDetailView.aspx?Page=Calendar&SelectedTab=EventDetails&pEventID=" & eventId)
+        user.Get("/Cal/EventDetails.aspx?pEventID=" & eventId & query)
+        Return user
+    End Function
+
+    Private Shared Function Client(user As WebUser) As HttpClient
+        ' the browser's own requests besides page posts (script calls, file uploads), with the session cookie
+        Return CType(GetType(WebUser).GetField("_client", BindingFlags.NonPublic Or BindingFlags.Instance).GetValue(user), HttpClient)
+    End Function
+
+    ''' <summary>The call the contact record's active box makes to the contact handler; returns its answer.</summary>
+    Private Shared Function SetActive(user As WebUser, id As Guid, active As Boolean) As String
+        Dim form As New FormUrlEncodedContent(New Dictionary(Of String, String) From {
+            {"hiddenContactId", id.ToString()}, {"clc_flag_active", active.ToString().ToLowerInvariant()}, {"selectedtab", ""}})
+        Return Client(user).PostAsync(Stack.WebBase & "/Contact/ContactAjax.ashx?operation=SAVECONTACTACTIVEINACTIVE", form).Result.Content.ReadAsStringAsync().Result
+    End Function
+
+    ''' <summary>Posts the page back as a multipart form with one file, as a browser sends a page with a file box.</summary>
+    Private Shared Sub PostWithFile(user As WebUser, fields As IDictionary(Of String, String), fileField As String, fileName As String, data As Byte())
+        Dim form As New MultipartFormDataContent()
+        For Each m As Match In Regex.Matches(user.Html, "<input[^>]*type=""hidden""[^>]*>", RegexOptions.IgnoreCase)
+            Dim name = Regex.Match(m.Value, "name=""([^""]*)""").Groups(1).Value
+            If name <> "" AndAlso Not fields.ContainsKey(name) Then
+                form.Add(New StringContent(Net.WebUtility.HtmlDecode(Regex.Match(m.Value, "value=""([^""]*)""").Groups(1).Value)), name)
+            End If
+        Next
+        For Each f In fields
+            form.Add(New StringContent(f.Value), f.Key)
+        Next
+        form.Add(New ByteArrayContent(data), fileField, fileName)
+        Dim response = Client(user).PostAsync(user.Url, form).Result
+        user.Html = response.Content.ReadAsStringAsync().Result
+    End Sub
+
+    ''' <summary>The event form filled in for a new event and saved.</summary>
+    Private Shared Sub SaveNewEvent(user As WebUser, title As String, type As String, project As Guid, day As String)
+        user.Post(New Dictionary(Of String, String) From {
+            {"txtEventID", title}, {"DDType", type}, {"DDProjectID", project.ToString()}, {"ddProjectName", project.ToString()},
+            {"txtDate", day}, {"txtStartTime", "10:00 AM"}, {"txtEndTime", "11:00 AM"}, {"txtHrs", "1"}, {"txtDescription", "about " & title},
+            {"__EVENTTARGET", "lnkSave"}, {"__EVENTARGUMENT", ""}})
+    End Sub
+
+    Private Shared Function Tag(prefix As String) As String
+        Return prefix & " " & Guid.NewGuid().ToString("N").Substring(0, 8)
+    End Function
+
+    ' ---- contacts ----
+
+    <Fact>
+    Public Sub TheContactsRecordOpensItsTabsOnTheContact()
+        Dim name = Tag("Tabs")
+        Dim id = NewContact(name)
+        Dim number = Tag("CP")
+        NewProject(number, id)
+        Dim user = OpenContact(id)
+        Assert.Matches("<iframe[^>]*src=""Contact_Log.aspx""", user.Html)
+
+        For Each tabPage In {"Contact_Log", "contact_documents", "contact_projects", "Contact_Event", "Contact_Miscellaneous", "Contact_Transaction", "Contact_Invoice"}
+            user.Get("/Contact/" & tabPage & ".aspx")
+            Assert.DoesNotContain("Application Exception", user.Html)
+            Assert.Contains("<form", user.Html)
+            If tabPage = "contact_projects" Then Assert.Contains(number, user.Html)
+        Next
+    End Sub
+
     <Fact>
     Public Sub NoteAddedFromTheLogTabIsTheContacts()
-        Dim tag = "note " & Guid.NewGuid().ToString("N").Substring(0, 8)
-        Dim id = NewContact("Log " & tag)
+        Dim text = Tag("note")
+        Dim id = NewContact("Log " & text)
         Dim user = OpenContact(id)
         user.Get("/Contact/Contact_Log.aspx")
 
-        user.Post(New Dictionary(Of String, String) From {{"txt_description_notes", tag}}, "bt_add")
+        user.Post(New Dictionary(Of String, String) From {{"txt_description_notes", text}}, "bt_add")
 
-        Assert.Contains(tag, user.Html)
-        Assert.Equal(1, Count("SELECT COUNT(*) FROM note N INNER JOIN note_contact NC ON N.note_id = NC.note_id WHERE NC.contact_id = @id AND N.note_comment = @text", id, tag))
+        Assert.Contains(text, user.Html)
+        Assert.Equal(1, Count("SELECT COUNT(*) FROM note N INNER JOIN note_contact NC ON N.note_id = NC.note_id WHERE NC.contact_id = @p0 AND N.note_comment = @p1", id, text))
     End Sub
 
     <Fact>
     Public Sub EventAddedFromTheEventsTabHasTheContactAsAttendee()
-        Dim tag = "event " & Guid.NewGuid().ToString("N").Substring(0, 8)
-        Dim id = NewContact("Event " & tag)
+        Dim text = Tag("event")
+        Dim id = NewContact("Event " & text)
         Dim user = OpenContact(id)
         user.Get("/Contact/Contact_Event.aspx")
 
-        user.Post(New Dictionary(Of String, String) From {{"txt_title", tag}, {"txt_Type", "Appointment"}, {"txt_hrs", "2"}}, "bt_add")
+        user.Post(New Dictionary(Of String, String) From {{"txt_title", text}, {"txt_Type", "Appointment"}, {"txt_hrs", "2"}}, "bt_add")
 
-        Assert.Contains(tag, user.Html)
-        Assert.Equal(1, Count("SELECT COUNT(*) FROM event E INNER JOIN event_attendee EA ON E.event_id = EA.event_id WHERE EA.contact_id = @id AND E.name = @text AND E.event_type = 'Appointment'", id.ToString(), tag))
+        Assert.Contains(text, user.Html)
+        Assert.Equal(1, Count("SELECT COUNT(*) FROM event E INNER JOIN event_attendee EA ON E.event_id = EA.event_id WHERE EA.contact_id = @p0 AND E.name = @p1 AND E.event_type = 'Appointment'", id.ToString(), text))
     End Sub
 
     <Fact>
     Public Sub EventWithoutTypeIsNotAddedAndTheFormAsksForIt()
-        Dim tag = "untyped " & Guid.NewGuid().ToString("N").Substring(0, 8)
-        Dim id = NewContact("Event " & tag)
+        Dim text = Tag("untyped")
+        Dim id = NewContact("Event " & text)
         Dim user = OpenContact(id)
         user.Get("/Contact/Contact_Event.aspx")
 
-        user.Post(New Dictionary(Of String, String) From {{"txt_title", tag}, {"txt_Type", ""}}, "bt_add")
+        user.Post(New Dictionary(Of String, String) From {{"txt_title", text}, {"txt_Type", ""}}, "bt_add")
 
         Assert.Contains("name=""txt_Type""", user.Html)
-        Assert.Equal(0, Count("SELECT COUNT(*) FROM event WHERE name = @text", id, tag))
+        Assert.Equal(0, Count("SELECT COUNT(*) FROM event WHERE name = @p0", text))
+    End Sub
+
+    <Fact>
+    Public Sub MiscellaneousDetailsAreSavedWithTheContactsPicture()
+        Dim text = Tag("met at")
+        Dim id = NewContact("Misc " & text)
+        Dim user = OpenContact(id)
+        user.Get("/Contact/Contact_Miscellaneous.aspx")
+
+        ' the picture box's upload posts the page back with the action name as its event source
+        PostWithFile(user, New Dictionary(Of String, String) From {
+            {"__EVENTTARGET", "UploadDoc"}, {"__EVENTARGUMENT", ""},
+            {"txt_Comments", text}, {"txt_Keywords", "fair"}, {"txt_Referred", "Bob"}, {"txt_Acct", "A-13"}},
+            "fileUploaddocument", "logo.png", New Byte() {&H89, &H50, &H4E, &H47, 13, 10, 26, 10})
+
+        Assert.Contains(id.ToString() & ".png", user.Html)
+        Assert.Equal(1, Count("SELECT COUNT(*) FROM contact WHERE contact_id = @p0 AND misc_comments = @p1 AND misc_keywords = 'fair' AND misc_referred = 'Bob' AND account_number = 'A-13' AND misc_image = @p2",
+                              id, text, id.ToString() & ".png"))
+    End Sub
+
+    <Fact>
+    Public Sub AFileThatIsNoPictureIsNotTaken()
+        Dim id = NewContact(Tag("Misc"))
+        Dim user = OpenContact(id)
+        user.Get("/Contact/Contact_Miscellaneous.aspx")
+
+        PostWithFile(user, New Dictionary(Of String, String) From {{"__EVENTTARGET", "UploadDoc"}, {"__EVENTARGUMENT", ""}},
+                     "fileUploaddocument", "notes.txt", Text.Encoding.ASCII.GetBytes("no picture"))
+
+        Assert.Equal(0, Count("SELECT COUNT(*) FROM contact WHERE contact_id = @p0 AND misc_image IS NOT NULL", id))
+    End Sub
+
+    <Fact>
+    Public Sub ContactMarkedInactiveLeavesTheUsersListAndComesBackWhenActive()
+        Dim id = NewContact(Tag("Active"))
+        Dim user = OpenContact(id)
+        Exec("INSERT INTO user_contact (user_contact_id, contact_id, user_id, ol_client_id) VALUES (@p0, @p1, @p2, 1)", Guid.NewGuid(), id, New Guid(AdminId))
+
+        Assert.Equal("true", SetActive(user, id, False))
+        Assert.Equal(1, Count("SELECT COUNT(*) FROM contact WHERE contact_id = @p0 AND clc_flag_active = 0", id))
+        Assert.Equal(0, Count("SELECT COUNT(*) FROM user_contact WHERE contact_id = @p0", id))
+
+        Assert.Equal("true", SetActive(user, id, True))
+        Assert.Equal(1, Count("SELECT COUNT(*) FROM contact WHERE contact_id = @p0 AND clc_flag_active = 1", id))
+        Assert.Equal(1, Count("SELECT COUNT(*) FROM user_contact WHERE contact_id = @p0 AND user_id = @p1", id, New Guid(AdminId)))
+    End Sub
+
+    <Fact>
+    Public Sub AContactThatIsNotThereIsNotMarked()
+        Dim user As New WebUser()
+        user.LogIn()
+
+        Assert.Equal("false", SetActive(user, Guid.NewGuid(), False))
+    End Sub
+
+    <Fact(Skip:="the SQL Server stand-in lacks uniqueidentifier = nvarchar comparisons (the list's phone column compares contact_id with CONVERT(varchar, contact_id))")>
+    Public Sub ContactFoundInTheListIsAssignedToANote()
+        Dim name = Tag("Findme")
+        Dim id = NewContact(name)
+        Dim note = Guid.NewGuid()
+        Exec("INSERT INTO note (note_id, note_comment, ol_client_id, create_date) VALUES (@p0, @p1, 1, @p2)", note, "note for " & name, Date.Now)
+        Dim user As New WebUser()
+        user.LogIn()
+        user.Get("/Contact/ContactList.aspx?AssignContact=y&LogID=" & note.ToString() & "&PName=ProjectNotesDetailView.aspx")
+
+        user.Post(New Dictionary(Of String, String) From {{"txtFinder", name}}, imageButton:="cmdFind")
+        Assert.Contains(id.ToString(), user.Html)
+        Dim assign = Regex.Match(user.Html, "name=""(gridContacts\$[^""]*\$cmdAssign)""").Groups(1).Value
+        user.Post(New Dictionary(Of String, String), imageButton:=assign)
+
+        Assert.Equal(1, Count("SELECT COUNT(*) FROM note_contact WHERE note_id = @p0 AND contact_id = @p1", note, id))
+    End Sub
+
+    <Fact>
+    Public Sub FindingNoContactSaysSo()
+        Dim user As New WebUser()
+        user.LogIn()
+        user.Get("/Contact/ContactList.aspx?List=FindAll")
+
+        user.Post(New Dictionary(Of String, String) From {{"txtFinder", Tag("nobody")}}, imageButton:="cmdFind")
+
+        Assert.Contains("Your search did not return any data.", user.Html)
+    End Sub
+
+    ' ---- the calendar ----
+
+    <Fact>
+    Public Sub AppointmentSavedHasTheUserAndTheContactAsAttendees()
+        Dim title = Tag("Appt")
+        Dim contact = NewContact("Guest " & title)
+        Dim project = NewProject(Tag("EP"), contact)
+        ' a new event for a contact, as the calendar opens it when a contact is dropped on a day
+        Dim user = OpenEvent("", "&ContactAttendee=" & contact.ToString())
+
+        SaveNewEvent(user, title, AppointmentType, project, "03/10/2026")
+
+        Dim id = CInt(Exec("SELECT event_id FROM event WHERE name = @p0 AND event_type = 'Appointment' AND project_id = @p1 AND start_datetime = @p2", title, project, New Date(2026, 3, 10, 10, 0, 0)))
+        Assert.Equal(1, Count("SELECT COUNT(*) FROM event_attendee WHERE event_id = @p0 AND user_id = @p1", id, New Guid(AdminId)))
+        Assert.Equal(1, Count("SELECT COUNT(*) FROM event_attendee WHERE event_id = @p0 AND contact_id = @p1", id, contact.ToString()))
+    End Sub
+
+    <Fact(Skip:="the SQL Server stand-in lacks UNION and CASE over uniqueidentifier and nvarchar columns (the event's attendee lists mix event_attendee.contact_id with contact.contact_id)")>
+    Public Sub ProjectContactTickedOnTheEventBecomesAnAttendee()
+        Dim title = Tag("Meeting")
+        Dim contact = NewContact("Member " & title)
+        Dim project = NewProject(Tag("MP"), contact)
+        Dim user = OpenEvent()
+        SaveNewEvent(user, title, AppointmentType, project, "03/12/2026")
+        Dim id = CInt(Exec("SELECT event_id FROM event WHERE name = @p0", title))
+
+        user = OpenEvent(id.ToString())
+        Dim box = Regex.Match(user.Html, "name=""(gridProjectContacts\$[^""]*\$chkProjContact)""").Groups(1).Value
+        user.Post(New Dictionary(Of String, String) From {{box, "on"}, {"__EVENTTARGET", "LnkAssignProjectContact"}, {"__EVENTARGUMENT", ""}})
+
+        Assert.Contains("Member " & title, user.Html)
+        Assert.Equal(1, Count("SELECT COUNT(*) FROM event_attendee WHERE event_id = @p0 AND contact_id = @p1", id, contact.ToString()))
+    End Sub
+
+    <Fact>
+    Public Sub ToDoIsPendingUntilEditedAsDone()
+        Dim title = Tag("ToDo")
+        Dim project = NewProject(Tag("TP"), NewContact(Tag("Client")))
+        Dim user = OpenEvent()
+        SaveNewEvent(user, title, ToDoType, project, "03/11/2026")
+        Dim id = CInt(Exec("SELECT event_id FROM event WHERE name = @p0 AND event_type = 'To Do' AND clc_eventstatus = 'Pending' AND flag_progress_done = 0", title))
+
+        user = OpenEvent(id.ToString())
+        Assert.Contains("value=""" & title & """", user.Html)
+        user.Post(New Dictionary(Of String, String) From {{"txtEventID", title & " done"}, {"chkstatus", "on"}, {"__EVENTTARGET", "lnkSave"}, {"__EVENTARGUMENT", ""}})
+
+        Assert.Equal(1, Count("SELECT COUNT(*) FROM event WHERE event_id = @p0 AND name = @p1 AND clc_eventstatus = 'Done' AND flag_progress_done = 1", id, title & " done"))
+    End Sub
+
+    <Fact>
+    Public Sub DeletingOneOccurrenceLeavesTheRestOfTheSeries()
+        Dim name = Tag("Series")
+        Dim ids = NewSeries(name, 3)
+        Dim user As New WebUser()
+        user.LogIn()
+        user.Get("/Cal/CalendarDetailView.aspx?Page=Calendar&SelectedTab=EventDetails&pEventID=" & ids(1))
+
+        user.Post(New Dictionary(Of String, String), "cmdPnlDeleteCurrentEvent")
+
+        Assert.Equal(0, Count("SELECT COUNT(*) FROM event WHERE event_id = @p0", ids(1)))
+        Assert.Equal(2, Count("SELECT COUNT(*) FROM event WHERE name = @p0", name))
+    End Sub
+
+    <Fact>
+    Public Sub DeletingTheSeriesRemovesEveryOccurrence()
+        Dim name = Tag("Series")
+        Dim ids = NewSeries(name, 3)
+        Dim user As New WebUser()
+        user.LogIn()
+        user.Get("/Cal/CalendarDetailView.aspx?Page=Calendar&SelectedTab=EventDetails&pEventID=" & ids(0))
+
+        user.Post(New Dictionary(Of String, String), "cmdPnlDeletewholeSeries")
+
+        Assert.Equal(0, Count("SELECT COUNT(*) FROM event WHERE name = @p0", name))
+        Assert.Equal(0, Count("SELECT COUNT(*) FROM event_recurrence WHERE event_recurrence_id = (SELECT event_recurrence_id FROM event WHERE event_id = @p0)", ids(0)))
+    End Sub
+
+    <Fact(Skip:="the SQL Server stand-in lacks uniqueidentifier = nvarchar comparisons (the filter lists join event_attendee.contact_id to contact.contact_id)")>
+    Public Sub EventListFiltersByType()
+        Dim name = Tag("Filtered")
+        NewSeries(name, 1)
+        Dim user As New WebUser()
+        user.LogIn()
+        user.Get("/Cal/CalendarDetailView.aspx?Page=Calendar")
+        user.Get("/Cal/CalendarFilter.aspx")
+
+        user.Post(New Dictionary(Of String, String) From {{"txtevent", name}, {"ddlType", ToDoType}, {"__EVENTTARGET", "ddlType"}, {"__EVENTARGUMENT", ""}})
+        Assert.DoesNotContain(">" & name & "<", user.Html)
+
+        user.Post(New Dictionary(Of String, String) From {{"txtevent", name}, {"ddlType", AppointmentType}, {"__EVENTTARGET", "ddlType"}, {"__EVENTARGUMENT", ""}})
+        Assert.Contains(">" & name & "<", user.Html)
+    End Sub
+
+    <Fact(Skip:="the search hands over to ../cal/EventList.aspx with Server.Transfer, which Mono does not match to Cal/ whatever the letter case")>
+    Public Sub EventSearchByNameListsTheEvent()
+        Dim name = Tag("Searched")
+        NewSeries(name, 1)
+        Dim user As New WebUser()
+        user.LogIn()
+        user.Get("/Cal/CalendarEventSearch.aspx")
+
+        user.Post(New Dictionary(Of String, String) From {{"txtname", name}}, "btnsearch")
+
+        Assert.Contains(name, user.Html)
+        Assert.Contains("CalendarDetailView.aspx?SelectedTab=EventDetails", user.Html)
     End Sub
 
 End Class

@@ -1,10 +1,12 @@
 Imports System.Data.SqlClient
 Imports System.IO
+Imports System.Text.RegularExpressions
 
 ''' <summary>
-''' Issue 14: the document and checklist-task searches hand their results to the list pages
-''' (new, extend, reduce, no match), a stored email shows and hands out its attachment, and the
-''' AJAX handler answers autocomplete lookups.
+''' Issue 14: the document, checklist-task, note, drawing and submittal searches hand their
+''' results to the list pages (new, extend, reduce, no match) with links to the detail pages, the
+''' RFI list finds, a document is made from a template for a contact, a stored email shows and
+''' hands out its attachment, and the AJAX handler answers autocomplete lookups.
 ''' </summary>
 Public Class DocumentSearchTests
 
@@ -73,6 +75,131 @@ Public Class DocumentSearchTests
         Assert.DoesNotContain(">" & tag, html)
     End Sub
 
+    ''' <summary>A project with three rows of one kind: two whose text holds tag &amp; "1", one tag &amp; "2".</summary>
+    Private Shared Function LogRows(kind As String, tag As String) As List(Of Guid)
+        Dim projectId As Guid = Guid.NewGuid(), statusId As Guid = Guid.NewGuid()
+        Dim adminId As Object = Stack.Scalar("SELECT user_id FROM user_table WHERE user_logon = 'Admin'")
+        Exec("INSERT INTO project (project_id, project_number, project_name, ol_client_id) VALUES (@p0, @p1, @p2, 1)", projectId, tag, tag & " project")
+        Exec("INSERT INTO value_lists_values (vl_values_id, description, vl_id, ol_client_id) VALUES (@p0, @p1, 27, 1)", statusId, tag & " open")
+        Dim ids As New List(Of Guid)
+        For Each rowText In {tag & "1 A", tag & "1 B", tag & "2 C"}
+            Dim id As Guid = Guid.NewGuid()
+            ids.Add(id)
+            Select Case kind
+                Case "Notes"
+                    Exec("INSERT INTO note (note_id, note_comment, create_date, created_by_id, ol_client_id) VALUES (@p0, @p1, @p2, @p3, 1)", id, rowText, DateTime.Now, adminId)
+                    Exec("INSERT INTO note_project (note_project_id, note_id, project_id, ol_client_id) VALUES (@p0, @p1, @p2, 1)", Guid.NewGuid(), id, projectId)
+                Case "Drawing"
+                    Exec("INSERT INTO drawing (drawing_id, title, drawing_nr, create_date, created_by_id, ol_client_id) VALUES (@p0, @p1, @p1, @p2, @p3, 1)", id, rowText, DateTime.Now, adminId)
+                    Exec("INSERT INTO drawing_project (drawing_project_id, drawing_id, project_id, ol_client_id) VALUES (@p0, @p1, @p2, 1)", Guid.NewGuid(), id, projectId)
+                Case "Submittals"
+                    Exec("INSERT INTO submittal (submittal_id, submittal_nr, clc_event_description, create_date, created_by_id, ol_client_id) VALUES (@p0, @p1, @p1, @p2, @p3, 1)", id, rowText, DateTime.Now, adminId)
+                    Exec("INSERT INTO submittal_project (submittal_project_id, submittal_id, project_id, ol_client_id) VALUES (@p0, @p1, @p2, 1)", Guid.NewGuid(), id, projectId)
+                Case "RFI"
+                    Exec("INSERT INTO rfi (rfi_id, rfi_number, description, status_id, create_date, created_by_id, ol_client_id) VALUES (@p0, @p1, @p1, @p2, @p3, @p4, 1)", id, rowText, statusId, DateTime.Now, adminId)
+                    Exec("INSERT INTO rfi_project (rfi_project_id, rfi_id, project_id, ol_client_id) VALUES (@p0, @p1, @p2, 1)", Guid.NewGuid(), id, projectId)
+            End Select
+        Next
+        Return ids
+    End Function
+
+    <Theory>
+    <InlineData("Notes", "txtnote_comment", "ProjectNotesDetailview.aspx?LogPage=Project&amp;FromList=true&amp;noteID=")>
+    <InlineData("Drawing", "txttitle", "ProjectDrawingDetailView.aspx?LogPage=Project&amp;FromList=true&amp;drawingID=")>
+    <InlineData("Submittals", "txtsubmittal_nr", "ProjectSubmittalDetailview.aspx?LogPage=Project&amp;FromList=true&amp;submittalID=")>
+    Public Sub LogSearchListsTheMatchesWithTheirDetailLinks(kind As String, field As String, detail As String)
+        Dim tag As String = "S" & Guid.NewGuid().ToString("N").Substring(0, 8)
+        Dim ids As List(Of Guid) = LogRows(kind, tag)
+        Dim user As New WebUser()
+        user.LogIn()
+
+        Dim html As String = Search(user, "/Search/" & kind & "Search.aspx?page=Project", field, tag & "1", "btnsearch")
+        Assert.Contains(tag & "1 A", html)
+        Assert.Contains(tag & "1 B", html)
+        Assert.DoesNotContain(tag & "2 C", html)
+        Assert.Contains("../Project/" & detail & ids(0).ToString(), html)
+
+        html = Search(user, "/Search/" & kind & "Search.aspx?page=Project", field, tag & "9", "btnsearch")
+        Assert.DoesNotContain(tag & "1", html)
+    End Sub
+
+    <Fact>
+    Public Sub RfiListFindsTheMatchingRfis()
+        Dim tag As String = "R" & Guid.NewGuid().ToString("N").Substring(0, 8)
+        Dim ids As List(Of Guid) = LogRows("RFI", tag)
+        Dim user As New WebUser()
+        user.LogIn()
+        user.Get("/ListForms/RFIList.aspx")
+
+        Dim html As String = user.Post(New Dictionary(Of String, String) From {{"txtFind", tag & "1"}}, imageButton:="cmdFind")
+        Assert.Contains(tag & "1 A", html)
+        Assert.Contains(tag & "1 B", html)
+        Assert.DoesNotContain(tag & "2 C", html)
+        Assert.Contains("&amp;RFI_ID=" & ids(0).ToString(), html)
+
+        html = user.Post(New Dictionary(Of String, String) From {{"txtFind", tag & "9"}}, imageButton:="cmdFind")
+        Assert.DoesNotContain(tag & "1 A", html)
+    End Sub
+
+    ''' <summary>
+    ''' A quick-document template (its file in the templates folder under preferences.doc_link_path_win)
+    ''' and a contact; the user opens the contact, then the new-document page, and picks the template.
+    ''' </summary>
+    Private Shared Function OpenNewContactDocument(tag As String, writeTemplate As Boolean, ByRef contactId As Guid) As WebUser
+        Dim root As String = CStr(Stack.Scalar("SELECT doc_link_path_win FROM preferences")).Replace("\", "/")
+        Dim templates As String = Path.Combine(root, "Storage", "Templates")
+        Directory.CreateDirectory(templates)
+        Dim templateFile As String = Path.Combine(templates, tag & " letter.txt")
+        If writeTemplate Then IO.File.WriteAllText(templateFile, "template " & tag)
+        Dim typeId As Guid = Guid.NewGuid()
+        contactId = Guid.NewGuid()
+        Exec("INSERT INTO contact (contact_id, contact_name, company_name, ol_client_id) VALUES (@p0, @p1, @p2, 1)", contactId, tag & " Smith", tag & " Co")
+        Exec("INSERT INTO pref_document_type (pref_document_type_id, ext_type) VALUES (@p0, 'txt')", typeId)
+        Exec("INSERT INTO pref_document_template (pref_document_template_id, file_name, file_title, file_unc_path, is_quick_doc, clc_file_type_id, sort_order, ol_client_id) VALUES (@p0, @p1, @p2, @p3, 1, @p4, 1, 1)",
+             Guid.NewGuid(), tag & " letter.txt", tag & " letter", templateFile, typeId)
+        Dim user As New WebUser()
+        user.LogIn()
+        user.Get("/Contact/ContactEdit.aspx?ContactId=" & contactId.ToString())
+        Dim html As String = user.Get("/DocumentManagement/NewContactDocument.aspx?Page=Contact")
+        Dim node As String = Regex.Match(html, "tv_quickdocs&#39;,&#39;(sel\|[0-9_]+)&#39;\)"">" & tag).Groups(1).Value
+        Assert.NotEqual("", node)
+        user.Post(New Dictionary(Of String, String) From {{"__EVENTTARGET", "tv_quickdocs"}, {"__EVENTARGUMENT", node}})
+        Return user
+    End Function
+
+    <Fact>
+    Public Sub DocumentFromATemplateIsMadeForTheContact()
+        Dim tag As String = "N" & Guid.NewGuid().ToString("N").Substring(0, 8)
+        Dim contactId As Guid
+        Dim user As WebUser = OpenNewContactDocument(tag, True, contactId)
+        Assert.Contains("value=""" & tag & " letter""", user.Html)
+        Dim defaultBox As String = Regex.Match(user.Html, "name=""(grd_Contacts\$[^""]*chkdefault)""").Groups(1).Value
+        Assert.NotEqual("", defaultBox)
+
+        ' The page's script posts "CreateContactDoc" for a contact's quick document.
+        user.Post(New Dictionary(Of String, String) From {
+            {"__EVENTTARGET", "CreateContactDoc"}, {"__EVENTARGUMENT", ""}, {"hdnCallFrom", "Contact Document"},
+            {"hdnDocType", "QuickDocks"}, {"txt_title", tag & " to Smith"}, {defaultBox, "on"}})
+
+        Dim filePath As String = CStr(Stack.Scalar("SELECT file_unc_path FROM document WHERE title = '" & tag & " to Smith'"))
+        Assert.EndsWith("\Storage\Contact Docs\C" & contactId.ToString() & "\" & tag & " to Smith.txt", filePath)
+        Assert.Equal("template " & tag, IO.File.ReadAllText(filePath.Replace("\", "/")))
+        Assert.Equal(1, CInt(Stack.Scalar("SELECT dc.is_default_contact FROM document_contact dc INNER JOIN document d ON d.document_id = dc.document_id WHERE d.title = '" & tag & " to Smith' AND dc.contact_id = '" & contactId.ToString() & "'")))
+    End Sub
+
+    <Fact>
+    Public Sub TemplateWithoutItsFileIsReportedAndMakesNoDocument()
+        Dim tag As String = "M" & Guid.NewGuid().ToString("N").Substring(0, 8)
+        Dim contactId As Guid
+        Dim user As WebUser = OpenNewContactDocument(tag, False, contactId)
+        Assert.Contains("fp_showAlertIfNodocExists('NotPhysical');", user.Html)
+
+        user.Post(New Dictionary(Of String, String) From {
+            {"__EVENTTARGET", "CreateContactDoc"}, {"__EVENTARGUMENT", ""}, {"hdnCallFrom", "Contact Document"},
+            {"hdnDocType", "QuickDocks"}, {"txt_title", tag & " to Smith"}})
+        Assert.Equal(0, CInt(Stack.Scalar("SELECT COUNT(*) FROM document WHERE title = '" & tag & " to Smith'")))
+    End Sub
+
     <Fact>
     Public Sub StoredEmailShowsAndHandsOutItsAttachment()
         Dim tag As String = "E" & Guid.NewGuid().ToString("N").Substring(0, 8)
@@ -113,14 +240,15 @@ Public Class DocumentSearchTests
         Assert.Contains(tag & " Baker |. ", answer)
         Assert.Equal("", user.Get("/Ajax/AOAjax.ashx?action=tablelookup&tableName=contact&textFld=contact_name&valueFld=contact_id&q=" & tag & "x"))
 
-        ' The login page leaves the user names for its autocomplete in Session("user_ajax").
-        Assert.StartsWith("Admin |. ", user.Get("/Ajax/AOAjax.ashx?action=lookup&sn=user&q=Adm"))
+        ' The login page leaves the user names for its autocomplete in Session("user_ajax") and
+        ' names that key in GetItems(this,event,'user_ajax',false).
+        Assert.StartsWith("Admin |. ", user.Get("/Ajax/AOAjax.ashx?action=lookup&sn=user_ajax&q=Adm"))
     End Sub
 
     <Fact>
     Public Sub AjaxHandlerRefusesRequestsWithoutASession()
         Dim user As New WebUser()
-        Assert.Equal("", user.Get("/Ajax/AOAjax.ashx?action=lookup&sn=user&q=Adm"))
+        Assert.Equal("", user.Get("/Ajax/AOAjax.ashx?action=lookup&sn=user_ajax&q=Adm"))
     End Sub
 
 End Class

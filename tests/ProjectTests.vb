@@ -1,6 +1,10 @@
+Imports System.Text.RegularExpressions
+
 ''' <summary>
 ''' 001's project record (Project/ProjectDetailView.aspx) and its tabs, run as Admin on a project
 ''' and client that each test puts in the database (no page of the program creates a project).
+''' Value-list rows (note types, submittal types, drawing statuses) and employees are test data too:
+''' the program's own pages for them are other parts' pages.
 ''' </summary>
 Public Class ProjectTests
 
@@ -24,6 +28,23 @@ Public Class ProjectTests
         Return projectId
     End Function
 
+    ''' <summary>A row of value list vlId (7 note types, 12 submittal types, 14 drawing statuses, 4 roles).</summary>
+    Private Shared Function NewListValue(vlId As Integer, description As String) As Guid
+        Dim id = Guid.NewGuid()
+        Exec("INSERT INTO value_lists_values (vl_values_id, vl_id, description, ol_client_id, is_active) VALUES (@p0, @p1, @p2, 1, 1)", id, vlId, description)
+        Return id
+    End Function
+
+    ''' <summary>An active employee whose HR record has the given bill rate; returns the user id.</summary>
+    Private Shared Function NewEmployee(name As String, billRate As Decimal) As Guid
+        Dim contactId = Guid.NewGuid(), hrId = Guid.NewGuid(), userId = Guid.NewGuid()
+        Exec("INSERT INTO contact (contact_id, contact_name) VALUES (@p0, @p1)", contactId, name)
+        Exec("INSERT INTO user_hr (user_hr_id, bill_rate, ol_client_id) VALUES (@p0, @p1, 1)", hrId, billRate)
+        Exec("INSERT INTO user_table (user_id, clc_user_name, user_hr_id, contact_id, status, is_active, ol_client_id) VALUES (@p0, @p1, @p2, @p3, 'Active', 1, 1)",
+             userId, name, hrId, contactId)
+        Return userId
+    End Function
+
     ''' <summary>Logs in and opens the project record, which makes it the session's project.</summary>
     Private Shared Function OpenProject(projectId As Guid) As WebUser
         Dim user As New WebUser()
@@ -36,6 +57,20 @@ Public Class ProjectTests
         Return prefix & "-" & Guid.NewGuid().ToString("N").Substring(0, 8)
     End Function
 
+    Private Shared Function Fields(ParamArray pairs() As String) As Dictionary(Of String, String)
+        Dim d As New Dictionary(Of String, String)
+        For i = 0 To pairs.Length - 2 Step 2
+            d(pairs(i)) = pairs(i + 1)
+        Next
+        Return d
+    End Function
+
+    Private Shared Function Match(html As String, pattern As String) As String
+        Dim m = Regex.Match(html, pattern)
+        Assert.True(m.Success, "not found: " & pattern)
+        Return m.Groups(1).Value
+    End Function
+
     <Fact>
     Public Sub DetailsTabSavesNameStatusAndAddress()
         Dim number = Unique("PD")
@@ -44,8 +79,8 @@ Public Class ProjectTests
         Assert.Contains(number & ":Project " & number, user.Html)
 
         Assert.Contains("value=""" & number & """", user.Get("/Project/ProjectDetails.aspx"))
-        user.Post(New Dictionary(Of String, String) From {{"__EVENTTARGET", "lnkSave"}, {"txtPrjNo", number}, {"txtPrjName", "Renamed"},
-                  {"txtDepartment", "Design"}, {"ddPrjStatus", "Awarded"}, {"ptype", "radBillable"}, {"txtCity", "Bern"}})
+        user.Post(Fields("__EVENTTARGET", "lnkSave", "txtPrjNo", number, "txtPrjName", "Renamed",
+                         "txtDepartment", "Design", "ddPrjStatus", "Awarded", "ptype", "radBillable", "txtCity", "Bern"))
 
         Assert.Contains("Project detail updated successfully.", user.Html)
         Assert.Equal("Renamed", Exec("SELECT project_name FROM project WHERE project_id=@p0", id))
@@ -54,21 +89,72 @@ Public Class ProjectTests
     End Sub
 
     <Fact>
-    Public Sub DetailsTabAddsAPhaseAndAJobCode()
+    Public Sub DetailsTabAddsAPhaseAndAJobCodeAndLinksThem()
         Dim number = Unique("PP")
         Dim id = NewProject(number)
         Dim user = OpenProject(id)
         user.Get("/Project/ProjectDetails.aspx")
-        Dim keep As New Dictionary(Of String, String) From {{"txtPrjNo", number}, {"txtPrjName", "Project " & number}}
+        Dim keep = Fields("txtPrjNo", number, "txtPrjName", "Project " & number)
+        Dim post = Sub(extra As Dictionary(Of String, String))
+                       Dim f As New Dictionary(Of String, String)(keep)
+                       For Each kv In extra
+                           f(kv.Key) = kv.Value
+                       Next
+                       user.Post(f)
+                   End Sub
+        Dim links = Function() CInt(Exec("SELECT COUNT(*) FROM project_phase_job_code PPJ INNER JOIN project_phase PP ON PP.project_phase_id = PPJ.project_phase_id WHERE PP.project_id=@p0", id))
 
-        user.Post(New Dictionary(Of String, String)(keep) From {{"__EVENTTARGET", "linkAddMainphase"}})
+        post(Fields("__EVENTTARGET", "linkAddMainphase"))
         Assert.Contains("Edit Description", user.Html)
-        user.Post(New Dictionary(Of String, String)(keep) From {{"__EVENTTARGET", "lnkbtnSavePhases"}, {"txtPhaseDetails", "Schematic Design"}})
-        user.Post(New Dictionary(Of String, String)(keep) From {{"__EVENTTARGET", "linkAddMainJobcode"}})
-        user.Post(New Dictionary(Of String, String)(keep) From {{"__EVENTTARGET", "lnkbtnSaveJobcodes"}, {"txtJobCodeDetails", "Drafting"}, {"txtBillRate", "100"}})
-
+        post(Fields("__EVENTTARGET", "lnkbtnSavePhases", "txtPhaseDetails", "Schematic Design"))
+        post(Fields("__EVENTTARGET", "linkAddMainJobcode"))
+        post(Fields("__EVENTTARGET", "lnkbtnSaveJobcodes", "txtJobCodeDetails", "Drafting", "txtBillRate", "100"))
         Assert.Equal("Schematic Design", Exec("SELECT phase_name FROM project_phase WHERE project_id=@p0", id))
         Assert.Equal("Drafting", Exec("SELECT job_code_name FROM project_job_code WHERE project_id=@p0", id))
+
+        ' The job code's check box under the selected phase links the two; clearing it unlinks them.
+        post(Fields("__EVENTTARGET", "treeviewPhases", "__EVENTARGUMENT", "sel|0"))
+        post(Fields("__EVENTTARGET", "lnkSave", "treeviewJobCodes_cs_0", "on"))
+        Assert.Equal(1, links())
+        post(Fields("__EVENTTARGET", "lnkSave"))
+        Assert.Equal(0, links())
+    End Sub
+
+    <Fact>
+    Public Sub DetailsTabAddsATeamMemberAtTheHrRateAndUpdatesTheRate()
+        Dim number = Unique("PT")
+        Dim id = NewProject(number)
+        Dim employee = NewEmployee("Tom " & number, 85D)
+        Dim role = "Architect " & number
+        NewListValue(4, role)
+        Dim user = OpenProject(id)
+        Assert.Contains(employee.ToString(), user.Get("/Project/ProjectDetails.aspx"))
+        Dim keep = Fields("txtPrjNo", number, "txtPrjName", "Project " & number)
+
+        user.Post(New Dictionary(Of String, String)(keep) From {{"hdn_EmpId", employee.ToString()}}, button:="btnOk")
+        Assert.Equal(85D, CDec(Exec("SELECT bill_rate FROM project_member WHERE project_id=@p0 AND user_id=@p1", id, employee)))
+
+        Dim row = Match(user.Html, "name=""(grid\$ctl\d+)\$txtBillRate""")
+        Dim update = Match(user.Html, "__doPostBack\(&#39;(grid\$ctl\d+\$ctl\d+)&#39;,&#39;&#39;\)"">Update")
+        user.Post(New Dictionary(Of String, String)(keep) From {{"__EVENTTARGET", update}, {row & "$txtBillRate", "120"}, {row & "$txtRole", role}, {row & "$chkFlagActive", "on"}})
+        Assert.Equal(120D, CDec(Exec("SELECT bill_rate FROM project_member WHERE project_id=@p0 AND user_id=@p1", id, employee)))
+        Assert.Equal(role, Exec("SELECT member_role FROM project_member WHERE project_id=@p0 AND user_id=@p1", id, employee))
+    End Sub
+
+    <Fact>
+    Public Sub AnEmployeeJoinsTheTeamOnlyOnce()
+        Dim number = Unique("PO")
+        Dim id = NewProject(number)
+        Dim employee = NewEmployee("Ann " & number, 70D)
+        Dim user = OpenProject(id)
+        user.Get("/Project/ProjectDetails.aspx")
+        Dim add = Fields("txtPrjNo", number, "txtPrjName", "Project " & number, "hdn_EmpId", employee.ToString())
+
+        user.Post(add, button:="btnOk")
+        Assert.DoesNotContain("value=""" & employee.ToString() & """", Regex.Match(user.Html, "<select name=""ddlEmployees"".*?</select>", RegexOptions.Singleline).Value)
+        user.Post(add, button:="btnOk")
+
+        Assert.Equal(1, CInt(Exec("SELECT COUNT(*) FROM project_member WHERE project_id=@p0 AND user_id=@p1", id, employee)))
     End Sub
 
     <Fact>
@@ -77,10 +163,189 @@ Public Class ProjectTests
         Dim user = OpenProject(id)
         user.Get("/Project/ProjectGeneral.aspx")
 
-        user.Post(New Dictionary(Of String, String) From {{"txtDiscShort", "Short text"}, {"txtNotes", "Secret note"}}, imageButton:="imgbtnSaveData")
+        user.Post(Fields("txtDiscShort", "Short text", "txtNotes", "Secret note"), imageButton:="imgbtnSaveData")
 
         Assert.Contains("New record created successfully.", user.Html)
         Assert.Equal("Short text", Exec("SELECT description_short FROM project_misc WHERE project_id=@p0", id))
+    End Sub
+
+    <Fact>
+    Public Sub LogsTabAddsANoteAndDeletesIt()
+        Dim number = Unique("PN")
+        Dim id = NewProject(number)
+        Dim type = NewListValue(7, "Phone " & number)
+        Dim user = OpenProject(id)
+        user.Get("/Project/ProjectLogs.aspx")
+        Dim notes = Function() CInt(Exec("SELECT COUNT(*) FROM note_project WHERE project_id=@p0", id))
+
+        user.Post(Fields("txt_date_Entry", "12/15/2026", "txt_Start", "10:00 AM", "txtType", "Phone " & number, "HiddenType", type.ToString(), "txtDescription", "Called the client"), button:="bt_add")
+        Assert.Contains("Called the client", user.Html)
+        Assert.Equal("Called the client", Exec("SELECT N.note_comment FROM note N INNER JOIN note_project NP ON NP.note_id = N.note_id WHERE NP.project_id=@p0", id))
+
+        Dim delete = Match(user.Html, "name=""(grid\$ctl\d+\$cmd_deleteSlip)""")
+        user.Post(Fields(delete & ".x", "1", delete & ".y", "1"))
+        Assert.Equal(0, notes())
+        Assert.DoesNotContain("Called the client", user.Html)
+    End Sub
+
+    <Fact>
+    Public Sub LogsTabAddsADrawing()
+        Dim number = Unique("PW")
+        Dim id = NewProject(number)
+        Dim status = NewListValue(14, "Issued " & number)
+        Dim user = OpenProject(id)
+        user.Get("/Project/ProjectLogs.aspx")
+
+        user.Post(Fields("txtdrawing_no", "A-101", "txtdate_issued", "12/01/2026", "txtlatestrev", "B", "txttitle", "Ground floor plan", "Hiddenstatus", status.ToString(), "txtstatus", "Issued " & number), button:="btnAddDrawing")
+
+        Assert.Contains("Ground floor plan", user.Html)
+        Assert.Equal("A-101", Exec("SELECT D.drawing_nr FROM drawing D INNER JOIN drawing_project DP ON DP.drawing_id = D.drawing_id WHERE DP.project_id=@p0", id))
+    End Sub
+
+    <Fact>
+    Public Sub NoteWindowSavesANoteThatTheLogsTabLists()
+        Dim number = Unique("NW")
+        Dim id = NewProject(number)
+        Dim type = NewListValue(7, "Meeting " & number)
+        Dim user = OpenProject(id)
+        user.Get("/Project/ProjectLogs.aspx")
+
+        user.Get("/Project/ProjectNotesDetailview.aspx?Page=Project&LogPage=Project")
+        user.Post(Fields("ddlNoteType", type.ToString(), "txtComments", "Site meeting minutes", "txtCreatedDate", "12/10/2026", "txtCreateTime", "09:30 AM"), button:="donBtn")
+
+        Assert.Equal("Meeting " & number, Exec("SELECT N.clc_note_type FROM note N INNER JOIN note_project NP ON NP.note_id = N.note_id WHERE NP.project_id=@p0", id))
+        Assert.Contains("Site meeting minutes", user.Get("/Project/ProjectLogs.aspx"))
+    End Sub
+
+    <Fact>
+    Public Sub SubmittalWindowSavesASubmittalThatTheLogsTabLists()
+        Dim number = Unique("SW")
+        Dim id = NewProject(number)
+        Dim type = NewListValue(12, "Shop drawings " & number)
+        Dim user = OpenProject(id)
+        Dim logs = user.Get("/Project/ProjectLogs.aspx")
+        Assert.Contains("value=""" & id.ToString() & """", logs)
+
+        user.Get("/Project/ProjectSubmittalDetailview.aspx?Page=Project&LogPage=Project&Project_ID=" & id.ToString())
+        user.Post(Fields("ddlType", type.ToString(), "txtSbmittalno", "S-001", "txtdescription", "Steel shop drawings", "ddlStatus", "0003d61b-0000-0000-0000-000000000000"), button:="donBtn")
+
+        Assert.Equal("S-001", Exec("SELECT S.submittal_nr FROM submittal S INNER JOIN submittal_project SP ON SP.submittal_id = S.submittal_id WHERE SP.project_id=@p0", id))
+        logs = user.Get("/Project/ProjectLogs.aspx")
+        Assert.Contains("Steel shop drawings", logs)
+        Assert.Contains("Pending", logs)
+    End Sub
+
+    <Fact>
+    Public Sub RfiWindowSavesAnRfiThatTheLogsTabLists()
+        Dim id = NewProject(Unique("RW"))
+        Dim user = OpenProject(id)
+        user.Get("/Project/ProjectLogs.aspx")
+
+        ' The record view hands the project to its frame, whose first load makes the RFI and
+        ' reopens the view on it.
+        user.Get("/Project/ProjectRFIDetailView.aspx?Page=Project&LogPage=Project")
+        Assert.Equal(id.ToString(), Match(user.Html, "RefreshbottomGrid\('([^']*)',''\)"))
+        user.Get("/Project/ProjectRFIDetail.aspx?Project_ID=" & id.ToString() & "&RFI_ID=&LogPage=Project")
+        Dim rfiId = Match(user.Html, "parent.window.location='[^']*RFI_ID=([0-9a-f-]{36})'")
+        user.Get("/Project/ProjectRFIDetail.aspx?Project_ID=" & id.ToString() & "&RFI_ID=" & rfiId & "&LogPage=Project")
+        user.Post(Fields("txtRfiNumber", "RFI-7", "txtDescription", "Which beam size?", "txtDueDate", "12/20/2026"), button:="donBtn")
+
+        Assert.Equal("RFI-7", Exec("SELECT R.rfi_number FROM rfi R INNER JOIN rfi_project RP ON RP.rfi_id = R.rfi_id WHERE RP.project_id=@p0", id))
+        Assert.Equal("Open", Exec("SELECT V.description FROM rfi R INNER JOIN value_lists_values V ON V.vl_values_id = R.status_id WHERE R.rfi_id=@p0", Guid.Parse(rfiId)))
+        Assert.Contains("Which beam size?", user.Get("/Project/ProjectLogs.aspx"))
+    End Sub
+
+    <Fact>
+    Public Sub DrawingWindowSavesADrawingThatTheLogsTabLists()
+        Dim number = Unique("DW")
+        Dim id = NewProject(number)
+        Dim status = NewListValue(14, "Approved " & number)
+        Dim user = OpenProject(id)
+        user.Get("/Project/ProjectLogs.aspx")
+
+        user.Get("/Project/ProjectDrawingDetailView.aspx?Page=Project&LogPage=Project")
+        Assert.Equal(id.ToString(), Match(user.Html, "RefreshbottomGrid\('([^']*)'\)"))
+        user.Get("/Project/ProjectDrawingDetail.aspx?Project_ID=" & id.ToString() & "&drawingID=&LogPage=Project&createUserID=")
+        Dim drawingId = Match(user.Html, "parent.window.location='[^']*drawingID=([0-9a-f-]{36})'")
+        user.Get("/Project/ProjectDrawingDetail.aspx?Project_ID=" & id.ToString() & "&drawingID=" & drawingId & "&LogPage=Project&createUserID=")
+        user.Post(Fields("txtDrawingNo", "A-201", "txtDrawingTitle", "Roof plan", "ddlStatus", status.ToString(), "txtDateIssued", "12/02/2026"), button:="donBtn")
+
+        Assert.Equal("Roof plan", Exec("SELECT title FROM drawing WHERE drawing_id=@p0", Guid.Parse(drawingId)))
+        Assert.Equal(status, Exec("SELECT status_id FROM drawing WHERE drawing_id=@p0", Guid.Parse(drawingId)))
+        Assert.Contains("Roof plan", user.Get("/Project/ProjectLogs.aspx"))
+    End Sub
+
+    <Fact>
+    Public Sub SubmittalWindowLinksAProjectContactOnceAndUnlinksIt()
+        Dim number = Unique("SC")
+        Dim id = NewProject(number)
+        Dim contact = CType(Exec("SELECT contact_id FROM project WHERE project_id=@p0", id), Guid)
+        Exec("INSERT INTO project_contact (project_contact_id, project_id, contact_id, contact_role, is_active, ol_client_id) VALUES (@p0, @p1, @p2, 'Client', 1, 1)", Guid.NewGuid(), id, contact)
+        Dim user = OpenProject(id)
+        user.Get("/Project/ProjectSubmittalDetailview.aspx?Page=Project&LogPage=Project&Project_ID=" & id.ToString())
+        Dim submittal = Exec("SELECT S.submittal_id FROM submittal S INNER JOIN submittal_project SP ON SP.submittal_id = S.submittal_id WHERE SP.project_id=@p0", id)
+        Dim links = Function() CInt(Exec("SELECT COUNT(*) FROM submittal_contact WHERE submittal_id=@p0", submittal))
+
+        user.Post(Fields("hdn_contact", contact.ToString()), button:="btnAddContact")
+        user.Post(Fields("hdn_contact", contact.ToString()), button:="btnAddContact")
+        Assert.Equal(1, links())
+        Assert.Contains("Client " & number, user.Html)
+
+        Dim delete = Match(user.Html, "name=""(gridContact\$ctl\d+\$lnkDelete)""")
+        user.Post(Fields(delete & ".x", "1", delete & ".y", "1"))
+        Assert.Equal(0, links())
+    End Sub
+
+    <Fact>
+    Public Sub EventsTabAddsAnAppointmentAndDeletesIt()
+        Dim number = Unique("EV")
+        Dim id = NewProject(number)
+        Dim user = OpenProject(id)
+        user.Get("/Project/ProjectEvents.aspx")
+        Dim events = Function() CInt(Exec("SELECT COUNT(*) FROM event WHERE project_id=@p0", id))
+
+        user.Post(Fields("ddlType", "00000003-0000-0000-0000-000000000000", "txt_title", "Kickoff " & number, "txt_date_Entry", "12/18/2026", "txt_Start", "10:00 AM", "txt_hrs", "2"), button:="bt_add")
+        Assert.Contains("Kickoff " & number, user.Html)
+        Assert.Equal("Appointment", Exec("SELECT event_type FROM event WHERE project_id=@p0", id))
+
+        Dim delete = Match(user.Html, "name=""(grid_event\$ctl\d+\$cmd_deleteEvent)""")
+        user.Post(Fields(delete & ".x", "1", delete & ".y", "1"))
+        Assert.Equal(0, events())
+    End Sub
+
+    <Fact(Skip:="The SQL Server stand-in lacks uuid = char comparison (checklist grid) and CASE '' as int (task window)")>
+    Public Sub ChecklistTaskIsAddedAndCompleted()
+        Dim id = NewProject(Unique("PC"))
+        Dim phase = Guid.NewGuid(), taskType = Guid.NewGuid()
+        Exec("INSERT INTO project_phase (project_phase_id, project_id, phase_name, ol_client_id, sort_order, flag_active) VALUES (@p0, @p1, 'Design development', 1, 1, 1)", phase, id)
+        Exec("INSERT INTO project_task_type (project_task_type_id, description, project_phase_id, ol_client_id) VALUES (@p0, 'Drawings', @p1, 1)", taskType, phase)
+        Dim user = OpenProject(id)
+
+        Dim link = System.Net.WebUtility.HtmlDecode(Match(user.Get("/Project/ProjectCheckLists.aspx"), "href='(ProjectCheckListsFilters\.aspx[^']*)'"))
+        user.Get("/Project/" & link)
+        user.Post(Fields("__EVENTTARGET", "lnkMain", "cmbType", taskType.ToString()))
+        Assert.Contains("Edit Description", user.Html)
+        Dim task = Exec("SELECT project_task_id FROM project_task WHERE phase_id=@p0", phase)
+
+        user.Get("/Project/ProjectCheckListTaskview.aspx?Task_Id=" & task.ToString() & "&PhaseId=" & phase.ToString())
+        user.Post(Fields("txtTask", "Check door schedule", "hdnStatus", "Completed", "hdnlabelChgd", "true"), button:="btdone")
+
+        Assert.Equal("Completed", Exec("SELECT status FROM project_task WHERE project_task_id=@p0", task))
+        Assert.Equal("Check door schedule", Exec("SELECT task FROM project_task WHERE project_task_id=@p0", task))
+    End Sub
+
+    <Fact>
+    Public Sub EachTabOpensForTheProject()
+        Dim number = Unique("PE")
+        Dim user = OpenProject(NewProject(number))
+
+        For Each tabName In {"ProjectDetails", "ProjectGeneral", "ProjectDocuments", "ProjectLogs", "ProjectEvents", "ProjectSlips", "ProjectCheckLists"}
+            Assert.Contains("show_Page('" & tabName & ".aspx'", user.Get("/Project/ProjectDetailView.aspx?_setTab=" & tabName))
+            Dim page = user.Get("/Project/" & tabName & ".aspx")
+            Assert.DoesNotContain("Error 500", page)
+            Assert.Contains("<form", page)
+        Next
+        Assert.Contains("value=""" & number & """", user.Get("/Project/ProjectDetails.aspx"))
     End Sub
 
     <Fact>
@@ -95,13 +360,25 @@ Public Class ProjectTests
     End Sub
 
     <Fact>
-    Public Sub DuplicateMakesACopyUnderTheNewNumber()
+    Public Sub DuplicateMakesACopyThatOpensUnderTheNewNumber()
         Dim number = Unique("PX"), copy = Unique("PY")
         Dim user = OpenProject(NewProject(number))
 
-        user.Post(New Dictionary(Of String, String) From {{"__EVENTTARGET", "lnkCreateDuplicateProject"}, {"__EVENTARGUMENT", copy}})
+        user.Post(Fields("__EVENTTARGET", "lnkCreateDuplicateProject", "__EVENTARGUMENT", copy))
 
-        Assert.Equal(1, CInt(Exec("SELECT COUNT(*) FROM project WHERE project_number=@p0", copy)))
+        Dim copyId = Exec("SELECT project_id FROM project WHERE project_number=@p0", copy)
+        Assert.NotNull(copyId)
+        Assert.Contains(copy & ":", user.Get("/Project/ProjectDetailView.aspx?pid=" & copyId.ToString()))
+    End Sub
+
+    <Fact>
+    Public Sub DeleteRemovesTheProject()
+        Dim id = NewProject(Unique("PR"))
+        Dim user = OpenProject(id)
+
+        user.Post(Fields("__EVENTTARGET", "lnk_deleteProject"))
+
+        Assert.Equal(0, CInt(Exec("SELECT COUNT(*) FROM project WHERE project_id=@p0", id)))
     End Sub
 
 End Class

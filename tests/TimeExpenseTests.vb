@@ -1,9 +1,11 @@
 ''' <summary>
 ''' 001's time and expense pages through HTTP: a slip entered, edited and approved on
-''' TimeExpense/TEDetail.aspx, the slip list and its bulk approval (TEList.aspx), duplicate and
-''' delete from the frame page (TimeAndExpense.aspx), and the rules these rest on. Each test puts
-''' its own project with a team member (user, HR row, phase, job code, expense code, billing tax)
-''' into AO2016.
+''' TimeExpense/TEDetail.aspx, the slip search (TimeSearch.aspx) and the list it leads to with its
+''' bulk approval and billing (TEList.aspx), the filter page and its bulk updates (TEFilter.aspx),
+''' the week's time card (Time.aspx), duplicate and delete from the frame page
+''' (TimeAndExpense.aspx), a slip made from a calendar event (Cal/CalendarSlips.aspx), and the
+''' rules these rest on. Each test puts its own project with a team member (user, HR row, phase,
+''' job code, expense code, billing tax) into AO2016.
 ''' </summary>
 Public Class TimeExpenseTests
 
@@ -74,6 +76,60 @@ Public Class TimeExpenseTests
         Return user
     End Function
 
+    ''' <summary>Enters a slip on the slip form as a user does.</summary>
+    Private Shared Sub EnterSlip(user As WebUser, fields As Dictionary(Of String, String))
+        user.Get("/TimeExpense/TEDetail.aspx")
+        user.Post(fields, "saveBtn")
+    End Sub
+
+    ''' <summary>The slip search for a project number; it leads to the slip list of what it found.</summary>
+    Private Shared Sub FindSlips(user As WebUser, projectNumber As String)
+        user.Get("/TimeExpense/TimeSearch.aspx?Page=Time")
+        user.Post(New Dictionary(Of String, String) From {{"txtproject_number_fm", projectNumber}}, "btnsearch")
+    End Sub
+
+    ''' <summary>The rows of a slip grid on the page: slip id to the row's name prefix.</summary>
+    Private Shared Function Rows(html As String, grid As String, idField As String) As Dictionary(Of String, String)
+        Dim found As New Dictionary(Of String, String)
+        For Each m As Text.RegularExpressions.Match In Text.RegularExpressions.Regex.Matches(html, "name=""(" & grid & "\$ctl\d+)\$" & idField & """[^>]*value=""([^""]+)""")
+            found(m.Groups(2).Value) = m.Groups(1).Value
+        Next
+        Return found
+    End Function
+
+    ''' <summary>A text box's value or a label's text (tags stripped) on the page.</summary>
+    Private Shared Function Shown(html As String, id As String) As String
+        Dim box = Text.RegularExpressions.Regex.Match(html, "<input[^>]*name=""" & id & """[^>]*>")
+        If box.Success Then Return Text.RegularExpressions.Regex.Match(box.Value, "value=""([^""]*)""").Groups(1).Value
+        Dim label = Text.RegularExpressions.Regex.Match(html, "<span id=""" & id & """[^>]*>(.*?)</span>")
+        Return Text.RegularExpressions.Regex.Replace(label.Groups(1).Value, "<[^>]+>", "")
+    End Function
+
+    ''' <summary>Opens the filter page and filters it on the project.</summary>
+    Private Shared Sub FilterOnProject(user As WebUser, t As Team)
+        user.Get("/TimeExpense/TEFilter.aspx")
+        user.Post(New Dictionary(Of String, String) From {{"ddProject", t.Project.ToString()}, {"__EVENTTARGET", "ddProject"}})
+    End Sub
+
+    ''' <summary>Ticks the slip in the grid and posts the other fields (the action pressed).</summary>
+    Private Shared Sub Tick(user As WebUser, grid As String, idField As String, id As Object, fields As Dictionary(Of String, String), Optional button As String = Nothing)
+        fields(Rows(user.Html, grid, idField)(id.ToString()) & "$chkSelect") = "on"
+        user.Post(fields, button)
+    End Sub
+
+    ''' <summary>An event of the project on 12/16/2026, 9:00 to 11:30, with the member attending; returns its event_id.</summary>
+    Private Shared Function MakeEvent(t As Team) As Integer
+        Dim id = CInt(Exec("INSERT INTO event (name, description, event_date, start_datetime, end_datetime, start_time, end_time, duration, project_id, ol_client_id, created_by_id, event_type_id) " &
+                           "VALUES (@p0, @p1, '12/16/2026', '12/16/2026 09:00', '12/16/2026 11:30', '9:00 AM', '11:30 AM', 2.5, @p2, 1, @p3, '00000003-0000-0000-0000-000000000000'); SELECT @@IDENTITY",
+                           t.Tag & " meeting", t.Tag & " site meeting", t.Project, New Guid(AdminId)))
+        Exec("INSERT INTO event_attendee (event_attendee_id, event_id, user_id, clc_user_name, ol_client_id) VALUES (@p0, @p1, @p2, @p3, 1)", Guid.NewGuid(), id, t.Member, t.Tag & " member")
+        Return id
+    End Function
+
+    Private Shared Function UsDate(d As Date) As String
+        Return d.ToString("MM/dd/yyyy", Globalization.CultureInfo.InvariantCulture)
+    End Function
+
     <Fact>
     Public Sub TimeAndExpenseSlipsAreEnteredEditedAndApproved()
         Dim t = MakeTeam()
@@ -117,34 +173,224 @@ Public Class TimeExpenseTests
     End Sub
 
     <Fact>
-    Public Sub TheListShowsTheSlipsAndApprovesTheTickedOne()
+    Public Sub TheSlipSearchFindsAProjectsSlipsAndNoneForAnUnknownNumber()
         Dim t = MakeTeam()
         Dim user = NewUser()
-        user.Get("/TimeExpense/TEDetail.aspx")
-        user.Post(SlipFields(t, "1", "50", t.Tag & " expense", expense:=True), "saveBtn")
-        Dim id = Slip(t.Tag & " expense", "time_expense_id").ToString()
+        EnterSlip(user, SlipFields(t, "2", "100", t.Tag & " time"))
+        EnterSlip(user, SlipFields(t, "1", "50", t.Tag & " expense", expense:=True))
 
-        user.Get("/TimeExpense/TEList.aspx?Page=Time")
-        Assert.Contains(t.Tag & " expense", user.Html)
-        Dim row = Text.RegularExpressions.Regex.Match(user.Html, "name=""(gridTE\$ctl\d+)\$hiddenTEid""[^>]*value=""" & id & """").Groups(1).Value
-        user.Post(New Dictionary(Of String, String) From {{row & "$chkSelect", "on"}, {"__EVENTTARGET", "lnkApprove"}})
+        FindSlips(user, t.Tag)
+
+        Assert.EndsWith("/TimeExpense/TEList.aspx?Page=Time&requestFromSearch=true", user.Url.ToString())
+        Dim found = Rows(user.Html, "gridTE", "hiddenTEid")
+        Assert.Equal(2, found.Count)
+        Assert.Contains(Slip(t.Tag & " time", "time_expense_id").ToString(), found.Keys)
+        Assert.Contains(Slip(t.Tag & " expense", "time_expense_id").ToString(), found.Keys)
+        Assert.Equal("2.00", Shown(user.Html, "txthours"))
+        Assert.Equal("$200.00", Shown(user.Html, "txttime"))
+        Assert.Equal("$50.00", Shown(user.Html, "txtexpense"))
+
+        FindSlips(user, t.Tag & "x")
+
+        Assert.Empty(Rows(user.Html, "gridTE", "hiddenTEid"))
+    End Sub
+
+    <Fact>
+    Public Sub TheListApprovesTheTickedSlip()
+        Dim t = MakeTeam()
+        Dim user = NewUser()
+        EnterSlip(user, SlipFields(t, "1", "50", t.Tag & " expense", expense:=True))
+
+        FindSlips(user, t.Tag)
+        Tick(user, "gridTE", "hiddenTEid", Slip(t.Tag & " expense", "time_expense_id"), New Dictionary(Of String, String) From {{"__EVENTTARGET", "lnkApprove"}})
 
         Assert.Equal(1, CInt(Slip(t.Tag & " expense", "flag_approved")))
+        Assert.Contains("slip_approved", Slip(t.Tag & " expense", "completion_image").ToString())
     End Sub
 
     <Fact>
     Public Sub OnlyATeamMemberWhoApprovesSlipsCanApproveFromTheList()
         Dim t = MakeTeam(adminApproves:=False)
         Dim user = NewUser()
-        user.Get("/TimeExpense/TEDetail.aspx")
-        user.Post(SlipFields(t, "2", "100", t.Tag & " time"), "saveBtn")
-        Dim id = Slip(t.Tag & " time", "time_expense_id").ToString()
+        EnterSlip(user, SlipFields(t, "2", "100", t.Tag & " time"))
 
-        user.Get("/TimeExpense/TEList.aspx?Page=Time")
-        Dim row = Text.RegularExpressions.Regex.Match(user.Html, "name=""(gridTE\$ctl\d+)\$hiddenTEid""[^>]*value=""" & id & """").Groups(1).Value
-        user.Post(New Dictionary(Of String, String) From {{row & "$chkSelect", "on"}, {"__EVENTTARGET", "lnkApprove"}})
+        FindSlips(user, t.Tag)
+        Tick(user, "gridTE", "hiddenTEid", Slip(t.Tag & " time", "time_expense_id"), New Dictionary(Of String, String) From {{"__EVENTTARGET", "lnkApprove"}})
 
         Assert.True(IsDBNull(Slip(t.Tag & " time", "flag_approved")) OrElse CInt(Slip(t.Tag & " time", "flag_approved")) = 0)
+        Assert.Contains("slip_complete", Slip(t.Tag & " time", "completion_image").ToString())
+    End Sub
+
+    <Fact>
+    Public Sub TheListMarksTheTickedSlipBilledOnTheProjectsFinalizedInvoice()
+        Dim t = MakeTeam()
+        Dim invoice = Guid.NewGuid()
+        Exec("INSERT INTO invoice (invoice_id, project_id, invoice_number, invoice_date, invoice_amount, flag_finalized, ol_client_id) VALUES (@p0, @p1, @p2, '12/01/2026', 500, 1, 1)", invoice, t.Project, "INV-" & t.Tag)
+        Dim user = NewUser()
+        EnterSlip(user, SlipFields(t, "2", "100", t.Tag & " time"))
+        Dim id = Slip(t.Tag & " time", "time_expense_id")
+        FindSlips(user, t.Tag)
+
+        ' Bill offers the project's finalized invoices; Mark billed puts the slip on the one chosen
+        Tick(user, "gridTE", "hiddenTEid", id, New Dictionary(Of String, String) From {{"__EVENTTARGET", "lnkBill"}})
+        Assert.Contains("INV-" & t.Tag, user.Html)
+        Tick(user, "gridTE", "hiddenTEid", id, New Dictionary(Of String, String) From {{"ddlInvoices", invoice.ToString()}}, "btnMarkBilled")
+
+        Assert.Equal(invoice, CType(Slip(t.Tag & " time", "invoice_id"), Guid))
+        Assert.Equal("INV-" & t.Tag, Slip(t.Tag & " time", "clc_invoice_number").ToString())
+        Assert.Contains("slip_billed", Slip(t.Tag & " time", "completion_image").ToString())
+    End Sub
+
+    <Fact>
+    Public Sub AProjectWithoutAFinalizedInvoiceCannotBeBilled()
+        Dim t = MakeTeam()
+        Exec("INSERT INTO invoice (invoice_id, project_id, invoice_number, invoice_date, invoice_amount, flag_finalized, ol_client_id) VALUES (@p0, @p1, @p2, '12/01/2026', 500, 0, 1)", Guid.NewGuid(), t.Project, "DRAFT-" & t.Tag)
+        Dim user = NewUser()
+        EnterSlip(user, SlipFields(t, "2", "100", t.Tag & " time"))
+        FindSlips(user, t.Tag)
+
+        Tick(user, "gridTE", "hiddenTEid", Slip(t.Tag & " time", "time_expense_id"), New Dictionary(Of String, String) From {{"__EVENTTARGET", "lnkBill"}})
+
+        Assert.Contains("cannot be marked as billed because the selected project has no finalized invoice", user.Html)
+        Assert.DoesNotContain("DRAFT-" & t.Tag, user.Html)
+        Assert.True(IsDBNull(Slip(t.Tag & " time", "invoice_id")))
+    End Sub
+
+    <Fact>
+    Public Sub DeleteAllOnTheListDeletesTheFoundSlipsButNotABilledOne()
+        Dim t = MakeTeam()
+        Dim user = NewUser()
+        EnterSlip(user, SlipFields(t, "2", "100", t.Tag & " time"))
+        EnterSlip(user, SlipFields(t, "1", "50", t.Tag & " expense", expense:=True))
+        EnterSlip(user, SlipFields(t, "3", "100", t.Tag & " billed"))
+        Exec("UPDATE time_expense SET completion_image = '../AO_Images/slip_billed.png' WHERE description = @p0", t.Tag & " billed")
+
+        FindSlips(user, t.Tag)
+        user.Post(New Dictionary(Of String, String) From {{"__EVENTTARGET", "btnDeleteAll"}})
+
+        Assert.Equal(1, CInt(Exec("SELECT COUNT(*) FROM time_expense WHERE project_id = @p0", t.Project)))
+        Assert.NotNull(Slip(t.Tag & " billed", "time_expense_id"))
+    End Sub
+
+    <Fact>
+    Public Sub TheFilterPageShowsAProjectsSlipsAndUpdatesTheTickedOnes()
+        Dim t = MakeTeam()
+        Dim user = NewUser()
+        EnterSlip(user, SlipFields(t, "2", "100", t.Tag & " time"))
+        EnterSlip(user, SlipFields(t, "1", "50", t.Tag & " expense", expense:=True))
+        Dim timeId = Slip(t.Tag & " time", "time_expense_id")
+        Dim expenseId = Slip(t.Tag & " expense", "time_expense_id")
+
+        FilterOnProject(user, t)
+
+        Assert.Equal(2, Rows(user.Html, "gridTimeExpense", "slipid").Count)
+        Assert.Equal("2", Shown(user.Html, "txthours"))
+        Assert.Equal("$200.00", Shown(user.Html, "txttime"))
+        Assert.Equal("$50.00", Shown(user.Html, "txtexpense"))
+
+        ' approve the time slip and give it another cost rate; put the expense slip on hold and mark it up
+        Tick(user, "gridTimeExpense", "slipid", timeId, New Dictionary(Of String, String) From {{"__EVENTTARGET", "lnkApprove"}})
+        Tick(user, "gridTimeExpense", "slipid", timeId, New Dictionary(Of String, String) From {{"txtCostRate", "55"}}, "btnUpdateCoseRate")
+        Tick(user, "gridTimeExpense", "slipid", expenseId, New Dictionary(Of String, String) From {{"ddlchargestatus", "-1"}}, "btnUpdateUpdateChrgStatus")
+        Tick(user, "gridTimeExpense", "slipid", expenseId, New Dictionary(Of String, String) From {{"__EVENTTARGET", "lnkApplyMarkUP"}})
+
+        Assert.Equal(1, CInt(Slip(t.Tag & " time", "flag_approved")))
+        Assert.Equal(55.0, CDbl(Slip(t.Tag & " time", "cost_rate")))
+        Assert.Equal(-1, CInt(Slip(t.Tag & " expense", "charge_status_id")))
+        Assert.Contains("slip_hold", Slip(t.Tag & " expense", "completion_image").ToString())
+        Assert.Equal(1, CInt(Slip(t.Tag & " expense", "flag_markup")))
+    End Sub
+
+    <Fact>
+    Public Sub AnApprovedSlipKeepsItsChargeStatusAndASlipOnHoldIsNotApproved()
+        Dim t = MakeTeam()
+        Dim user = NewUser()
+        EnterSlip(user, SlipFields(t, "2", "100", t.Tag & " time"))
+        EnterSlip(user, SlipFields(t, "1", "50", t.Tag & " expense", expense:=True))
+        Dim timeId = Slip(t.Tag & " time", "time_expense_id")
+        Dim expenseId = Slip(t.Tag & " expense", "time_expense_id")
+        FilterOnProject(user, t)
+
+        Tick(user, "gridTimeExpense", "slipid", timeId, New Dictionary(Of String, String) From {{"__EVENTTARGET", "lnkApprove"}})
+        Tick(user, "gridTimeExpense", "slipid", timeId, New Dictionary(Of String, String) From {{"ddlchargestatus", "0"}}, "btnUpdateUpdateChrgStatus")
+        Tick(user, "gridTimeExpense", "slipid", expenseId, New Dictionary(Of String, String) From {{"ddlchargestatus", "-1"}}, "btnUpdateUpdateChrgStatus")
+        Tick(user, "gridTimeExpense", "slipid", expenseId, New Dictionary(Of String, String) From {{"__EVENTTARGET", "lnkApprove"}})
+
+        Assert.Equal(1, CInt(Slip(t.Tag & " time", "charge_status_id")))
+        Assert.Contains("slip_approved", Slip(t.Tag & " time", "completion_image").ToString())
+        Assert.Equal(0, CInt(Slip(t.Tag & " expense", "flag_approved")))
+        Assert.Contains("slip_hold", Slip(t.Tag & " expense", "completion_image").ToString())
+    End Sub
+
+    <Fact>
+    Public Sub TheTimeCardShowsTheWeeksHoursAndTotals()
+        Dim t = MakeTeam()
+        Exec("UPDATE project SET flag_billable = 1 WHERE project_id = @p0", t.Project)
+        Exec("UPDATE user_hr SET req_hours1 = 0, req_hours2 = 8, req_hours3 = 8, req_hours4 = 8, req_hours5 = 8, req_hours6 = 8, req_hours7 = 0 WHERE user_id = @p0", t.Member)
+        ' the card starts its week on the firm's first day of the week (1 = Sunday ... 7 = Saturday)
+        Dim first = Stack.Scalar("SELECT start_of_week_day_number FROM invoice_defaults WHERE ol_client_id = 1")
+        Dim firstDay = If(IsDBNull(first) OrElse first Is Nothing OrElse first.ToString() = "", 1, CInt(first))
+        Dim weekStart = Date.Today.AddDays(-((CInt(Date.Today.DayOfWeek) + 1 - firstDay + 7) Mod 7))
+        Dim user = NewUser()
+        Dim charged = SlipFields(t, "2", "100", t.Tag & " charged")
+        charged("txtDate") = UsDate(weekStart.AddDays(1))
+        EnterSlip(user, charged)
+        Dim notCharged = SlipFields(t, "1.5", "100", t.Tag & " not charged")
+        notCharged("txtDate") = UsDate(weekStart.AddDays(2))
+        notCharged("ddChargeStatus") = "0"
+        EnterSlip(user, notCharged)
+
+        user.Get("/TimeExpense/Time.aspx")
+        user.Post(New Dictionary(Of String, String) From {{"ddEmployee", t.Member.ToString()}, {"__EVENTTARGET", "ddEmployee"}})
+
+        ' the week's columns are named Sun to Sat by position
+        Assert.Equal(UsDate(weekStart), Shown(user.Html, "Sun_Date"))
+        Assert.Equal("2", Shown(user.Html, "Hrs_Entered_MON"))
+        Assert.Equal("1.5", Shown(user.Html, "Hrs_Entered_TUE"))
+        Assert.Equal("2", Shown(user.Html, "lbl_ChgTotal"))
+        Assert.Equal("1.5", Shown(user.Html, "lbl_NonChgTotal"))
+        Assert.Equal("3.5", Shown(user.Html, "Hrs_Entered_Total"))
+        Assert.Equal("40", Shown(user.Html, "Hrs_Req_Total"))
+        Assert.Equal("36.5", Shown(user.Html, "Hrs_Rem_Total"))
+        Assert.Equal("5%", Shown(user.Html, "Slip_Eff_Total"))
+    End Sub
+
+    <Fact>
+    Public Sub ASlipIsMadeFromACalendarEventForItsAttendee()
+        Dim t = MakeTeam()
+        Dim eventId = MakeEvent(t)
+        Dim user = NewUser()
+
+        ' the window the event's "create slip" link opens: arguments = project id + "+," + event id
+        user.Get("/Cal/CalendarSlips.aspx?arguments=" & t.Project.ToString() & "+," & eventId)
+        user.Post(New Dictionary(Of String, String) From {
+            {"txt_projectphase", "Design"}, {"Hidden_projectphase", t.Phase.ToString()},
+            {"txt_jobcode", "Drafting"}, {"Hidden_jobcode", t.JobCode.ToString()}, {"__EVENTTARGET", "LnkOk"}})
+
+        Dim description = t.Tag & " site meeting"
+        Assert.Equal(t.Member, CType(Slip(description, "user_id"), Guid))
+        Assert.Equal(t.Project, CType(Slip(description, "project_id"), Guid))
+        Assert.Equal(t.Phase, CType(Slip(description, "phase_id"), Guid))
+        Assert.Equal(t.JobCode, CType(Slip(description, "job_code_id"), Guid))
+        Assert.Equal(New Date(2026, 12, 16), CDate(Slip(description, "slip_date")))
+        Assert.Equal(2.5, CDbl(Slip(description, "hours")))
+        Assert.Equal(250.0, CDbl(Slip(description, "total")))
+        Assert.Equal(40.0, CDbl(Slip(description, "cost_rate")))
+        Assert.Contains("slip_complete", Slip(description, "completion_image").ToString())
+    End Sub
+
+    <Fact>
+    Public Sub ACalendarSlipWithoutPhaseAndCodeIsIncomplete()
+        Dim t = MakeTeam()
+        Dim eventId = MakeEvent(t)
+        Dim user = NewUser()
+
+        user.Get("/Cal/CalendarSlips.aspx?arguments=" & t.Project.ToString() & "+," & eventId)
+        user.Post(New Dictionary(Of String, String) From {{"__EVENTTARGET", "LnkOk"}})
+
+        Assert.Equal(2.5, CDbl(Slip(t.Tag & " site meeting", "hours")))
+        Assert.True(IsDBNull(Slip(t.Tag & " site meeting", "phase_id")))
+        Assert.Contains("slip_incomplete", Slip(t.Tag & " site meeting", "completion_image").ToString())
     End Sub
 
     <Fact>

@@ -46,9 +46,10 @@ Partial Public Class AOAjax
         context.Response.ContentType = "text/plain"
         Select Case (q("action") & "").ToUpper
             Case "LOOKUP"
-                ' Autocomplete from a lookup table that a page left in Session("<name>_ajax"):
-                ' the "text |. id" entries that begin with the typed text, one a line.
-                SnName = q("sn") & "_ajax"
+                ' Autocomplete from a lookup table that a page left in Session: sn is the key the
+                ' page's GetItems(this,event,'<key>',...) names (e.g. user_ajax); the "text |. id"
+                ' entries that begin with the typed text, one a line.
+                SnName = q("sn") & ""
                 m_InputDataString = q("q") & ""
                 m_MaxRecords = If(IsNumeric(q("max")), CInt(q("max")), 20)
                 m_dt = TryCast(context.Session(SnName), DataTable)

@@ -514,11 +514,12 @@ Public Class Document
     ''' <summary>
     ''' A folder ending in "/": 0 the project's documents (pId is the project id), 1 the document
     ''' templates, 2 the contact documents (callers add "C" and the contact id). pId is not used for
-    ''' 1 and 2.
+    ''' 1 and 2; an empty project id (no project chosen) gives "".
     ''' </summary>
     Public Shared Function get_DocumentPath(ByVal pId As String, ByVal pKind As Integer) As String
         Select Case pKind
             Case DocumentType.Project
+                If String.IsNullOrEmpty(pId) Then Return ""
                 Return gf_GetProjectDocPath(pId) & "/"
             Case DocumentType.Contact
                 Return lf_StorageRoot() & "/Storage/Contact Docs/"

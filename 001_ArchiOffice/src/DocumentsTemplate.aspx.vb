@@ -1057,7 +1057,7 @@ Partial Public Class DocumentsTemplate
     End Sub
 
     Private Function IsWithinFolder(pBase As String, pPath As String) As Boolean
-        Dim lsBase As String = Path.GetFullPath(If(String.IsNullOrEmpty(pBase), ".", pBase)).TrimEnd("\"c) & "\"
+        Dim lsBase As String = Path.GetFullPath(If(String.IsNullOrEmpty(pBase), ".", pBase)).TrimEnd("\"c, "/"c) & Path.DirectorySeparatorChar
         Dim lsFull As String = Path.GetFullPath(pPath)
         Return lsFull.StartsWith(lsBase, StringComparison.OrdinalIgnoreCase)
     End Function

@@ -20,7 +20,7 @@ Partial Public Class ProjectEvents
             If Not Page.IsPostBack Then
                 Session("CalenderSec") = gf_getSecurity(Security.SecModules.Calendar)
                 Dim ls_dt_id As String = "PROJECT_EVENTS_" + grid_event.ID + "_" & Session("gs_user_Id")
-                ddlrowsno.SelectedValue = gf_GetSettings("", ls_dt_id, "", "String")
+                ddlrowsno.SelectedValue = gf_GetSettings("", ls_dt_id, "25", "String")
                 Dim ls_projectID As String = Session("pid").ToString()
                 Fill_dropdownListType()
                 Fill_dropdownFilterAssignedContacts()

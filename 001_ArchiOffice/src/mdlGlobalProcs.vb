@@ -338,7 +338,7 @@ Public Module mdlGlobalProcs
     End Sub
 
     Public Sub gp_ApplyFolderPermission(ByVal pdInfo As IO.DirectoryInfo)
-        Dim dSecurity As DirectorySecurity = pdInfo.GetAccessControl()
+        Dim dSecurity As DirectorySecurity : Try : dSecurity = pdInfo.GetAccessControl() : Catch : Exit Sub : End Try
         'Apply Access rule for Folder
         Try
             Dim ASAccount As New FileSystemAccessRule(Environment.MachineName.ToString() & "\ASPNET", System.Security.AccessControl.FileSystemRights.FullControl, System.Security.AccessControl.AccessControlType.Allow)

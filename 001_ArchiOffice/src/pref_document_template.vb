@@ -514,7 +514,7 @@ Public Class pref_document_template
 	''' </summary>
 	Public Function Insert_pref_document_template() As Boolean
 		'Insert a new row in the pref_document_template table
-		_da_pref_document_template = New SqlDataAdapter("SELECT * FROM pref_document_template WHERE 1=2;", CStr(System.Web.HttpContext.Current.Session("cnGlobal")))
+		_da_pref_document_template = New SqlDataAdapter("SELECT * FROM pref_document_template WHERE 1=2;", CType(System.Web.HttpContext.Current.Session("cnGlobal"), SqlConnection))
 		' The adapter's SELECT uses WHERE 1=2, which matches no row. Fill therefore loads only
 		' the table's columns, giving NewRow the right schema without reading any data.
 		_ds_pref_document_template = New DataSet()
@@ -669,7 +669,7 @@ Public Class pref_document_template
 	''' </summary>
 	Public Function Update_pref_document_template(ByVal p_id As System.Guid) As Boolean
 		'Update row in pref_document_template table with Primary Key of 'p_id'
-		_da_pref_document_template = New SqlDataAdapter("SELECT * FROM pref_document_template WHERE pref_document_template_id = '" & p_id.ToString & "';", CStr(System.Web.HttpContext.Current.Session("cnGlobal")))
+		_da_pref_document_template = New SqlDataAdapter("SELECT * FROM pref_document_template WHERE pref_document_template_id = '" & p_id.ToString & "';", CType(System.Web.HttpContext.Current.Session("cnGlobal"), SqlConnection))
 		_ds_pref_document_template = New DataSet()
 		' Loads the single row with key p_id. The command builder then needs the key column in
 		' this SELECT * to build the UPDATE.
@@ -966,7 +966,7 @@ Public Class pref_document_template_filter
 	''' </summary>
 	Public Function Insert_pref_document_template_filter() As Boolean
 		'Insert a new row in the pref_document_template_filter table
-		_da_pref_document_template_filter = New SqlDataAdapter("SELECT * FROM pref_document_template_filter WHERE 1=2;", CStr(System.Web.HttpContext.Current.Session("cnGlobal")))
+		_da_pref_document_template_filter = New SqlDataAdapter("SELECT * FROM pref_document_template_filter WHERE 1=2;", CType(System.Web.HttpContext.Current.Session("cnGlobal"), SqlConnection))
 		_ds_pref_document_template_filter = New DataSet()
 		_da_pref_document_template_filter.Fill(_ds_pref_document_template_filter)
 		_cmdBuilder = New SqlCommandBuilder(_da_pref_document_template_filter)
@@ -1013,7 +1013,7 @@ Public Class pref_document_template_filter
 	''' </summary>
 	Public Function Update_pref_document_template_filter(ByVal p_id As System.Guid) As Boolean
 		'Update row in pref_document_template_filter table with Primary Key of 'p_id'
-		_da_pref_document_template_filter = New SqlDataAdapter("SELECT * FROM pref_document_template_filter WHERE pref_document_template_filter_id = '" & p_id.ToString & "';", CStr(System.Web.HttpContext.Current.Session("cnGlobal")))
+		_da_pref_document_template_filter = New SqlDataAdapter("SELECT * FROM pref_document_template_filter WHERE pref_document_template_filter_id = '" & p_id.ToString & "';", CType(System.Web.HttpContext.Current.Session("cnGlobal"), SqlConnection))
 		_ds_pref_document_template_filter = New DataSet()
 		_da_pref_document_template_filter.Fill(_ds_pref_document_template_filter)
 		_cmdBuilder = New SqlCommandBuilder(_da_pref_document_template_filter)

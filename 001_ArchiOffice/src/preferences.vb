@@ -478,7 +478,7 @@ Public Class preferences
 
     Public Function Insert_preferences() As Boolean
 
-        _da_preferences = New SqlClient.SqlDataAdapter("SELECT * FROM preferences WHERE 1=2;", CStr(HttpContext.Current.Session("cnGlobal")))
+        _da_preferences = New SqlClient.SqlDataAdapter("SELECT * FROM preferences WHERE 1=2;", CType(HttpContext.Current.Session("cnGlobal"), SqlClient.SqlConnection))
         _ds_preferences = New DataSet
         _da_preferences.Fill(_ds_preferences)
         _cmdBuilder = New SqlClient.SqlCommandBuilder(_da_preferences)
@@ -524,7 +524,7 @@ Public Class preferences
     ''' </summary>
     Public Function Update_preferences(ByVal p_id As Guid) As Boolean
 
-        _da_preferences = New SqlClient.SqlDataAdapter("SELECT * FROM preferences WHERE pref_id = '" & p_id.ToString & "';", CStr(HttpContext.Current.Session("cnGlobal")))
+        _da_preferences = New SqlClient.SqlDataAdapter("SELECT * FROM preferences WHERE pref_id = '" & p_id.ToString & "';", CType(HttpContext.Current.Session("cnGlobal"), SqlClient.SqlConnection))
         _ds_preferences = New DataSet
         _da_preferences.Fill(_ds_preferences)
         _cmdBuilder = New SqlClient.SqlCommandBuilder(_da_preferences)

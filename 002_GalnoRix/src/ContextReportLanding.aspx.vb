@@ -1,9 +1,11 @@
 ''' <summary>
 ''' ContextReportLanding.aspx: where the landing page sends a report that a page of 001 asked for.
-''' ReportCenterReportInfo (encrypted by 001's gf_BuildReportCenterLandingPageURL) names it:
-''' CONTEXTREPORT gives the report's SessionName ("ReportDocument_" and the report name), sort and
-''' SelectionFormula; INVOICE gives InvoiceNo, IsEmail and EmailString. The report is made here and
-''' shown in ReportView.
+''' ReportCenterReportInfo (encrypted by 001's gf_BuildReportCenterLandingPageURL) names it.
+''' CONTEXTREPORT gives the report's SessionName ("ReportDocument_" and the report name): the page
+''' of 001 has made that report with its own filter (report.PrintReport exports it to the report
+''' centre's ReportExport folder, which 001 reaches as ReportCenter\ReportExport); ReportView opens
+''' that document by the report's template. INVOICE gives InvoiceNo, IsEmail and EmailString: the
+''' invoice is made here and ReportView opens it.
 ''' </summary>
 Public Class ContextReportLanding
     Inherits System.Web.UI.Page
@@ -13,11 +15,17 @@ Public Class ContextReportLanding
         Select Case UCase(Request.QueryString("LoadApp"))
             Case "CONTEXTREPORT"
                 Dim lsSessionName As String = lcInfo("SessionName") & ""
-                Dim lsError As String = report.PrintReport(Replace(lsSessionName, "ReportDocument_", "", 1, 1), 0, lcInfo("SelectionFormula") & "", Nothing, Nothing, Nothing, False, "", lcInfo("sort") & "")
-                If lsError = String.Empty AndAlso Session(lsSessionName) IsNot Nothing Then
+                Dim lsTemplate As String = Server.MapPath("Reports/" & Replace(lsSessionName, "ReportDocument_", "", 1, 1) & ".rpt")
+                If lsSessionName.StartsWith("ReportDocument_") AndAlso IO.File.Exists(lsTemplate) Then
+                    Dim lcReport As New CrystalDecisions.CrystalReports.Engine.ReportDocument
+                    lcReport.Load(lsTemplate)
+                    Session(lsSessionName) = lcReport
+                    Session("currentReport") = lcReport
+                    Session("CalledFrom") = "Reports"
+                    Session("ViewOption") = "PDF"
                     Response.Redirect("ReportCenter/ReportView.aspx?SessionName=" & Server.UrlEncode(lsSessionName))
                 End If
-                Response.Write(HttpUtility.HtmlEncode(If(lsError = String.Empty, "The report " & lsSessionName & " could not be made.", lsError)))
+                Response.Write(HttpUtility.HtmlEncode("The report " & lsSessionName & " could not be found."))
             Case "INVOICE"
                 If Invoice.gf_PreviewInvoice(lcInfo("InvoiceNo") & "", lcInfo("IsEmail") = "True", lcInfo("EmailString") & "") Then
                     Response.Redirect("ReportCenter/ReportView.aspx")

@@ -234,7 +234,7 @@ Partial Public Class ReportView
             End If
             CType(Session("InvoicePDF" & iQueryString), CrystalDecisions.CrystalReports.Engine.ReportDocument).Close()
             CType(Session("InvoicePDF" & iQueryString), CrystalDecisions.CrystalReports.Engine.ReportDocument).Dispose()
-            Response.Redirect(HttpUtility.UrlEncode(_newPath))
+            Response.Redirect(HttpUtility.UrlPathEncode(_newPath))
         Else
             _reportName = Path.GetFileName(CType(Session(Request.QueryString("SessionName")), CrystalDecisions.CrystalReports.Engine.ReportDocument).FilePath)
             If Session("currentReport") IsNot Nothing Then
@@ -257,7 +257,7 @@ Partial Public Class ReportView
             CType(Session(Request.QueryString("SessionName")), CrystalDecisions.CrystalReports.Engine.ReportDocument).Close()
             CType(Session(Request.QueryString("SessionName")), CrystalDecisions.CrystalReports.Engine.ReportDocument).Dispose()
             CType(Session("currentReport"), CrystalDecisions.CrystalReports.Engine.ReportDocument).Close()
-            Response.Redirect(HttpUtility.UrlEncode(_newPath))
+            Response.Redirect(HttpUtility.UrlPathEncode(_newPath))
         End If
 
     End Sub

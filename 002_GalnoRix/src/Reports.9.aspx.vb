@@ -303,7 +303,7 @@ Partial Public Class Reports
         Dim psEndDateValue As String
         Dim lsGetDateCriteria As String
         Dim lsReportName As String = ""
-        Dim lsSelectDateRange As String = "SELECT mreports_param11, mreports_param12 FROM report R INNER JOIN report_filters RF ON R.report_id = RF.report_id " & _
+        Dim lsSelectDateRange As String = "SELECT mreports_param11, RF.mreports_param12 FROM report R INNER JOIN report_filters RF ON R.report_id = RF.report_id " & _
             "WHERE R.report_id = @report_id "
         Dim lsUserID As String
 

@@ -13,7 +13,7 @@ Imports CrystalDecisions.Web
 Partial Public Class frmEmail
     Inherits System.Web.UI.Page
     Dim f_EmailFormat As String
-    Dim f_ReportObj As ReportDocument
+    Shared f_ReportObj As ReportDocument
     Public f_AttachmentName As New System.Collections.ArrayList
 
     Protected Sub Page_Load(ByVal sender As Object, ByVal e As System.EventArgs) Handles Me.Load
@@ -89,7 +89,7 @@ Partial Public Class frmEmail
             Dim strFileName As String = ""
             Dim strProjectNumber As String = ""
             If Me.ViewState("FileName") Is Nothing AndAlso Me.ViewState("FileName") = "" AndAlso f_ReportObj IsNot Nothing Then
-                If f_ReportObj.RecordSelectionFormula.ToUpper.Split(strFirst, StringSplitOptions.RemoveEmptyEntries)(0).Split("=").Length > 1 Then strFileName = f_ReportObj.RecordSelectionFormula.ToUpper.Split(strFirst, StringSplitOptions.RemoveEmptyEntries)(0).Split("=")(1).Trim.Replace("  )", "").Replace("""", "")
+                If f_ReportObj.RecordSelectionFormula.ToUpper.Split(strFirst, StringSplitOptions.None)(0).Split("=").Length > 1 Then strFileName = f_ReportObj.RecordSelectionFormula.ToUpper.Split(strFirst, StringSplitOptions.RemoveEmptyEntries)(0).Split("=")(1).Trim.Replace("  )", "").Replace("""", "")
             Else
                 strFileName = Me.ViewState("FileName")
             End If

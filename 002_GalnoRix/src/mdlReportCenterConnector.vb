@@ -44,7 +44,7 @@ Module mdlReportCenterConnector
 
         ' Set the Reports Path if not already set in the Settings file or the login page
         If HttpContext.Current.Session("ReportsPath") Is Nothing Then
-            HttpContext.Current.Session("ReportsPath") = ff_GetSettings("APPSETTINGS", "ReportsPath", HttpContext.Current.Session("gs_SettingPath"))
+            HttpContext.Current.Session("ReportsPath") = ff_GetSettings("APPSETTINGS", "ReportsPath", HttpContext.Current.Session("gs_SettingPath") & "")
         End If
 
         Dim cn As SqlConnection

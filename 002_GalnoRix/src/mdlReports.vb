@@ -15,7 +15,7 @@ Imports CrystalDecisions.ReportAppServer.ReportDefModel
 
 Public Module mdlReports
     Public g_ReportObject As New ArrayList
-    Public g_ReportObjectMulEmail As New ArrayList
+    Public g_ReportObjectMulEmail As New ArrayList From {New ArrayList}
 
     ''' <summary>
     ''' Points every database connection of the report at the session's server and catalog, or

@@ -1132,7 +1132,7 @@ Partial Public Class report
         Dim li_ReportsIndex As Integer
 
         Dim ls_inv As String
-        li_ReportsIndex = InStr(HttpContext.Current.Server.MapPath(ReportPath), "\Reports\")
+        li_ReportsIndex = InStr(HttpContext.Current.Server.MapPath(ReportPath).Replace("/", "\"), "\Reports\")
         If Not Directory.Exists((HttpContext.Current.Server.MapPath(ReportPath).Remove(li_ReportsIndex) + "ReportExport")) Then
             Directory.CreateDirectory((HttpContext.Current.Server.MapPath(ReportPath).Remove(li_ReportsIndex) + "ReportExport"))
         End If
@@ -1160,11 +1160,11 @@ Partial Public Class report
 
         Select Case (sViewOption)
             Case "PDF"
-                fp_SantizeReportInvoicePath(ls_report_path, ls_ProjNo, ls_inv, li_ReportsIndex, ExportDirectory, ".pdf")
+                fp_SantizeReportInvoicePath(ls_report_path, ls_ProjNo, ls_inv, li_ReportsIndex, ExportDirectory, ".PDF")
             Case "RTF"
-                fp_SantizeReportInvoicePath(ls_report_path, ls_ProjNo, ls_inv, li_ReportsIndex, ExportDirectory, ".rtf")
+                fp_SantizeReportInvoicePath(ls_report_path, ls_ProjNo, ls_inv, li_ReportsIndex, ExportDirectory, ".RTF")
             Case "EXPORT"
-                fp_SantizeReportInvoicePath(ls_report_path, ls_ProjNo, ls_inv, li_ReportsIndex, ExportDirectory, ".csv")
+                fp_SantizeReportInvoicePath(ls_report_path, ls_ProjNo, ls_inv, li_ReportsIndex, ExportDirectory, ".CSV")
             Case "EMAIL"
                 Dim maintoaddress As CrystalDecisions.Shared.MicrosoftMailDestinationOptions
                 maintoaddress = New CrystalDecisions.Shared.MicrosoftMailDestinationOptions()
@@ -1230,6 +1230,7 @@ Partial Public Class report
             If String.IsNullOrEmpty(sPath) Or String.IsNullOrWhiteSpace(sPath) Then
                 Exit Sub
             End If
+            sPath = sPath.Replace("/", "\")
             'Add Current Date to the file name
             sPath = Replace(sPath, ".rpt", "_" & Date.Today.ToShortDateString.Replace("/", "_") & ExportOption, 1, -1, CompareMethod.Text)
 
@@ -1261,13 +1262,13 @@ Partial Public Class report
 
             Dim ExportAOPath As String
             ExportAOPath = "..\ReportCenter\ReportExport\"
-            If (HttpContext.Current.Server.MapPath("..")).Contains("ReportCenter") Then
+            If (HttpContext.Current.Server.MapPath("~")).Contains("ReportCenter") Then
                 ExportAOPath = ExportAOPath.Replace("\ReportCenter", String.Empty)
             End If
             'Exception for Custom Folder
 
             If sPath.ToUpper.Contains("\REPORTS\CUSTOM\") Then
-                sPath = Replace(sPath, "\REPORTS\CUSTOM\", "\REPORTEXPORT\", , , CompareMethod.Text)
+                sPath = Replace(sPath, "\REPORTS\CUSTOM\", "\ReportExport\", , , CompareMethod.Text)
             ElseIf (sPath.ToUpper.Contains("\CUSTOM REPORTS\") AndAlso HttpContext.Current.Session("Mode") = "HOST") AndAlso (HttpContext.Current.Session("isCustomReport") = True Or HttpContext.Current.Session("isCustomInvoice") = True) Then
                 iLocation = ReportPath.LastIndexOf("\")
                 If Not Directory.Exists(HttpContext.Current.Server.MapPath(ExportAOPath) & HttpContext.Current.Session("DBID")) Then
@@ -1280,9 +1281,10 @@ Partial Public Class report
             ElseIf HttpContext.Current.Session("Mode") = "HOST" Then
                 sPath = Replace(sPath, "\REPORTS\", "\REPORTEXPORT\" & HttpContext.Current.Session("DBID") & "\", , , CompareMethod.Text)
             Else
-                sPath = Replace(sPath, "\REPORTS\", "\REPORTEXPORT\", , , CompareMethod.Text)
+                sPath = Replace(sPath, "\REPORTS\", "\ReportExport\", , , CompareMethod.Text)
             End If
 
+            sPath = sPath.Replace("\", Path.DirectorySeparatorChar)
             gp_ApplyFolderPermission(ExportDirectory)
             gp_ApplyFolderFilePermission(sPath)
             If File.Exists(sPath) Then

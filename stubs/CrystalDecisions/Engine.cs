@@ -1,14 +1,19 @@
 // Stand-in for this machine: the report engine's ReportDocument and the objects reached from it, with
 // only the members the report class calls. A loaded report has no layout here: it keeps the data set
 // given to SetDataSource, the formula texts and selection formulas set on it, and exports the data as
-// plain text (comma-separated for ExcelRecord / CharacterSeparatedValues).
+// plain text (comma-separated for ExcelRecord / CharacterSeparatedValues). A report given no data set
+// (an invoice template) reads the tables its template file names, one a line, through the log-on info
+// the code applies to them, keeping the rows that its selection formula's {table.field} = 'value'
+// terms name.
 using System;
 using System.Collections;
 using System.Collections.Generic;
 using System.Data;
+using System.Data.SqlClient;
 using System.IO;
 using System.Linq;
 using System.Text;
+using System.Text.RegularExpressions;
 using CrystalDecisions.Shared;
 
 namespace CrystalDecisions.CrystalReports.Engine
@@ -29,8 +34,12 @@ namespace CrystalDecisions.CrystalReports.Engine
         public ExportOptions ExportOptions { get; } = new ExportOptions();
         public ReportAppServer.ClientDoc.ISCDReportClientDocument ReportClientDocument { get; } = new ReportAppServer.ClientDoc.ISCDReportClientDocument();
 
-        /// <summary>Remembers the report file; the caller has checked that it exists.</summary>
-        public void Load(string filename) { FileName = filename ?? ""; }
+        /// <summary>Remembers the report file (the caller has checked that it exists) and the tables it names.</summary>
+        public void Load(string filename)
+        {
+            FileName = filename ?? "";
+            Database.Tables.Reset(File.ReadAllLines(FileName).Select(l => l.Trim()).Where(l => Regex.IsMatch(l, @"^\w+$")).Select(l => new Table(l)));
+        }
 
         /// <summary>Takes a DataSet, DataTable or DataView; its tables become the report's tables.</summary>
         public void SetDataSource(object dataSet)
@@ -72,7 +81,7 @@ namespace CrystalDecisions.CrystalReports.Engine
                 if (DataDefinition.RecordSelectionFormula != "") sb.AppendLine("Selection: " + DataDefinition.RecordSelectionFormula);
                 sb.AppendLine();
             }
-            foreach (DataTable t in _data.Tables)
+            foreach (DataTable t in (_data.Tables.Count > 0 ? _data : ReadTables()).Tables)
             {
                 sb.AppendLine(string.Join(sep, t.Columns.Cast<DataColumn>().Select(c => Cell(c.ColumnName, csv))));
                 foreach (DataRow r in t.Rows) sb.AppendLine(string.Join(sep, r.ItemArray.Select(v => Cell(Convert.ToString(v), csv))));
@@ -80,6 +89,35 @@ namespace CrystalDecisions.CrystalReports.Engine
                 sb.AppendLine();
             }
             return sb.ToString();
+        }
+
+        /// <summary>The template's tables as the log-on info reaches them, with the selection formula's rows.</summary>
+        private DataSet ReadTables()
+        {
+            var ds = new DataSet();
+            foreach (Table t in Database.Tables)
+            {
+                var ci = t.LogOnInfo.ConnectionInfo;
+                if (string.IsNullOrEmpty(ci.ServerName)) continue;
+                var cmd = new SqlCommand();
+                var where = new List<string>();
+                foreach (Match m in Regex.Matches(DataDefinition.RecordSelectionFormula ?? "", @"\{(\w+)\.(\w+)\}\s*=\s*(['""])(.*?)\3"))
+                {
+                    if (!string.Equals(m.Groups[1].Value, t.Name, StringComparison.OrdinalIgnoreCase)) continue;
+                    cmd.Parameters.AddWithValue("@p" + where.Count, m.Groups[4].Value);
+                    where.Add("[" + m.Groups[2].Value + "] = @p" + where.Count);
+                }
+                cmd.CommandText = "SELECT * FROM [" + t.Name + "]" + (where.Count > 0 ? " WHERE " + string.Join(" AND ", where) : "");
+                var cs = new SqlConnectionStringBuilder { DataSource = ci.ServerName, InitialCatalog = ci.DatabaseName ?? "", UserID = ci.UserID ?? "", Password = ci.Password ?? "" };
+                using (var cn = new SqlConnection(cs.ConnectionString))
+                {
+                    cmd.Connection = cn;
+                    var dt = new DataTable(t.Name);
+                    new SqlDataAdapter(cmd).Fill(dt);
+                    ds.Tables.Add(dt);
+                }
+            }
+            return ds;
         }
 
         private static string Cell(string s, bool csv)

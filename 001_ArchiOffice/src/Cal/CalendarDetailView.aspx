@@ -23,8 +23,17 @@
 <asp:Panel ID="pnlTabBox" runat="server" />
 <asp:Panel ID="Tabs" runat="server" />
 <asp:Panel ID="Calendar" runat="server" />
-<asp:Panel ID="EventDetails" runat="server" />
-<asp:Panel ID="CalendarFilter" runat="server" />
+<asp:Panel ID="EventDetails" runat="server"><a href="CalendarDetailView.aspx?Page=Calendar&amp;SelectedTab=EventDetails">New event</a></asp:Panel>
+<asp:Panel ID="CalendarFilter" runat="server"><a href="CalendarDetailView.aspx?Page=Calendar&amp;SelectedTab=CalendarFilter">Event list</a> | <a href="CalendarEventSearch.aspx">Search</a></asp:Panel>
+<iframe id="frmTab" name="frmTab" width="100%" height="800"></iframe>
+<script type="text/javascript">
+function selectTab() {
+    var tab = document.getElementById('hdnSelectedTab').value;
+    document.getElementById('frmTab').src = tab == 'EventDetails'
+        ? 'EventDetails.aspx?pEventID=' + document.getElementById('hdnEventId').value + '&pEventType=' + encodeURIComponent(document.getElementById('hdnEventType').value)
+        : 'CalendarFilter.aspx';
+}
+</script>
 <asp:Panel ID="panel_details" runat="server" />
 <asp:Label ID="lblTextDesc" runat="server" />
 <asp:Button ID="cmdPnlDeleteCurrentEvent" runat="server" Text="cmdPnlDeleteCurrentEvent" />

@@ -9,8 +9,8 @@
   <asp:LinkButton ID="lnkClose" runat="server" Text="Close" />
   <asp:Label ID="Label3" runat="server" />
   <asp:Label ID="Label1" runat="server" />
-  <asp:Label ID="lblTM" runat="server" />
-  <asp:DropDownList ID="ddTeamMembers" runat="server" />
+  <asp:Label ID="lblTM" runat="server" style="display:none" />
+  <asp:DropDownList ID="ddTeamMembers" runat="server" style="display:none" />
   <asp:TextBox ID="txt_projectphase" runat="server" AutoPostBack="true" />
   <asp:Label ID="Label2" runat="server" />
   <asp:TextBox ID="txt_jobcode" runat="server" />

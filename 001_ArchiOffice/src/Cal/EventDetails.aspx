@@ -35,22 +35,65 @@
 <asp:Panel ID="panelDocContainer" runat="server" />
 <asp:LinkButton ID="lnkAssignDoc" runat="server" Text="lnkAssignDoc" />
 <table id="tbDocsGridHeader" runat="server"><tr><td></td></tr></table>
-<asp:DataGrid ID="grid_Documents" runat="server" />
+<asp:DataGrid ID="grid_Documents" runat="server" AutoGenerateColumns="false">
+<Columns>
+<asp:BoundColumn DataField="event_document_id" HeaderText="Id" />
+<asp:BoundColumn DataField="document_id" HeaderText="Document" />
+<asp:BoundColumn DataField="file_unc_path" HeaderText="Path" />
+<asp:BoundColumn DataField="Title" HeaderText="Title" />
+<asp:BoundColumn DataField="Description" HeaderText="Description" />
+<asp:BoundColumn DataField="clc_project_number" HeaderText="Project" />
+<asp:BoundColumn DataField="Date" HeaderText="Date" />
+<asp:BoundColumn DataField="clc_file_type" HeaderText="Type" />
+<asp:TemplateColumn><ItemTemplate><asp:ImageButton ID="lnkEditDoc" runat="server" AlternateText="Open" CommandName="cmdOpenDoc" /></ItemTemplate></asp:TemplateColumn>
+<asp:TemplateColumn><ItemTemplate><asp:ImageButton ID="cmd_deleteDoc" runat="server" AlternateText="Delete" CommandName="Delete" /></ItemTemplate></asp:TemplateColumn>
+</Columns>
+</asp:DataGrid>
 <asp:Panel ID="pnlNotes" runat="server" />
 <asp:TextBox ID="txtDescription" runat="server" />
 <asp:Panel ID="PnlContainer2" runat="server" />
 <asp:Panel ID="Panel1" runat="server" />
-<asp:DataGrid ID="gridEventAttendee" runat="server" />
+<asp:DataGrid ID="gridEventAttendee" runat="server" AutoGenerateColumns="false">
+<Columns>
+<asp:BoundColumn DataField="event_attendee_id" HeaderText="Id" />
+<asp:TemplateColumn HeaderText="Attendee"><ItemTemplate><asp:TextBox ID="txtclc_user_name" runat="server" Text='<%# Eval("clc_user_name") %>' /></ItemTemplate></asp:TemplateColumn>
+<asp:TemplateColumn HeaderText="Description"><ItemTemplate><asp:TextBox ID="txtdescription" runat="server" Text='<%# Eval("description") %>' /></ItemTemplate></asp:TemplateColumn>
+<asp:TemplateColumn><ItemTemplate><asp:ImageButton ID="lnkDelete" runat="server" AlternateText="Delete" CommandName="Delete" /></ItemTemplate></asp:TemplateColumn>
+<asp:TemplateColumn><ItemTemplate><asp:ImageButton ID="lnkUpdate" runat="server" AlternateText="Save" CommandName="Update" /></ItemTemplate></asp:TemplateColumn>
+<asp:TemplateColumn><ItemTemplate><asp:HiddenField ID="hndconflict" runat="server" Value='<%# Eval("clc_event_conflict") %>' /><asp:Image ID="imgconflictdate" runat="server" AlternateText="Conflict" /></ItemTemplate></asp:TemplateColumn>
+<asp:BoundColumn DataField="linkContact" HeaderText="Contact" />
+<asp:BoundColumn DataField="user_id" HeaderText="User" />
+</Columns>
+</asp:DataGrid>
 <asp:LinkButton ID="LnkAssignOthersC" runat="server" Text="LnkAssignOthersC" />
 <asp:Panel ID="PnlContainer3" runat="server" />
 <asp:Panel ID="Panel2" runat="server" />
-<asp:DataGrid ID="gridteam_projects" runat="server" />
+<asp:DataGrid ID="gridteam_projects" runat="server" AutoGenerateColumns="false">
+<Columns>
+<asp:BoundColumn DataField="user_id" HeaderText="User" />
+<asp:TemplateColumn><ItemTemplate><asp:CheckBox ID="chkAssignTeam" runat="server" /></ItemTemplate></asp:TemplateColumn>
+<asp:TemplateColumn HeaderText="Team member"><ItemTemplate><asp:TextBox ID="txtuser_logon" runat="server" Text='<%# Eval("user_logon") %>' /></ItemTemplate></asp:TemplateColumn>
+<asp:BoundColumn DataField="member_role" HeaderText="Role" />
+<asp:BoundColumn DataField="ID" HeaderText="Project" />
+<asp:BoundColumn DataField="contact_id" HeaderText="Contact" />
+<asp:BoundColumn DataField="EAID" HeaderText="Attending" />
+</Columns>
+</asp:DataGrid>
 <asp:LinkButton ID="LnkCreateSlip" runat="server" Text="LnkCreateSlip" />
 <asp:LinkButton ID="LnkAssignTeam" runat="server" Text="LnkAssignTeam" />
 <asp:ImageButton ID="btnDeleteAttendeeTeam" runat="server" AlternateText="btnDeleteAttendeeTeam" />
 <asp:Panel ID="PnlContainer4" runat="server" />
 <asp:Panel ID="Panel3" runat="server" />
-<asp:DataGrid ID="gridProjectContacts" runat="server" />
+<asp:DataGrid ID="gridProjectContacts" runat="server" AutoGenerateColumns="false">
+<Columns>
+<asp:BoundColumn DataField="contact_id" HeaderText="Contact" />
+<asp:TemplateColumn><ItemTemplate><asp:CheckBox ID="chkProjContact" runat="server" /></ItemTemplate></asp:TemplateColumn>
+<asp:BoundColumn DataField="contact_role" HeaderText="Role" />
+<asp:BoundColumn DataField="clc_contact_name_display" HeaderText="Name" />
+<asp:BoundColumn DataField="contact_name" HeaderText="Contact name" />
+<asp:BoundColumn DataField="EAID" HeaderText="Attending" />
+</Columns>
+</asp:DataGrid>
 <asp:LinkButton ID="LnkAssignProjectContact" runat="server" Text="LnkAssignProjectContact" />
 <asp:ImageButton ID="btnDeleteAttendeeContact" runat="server" AlternateText="btnDeleteAttendeeContact" />
 <asp:HiddenField ID="HiddenFldChkDelete" runat="server" />

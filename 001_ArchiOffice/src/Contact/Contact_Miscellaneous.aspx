@@ -33,7 +33,16 @@
 <asp:Label ID="Label1" runat="server" />
 <asp:TextBox ID="txt_SecurityNotes" runat="server" />
 <div id="DivTitle" runat="server"></div>
-<asp:GridView ID="gridContactMiscellaneous" runat="server" />
+<asp:GridView ID="gridContactMiscellaneous" runat="server" AutoGenerateColumns="false" ShowFooter="true">
+<Columns>
+<asp:BoundField DataField="contacts_misc_id" HeaderText="Id" />
+<asp:TemplateField HeaderText="Title"><ItemTemplate><asp:TextBox ID="txt_Title" runat="server" Text='<%# Eval("field_name") %>' /></ItemTemplate><FooterTemplate><asp:TextBox ID="txt_TitleFooter" runat="server" /></FooterTemplate></asp:TemplateField>
+<asp:TemplateField HeaderText="Description"><ItemTemplate><asp:TextBox ID="txt_Description" runat="server" Text='<%# Eval("field_value") %>' /></ItemTemplate><FooterTemplate><asp:TextBox ID="txt_DescriptionFooter" runat="server" /></FooterTemplate></asp:TemplateField>
+<asp:TemplateField HeaderText="Secured notes"><ItemTemplate><asp:TextBox ID="txt_SecurityNotes" runat="server" Text='<%# Eval("notes_secure") %>' /></ItemTemplate><FooterTemplate><asp:TextBox ID="txt_SecurityNotesFooter" runat="server" /></FooterTemplate></asp:TemplateField>
+<asp:TemplateField HeaderText="Picture"><ItemTemplate><asp:Image ID="LogoPicLineItem" runat="server" /><asp:ImageButton ID="btnNewUpdate" runat="server" AlternateText="Change picture" /><asp:ImageButton ID="btnDelete" runat="server" AlternateText="Delete picture" /></ItemTemplate><FooterTemplate><asp:Image ID="LogoPicFooter" runat="server" /></FooterTemplate></asp:TemplateField>
+<asp:TemplateField><ItemTemplate><asp:ImageButton ID="cmdUpdate" runat="server" AlternateText="Save" CommandName="UpdateRow" CommandArgument='<%# Container.DataItemIndex %>' /><asp:ImageButton ID="cmdDelete" runat="server" AlternateText="Delete" CommandName="deleterow" /></ItemTemplate><FooterTemplate><asp:ImageButton ID="cmdInsert" runat="server" AlternateText="Add" CommandName="Insert" /></FooterTemplate></asp:TemplateField>
+</Columns>
+</asp:GridView>
 <asp:HiddenField ID="Hidden_Terms" runat="server" />
 <asp:FileUpload ID="fileUploaddocument" runat="server" />
 <asp:Button ID="btnCancel" runat="server" Text="btnCancel" />

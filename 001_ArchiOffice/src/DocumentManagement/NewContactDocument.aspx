@@ -3,6 +3,7 @@
 <head runat="server"><title>New document</title></head>
 <body>
 <form id="form1" runat="server">
+  <asp:ScriptManager runat="server" /><%-- without one, Mono drops what ScriptManager.RegisterStartupScript registers --%>
   <asp:Label ID="lblDocIsUnsaved" runat="server" />
   <div id="panelquickdocs" runat="server"></div>
   <asp:TreeView ID="tv_quickdocs" runat="server" />

@@ -455,7 +455,11 @@ Public Class ProjectPhasesJobCodes
 
 #Region "Treecheckchanged"
 
+    Private _inCheckChanged As Boolean
     Private Sub treeviewJobCodes_TreeNodeCheckChanged(ByVal sender As Object, ByVal e As TreeNodeEventArgs) Handles treeviewJobCodes.TreeNodeCheckChanged
+        ' Mono raises this whenever Checked is set (by this code too, and for every posted box): act only on a real change
+        If _inCheckChanged OrElse e.Node.Checked = fp_GetCheckState(e.Node.Value) Then Exit Sub
+        _inCheckChanged = True
 
         e.Node.Selected = True
         If Not treeviewPhases.SelectedNode Is Nothing Then
@@ -482,6 +486,7 @@ Public Class ProjectPhasesJobCodes
 
             treeviewJobCodes_SelectedNodeChanged(sender, Nothing)
         End If
+        _inCheckChanged = False
 
     End Sub
 

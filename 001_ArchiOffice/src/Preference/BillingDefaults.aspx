@@ -3,6 +3,7 @@
 <head id="Head1" runat="server"><title></title></head>
 <body>
 <form id="form1" runat="server">
+  <asp:ScriptManager runat="server" /><%-- without one, Mono drops what ScriptManager.RegisterStartupScript registers --%>
   <asp:Panel ID="pnlTB" runat="server" />
   <asp:ImageButton ID="cmdSave" runat="server" AlternateText="cmdSave" />
   <asp:LinkButton ID="lnkSave" runat="server" Text="lnkSave" />

@@ -3,6 +3,7 @@
 <head><title></title></head>
 <body>
 <form id="form1" runat="server">
+  <asp:ScriptManager runat="server" /><%-- without one, Mono drops what ScriptManager.RegisterStartupScript registers --%>
   <asp:Label ID="l1" runat="server" />
   <asp:Panel ID="Panel1" runat="server" />
   <asp:DropDownList ID="DropDownList1" runat="server" AutoPostBack="true">

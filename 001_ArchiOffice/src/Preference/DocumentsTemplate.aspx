@@ -3,6 +3,7 @@
 <head><title></title></head>
 <body>
 <form id="form1" runat="server">
+  <asp:ScriptManager runat="server" /><%-- without one, Mono drops what ScriptManager.RegisterStartupScript registers --%>
   <asp:Label ID="l1" runat="server" />
   <asp:Label ID="lblMissingDoc" runat="server" />
   <asp:TextBox ID="txtHiddenField" runat="server" />

@@ -3,6 +3,7 @@
 <head id="Head1" runat="server"><title></title></head>
 <body>
 <form id="form1" runat="server">
+  <asp:ScriptManager runat="server" /><%-- without one, Mono drops what ScriptManager.RegisterStartupScript registers --%>
   <asp:LinkButton ID="lnkbtnSavePhases" runat="server" Text="lnkbtnSavePhases" />
   <asp:LinkButton ID="linkLoadDefPhases" runat="server" Text="linkLoadDefPhases" />
   <asp:LinkButton ID="linkAddMainphase" runat="server" Text="linkAddMainphase" />
@@ -59,7 +60,7 @@
   <asp:CheckBox ID="chkJovcodeActive" runat="server" Text="chkJovcodeActive" />
   <asp:RadioButton ID="radAdditional" runat="server" Text="radAdditional" />
   <asp:DataGrid ID="DataGrid1" runat="server" />
-  <asp:TreeView ID="treeviewJobCodes" runat="server" />
+  <asp:TreeView ID="treeviewJobCodes" runat="server" ShowCheckBoxes="All" />
   <div id="divJobcodes" runat="server"></div>
   <asp:Panel ID="pnlJobCodesTop" runat="server" />
   <asp:Label ID="lbljobtemp" runat="server" />

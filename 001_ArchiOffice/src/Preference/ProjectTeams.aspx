@@ -3,16 +3,36 @@
 <head><title></title></head>
 <body>
 <form id="form1" runat="server">
+  <asp:ScriptManager runat="server" /><%-- without one, Mono drops what ScriptManager.RegisterStartupScript registers --%>
   <div id="pnlAll" runat="server"></div>
   <asp:Label ID="Label1" runat="server" />
   <asp:ImageButton ID="btnNew" runat="server" AlternateText="btnNew" />
   <div id="pnlTeamPanel" runat="server"></div>
-  <asp:DataGrid ID="gridTeams" runat="server" />
+  <asp:DataGrid ID="gridTeams" runat="server" AutoGenerateColumns="false" AllowSorting="true">
+    <Columns>
+      <asp:BoundColumn DataField="pref_project_team_id" Visible="false" />
+      <asp:ButtonColumn CommandName="Select" Text="Select" />
+      <asp:TemplateColumn HeaderText="Team" SortExpression="description"><ItemTemplate><asp:TextBox ID="txtname" runat="server" Text='<%# Eval("description") %>' /><asp:HiddenField ID="hdnRowChanged" runat="server" /></ItemTemplate></asp:TemplateColumn>
+      <asp:TemplateColumn HeaderText="Active"><ItemTemplate><asp:CheckBox ID="chkis_active" runat="server" Checked='<%# ff_IsNull(Eval("is_active")) %>' /></ItemTemplate></asp:TemplateColumn>
+      <asp:TemplateColumn HeaderText="Add to project"><ItemTemplate><asp:CheckBox ID="chkAdd" runat="server" Checked='<%# ff_IsNull(Eval("add_to_project")) %>' /></ItemTemplate></asp:TemplateColumn>
+      <asp:ButtonColumn CommandName="Delete" Text="Delete" />
+    </Columns>
+  </asp:DataGrid>
   <asp:Button ID="btnAssignProject" runat="server" Text="btnAssignProject" />
   <asp:ImageButton ID="btnAddRecordTeam" runat="server" AlternateText="btnAddRecordTeam" />
   <asp:Label ID="lblPrivileges" runat="server" />
   <div id="pnlMemberPanel" runat="server"></div>
-  <asp:DataGrid ID="gridMembers" runat="server" />
+  <asp:DataGrid ID="gridMembers" runat="server" AutoGenerateColumns="false" AllowSorting="true">
+    <Columns>
+      <asp:BoundColumn DataField="pref_project_team_member_id" Visible="false" />
+      <asp:TemplateColumn HeaderText="Member" SortExpression="clc_user_name"><ItemTemplate><asp:TextBox ID="txtMember" runat="server" Text='<%# Eval("clc_user_name") %>' /><asp:HiddenField ID="HiddenMember" runat="server" Value='<%# Eval("user_id") %>' /><asp:HiddenField ID="hdnRowChanged" runat="server" /></ItemTemplate><FooterTemplate><asp:TextBox ID="txtFooterMember" runat="server" /></FooterTemplate></asp:TemplateColumn>
+      <asp:TemplateColumn HeaderText="Role" SortExpression="description"><ItemTemplate><asp:TextBox ID="txtRole" runat="server" Text='<%# Eval("description") %>' /><asp:HiddenField ID="HiddenRole" runat="server" Value='<%# Eval("role_id") %>' /></ItemTemplate><FooterTemplate><asp:TextBox ID="txtFooterRole" runat="server" /></FooterTemplate></asp:TemplateColumn>
+      <asp:TemplateColumn HeaderText="Bill rate"><ItemTemplate><asp:TextBox ID="txtBillRate" runat="server" Text='<%# Eval("billing_rate") %>' /></ItemTemplate></asp:TemplateColumn>
+      <asp:TemplateColumn HeaderText="Approve slips"><ItemTemplate><asp:CheckBox ID="chkApprove" runat="server" Checked='<%# ff_IsNull(Eval("flag_approve_slips")) %>' /></ItemTemplate></asp:TemplateColumn>
+      <asp:TemplateColumn HeaderText="Active"><ItemTemplate><asp:CheckBox ID="chkActive" runat="server" Checked='<%# ff_IsNull(Eval("flag_active")) %>' /></ItemTemplate></asp:TemplateColumn>
+      <asp:ButtonColumn CommandName="Delete" Text="Delete" />
+    </Columns>
+  </asp:DataGrid>
   <asp:Button ID="btnUpdateRates" runat="server" Text="btnUpdateRates" />
   <asp:Label ID="txtTeam" runat="server" />
   <asp:ImageButton ID="btnNew2" runat="server" AlternateText="btnNew2" />

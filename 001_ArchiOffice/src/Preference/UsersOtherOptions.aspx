@@ -3,6 +3,7 @@
 <head><title></title></head>
 <body>
 <form id="form1" runat="server">
+  <asp:ScriptManager runat="server" /><%-- without one, Mono drops what ScriptManager.RegisterStartupScript registers --%>
   <asp:Label ID="Label1" runat="server" />
   <a id="btnAddOnlineUser" runat="server">btnAddOnlineUser</a>
   <asp:ImageButton ID="btnGoToContact" runat="server" AlternateText="btnGoToContact" />
@@ -42,7 +43,11 @@
   <asp:Label ID="Label13" runat="server" />
   <asp:Label ID="Label14" runat="server" />
   <asp:Label ID="lblOtherOptions" runat="server" />
-  <asp:DropDownList ID="ddCalendarView" runat="server" />
+  <asp:DropDownList ID="ddCalendarView" runat="server">
+    <asp:ListItem Value="Daily" Text="Daily" />
+    <asp:ListItem Value="Weekly" Text="Weekly" />
+    <asp:ListItem Value="Monthly" Text="Monthly" />
+  </asp:DropDownList>
   <asp:ImageButton ID="cmdSave" runat="server" AlternateText="cmdSave" />
   <asp:LinkButton ID="lnkSave" runat="server" Text="lnkSave" />
   <asp:Label ID="lblCalendarView" runat="server" />

@@ -3,6 +3,7 @@
 <head><title></title></head>
 <body>
 <form id="form1" runat="server">
+  <asp:ScriptManager runat="server" /><%-- without one, Mono drops what ScriptManager.RegisterStartupScript registers --%>
   <asp:Label ID="Label1" runat="server" />
   <a id="btnAddOnlineUser" runat="server">btnAddOnlineUser</a>
   <asp:ImageButton ID="btnGoToContact" runat="server" AlternateText="btnGoToContact" />
@@ -41,10 +42,19 @@
   <asp:Label ID="Label13" runat="server" />
   <asp:Label ID="Label14" runat="server" />
   <asp:Label ID="lblReports" runat="server" />
-  <asp:DropDownList ID="ddType" runat="server" />
+  <asp:DropDownList ID="ddType" runat="server" AutoPostBack="true" />
   <asp:ImageButton ID="cmdSave" runat="server" AlternateText="cmdSave" />
   <asp:LinkButton ID="lnkSave" runat="server" Text="lnkSave" />
-  <asp:DataGrid ID="gridReport" runat="server" />
+  <asp:DataGrid ID="gridReport" runat="server" AutoGenerateColumns="false">
+    <Columns>
+      <asp:BoundColumn DataField="users_security_report_id" Visible="false" />
+      <asp:TemplateColumn><ItemTemplate><asp:CheckBox ID="chkAllowed" runat="server" Checked='<%# ff_IsNull(Eval("is_allowed")) %>' /></ItemTemplate></asp:TemplateColumn>
+      <asp:BoundColumn DataField="name" />
+      <asp:BoundColumn DataField="is_custom" Visible="false" />
+      <asp:BoundColumn DataField="is_allowed" Visible="false" />
+      <asp:BoundColumn DataField="group_is_allowed" Visible="false" />
+    </Columns>
+  </asp:DataGrid>
   <asp:Label ID="lblMsg" runat="server" />
   <div id="divUserAdd" runat="server"></div>
   <asp:Panel ID="pnlAddUser" runat="server" />

@@ -3,6 +3,7 @@
 <head><title></title></head>
 <body>
 <form id="form1" runat="server">
+  <asp:ScriptManager runat="server" /><%-- without one, Mono drops what ScriptManager.RegisterStartupScript registers --%>
   <asp:Label ID="Label1" runat="server" />
   <a id="btnAddOnlineUser" runat="server">btnAddOnlineUser</a>
   <asp:ImageButton ID="btnGoToContact" runat="server" AlternateText="btnGoToContact" />

@@ -3,6 +3,7 @@
 <head id="Head1" runat="server"><title></title></head>
 <body>
 <form id="Checklisttaskview" runat="server">
+  <asp:ScriptManager runat="server" /><%-- without one, Mono drops what ScriptManager.RegisterStartupScript registers --%>
   <asp:ImageButton ID="cmd_delete" runat="server" AlternateText="cmd_delete" />
   <asp:LinkButton ID="lnkdelete" runat="server" Text="lnkdelete" />
   <asp:Label ID="Label7" runat="server" />
@@ -54,9 +55,21 @@
   <asp:TextBox ID="txtdescription" runat="server" />
   <asp:Button ID="btdone" runat="server" Text="btdone" />
   <asp:Label ID="lblcontact" runat="server" />
-  <asp:GridView ID="gridcontact" runat="server" />
+  <asp:GridView ID="gridcontact" runat="server" AutoGenerateColumns="false">
+  <Columns>
+  <asp:TemplateField><ItemTemplate><asp:CheckBox ID="chkAssign" runat="server" Checked='<%# Convert.ToString(Eval("chk")) == "1" %>' /><asp:Label ID="lblContact_id" runat="server" Text='<%# Eval("contact_id") %>' /><asp:HiddenField ID="hdnPTCId" runat="server" Value='<%# Eval("project_task_contact_id") %>' /></ItemTemplate></asp:TemplateField>
+  <asp:BoundField DataField="contact_name" HeaderText="Contact" />
+  <asp:BoundField DataField="contact_role" HeaderText="Role" />
+  </Columns>
+  </asp:GridView>
   <asp:Label ID="lblprojteam" runat="server" />
-  <asp:GridView ID="gridprojectteam" runat="server" />
+  <asp:GridView ID="gridprojectteam" runat="server" AutoGenerateColumns="false">
+  <Columns>
+  <asp:TemplateField><ItemTemplate><asp:CheckBox ID="chkprjAssign" runat="server" Checked='<%# Convert.ToString(Eval("chk")) == "1" %>' /><asp:Label ID="lbluser_id" runat="server" Text='<%# Eval("user_id") %>' /><asp:Label ID="lblproject_task_user_id" runat="server" Text='<%# Eval("project_task_user_id") %>' /></ItemTemplate></asp:TemplateField>
+  <asp:BoundField DataField="clc_user_name" HeaderText="Team member" />
+  <asp:BoundField DataField="member_role" HeaderText="Role" />
+  </Columns>
+  </asp:GridView>
   <asp:HiddenField ID="hdnStatus" runat="server" />
   <asp:HiddenField ID="hdnlabelChgd" runat="server" />
   <asp:HiddenField ID="hdnNewDate" runat="server" />

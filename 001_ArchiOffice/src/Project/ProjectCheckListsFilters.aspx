@@ -1,6 +1,8 @@
 <%@ Page AutoEventWireup="false" Inherits="ArchiOffice.ProjectCheckListsFilters" %>
 <html>
-<head id="Head1" runat="server"><title></title></head>
+<head id="Head1" runat="server"><title></title>
+<script type="text/javascript">function refreshPage(log) { __doPostBack(log, ''); }</script>
+</head>
 <body>
 <form id="form1" runat="server">
   <asp:Label ID="lblPhase" runat="server" />
@@ -14,7 +16,33 @@
   <asp:LinkButton ID="lnkMoveUp" runat="server" Text="lnkMoveUp" />
   <asp:LinkButton ID="lnkMoveDown" runat="server" Text="lnkMoveDown" />
   <a id="taskLst" runat="server"></a>
-  <asp:GridView ID="gridCheckListBottom" runat="server" />
+  <asp:GridView ID="gridCheckListBottom" runat="server" AutoGenerateColumns="false" AllowSorting="true">
+  <Columns>
+  <asp:BoundField DataField="task" HeaderText="Task" SortExpression="task" />
+  <asp:TemplateField HeaderText="Start"><ItemTemplate><asp:HiddenField ID="hdntaskid" runat="server" Value='<%# Eval("project_task_id") %>' /><asp:HiddenField ID="hdnStatus" runat="server" /><asp:HiddenField ID="hdnExpanded" runat="server" Value='<%# Eval("node_expanded") %>' /><asp:TextBox ID="txtStartDate" runat="server" Text='<%# Eval("budget_start_date") %>' /></ItemTemplate></asp:TemplateField>
+  <asp:TemplateField HeaderText="End"><ItemTemplate><asp:TextBox ID="txtEndDate" runat="server" Text='<%# Eval("budget_end_date") %>' /></ItemTemplate></asp:TemplateField>
+  <asp:TemplateField HeaderText="Budget hours"><ItemTemplate><asp:TextBox ID="txtBudHours" runat="server" Text='<%# Eval("budget_hours") %>' /></ItemTemplate></asp:TemplateField>
+  <asp:BoundField DataField="clc_actual_hours" HeaderText="Actual hours" />
+  <asp:TemplateField HeaderText="Status" SortExpression="status"><ItemTemplate><asp:Label ID="txtStatus" runat="server" Text='<%# Eval("status") %>' /></ItemTemplate></asp:TemplateField>
+  <asp:TemplateField><ItemTemplate><asp:ImageButton ID="cmd_copyitem" runat="server" AlternateText="Open" /><asp:ImageButton ID="cmd_delete" runat="server" AlternateText="Delete" CommandName="deleterow" CommandArgument='<%# Eval("project_task_id") %>' /><asp:GridView ID="gridCheckListBottom1" runat="server" AutoGenerateColumns="false" OnRowDataBound="gridCheckListBottomN_RowBound"><Columns>
+  <asp:BoundField DataField="task" HeaderText="Task" SortExpression="task" />
+  <asp:TemplateField HeaderText="Start"><ItemTemplate><asp:HiddenField ID="hdntaskid" runat="server" Value='<%# Eval("project_task_id") %>' /><asp:HiddenField ID="hdnStatus" runat="server" /><asp:HiddenField ID="hdnExpanded" runat="server" Value='<%# Eval("node_expanded") %>' /><asp:TextBox ID="txtStartDate" runat="server" Text='<%# Eval("budget_start_date") %>' /></ItemTemplate></asp:TemplateField>
+  <asp:TemplateField HeaderText="End"><ItemTemplate><asp:TextBox ID="txtEndDate" runat="server" Text='<%# Eval("budget_end_date") %>' /></ItemTemplate></asp:TemplateField>
+  <asp:TemplateField HeaderText="Budget hours"><ItemTemplate><asp:TextBox ID="txtBudHours" runat="server" Text='<%# Eval("budget_hours") %>' /></ItemTemplate></asp:TemplateField>
+  <asp:BoundField DataField="clc_actual_hours" HeaderText="Actual hours" />
+  <asp:TemplateField HeaderText="Status" SortExpression="status"><ItemTemplate><asp:Label ID="txtStatus" runat="server" Text='<%# Eval("status") %>' /></ItemTemplate></asp:TemplateField>
+  <asp:TemplateField><ItemTemplate><asp:ImageButton ID="cmd_copyitem" runat="server" AlternateText="Open" /><asp:ImageButton ID="cmd_delete" runat="server" AlternateText="Delete" CommandName="deleterow" CommandArgument='<%# Eval("project_task_id") %>' /><asp:GridView ID="gridCheckListBottom2" runat="server" AutoGenerateColumns="false" OnRowDataBound="gridCheckListBottomN_RowBound"><Columns>
+  <asp:BoundField DataField="task" HeaderText="Task" SortExpression="task" />
+  <asp:TemplateField HeaderText="Start"><ItemTemplate><asp:HiddenField ID="hdntaskid" runat="server" Value='<%# Eval("project_task_id") %>' /><asp:HiddenField ID="hdnStatus" runat="server" /><asp:HiddenField ID="hdnExpanded" runat="server" Value='<%# Eval("node_expanded") %>' /><asp:TextBox ID="txtStartDate" runat="server" Text='<%# Eval("budget_start_date") %>' /></ItemTemplate></asp:TemplateField>
+  <asp:TemplateField HeaderText="End"><ItemTemplate><asp:TextBox ID="txtEndDate" runat="server" Text='<%# Eval("budget_end_date") %>' /></ItemTemplate></asp:TemplateField>
+  <asp:TemplateField HeaderText="Budget hours"><ItemTemplate><asp:TextBox ID="txtBudHours" runat="server" Text='<%# Eval("budget_hours") %>' /></ItemTemplate></asp:TemplateField>
+  <asp:BoundField DataField="clc_actual_hours" HeaderText="Actual hours" />
+  <asp:TemplateField HeaderText="Status" SortExpression="status"><ItemTemplate><asp:Label ID="txtStatus" runat="server" Text='<%# Eval("status") %>' /></ItemTemplate></asp:TemplateField>
+  <asp:TemplateField><ItemTemplate><asp:ImageButton ID="cmd_copyitem" runat="server" AlternateText="Open" /><asp:ImageButton ID="cmd_delete" runat="server" AlternateText="Delete" CommandName="deleterow" CommandArgument='<%# Eval("project_task_id") %>' /></ItemTemplate></asp:TemplateField>
+  </Columns></asp:GridView></ItemTemplate></asp:TemplateField>
+  </Columns></asp:GridView></ItemTemplate></asp:TemplateField>
+  </Columns>
+  </asp:GridView>
   <asp:Label ID="lblTotBudHrs" runat="server" />
   <asp:Label ID="lblTotActHrs" runat="server" />
   <asp:Label ID="lnkPhaseName" runat="server" />

@@ -2,9 +2,11 @@
 <html>
 <head id="Head1" runat="server"><title></title>
 <script type="text/javascript">function show_Page(page, tab) { document.getElementById('tabFrame').src = page; }</script>
+<script type="text/javascript">function fp_Move(step) { var ids = document.getElementById('hdnIDcollection').value.split('|.'); var i = ids.indexOf(document.getElementById('hdncurrentID').value); if (i >= 0 && ids[i + step]) location = 'ProjectDetailView.aspx?pid=' + ids[i + step]; }</script>
 </head>
 <body>
 <form id="Project_Detail" runat="server">
+  <asp:ScriptManager runat="server" /><%-- without one, Mono drops what ScriptManager.RegisterStartupScript registers --%>
   <asp:Panel ID="pnlMain" runat="server"></asp:Panel>
   <asp:Panel ID="pnlBottom" runat="server"></asp:Panel>
   <asp:TextBox ID="txtprojectname" runat="server" />
@@ -17,6 +19,7 @@
   <asp:LinkButton ID="lnklist" runat="server" Text="lnklist" />
   <asp:LinkButton ID="lnkfind" runat="server" Text="lnkfind" />
   <asp:LinkButton ID="lnkrefind" runat="server" Text="lnkrefind" />
+  <a href="javascript:fp_Move(-1)">Previous</a> <a href="javascript:fp_Move(1)">Next</a>
   <asp:Panel ID="pnlTabBox" runat="server"></asp:Panel>
   <asp:Panel ID="Tabs" runat="server"></asp:Panel>
   <asp:Panel ID="detailstab" runat="server"><a href="javascript:show_Page('ProjectDetails.aspx','detailstab')">Details</a></asp:Panel>

@@ -3,6 +3,7 @@
 <head id="Head1" runat="server"><title></title></head>
 <body>
 <form id="form1" runat="server">
+  <asp:ScriptManager runat="server" /><%-- without one, Mono drops what ScriptManager.RegisterStartupScript registers --%>
   <asp:TextBox ID="txtPhaseDetails" runat="server" />
   <asp:TextBox ID="txtBudgetHrs" runat="server" />
   <asp:CheckBox ID="chkCap" runat="server" />

@@ -3,6 +3,7 @@
 <head id="Head1" runat="server"><title></title></head>
 <body>
 <form runat="server">
+  <asp:ScriptManager runat="server" /><%-- without one, Mono drops what ScriptManager.RegisterStartupScript registers --%>
   <div id="Links" runat="server"></div>
   <asp:LinkButton ID="LnkDel" runat="server" Text="LnkDel" />
   <asp:Label ID="Label5" runat="server" />

@@ -3,6 +3,7 @@
 <head id="Head1" runat="server"><title></title></head>
 <body>
 <form id="form1" runat="server">
+  <asp:ScriptManager runat="server" /><%-- without one, Mono drops what ScriptManager.RegisterStartupScript registers --%>
   <asp:Image ID="imgDocColorInfo" runat="server" />
   <asp:DropDownList ID="ddrowsel" runat="server" />
   <asp:LinkButton ID="lnkSaveNode" runat="server" Text="lnkSaveNode" />

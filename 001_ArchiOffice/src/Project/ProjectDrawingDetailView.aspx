@@ -1,9 +1,12 @@
 <%@ Page AutoEventWireup="false" Inherits="ArchiOffice.ProjectDrawingDetailView" %>
 <%@ Register TagPrefix="uc" TagName="DateTimeRangeSelector" Src="~/DateTimeRangeSelector.ascx" %>
 <html>
-<head id="Head1" runat="server"><title></title></head>
+<head id="Head1" runat="server"><title></title>
+<script type="text/javascript">function RefreshbottomGrid(projectId) { var q = new URLSearchParams(location.search); document.getElementById('drawingFrame').src = 'ProjectDrawingDetail.aspx?Project_ID=' + encodeURIComponent(projectId) + '&drawingID=' + encodeURIComponent(q.get('drawingID') || '') + '&LogPage=' + encodeURIComponent(q.get('LogPage') || '') + '&createUserID=' + encodeURIComponent(q.get('createUserID') || ''); }</script>
+</head>
 <body>
 <form id="Form1" runat="server">
+  <asp:ScriptManager runat="server" /><%-- without one, Mono drops what ScriptManager.RegisterStartupScript registers --%>
   <asp:LinkButton ID="lnkNewDrwaing" runat="server" Text="lnkNewDrwaing" />
   <asp:LinkButton ID="LnkDel" runat="server" Text="LnkDel" />
   <asp:LinkButton ID="lnkcmd_mylist" runat="server" Text="lnkcmd_mylist" />
@@ -29,6 +32,7 @@
   <asp:HiddenField ID="hdndelall" runat="server" />
   <asp:HiddenField ID="hdnModule" runat="server" />
   <asp:HiddenField ID="hdnAOMode" runat="server" />
+  <iframe id="drawingFrame" name="drawingFrame" width="100%" height="500"></iframe>
 </form>
 </body>
 </html>

@@ -1,9 +1,12 @@
 <%@ Page AutoEventWireup="false" Inherits="ArchiOffice.ProjectRFIDetailView" %>
 <%@ Register TagPrefix="uc" TagName="DateTimeRangeSelector" Src="~/DateTimeRangeSelector.ascx" %>
 <html>
-<head id="Head1" runat="server"><title></title></head>
+<head id="Head1" runat="server"><title></title>
+<script type="text/javascript">function RefreshbottomGrid(projectId, rfiId) { var q = new URLSearchParams(location.search); document.getElementById('rfiFrame').src = 'ProjectRFIDetail.aspx?Project_ID=' + encodeURIComponent(projectId) + '&RFI_ID=' + encodeURIComponent(rfiId) + '&LogPage=' + encodeURIComponent(q.get('LogPage') || ''); }</script>
+</head>
 <body>
 <form id="TransactionDetailFrm" runat="server">
+  <asp:ScriptManager runat="server" /><%-- without one, Mono drops what ScriptManager.RegisterStartupScript registers --%>
   <asp:LinkButton ID="lnkNewRFI" runat="server" Text="lnkNewRFI" />
   <asp:LinkButton ID="LnkDel" runat="server" Text="LnkDel" />
   <asp:LinkButton ID="lnkcmd_mylist" runat="server" Text="lnkcmd_mylist" />
@@ -26,6 +29,7 @@
   <asp:HiddenField ID="hdn_RFIID" runat="server" />
   <asp:HiddenField ID="hdnModule" runat="server" />
   <asp:HiddenField ID="hdnAOMode" runat="server" />
+  <iframe id="rfiFrame" name="rfiFrame" width="100%" height="500"></iframe>
 </form>
 </body>
 </html>

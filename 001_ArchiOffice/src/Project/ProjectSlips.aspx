@@ -3,6 +3,7 @@
 <head id="Head1" runat="server"><title></title></head>
 <body>
 <form id="form1" runat="server">
+  <asp:ScriptManager runat="server" /><%-- without one, Mono drops what ScriptManager.RegisterStartupScript registers --%>
   <div id="Div_TopToolbar" runat="server"></div>
   <asp:Label ID="lblSlipType" runat="server" />
   <asp:RadioButton ID="radTime" runat="server" />

@@ -11,7 +11,7 @@
   <asp:RadioButton ID="radBasic" runat="server" />
   <asp:RadioButton ID="radAdditional" runat="server" />
   <asp:RadioButton ID="radBoth" runat="server" />
-  <asp:DropDownList ID="ddlrowsno" runat="server" />
+  <asp:DropDownList ID="ddlrowsno" runat="server" AutoPostBack="true"><asp:ListItem>25</asp:ListItem><asp:ListItem>50</asp:ListItem><asp:ListItem>100</asp:ListItem></asp:DropDownList>
   <uc:DateTimeRangeSelector ID="drsslip_date" runat="server" />
   <asp:DropDownList ID="ddInvStatus" runat="server" />
   <asp:DropDownList ID="ddlStatus" runat="server" />

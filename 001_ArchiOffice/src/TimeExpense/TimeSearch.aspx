@@ -8,8 +8,8 @@
   <asp:Label ID="Label7" runat="server" />
   <asp:Button ID="Button1" runat="server" Text="Button1" />
   <asp:Button ID="Button2" runat="server" Text="Button2" />
-  <asp:Panel ID="pnlmain" runat="server"></asp:Panel>
-  <asp:Panel ID="pnlcontrol" runat="server"></asp:Panel>
+  <asp:Panel ID="pnlmain" runat="server">
+  <asp:Panel ID="pnlcontrol" runat="server">
   <asp:Label ID="lblemployee" runat="server" />
   <asp:TextBox ID="txtclc_user_name_ft" runat="server" />
   <asp:CheckBox ID="chkbx_ActiveOnly" runat="server" />
@@ -74,10 +74,13 @@
   <asp:TextBox ID="txt_Invoice_Status" runat="server" />
   <asp:Label ID="lblinvno" runat="server" />
   <asp:TextBox ID="txtclc_invoice_number" runat="server" />
-  <asp:Panel ID="panel1" runat="server"></asp:Panel>
+  </asp:Panel>
+  <asp:Panel ID="panel1" runat="server">
   <asp:Button ID="btnextend" runat="server" Text="Extend" />
   <asp:Button ID="btnreduce" runat="server" Text="Reduce" />
   <asp:Button ID="btnsearch" runat="server" Text="Search" />
+  </asp:Panel>
+  </asp:Panel>
 </form>
 </body>
 </html>

@@ -19,7 +19,7 @@
       <asp:BoundColumn DataField="output_format" Visible="false" />
       <asp:ButtonColumn CommandName="Select" DataTextField="name" />
       <asp:BoundColumn DataField="name" Visible="false" />
-      <asp:BoundColumn DataField="IsCustom" Visible="false" />
+      <asp:TemplateColumn />
       <asp:ButtonColumn CommandName="Delete" Text="Delete" />
       <asp:BoundColumn DataField="parent_id" Visible="false" />
     </Columns>

@@ -44,7 +44,7 @@ INSERT INTO [security_privilege_category] ([security_privilege_category_id], [na
 GO
 INSERT INTO [event_type] ([event_type_id], [name], [sort_order]) VALUES ('00000001-0000-0000-0000-000000000000', N'Milestone', 1)
 GO
-INSERT INTO [event_type] ([event_type_id], [name], [sort_order]) VALUES ('00000002-0000-0000-0000-000000000000', N'Task', 2)
+INSERT INTO [event_type] ([event_type_id], [name], [sort_order]) VALUES ('00000002-0000-0000-0000-000000000000', N'To Do', 2)
 GO
 INSERT INTO [event_type] ([event_type_id], [name], [sort_order]) VALUES ('00000003-0000-0000-0000-000000000000', N'Appointment', 3)
 GO
@@ -109,6 +109,8 @@ GO
 INSERT INTO [value_lists_values] ([vl_values_id], [sort_order], [description], [ol_client_id], [vl_id]) VALUES ('6B2E9D41-7C3A-4F58-9E12-0A4D8C6F2B02', 2, '30', 1, 6)
 GO
 INSERT INTO [value_lists_values] ([vl_values_id], [sort_order], [description], [ol_client_id], [vl_id]) VALUES ('6B2E9D41-7C3A-4F58-9E12-0A4D8C6F2B03', 3, '60', 1, 6)
+GO
+INSERT INTO [value_lists_values] ([vl_values_id], [sort_order], [description], [ol_client_id], [vl_id]) VALUES ('0003D61B-0000-0000-0000-000000000000', 1, 'Pending', 1, 17)
 GO
 INSERT INTO [chart] ([chart_id], [chart_name]) VALUES ('1987C174-A270-481B-851C-950A984BC779', N'Realisation')
 GO
@@ -277,6 +279,13 @@ INSERT INTO [security_privilege] ([security_privilege_id], [security_privilege_c
 INSERT INTO [security_privilege] ([security_privilege_id], [security_privilege_category_id], [name], [code]) VALUES (NEWID(), '0000000A-0000-0000-0000-000000000000', N'View all', N'view_all')
 INSERT INTO [security_privilege] ([security_privilege_id], [security_privilege_category_id], [name], [code]) VALUES (NEWID(), '0000000A-0000-0000-0000-000000000000', N'View hours all', N'view_hours_all')
 INSERT INTO [security_privilege] ([security_privilege_id], [security_privilege_category_id], [name], [code]) VALUES (NEWID(), '0000000A-0000-0000-0000-000000000000', N'View values', N'view_values')
+INSERT INTO [security_privilege] ([security_privilege_id], [security_privilege_category_id], [name], [code]) VALUES (NEWID(), '0000000A-0000-0000-0000-000000000000', N'Edit charge status', N'edit_charge_status')
+INSERT INTO [security_privilege] ([security_privilege_id], [security_privilege_category_id], [name], [code]) VALUES (NEWID(), '0000000A-0000-0000-0000-000000000000', N'Edit expense cost', N'edit_expense_cost')
+INSERT INTO [security_privilege] ([security_privilege_id], [security_privilege_category_id], [name], [code]) VALUES (NEWID(), '0000000A-0000-0000-0000-000000000000', N'Edit expense rate', N'edit_expense_rate')
+INSERT INTO [security_privilege] ([security_privilege_id], [security_privilege_category_id], [name], [code]) VALUES (NEWID(), '0000000A-0000-0000-0000-000000000000', N'Edit time cost', N'edit_time_cost')
+INSERT INTO [security_privilege] ([security_privilege_id], [security_privilege_category_id], [name], [code]) VALUES (NEWID(), '0000000A-0000-0000-0000-000000000000', N'Edit time rate', N'edit_time_rate')
+INSERT INTO [security_privilege] ([security_privilege_id], [security_privilege_category_id], [name], [code]) VALUES (NEWID(), '0000000A-0000-0000-0000-000000000000', N'Mark paid out after approval or billing', N'mark_paid_out_after_AB')
+INSERT INTO [security_privilege] ([security_privilege_id], [security_privilege_category_id], [name], [code]) VALUES (NEWID(), '0000000A-0000-0000-0000-000000000000', N'Mark reimbursable after approval or billing', N'mark_reimbursable_after_AB')
 INSERT INTO [security_privilege] ([security_privilege_id], [security_privilege_category_id], [name], [code]) VALUES (NEWID(), '0000000C-0000-0000-0000-000000000000', N'Assign contacts', N'assign_contacts')
 INSERT INTO [security_privilege] ([security_privilege_id], [security_privilege_category_id], [name], [code]) VALUES (NEWID(), '0000000C-0000-0000-0000-000000000000', N'Assign docs', N'assign_docs')
 INSERT INTO [security_privilege] ([security_privilege_id], [security_privilege_category_id], [name], [code]) VALUES (NEWID(), '0000000C-0000-0000-0000-000000000000', N'Change status', N'change_status')
@@ -297,4 +306,11 @@ GO
 INSERT INTO [security_group_privilege] ([security_group_privilege_id], [security_group_id], [security_privilege_id], [is_allowed], [ol_client_id]) SELECT NEWID(), [security_group_id], [security_privilege_id], 1, 1 FROM [security_group] CROSS JOIN [security_privilege]
 GO
 INSERT INTO [user_security_privilege] ([user_security_privilege_id], [security_privilege_id], [is_allowed], [user_id], [ol_client_id], [is_custom]) SELECT NEWID(), [security_privilege_id], 1, [user_id], 1, NULL FROM [security_privilege] CROSS JOIN [user_table]
+GO
+-- The standard reports that 001's pages print by name (report.PrintReport): Note List (the notes list's
+-- print, filtered by NOTEID) and Time Card (the time sheet's print; its SPExeCommand takes the
+-- employee and week that the page puts in front of its WHERE condition). Their queries live in the master data file.
+INSERT INTO [report] ([report_id], [name], [base_table_name], [sql_query], [SPExeCommand], [flag_system], [IsCustom], [sort_order], [ol_client_id], [output_format]) VALUES ('00000040-0000-0000-0000-000000000000', N'Note List', N'note', N'SELECT CONVERT(nvarchar(36), note.note_id) AS NOTEID, note.create_date AS NOTEDATE, value_lists_values.description AS NOTETYPE, project.project_number AS PROJNO, project.project_name AS PROJNAME, contact.last_name AS CONLAST, contact.first_name AS CONFIRST, user_table.clc_user_name AS CREATEDBY, CONVERT(nvarchar(MAX), note.note_comment) AS NOTE FROM note LEFT JOIN note_project ON note_project.note_id = note.note_id LEFT JOIN project ON project.project_id = note_project.project_id LEFT JOIN note_contact ON note_contact.note_id = note.note_id LEFT JOIN contact ON contact.contact_id = note_contact.contact_id LEFT JOIN user_table ON user_table.user_id = note.created_by_id LEFT JOIN value_lists_values ON value_lists_values.vl_values_id = note.pref_note_type_id', NULL, 1, 0, 40, 1, N'PDF')
+GO
+INSERT INTO [report] ([report_id], [name], [base_table_name], [sql_query], [SPExeCommand], [flag_system], [IsCustom], [sort_order], [ol_client_id], [output_format]) VALUES ('00000041-0000-0000-0000-000000000000', N'Time Card', N'time_expense', N'SELECT te.slip_date AS SLIPDATE, te.slip_type_id AS SLIPTYPE, ut.clc_user_name AS EMPLOYEE, p.project_number AS PROJNO, p.project_name AS PROJNAME, pp.phase_name AS PHASE, jc.job_code_name AS SERVICETYPE, te.hours AS HOURS, te.bill_rate AS RATE, te.total AS TOTAL, CONVERT(nvarchar(MAX), te.description) AS DESCRIPTION FROM time_expense te LEFT JOIN user_table ut ON ut.user_id = te.user_id LEFT JOIN project p ON p.project_id = te.project_id LEFT JOIN project_phase pp ON pp.project_phase_id = te.phase_id LEFT JOIN project_job_code jc ON jc.project_job_code_id = te.job_code_id WHERE te.slip_type_id = 1', N'SELECT te.slip_date AS SLIPDATE, te.slip_type_id AS SLIPTYPE, ut.clc_user_name AS EMPLOYEE, p.project_number AS PROJNO, p.project_name AS PROJNAME, pp.phase_name AS PHASE, jc.job_code_name AS SERVICETYPE, te.hours AS HOURS, te.bill_rate AS RATE, te.total AS TOTAL, CONVERT(nvarchar(MAX), te.description) AS DESCRIPTION FROM time_expense te LEFT JOIN user_table ut ON ut.user_id = te.user_id LEFT JOIN project p ON p.project_id = te.project_id LEFT JOIN project_phase pp ON pp.project_phase_id = te.phase_id LEFT JOIN project_job_code jc ON jc.project_job_code_id = te.job_code_id WHERE te.slip_type_id = 1', 1, 0, 41, 1, N'PDF')
 GO
