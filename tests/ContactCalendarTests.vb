@@ -236,7 +236,7 @@ Public Class ContactCalendarTests
         Assert.Equal("false", SetActive(user, Guid.NewGuid(), False))
     End Sub
 
-    <Fact(Skip:="the SQL Server stand-in lacks uniqueidentifier = nvarchar comparisons (the list's phone column compares contact_id with CONVERT(varchar, contact_id))")>
+    <Fact>
     Public Sub ContactFoundInTheListIsAssignedToANote()
         Dim name = Tag("Findme")
         Dim id = NewContact(name)
@@ -342,7 +342,7 @@ Public Class ContactCalendarTests
         Assert.Equal(0, Count("SELECT COUNT(*) FROM event_recurrence WHERE event_recurrence_id = (SELECT event_recurrence_id FROM event WHERE event_id = @p0)", ids(0)))
     End Sub
 
-    <Fact(Skip:="the SQL Server stand-in lacks uniqueidentifier = nvarchar comparisons (the filter lists join event_attendee.contact_id to contact.contact_id)")>
+    <Fact>
     Public Sub EventListFiltersByType()
         Dim name = Tag("Filtered")
         NewSeries(name, 1)
