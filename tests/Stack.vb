@@ -60,6 +60,11 @@ Public Class WebUser
     ''' </summary>
     Private Shared ReadOnly Sessions As New Dictionary(Of String, String)
 
+    Shared Sub New()
+        ' Mono's HttpClient goes through ServicePointManager, which allows 2 connections to a host
+        ServicePointManager.DefaultConnectionLimit = 100
+    End Sub
+
     Public Sub New()
         _client = New HttpClient(New HttpClientHandler With {.CookieContainer = _cookies, .AllowAutoRedirect = True})
         _client.Timeout = TimeSpan.FromSeconds(90)
@@ -107,6 +112,7 @@ Public Class WebUser
     Private Function Take(response As HttpResponseMessage) As String
         Url = response.RequestMessage.RequestUri
         Html = response.Content.ReadAsStringAsync().Result
+        response.Dispose()
         Return Html
     End Function
 End Class
