@@ -50,7 +50,7 @@ static class MakeDatabase
             cmd.Parameters.AddWithValue("@invoices", Path.Combine(args[5], "Invoices"));
             cmd.ExecuteNonQuery();
         }
-        foreach (var folder in new[] { "Templates2016", "Invoices" })
+        foreach (var folder in new[] { "Templates2016", "Invoices", Path.Combine("Storage", "Templates") })
             Directory.CreateDirectory(Path.Combine(args[5], folder));
         Console.WriteLine("database " + db.gs_DatabaseName + " made");
         return 0;
