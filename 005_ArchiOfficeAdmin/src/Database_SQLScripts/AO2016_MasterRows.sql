@@ -104,6 +104,9 @@ INSERT INTO [value_lists_values] ([vl_values_id], [sort_order], [description], [
 GO
 INSERT INTO [value_lists_values] ([vl_values_id], [sort_order], [description], [ol_client_id], [vl_id]) VALUES ('E3B0A6C2-1F4D-4B7A-9C58-0D2E6F8A4B12', 2, 'Closed', 1, 27)
 GO
+-- the phone number format the system formats page restores as its default
+INSERT INTO [value_lists_values] ([vl_values_id], [sort_order], [description], [ol_client_id], [vl_id]) VALUES ('5A7C1E93-2B64-4D08-8F31-9C2E7A4B6D21', 1, '(###) ###-####', 1, 21)
+GO
 INSERT INTO [value_lists_values] ([vl_values_id], [sort_order], [description], [ol_client_id], [vl_id]) VALUES ('6B2E9D41-7C3A-4F58-9E12-0A4D8C6F2B01', 1, '15', 1, 6)
 GO
 INSERT INTO [value_lists_values] ([vl_values_id], [sort_order], [description], [ol_client_id], [vl_id]) VALUES ('6B2E9D41-7C3A-4F58-9E12-0A4D8C6F2B02', 2, '30', 1, 6)
