@@ -16,17 +16,6 @@ Public Class ContactCalendarTests
 
     ' ---- test data, put in through the SQL Server stand-in ----
 
-    Private Shared Function Exec(sql As String, ParamArray values() As Object) As Object
-        Using cn As New SqlConnection(Stack.ConnectionString())
-            cn.Open()
-            Dim cmd As New SqlCommand(sql, cn)
-            For i = 0 To values.Length - 1
-                cmd.Parameters.AddWithValue("@p" & i, values(i))
-            Next
-            Return cmd.ExecuteScalar()
-        End Using
-    End Function
-
     Private Shared Function Count(sql As String, ParamArray values() As Object) As Integer
         Return CInt(Exec(sql, values))
     End Function

@@ -8,17 +8,6 @@ Imports System.Text.RegularExpressions
 ''' </summary>
 Public Class ProjectTests
 
-    Private Shared Function Exec(sql As String, ParamArray values() As Object) As Object
-        Using cn As New SqlConnection(Stack.ConnectionString())
-            cn.Open()
-            Dim cmd As New SqlCommand(sql, cn)
-            For i = 0 To values.Length - 1
-                cmd.Parameters.AddWithValue("@p" & i, values(i))
-            Next
-            Return cmd.ExecuteScalar()
-        End Using
-    End Function
-
     ''' <summary>A client and an active billable project of it; returns the project id.</summary>
     Private Shared Function NewProject(number As String) As Guid
         Dim contactId = Guid.NewGuid(), projectId = Guid.NewGuid()

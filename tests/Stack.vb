@@ -33,6 +33,18 @@ Public Module Stack
         End Using
     End Function
 
+    ''' <summary>Runs a statement on AO2016 with its values as parameters @p0, @p1, ...; the first column of the first row.</summary>
+    Public Function Exec(sql As String, ParamArray values() As Object) As Object
+        Using cn As New SqlConnection(ConnectionString())
+            cn.Open()
+            Dim cmd As New SqlCommand(sql, cn)
+            For i = 0 To values.Length - 1
+                cmd.Parameters.AddWithValue("@p" & i, values(i))
+            Next
+            Return cmd.ExecuteScalar()
+        End Using
+    End Function
+
     Private Function FindRoot() As String
         Dim d = AppDomain.CurrentDomain.BaseDirectory
         While d IsNot Nothing AndAlso Not File.Exists(Path.Combine(d, "AO.sln"))

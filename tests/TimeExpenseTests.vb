@@ -18,17 +18,6 @@ Public Class TimeExpenseTests
         Public Tag As String = "te" & Guid.NewGuid().ToString("N").Substring(0, 8)
     End Class
 
-    Private Shared Function Exec(sql As String, ParamArray values As Object()) As Object
-        Using cn As New SqlConnection(Stack.ConnectionString())
-            cn.Open()
-            Dim cmd As New SqlCommand(sql, cn)
-            For i = 0 To values.Length - 1
-                cmd.Parameters.AddWithValue("@p" & i, values(i))
-            Next
-            Return cmd.ExecuteScalar()
-        End Using
-    End Function
-
     ''' <summary>A project (slips need approval when approval is True) with the member on its team,
     ''' a phase, a job code, an expense code and two tax rates of 5 % and 10 %; Admin approves slips.</summary>
     Private Shared Function MakeTeam(Optional adminApproves As Boolean = True) As Team
