@@ -22,9 +22,9 @@ Public Class PreferencesTests
             user.Post(New Dictionary(Of String, String) From {{"DropDownList1", PhoneFormats}, {row & "txtDescription", value}, {row & "hdnRowChanged", "RowChanged"}, {"__EVENTTARGET", "lnkSave"}})
 
             Assert.Contains(value, user.Html)
-            Assert.Equal(1, CInt(Query("SELECT COUNT(*) FROM value_lists_values WHERE vl_id = 21 AND description = @v", "@v", value)))
+            Assert.Equal(1, CInt(Exec("SELECT COUNT(*) FROM value_lists_values WHERE vl_id = 21 AND description = @p0", value)))
         Finally
-            Query("DELETE FROM value_lists_values WHERE vl_id = 21 AND (description = @v OR description = '' OR description IS NULL)", "@v", value)
+            Exec("DELETE FROM value_lists_values WHERE vl_id = 21 AND (description = @p0 OR description = '' OR description IS NULL)", value)
         End Try
     End Sub
 
@@ -32,7 +32,7 @@ Public Class PreferencesTests
     Public Sub DateFormatIsAppliedOnTheUsersHRPage()
         Dim name = "HR " & Unique()
         Dim id = NewUser(name, "hr" & Unique(), "pw")
-        Query("UPDATE user_hr SET start_date = '2025-03-04' WHERE user_id = @id", "@id", id)
+        Exec("UPDATE user_hr SET start_date = '2025-03-04' WHERE user_id = @p0", id)
         Try
             Dim user = Admin()
             SaveDateFormat(user, "dd/MM/yyyy")
@@ -41,13 +41,13 @@ Public Class PreferencesTests
             SaveDateFormat(user, "MM/dd/yyyy")
             Assert.Equal("03/04/2025", StartDateOf(user, name))
         Finally
-            Query("UPDATE preferences_locale SET date_format = 'MM/dd/yyyy'")
+            Exec("UPDATE preferences_locale SET date_format = 'MM/dd/yyyy'")
         End Try
     End Sub
 
     <Fact>
     Public Sub SavesBillingDefaults()
-        Dim before = Query("SELECT invoice_number FROM invoice_defaults WHERE ol_client_id = 1")
+        Dim before = Exec("SELECT invoice_number FROM invoice_defaults WHERE ol_client_id = 1")
         Dim number = CStr(1000 + New Random().Next(1, 8999))
         Dim user = Admin()
         user.Get("/Preference/BillingDefaults.aspx")
@@ -56,10 +56,10 @@ Public Class PreferencesTests
             user.Post(New Dictionary(Of String, String) From {{"txtInvNo", number}, {"ddPaymentTerms", terms}, {"ddExpenseMarkup", "1"}, {"ddBillingPeriod", "Monthly"}, {"optShowProjectBalance", "optShowProjectBalance"}, {"__EVENTTARGET", "lnkSave"}})
 
             Assert.Contains("value=""" & number & """", user.Html)
-            Assert.Equal(number, Query("SELECT invoice_number FROM invoice_defaults WHERE ol_client_id = 1"))
-            Assert.Equal(terms, Query("SELECT payment_terms_days FROM invoice_defaults WHERE ol_client_id = 1").ToString)
+            Assert.Equal(number, Exec("SELECT invoice_number FROM invoice_defaults WHERE ol_client_id = 1"))
+            Assert.Equal(terms, Exec("SELECT payment_terms_days FROM invoice_defaults WHERE ol_client_id = 1").ToString)
         Finally
-            Query("UPDATE invoice_defaults SET invoice_number = @n, payment_terms_days = NULL, expense_markup_use_percent = NULL, billing_period_timespan = NULL, expense_markup = NULL, timer_round_to_minutes = NULL, billing_eff_target_prcnt = NULL, pref_invoice_output = NULL WHERE ol_client_id = 1", "@n", before)
+            Exec("UPDATE invoice_defaults SET invoice_number = @p0, payment_terms_days = NULL, expense_markup_use_percent = NULL, billing_period_timespan = NULL, expense_markup = NULL, timer_round_to_minutes = NULL, billing_eff_target_prcnt = NULL, pref_invoice_output = NULL WHERE ol_client_id = 1", before)
         End Try
     End Sub
 
@@ -74,9 +74,9 @@ Public Class PreferencesTests
             user.Post(New Dictionary(Of String, String) From {{row & "txtname", name}, {row & "txtPrice", "0.65"}, {row & "txtQuantity", "10"}, {row & "chkEmpReimb", "on"}, {row & "hdnRowChanged", "RowChanged"}, {"__EVENTTARGET", "lnkSave"}})
 
             Assert.Contains(name, user.Html)
-            Assert.Equal("10|1|expense", Query("SELECT CAST(default_quantity AS varchar(10)) + '|' + CAST(emp_reimbursable AS varchar(10)) + '|' + account_type FROM account_code WHERE name = @n", "@n", name))
+            Assert.Equal("10|1|expense", Exec("SELECT CAST(default_quantity AS varchar(10)) + '|' + CAST(emp_reimbursable AS varchar(10)) + '|' + account_type FROM account_code WHERE name = @p0", name))
         Finally
-            Query("DELETE FROM account_code WHERE account_type = 'expense' AND (name = @n OR name = '')", "@n", name)
+            Exec("DELETE FROM account_code WHERE account_type = 'expense' AND (name = @p0 OR name = '')", name)
         End Try
     End Sub
 
@@ -92,7 +92,7 @@ Public Class PreferencesTests
         user.Post(New Dictionary(Of String, String) From {{"ddType", SystemCategory}, {RowPrefix(user.Html, "gridPrivilege", ">Accounting<") & "chkAllowed", "on"}, {"__EVENTTARGET", "lnkSave"}})
 
         Assert.Contains("Privileges: " & name, user.Html)
-        Assert.Equal("Accounting", Query("SELECT p.name FROM security_group g JOIN security_group_privilege gp ON gp.security_group_id = g.security_group_id JOIN security_privilege p ON p.security_privilege_id = gp.security_privilege_id WHERE g.name = @n AND gp.is_allowed = 1", "@n", name))
+        Assert.Equal("Accounting", Exec("SELECT p.name FROM security_group g JOIN security_group_privilege gp ON gp.security_group_id = g.security_group_id JOIN security_privilege p ON p.security_privilege_id = gp.security_privilege_id WHERE g.name = @p0 AND gp.is_allowed = 1", name))
     End Sub
 
     <Fact>
@@ -103,21 +103,21 @@ Public Class PreferencesTests
         admin.Get("/Preference/UsersDetails.aspx")
         admin.Post(New Dictionary(Of String, String) From {{"hdnUserDetails", name & "^UT^" & logon & "^pw 15"}}, button:="btnDone")
         Assert.Contains(name, admin.Html)
-        Assert.Equal("pw 15", Query("SELECT user_password FROM user_table WHERE user_logon = @l", "@l", logon))
+        Assert.Equal("pw 15", Exec("SELECT user_password FROM user_table WHERE user_logon = @p0", logon))
 
         ' HR frame: the user is licensed
         admin.Get("/Preference/UsersHR.aspx")
         admin.Post(New Dictionary(Of String, String) From {{"__EVENTTARGET", RowTargets(admin.Html, name)(0)}})
         Dim row = RowPrefix(admin.Html, "gridUser", name)
         admin.Post(New Dictionary(Of String, String) From {{row & "chkLicensed", "on"}, {row & "hdnRowChanged", "RowChanged"}, {"hdngridUserUpdated", "True"}}, imageButton:="cmdSave")
-        Assert.Equal("1", Query("SELECT CAST(is_licensed AS varchar(5)) FROM user_table WHERE user_logon = @l", "@l", logon))
+        Assert.Equal("1", Exec("SELECT CAST(is_licensed AS varchar(5)) FROM user_table WHERE user_logon = @p0", logon))
 
         ' Security frame: the System privilege "Preferences" taken away
         admin.Get("/Preference/UsersSecurity.aspx")
         admin.Post(New Dictionary(Of String, String) From {{"__EVENTTARGET", RowTargets(admin.Html, name)(0)}})
         admin.Post(New Dictionary(Of String, String) From {{"ddType", SystemCategory}, {"__EVENTTARGET", "ddType"}})
         admin.Post(New Dictionary(Of String, String) From {{"ddType", SystemCategory}, {RowPrefix(admin.Html, "gridPrivilege", ">Accounting<") & "chkAllowed", "on"}, {"__EVENTTARGET", "lnkSave"}})
-        Assert.Equal("0", Query("SELECT CAST(usp.is_allowed AS varchar(5)) FROM user_security_privilege usp JOIN security_privilege p ON p.security_privilege_id = usp.security_privilege_id JOIN user_table u ON u.user_id = usp.user_id WHERE u.user_logon = @l AND p.name = 'Preferences'", "@l", logon))
+        Assert.Equal("0", Exec("SELECT CAST(usp.is_allowed AS varchar(5)) FROM user_security_privilege usp JOIN security_privilege p ON p.security_privilege_id = usp.security_privilege_id JOIN user_table u ON u.user_id = usp.user_id WHERE u.user_logon = @p0 AND p.name = 'Preferences'", logon))
 
         Dim newUser As New WebUser()
         newUser.LogIn(logon, "pw 15")
@@ -140,7 +140,230 @@ Public Class PreferencesTests
         user.Post(New Dictionary(Of String, String) From {{"hdnUserDetails", "Other " & Unique() & "^OT^" & logon & "^pw"}}, button:="btnDone")
 
         Assert.Contains("The user login " & logon & " is already in use with another user account.", WebUtility.HtmlDecode(Regex.Unescape(user.Html)))
-        Assert.Equal(1, CInt(Query("SELECT COUNT(*) FROM user_table WHERE user_logon = @l", "@l", logon)))
+        Assert.Equal(1, CInt(Exec("SELECT COUNT(*) FROM user_table WHERE user_logon = @p0", logon)))
+    End Sub
+
+    <Fact>
+    Public Sub AddsPhaseAndJobCodeTemplatesAndAssignsTheCodeToThePhase()
+        Dim name = Unique()
+        Dim user = Admin()
+        Try
+            AddPhase(user, "Phase " & name)
+            user.Post(New Dictionary(Of String, String) From {{"__EVENTTARGET", "linkAddMainJobcode"}})
+            user.Post(New Dictionary(Of String, String) From {{"txtJobCodeDetails", "Code " & name}, {"txtBillRate", "85"}, {"__EVENTTARGET", "lnkbtnSaveJobcodes"}})
+            Dim box = Regex.Match(user.Html, "name=""(treeviewJobCodes_cs_\d+)"" type=""checkbox"" /><a[^>]*>Code " & name & "<").Groups(1).Value
+            user.Post(New Dictionary(Of String, String) From {{box, "on"}})
+
+            Assert.Contains(">Phase " & name & "<", user.Html)
+            Assert.Contains("name=""" & box & """ type=""checkbox"" checked=""checked""", user.Html)
+            Assert.Equal("Code " & name, Exec("SELECT j.description FROM pref_phases_job_codes x JOIN pref_phases p ON p.pref_phase_id = x.pref_phase_id JOIN pref_job_codes j ON j.pref_job_code_id = x.pref_job_code_id WHERE p.description = @p0 AND j.bill_rate = 85", "Phase " & name))
+        Finally
+            Exec("DELETE FROM pref_phases_job_codes WHERE pref_phase_id IN (SELECT pref_phase_id FROM pref_phases WHERE description = @p0)", "Phase " & name)
+            Exec("DELETE FROM pref_phases WHERE description = @p0", "Phase " & name)
+            Exec("DELETE FROM pref_job_codes WHERE description = @p0", "Code " & name)
+        End Try
+    End Sub
+
+    <Fact>
+    Public Sub AddsAChecklistTaskTemplateToAPhase()
+        Dim name = Unique()
+        Dim user = Admin()
+        Try
+            AddPhase(user, "Phase " & name)
+            user.Get("/Preference/ProjectTasks.aspx?ID=1")
+            Dim phase = Regex.Match(user.Html, "__doPostBack\(&#39;tvPhase&#39;,&#39;([^&]*)&#39;\)""[^>]*>Phase " & name & "<").Groups(1).Value
+            user.Post(New Dictionary(Of String, String) From {{"__EVENTTARGET", "tvPhase"}, {"__EVENTARGUMENT", phase}})
+            Dim addType = Regex.Match(user.Html, "value=""([^""]*)"">ADD TASK TYPE<").Groups(1).Value
+            user.Post(New Dictionary(Of String, String) From {{"ddTaskType", addType}, {"txtTaskTypeDesc", "Type " & name}}, button:="btnOK")
+            Dim type = Regex.Match(user.Html, "value=""([^""]*)"">Type " & name & "<").Groups(1).Value
+            user.Post(New Dictionary(Of String, String) From {{"ddTaskType", type}, {"__EVENTTARGET", "cmdAddRoot"}})
+            user.Post(New Dictionary(Of String, String) From {{"ddTaskType", type}, {"txtTask", "Task " & name}, {"txtHours", "5"}, {"__EVENTTARGET", "lnkSave"}})
+
+            Assert.Contains(">Task " & name & "<", user.Html)
+            Assert.Equal(1, CInt(Exec("SELECT COUNT(*) FROM pref_task t JOIN pref_task_type tt ON tt.pref_task_type_id = t.pref_task_type_id JOIN pref_phases p ON p.pref_phase_id = tt.pref_phase_id WHERE t.description = @p0 AND t.budget_hours = 5 AND tt.description = @p1 AND p.description = @p2", "Task " & name, "Type " & name, "Phase " & name)))
+        Finally
+            Exec("DELETE FROM pref_task WHERE pref_task_type_id IN (SELECT pref_task_type_id FROM pref_task_type WHERE description = @p0)", "Type " & name)
+            Exec("DELETE FROM pref_task_type WHERE description = @p0", "Type " & name)
+            Exec("DELETE FROM pref_phases WHERE description = @p0", "Phase " & name)
+        End Try
+    End Sub
+
+    <Fact>
+    Public Sub AddsAProjectTeamWithAMemberOnlyOnce()
+        Dim team = "Team " & Unique()
+        Dim member = "Member " & Unique()
+        Dim memberId = NewUser(member, "m" & Unique(), "pw")
+        Dim user = Admin()
+        Try
+            user.Get("/Preference/ProjectTeams.aspx")
+            user.Post(New Dictionary(Of String, String), imageButton:="btnAddRecordTeam")
+            Dim row = EmptyTextBox(user.Html, "txtname").Replace("txtname", "")
+            user.Post(New Dictionary(Of String, String) From {{row & "txtname", team}, {row & "hdnRowChanged", "RowChanged"}, {"__EVENTTARGET", "lnkSave"}})
+            user.Post(New Dictionary(Of String, String) From {{"__EVENTTARGET", RowTargets(user.Html, team)(0)}})
+            For Each billRate In {"120", "90"}
+                user.Post(New Dictionary(Of String, String) From {{"__EVENTTARGET", "lnkbtnAdd"}})
+                row = EmptyTextBox(user.Html, "txtMember").Replace("txtMember", "")
+                user.Post(New Dictionary(Of String, String) From {{row & "txtMember", member}, {row & "HiddenMember", memberId}, {row & "txtBillRate", billRate}, {row & "chkActive", "on"}, {row & "hdnRowChanged", "RowChanged"}, {"__EVENTTARGET", "lnkSave"}})
+            Next
+
+            ' the second time the code refuses the same user
+            Assert.Contains("User is already added", user.Html)
+            Assert.Equal(1, CInt(Exec("SELECT COUNT(*) FROM pref_project_team t JOIN pref_project_team_member m ON m.pref_project_team_id = t.pref_project_team_id WHERE t.description = @p0 AND m.user_id = @p1 AND m.billing_rate = 120 AND m.flag_active = 1", team, Guid.Parse(memberId))))
+        Finally
+            Exec("DELETE FROM pref_project_team_member WHERE pref_project_team_id IN (SELECT pref_project_team_id FROM pref_project_team WHERE description = @p0)", team)
+            Exec("DELETE FROM pref_project_team WHERE description = @p0", team)
+        End Try
+    End Sub
+
+    <Fact>
+    Public Sub AddsADocumentTemplateFolder()
+        Dim name = "Folder " & Unique()
+        Dim user = Admin()
+        user.Get("/Preference/DocumentsTemplate.aspx")
+        user.Post(New Dictionary(Of String, String) From {{"hdnNewFolder", name}}, imageButton:="cmdAddRoot")
+        Dim folder = CStr(Exec("SELECT file_unc_path FROM pref_document_template WHERE file_title = @p0", name)).Replace("\", "/")
+        Try
+            Assert.Contains(">" & name & "<", user.Html)
+            Assert.True(Directory.Exists(folder))
+        Finally
+            Exec("DELETE FROM pref_document_template WHERE file_title = @p0", name)
+            Directory.Delete(folder)
+        End Try
+    End Sub
+
+    <Fact>
+    Public Sub AWorkgroupsReportRightsPassToItsUserWhoseOwnCanDiffer()
+        Dim name = Unique()
+        Dim report = Guid.NewGuid()
+        Exec("INSERT INTO report_category (report_category_id, name) VALUES (@p0, @p1)", "C" & name, "Category " & name)
+        Exec("INSERT INTO report (report_id, name, report_category_id, ol_client_id) VALUES (@p0, @p1, @p2, 1)", report, "Report " & name, "C" & name)
+        Dim userId = NewUser("Rights " & name, "r" & name, "pw")
+        Dim user = Admin()
+        Try
+            ' a new workgroup allowed the report
+            user.Get("/Preference/WorkGroupReports.aspx")
+            user.Post(New Dictionary(Of String, String), imageButton:="btnAddRecord")
+            Dim row = EmptyTextBox(user.Html, "txtname").Replace("txtname", "")
+            user.Post(New Dictionary(Of String, String) From {{row & "txtname", "Group " & name}, {row & "hdnRowChanged", "RowChanged"}, {"ddType", "C" & name}, {"__EVENTTARGET", "ddType"}})
+            user.Post(New Dictionary(Of String, String) From {{"ddType", "C" & name}, {RowPrefix(user.Html, "gridReport", "Report " & name) & "chkAllowed", "on"}, {"__EVENTTARGET", "lnkSave"}})
+            Dim group = Exec("SELECT security_group_id FROM security_group WHERE name = @p0", "Group " & name).ToString
+
+            ' the user put in that workgroup gets the report, then loses it alone
+            user.Get("/Preference/UsersReports.aspx")
+            user.Post(New Dictionary(Of String, String) From {{"__EVENTTARGET", RowTargets(user.Html, "Rights " & name)(0)}})
+            row = RowPrefix(user.Html, "gridUser", "Rights " & name)
+            user.Post(New Dictionary(Of String, String) From {{row & "ddGroup", group}, {row & "hdnRowChanged", "RowChanged"}, {"hdngridUserUpdated", "True"}, {"ddType", "C" & name}, {"__EVENTTARGET", "lnkSave"}})
+            Assert.Contains("checked=""checked""", RowHtml(user.Html, "Report " & name))
+            user.Post(New Dictionary(Of String, String) From {{"ddType", "C" & name}, {"__EVENTTARGET", "lnkSave"}})
+
+            Assert.Contains("Custom security settings based on Security Workgroup: Group " & name, user.Html)
+            Assert.Equal("0|1", Exec("SELECT CAST(is_allowed AS varchar(5)) + '|' + CAST(is_custom AS varchar(5)) FROM user_security_report WHERE user_id = @p0 AND report_id = @p1", Guid.Parse(userId), report))
+            Assert.Equal(1, CInt(Exec("SELECT is_allowed FROM security_group_report WHERE security_group_id = @p0 AND report_id = @p1", Guid.Parse(group), report)))
+        Finally
+            Exec("DELETE FROM user_security_report WHERE report_id = @p0", report)
+            Exec("DELETE FROM security_group_report WHERE report_id = @p0", report)
+            Exec("DELETE FROM report WHERE report_id = @p0", report)
+            Exec("DELETE FROM report_category WHERE report_category_id = @p0", "C" & name)
+        End Try
+    End Sub
+
+    <Fact>
+    Public Sub SavesAUsersOtherOptions()
+        Dim name = "Options " & Unique()
+        Dim id = NewUser(name, "o" & Unique(), "pw")
+        ' the save also sets the signed-in user's time zone: GMT leaves Admin's times as they are
+        Dim zone = "TimeZone_" & AdminId()
+        Dim before = Exec("SELECT ParamValue FROM AOSTable WHERE ParamName = @p0", zone)
+        Dim user = OnUserRow("/Preference/UsersOtherOptions.aspx", name)
+        Try
+            user.Post(New Dictionary(Of String, String) From {{"ddCalendarView", "Monthly"}, {"txtTodoLookAhead", "14"}, {"chkUseSkype", "on"}, {"ddMapWebsite", Guid.Empty.ToString()}, {"ddlTimeZones", "Africa/Abidjan"}, {"__EVENTTARGET", "lnkSave"}})
+
+            Assert.Contains("selected=""selected"" value=""Monthly""", user.Html)
+            Assert.Equal(1, CInt(Exec("SELECT COUNT(*) FROM user_table WHERE user_id = @p0 AND calendar_view = 'Monthly' AND todo_look_ahead = 14 AND skype_default_option = 1", Guid.Parse(id))))
+        Finally
+            RestoreSetting(zone, before)
+        End Try
+    End Sub
+
+    <Fact>
+    Public Sub SavesUserDefaultsThatANewUserTakes()
+        Dim keys = {"UsersForUpdatePatchNotification", AdminId() & "_EventNotificationMinutes", AdminId() & "_EventNotificationOff"}
+        Dim settings = keys.Select(Function(k) Exec("SELECT ParamValue FROM AOSTable WHERE ParamName = @p0", k)).ToList()
+        Dim rates = Exec("SELECT CAST(charge_rate AS varchar(20)) + '|' + CAST(cost_rate AS varchar(20)) + '|' + CAST(use_skype AS varchar(5)) FROM preferences_user_defaults WHERE ol_client_id = 1")
+        Dim user = Admin()
+        Try
+            user.Get("/Preference/UsersDefaults.aspx")
+            user.Post(New Dictionary(Of String, String) From {{"txtChargeRate", "95"}, {"txtCostRate", "40"}, {"txtEventNotify", "15"}, {"__EVENTTARGET", "lnkSave"}})
+            Assert.Contains("value=""$95.00""", user.Html)
+
+            Dim id = NewUser("Defaults " & Unique(), "df" & Unique(), "pw")
+            Assert.Equal(1, CInt(Exec("SELECT COUNT(*) FROM user_hr WHERE user_id = @p0 AND bill_rate = 95 AND cost_rate = 40", Guid.Parse(id))))
+        Finally
+            If rates Is Nothing Then
+                Exec("DELETE FROM preferences_user_defaults WHERE ol_client_id = 1")
+            Else
+                Dim old = CStr(rates).Split("|"c)
+                Exec("UPDATE preferences_user_defaults SET charge_rate = @p0, cost_rate = @p1, use_skype = @p2 WHERE ol_client_id = 1", CDbl(old(0)), CDbl(old(1)), CInt(old(2)))
+            End If
+            For i = 0 To keys.Length - 1
+                RestoreSetting(keys(i), settings(i))
+            Next
+        End Try
+    End Sub
+
+    <Fact>
+    Public Sub SavesAUsersTimeAndExpenseOptions()
+        Dim name = "TE " & Unique()
+        Dim id = NewUser(name, "te" & Unique(), "pw")
+        Dim user = OnUserRow("/Preference/UsersTimeExpense.aspx", name)
+
+        user.Post(New Dictionary(Of String, String) From {{"ddDate", "Previous Record"}, {"ddProject", "Previous Record"}, {"ddEmployee", "Current User"}, {"ddType", "Expense"}, {"txtMonHours", "7"}, {"txtChargeRate", "$110.00"}, {"ProjectFormat", "rdNumber"}, {"__EVENTTARGET", "lnkSave"}})
+
+        Assert.Contains("selected=""selected"" value=""Expense""", user.Html)
+        Assert.Equal(1, CInt(Exec("SELECT COUNT(*) FROM user_hr WHERE user_id = @p0 AND time_expense_slip_date_option = 'Previous Record' AND time_expense_slip_proj_option = 'Previous Record' AND time_expense_slip_type_option = 'Expense' AND req_hours2 = 7 AND bill_rate = 110", Guid.Parse(id))))
+        Assert.Equal(2, CInt(Exec("SELECT time_project_vl_format FROM user_table WHERE user_id = @p0", Guid.Parse(id))))
+    End Sub
+
+    <Fact>
+    Public Sub SavesAUsersHomeScreenAndChartCategory()
+        Dim name = "Home " & Unique()
+        Dim id = NewUser(name, "h" & Unique(), "pw")
+        Dim category = "Chart " & Unique()
+        Dim user = OnUserRow("/Preference/UsersDashboards.aspx", name)
+        Try
+            Dim invoicing = Regex.Match(user.Html, "value=""([^""]*)"">\*Invoicing<").Groups(1).Value
+            user.Post(New Dictionary(Of String, String) From {{"ddHomeDefault", invoicing}, {"__EVENTTARGET", "cmdSaveHomeDefault"}})
+            Assert.Contains("Information saved successfully.", user.Html)
+
+            Dim footer = Regex.Match(user.Html, "name=""(gridChartCategory\$ctl\d+\$)txtFooterChartCategory""").Groups(1).Value
+            user.Post(New Dictionary(Of String, String) From {{footer & "txtFooterChartCategory", category}, {"__EVENTTARGET", footer & "ctl00"}})
+            Dim row = RowPrefix(user.Html, "gridChartCategory", category)
+            user.Post(New Dictionary(Of String, String) From {{row & "txtChartCategory", category}, {row & "chkActive", "on"}, {"__EVENTTARGET", RowTargets(user.Html, category).Last()}})
+
+            Assert.Contains("checked=""checked""", RowHtml(user.Html, category))
+            Assert.Equal("Invoicing", Exec("SELECT h.home_name FROM user_table u JOIN home h ON h.home_id = u.home_screen_id WHERE u.user_id = @p0", Guid.Parse(id)))
+            Assert.Equal(1, CInt(Exec("SELECT COUNT(*) FROM chart_categories c JOIN user_chart_categories u ON u.chart_category_id = c.chart_category_id WHERE c.name = @p0 AND u.user_id = @p1", category, Guid.Parse(id))))
+        Finally
+            Exec("DELETE FROM user_chart_categories WHERE chart_category_id IN (SELECT chart_category_id FROM chart_categories WHERE name = @p0)", category)
+            Exec("DELETE FROM chart_categories WHERE name = @p0", category)
+        End Try
+    End Sub
+
+    <Fact>
+    Public Sub AssignsAContactToAUserAndComesBackToThePreferences()
+        Dim name = "Assign " & Unique()
+        Dim id = NewUser(name, "a" & Unique(), "pw")
+        ' each user comes with a contact of the same name: this one is given to the first user
+        Dim contact = "Contact " & Unique()
+        NewUser(contact, "c" & Unique(), "pw")
+        Dim user = OnUserRow("/Preference/UsersDetails.aspx", name)
+
+        user.Post(New Dictionary(Of String, String) From {{"__EVENTTARGET", "lnkAssignContact"}})
+        user.Post(New Dictionary(Of String, String) From {{"txtFinder", contact}}, imageButton:="cmdFind")
+        user.Post(New Dictionary(Of String, String), imageButton:=RowPrefix(user.Html, "gridContacts", contact) & "cmdAssign")
+
+        Assert.Equal("/Preference/Preference.aspx", user.Url.AbsolutePath)
+        Assert.Equal(contact, Exec("SELECT c.contact_name FROM user_table u JOIN contact c ON c.contact_id = u.contact_id WHERE u.user_id = @p0", Guid.Parse(id)))
     End Sub
 
     ' ---- helpers ----
@@ -165,8 +388,36 @@ Public Class PreferencesTests
         Dim user = Admin()
         user.Get("/Preference/UsersDetails.aspx")
         user.Post(New Dictionary(Of String, String) From {{"hdnUserDetails", name & "^XX^" & logon & "^" & password}}, button:="btnDone")
-        Return Query("SELECT user_id FROM user_table WHERE user_logon = @l", "@l", logon).ToString
+        Return Exec("SELECT user_id FROM user_table WHERE user_logon = @p0", logon).ToString
     End Function
+
+    Private Shared Function AdminId() As String
+        Return Exec("SELECT user_id FROM user_table WHERE user_logon = 'Admin'").ToString
+    End Function
+
+    ''' <summary>Opens a users frame as Admin with the named user's row selected.</summary>
+    Private Shared Function OnUserRow(page As String, name As String) As WebUser
+        Dim user = Admin()
+        user.Get(page)
+        user.Post(New Dictionary(Of String, String) From {{"__EVENTTARGET", RowTargets(user.Html, name)(0)}})
+        Return user
+    End Function
+
+    ''' <summary>Adds a billable phase template through the phases frame, where it stays selected.</summary>
+    Private Shared Sub AddPhase(user As WebUser, name As String)
+        user.Get("/Preference/ProjectPhasesJobCodes.aspx?ID=1")
+        user.Post(New Dictionary(Of String, String) From {{"__EVENTTARGET", "linkAddMainphase"}})
+        user.Post(New Dictionary(Of String, String) From {{"txtPhaseDetails", name}, {"__EVENTTARGET", "lnkbtnSavePhases"}})
+    End Sub
+
+    ''' <summary>Puts a setting of AOSTable back as it was (Nothing: it was not there).</summary>
+    Private Shared Sub RestoreSetting(key As String, value As Object)
+        If value Is Nothing Then
+            Exec("DELETE FROM AOSTable WHERE ParamName = @p0", key)
+        Else
+            Exec("UPDATE AOSTable SET ParamValue = @p0 WHERE ParamName = @p1", value, key)
+        End If
+    End Sub
 
     Private Shared Sub SaveDateFormat(user As WebUser, format As String)
         user.Get("/Preference/SystemFormats.aspx")
@@ -176,7 +427,7 @@ Public Class PreferencesTests
             fields(list) = WebUtility.HtmlDecode(Regex.Match(sel, "selected=""selected"" value=""([^""]*)""").Groups(1).Value)
         Next
         user.Post(fields)
-        Assert.Equal(format, Query("SELECT date_format FROM preferences_locale WHERE ol_client_id = 1"))
+        Assert.Equal(format, Exec("SELECT date_format FROM preferences_locale WHERE ol_client_id = 1"))
     End Sub
 
     Private Shared Function StartDateOf(user As WebUser, name As String) As String
@@ -209,17 +460,6 @@ Public Class PreferencesTests
     ''' <summary>The postback targets of a row's links (Select first, then Delete).</summary>
     Private Shared Function RowTargets(html As String, label As String) As List(Of String)
         Return (From m As Match In Regex.Matches(RowHtml(html, label), "__doPostBack\(&#39;([^&]*)&#39;") Select m.Groups(1).Value).ToList()
-    End Function
-
-    Private Shared Function Query(sql As String, ParamArray args() As Object) As Object
-        Using cn As New SqlConnection(Stack.ConnectionString())
-            cn.Open()
-            Dim cmd As New SqlCommand(sql, cn)
-            For i = 0 To args.Length - 2 Step 2
-                cmd.Parameters.AddWithValue(CStr(args(i)), If(args(i + 1), DBNull.Value))
-            Next
-            Return cmd.ExecuteScalar()
-        End Using
     End Function
 
 End Class

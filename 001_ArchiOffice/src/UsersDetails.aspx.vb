@@ -252,6 +252,10 @@ Public Class UsersDetails
         End If
     End Sub
 
+    Private Sub lnkAssignContact_Click(ByVal sender As Object, ByVal e As System.EventArgs) Handles lnkAssignContact.Click
+        Response.Redirect("../Contact/ContactList.aspx?AssignContact=y&_setTab=UserDetails&UserId=" & gridUser.SelectedItem.Cells(0).Text)
+    End Sub
+
 #End Region
 
 #Region "   Refresh Grid"

@@ -52,13 +52,13 @@
   <asp:TextBox ID="txtJobCodeDetails" runat="server" />
   <asp:TextBox ID="txtBillRate" runat="server" />
   <asp:CheckBox ID="chkJobAdd" runat="server" Text="chkJobAdd" />
-  <asp:RadioButton ID="radBasic" runat="server" Text="radBasic" />
+  <asp:RadioButton ID="radBasic" runat="server" GroupName="CapFlag" Text="radBasic" />
   <asp:Label ID="Label25" runat="server" />
   <asp:TextBox ID="txtJobcodeParent" runat="server" />
   <asp:ImageButton ID="cmdClearJobCodeParent" runat="server" AlternateText="cmdClearJobCodeParent" />
   <asp:Label ID="Label26" runat="server" />
   <asp:CheckBox ID="chkJovcodeActive" runat="server" Text="chkJovcodeActive" />
-  <asp:RadioButton ID="radAdditional" runat="server" Text="radAdditional" />
+  <asp:RadioButton ID="radAdditional" runat="server" GroupName="CapFlag" Text="radAdditional" />
   <asp:DataGrid ID="DataGrid1" runat="server" />
   <asp:TreeView ID="treeviewJobCodes" runat="server" ShowCheckBoxes="All" />
   <div id="divJobcodes" runat="server"></div>

@@ -45,8 +45,8 @@
   <asp:Panel ID="pnlAssignProject" runat="server" />
   <asp:Label ID="lblTN" runat="server" />
   <asp:Panel ID="Panel2" runat="server" />
-  <asp:RadioButton ID="radProjectType" runat="server" Text="radProjectType" />
-  <asp:RadioButton ID="radProject" runat="server" Text="radProject" />
+  <asp:RadioButton ID="radProjectType" runat="server" GroupName="AssignTo" Text="radProjectType" />
+  <asp:RadioButton ID="radProject" runat="server" GroupName="AssignTo" Text="radProject" />
   <asp:Label ID="lblCaption" runat="server" />
   <asp:DropDownList ID="ddListProject" runat="server" />
   <asp:DropDownList ID="ddListProjectTypes" runat="server" />

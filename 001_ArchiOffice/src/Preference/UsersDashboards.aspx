@@ -46,8 +46,23 @@
   <asp:Label ID="lblDefault" runat="server" />
   <asp:Label ID="lblCalendarView" runat="server" />
   <asp:DropDownList ID="ddHomeDefault" runat="server" />
-  <asp:DataGrid ID="gridChartCategory" runat="server" />
-  <asp:DataGrid ID="gridHomePortals" runat="server" />
+  <asp:DataGrid ID="gridChartCategory" runat="server" AutoGenerateColumns="false" ShowFooter="true">
+    <Columns>
+      <asp:BoundColumn DataField="chart_category_id" Visible="false" />
+      <asp:BoundColumn DataField="flag_system" Visible="false" />
+      <asp:TemplateColumn><ItemTemplate><asp:TextBox ID="txtChartCategory" runat="server" Text='<%# Eval("name") %>' /><asp:ImageButton ID="lnkChartCategoryDelete" runat="server" CommandName="Delete" AlternateText="Delete" /></ItemTemplate><FooterTemplate><asp:TextBox ID="txtFooterChartCategory" runat="server" /><asp:LinkButton runat="server" CommandName="Insert" Text="Add" /></FooterTemplate></asp:TemplateColumn>
+      <asp:TemplateColumn><ItemTemplate><asp:CheckBox ID="chkActive" runat="server" Checked='<%# Convert.ToBoolean(Eval("flag_active")) %>' /></ItemTemplate></asp:TemplateColumn>
+      <asp:ButtonColumn CommandName="Update" Text="Save" />
+    </Columns>
+  </asp:DataGrid>
+  <asp:DataGrid ID="gridHomePortals" runat="server" AutoGenerateColumns="false">
+    <Columns>
+      <asp:BoundColumn DataField="home_master_item_id" Visible="false" />
+      <asp:BoundColumn DataField="description" />
+      <asp:TemplateColumn><ItemTemplate><asp:CheckBox ID="chkActive" runat="server" Checked='<%# Convert.ToBoolean(Eval("flag_active")) %>' /></ItemTemplate></asp:TemplateColumn>
+      <asp:ButtonColumn CommandName="Update" Text="Save" />
+    </Columns>
+  </asp:DataGrid>
   <asp:Label ID="lblUserName" runat="server" />
   <asp:Label ID="Label15" runat="server" />
   <asp:ImageButton ID="cmdSaveHomeDefault1" runat="server" AlternateText="cmdSaveHomeDefault1" />

@@ -28,13 +28,19 @@
   <asp:TextBox ID="txtRemindersFor" runat="server" />
   <asp:ImageButton ID="Image1" runat="server" AlternateText="Image1" />
   <asp:Panel ID="PanEmp" runat="server" />
-  <asp:DataGrid ID="gridUsersForNotification" runat="server" />
+  <asp:DataGrid ID="gridUsersForNotification" runat="server" AutoGenerateColumns="false">
+    <Columns>
+      <asp:TemplateColumn><ItemTemplate><asp:CheckBox ID="chkSelect" runat="server" Checked='<%# Convert.ToBoolean(Eval("cSEL")) %>' /></ItemTemplate></asp:TemplateColumn>
+      <asp:BoundColumn DataField="user_logon" />
+      <asp:BoundColumn DataField="user_id" Visible="false" />
+    </Columns>
+  </asp:DataGrid>
   <asp:Label ID="Label4" runat="server" />
   <asp:TextBox ID="txtEventNotify" runat="server" />
   <asp:Label ID="Label5" runat="server" />
   <asp:CheckBox ID="chkEventNotify" runat="server" Text="chkEventNotify" />
   <asp:HiddenField ID="hdnDecimalSeparator" runat="server" />
-  <asp:HiddenField ID="CountHiddenField" runat="server" />
+  <asp:HiddenField ID="CountHiddenField" runat="server" Value="0" />
   <asp:HiddenField ID="hdnBufferState" runat="server" />
 </form>
 </body>

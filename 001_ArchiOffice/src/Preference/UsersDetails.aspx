@@ -101,8 +101,8 @@
   <asp:Button ID="btnEmailSave" runat="server" Text="btnEmailSave" />
   <asp:Panel ID="pnlAssignProject" runat="server" />
   <asp:Panel ID="Panel2" runat="server" />
-  <asp:RadioButton ID="radProjectType" runat="server" Text="radProjectType" />
-  <asp:RadioButton ID="radProject" runat="server" Text="radProject" />
+  <asp:RadioButton ID="radProjectType" runat="server" GroupName="AssignTo" Text="radProjectType" />
+  <asp:RadioButton ID="radProject" runat="server" GroupName="AssignTo" Text="radProject" />
   <asp:Label ID="lblCaption" runat="server" />
   <asp:Button ID="btnAPOK" runat="server" Text="btnAPOK" />
   <asp:Button ID="btnAPCancel" runat="server" Text="btnAPCancel" />

@@ -75,23 +75,37 @@
   <asp:CheckBox ID="chkOverhead" runat="server" Text="chkOverhead" />
   <asp:Panel ID="Panel1" runat="server" />
   <asp:Label ID="lblTimeExpense9" runat="server" />
-  <asp:RadioButton ID="rdName" runat="server" Text="rdName" />
-  <asp:RadioButton ID="rdNumber" runat="server" Text="rdNumber" />
-  <asp:RadioButton ID="rdNumberName" runat="server" Text="rdNumberName" />
-  <asp:RadioButton ID="rdNameNumber" runat="server" Text="rdNameNumber" />
+  <asp:RadioButton ID="rdName" runat="server" GroupName="ProjectFormat" Text="rdName" />
+  <asp:RadioButton ID="rdNumber" runat="server" GroupName="ProjectFormat" Text="rdNumber" />
+  <asp:RadioButton ID="rdNumberName" runat="server" GroupName="ProjectFormat" Text="rdNumberName" />
+  <asp:RadioButton ID="rdNameNumber" runat="server" GroupName="ProjectFormat" Text="rdNameNumber" />
   <asp:ImageButton ID="cmdSave" runat="server" AlternateText="cmdSave" />
   <asp:LinkButton ID="lnkSave" runat="server" Text="lnkSave" />
   <asp:Label ID="lblUserName" runat="server" />
   <asp:CheckBox ID="chkprefilledte" runat="server" Text="chkprefilledte" />
   <asp:Panel ID="pnlTEDetailOptions" runat="server" />
-  <asp:DropDownList ID="ddDate" runat="server" />
+  <asp:DropDownList ID="ddDate" runat="server">
+    <asp:ListItem Value="Current Date" Text="Current Date" />
+    <asp:ListItem Value="Previous Record" Text="Previous Record" />
+    <asp:ListItem Value="Blank" Text="Blank" />
+  </asp:DropDownList>
   <asp:Label ID="lblDefaultDate" runat="server" />
   <asp:Label ID="lblDefaultProject" runat="server" />
   <asp:Label ID="lbldefaultEmployee" runat="server" />
   <asp:Label ID="lblDefaultType" runat="server" />
-  <asp:DropDownList ID="ddProject" runat="server" />
-  <asp:DropDownList ID="ddEmployee" runat="server" />
-  <asp:DropDownList ID="ddType" runat="server" />
+  <asp:DropDownList ID="ddProject" runat="server">
+    <asp:ListItem Value="Blank" Text="Blank" />
+    <asp:ListItem Value="Previous Record" Text="Previous Record" />
+  </asp:DropDownList>
+  <asp:DropDownList ID="ddEmployee" runat="server">
+    <asp:ListItem Value="Current User" Text="Current User" />
+    <asp:ListItem Value="Previous Record" Text="Previous Record" />
+    <asp:ListItem Value="Blank" Text="Blank" />
+  </asp:DropDownList>
+  <asp:DropDownList ID="ddType" runat="server">
+    <asp:ListItem Value="Time" Text="Time" />
+    <asp:ListItem Value="Expense" Text="Expense" />
+  </asp:DropDownList>
   <asp:Label ID="Label18" runat="server" />
   <asp:HiddenField ID="txtUserHRID" runat="server" />
   <div id="divUserAdd" runat="server"></div>
