@@ -17,6 +17,7 @@ class Result
     public List<uint> TableOids = new();
     public List<int> AttNums = new();
     public List<int?> Scales = new();
+    public List<string> PgTypes = new();
     public List<object[]> Rows = new();
     public int Affected = -1;
     public bool HasColumns;
@@ -66,6 +67,11 @@ partial class Session
                 list.Add(val); n = list.Count; idx[v] = n;
             }
             return "$" + n;
+        };
+        rw.TypesOf = q =>
+        {
+            try { var r = Query("SELECT * FROM (" + q + ") tds_d LIMIT 0", list); return r.Names.Select((n, k) => (n, r.PgTypes[k])).ToList(); }
+            catch (PostgresException) { return null; }
         };
         string sql = rw.Statement(t);
         ps = list;
@@ -117,9 +123,17 @@ partial class Session
         var rw = new Rewriter();
         string sql = Rewrite(t, out var ps, rw);
         if (sql.Length == 0) { DoneOnly(); return; }
-        if (_fmtOnly && w0 == "SELECT" && !t.Any(x => x.Is("INTO"))) sql = "SELECT * FROM (" + sql + ") tds_fmt LIMIT 0";
+        bool fmt = _fmtOnly && w0 == "SELECT" && !t.Any(x => x.Is("INTO"));
         int curCmd = w0 switch { "SELECT" => 0xC1, "INSERT" => 0xC3, "DELETE" => 0xC4, "UPDATE" => 0xC5, _ => 0 };
-        var r = Query(sql, ps);
+        Result r;
+        try { r = Query(fmt ? "SELECT * FROM (" + sql + ") tds_fmt LIMIT 0" : sql, ps); }
+        catch (PostgresException e) when (e.SqlState == "42804" && e.MessageText.EndsWith("cannot be matched") || e.SqlState == "22P02" && e.MessageText.EndsWith(": \"\""))
+        {
+            // PostgreSQL refused a CASE or UNION over mixed types (or '' as a number): once more with T-SQL's data-type precedence
+            rw = new Rewriter { Precedence = true };
+            sql = Rewrite(t, out ps, rw);
+            r = Query(fmt ? "SELECT * FROM (" + sql + ") tds_fmt LIMIT 0" : sql, ps);
+        }
         foreach (var extra in rw.After) Query(extra, new List<PVal>());
         if (w0 is "CREATE" or "ALTER" or "DROP" || t.Any(x => x.Is("INTO")) || w0 == "EXEC") Meta.Clear();
         Send(r, curCmd, rw.Aliases);
@@ -456,6 +470,7 @@ partial class Session
                 r.TableOids.Add(schema[i].TableOID);
                 r.AttNums.Add(schema[i].ColumnAttributeNumber ?? 0);
                 r.Scales.Add(schema[i].NumericScale);
+                r.PgTypes.Add(rd.GetDataTypeName(i));
             }
             while (rd.Read())
             {

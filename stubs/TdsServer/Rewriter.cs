@@ -8,6 +8,8 @@ class Rewriter
     public Func<string, string> VarRef = v => throw new Exception("Must declare the scalar variable \"" + v + "\".");
     public List<string> After = new();                      // statements to run after the main one (COMMENT ON ...)
     public Dictionary<string, string> Aliases = new();      // lower -> alias as written
+    public bool Precedence;                                 // CASE and UNION results take T-SQL's data-type precedence
+    public Func<string, List<(string name, string type)>> TypesOf;   // a query's columns as PostgreSQL types them (null: it fails)
 
     static readonly HashSet<string> Hints = new(StringComparer.OrdinalIgnoreCase)
     { "NOLOCK", "HOLDLOCK", "TABLOCKX", "TABLOCK", "ROWLOCK", "UPDLOCK", "READPAST", "PAGLOCK", "XLOCK", "READUNCOMMITTED", "READCOMMITTED", "SERIALIZABLE", "REPEATABLEREAD", "NOWAIT", "INDEX" };
@@ -355,6 +357,7 @@ class Rewriter
     // ---------------- expressions ----------------
     public string Emit(List<Tok> t)
     {
+        if (Precedence && Union(t) is string u) return u;
         var o = new List<string>();
         string pendingLimit = null;
         bool selectList = false;
@@ -367,6 +370,7 @@ class Rewriter
                 case TK.Word:
                     {
                         string lw = x.Lower;
+                        if (lw == "case" && Precedence) { o.Add(Case(t, ref i)); continue; }
                         if (lw == "select")
                         {
                             o.Add("select"); selectList = true;
@@ -426,6 +430,89 @@ class Rewriter
         }
         if (pendingLimit != null) o.Add("limit " + pendingLimit);
         return string.Join(" ", o);
+    }
+
+    /// <summary>CASE [x] WHEN c THEN r ... [ELSE r] END at t[i] with each result converted to the type of highest
+    /// precedence among them (tsql_t, tsql_c in Setup.sql); i ends on the END.</summary>
+    string Case(List<Tok> t, ref int i)
+    {
+        var parts = new List<(string kw, List<Tok> toks)>();
+        string kw = "case";
+        var cur = new List<Tok>();
+        int depth = 0, j = i + 1;
+        for (; j < t.Count; j++)
+        {
+            var x = t[j];
+            if (x.Is("CASE")) depth++;
+            else if (x.Is("END")) { if (depth == 0) break; depth--; }
+            else if (depth == 0 && (x.Is("WHEN") || x.Is("THEN") || x.Is("ELSE"))) { parts.Add((kw, cur)); kw = x.Lower; cur = new List<Tok>(); continue; }
+            cur.Add(x);
+        }
+        parts.Add((kw, cur));
+        i = j;
+        bool Result(string k) => k is "then" or "else";
+        bool Plain(List<Tok> r) => r.Count == 1 && (r[0].Is("NULL") || r[0].K == TK.Str);
+        var text = parts.Select(p => Emit(p.toks)).ToList();
+        var typed = parts.Select((p, k) => (p, k)).Where(x => Result(x.p.kw) && !Plain(x.p.toks)).Select(x => "case when false then " + text[x.k] + " end").ToList();
+        bool mixed = parts.Any(p => Result(p.kw) && p.toks.Count == 1 && p.toks[0].K == TK.Str) ? typed.Count > 0
+            : typed.Count > 1 && parts.Any(p => Result(p.kw) && !(Plain(p.toks) || p.toks.Count == 1 && p.toks[0].K == TK.Num));
+        string probe = typed.Count == 0 ? null : typed.Skip(1).Aggregate(typed[0], (a, b) => "tsql_t(" + a + ", " + b + ")");
+        var o = new StringBuilder();
+        for (int k = 0; k < parts.Count; k++)
+        {
+            var (w, r) = parts[k];
+            string e = text[k];
+            if (mixed && Result(w) && !(r.Count == 1 && r[0].Is("NULL"))) e = "tsql_c(" + (r.Count == 1 && r[0].K == TK.Str ? e + "::citext" : e) + ", " + probe + ")";
+            o.Append(w).Append(' ').Append(e).Append(' ');
+        }
+        return o.Append("end").ToString();
+    }
+
+    /// <summary>[prefix] SELECT ... UNION SELECT ... [ORDER BY ...] with each arm's character columns converted to the
+    /// other arms' type where they meet a column of another type; null when t holds no set operation.</summary>
+    string Union(List<Tok> t)
+    {
+        int s = t.FindIndex(x => x.Is("SELECT"));
+        if (s < 0 || TypesOf == null || !t.Skip(s).Any(x => x.Is("UNION") || x.Is("EXCEPT") || x.Is("INTERSECT"))) return null;
+        var arms = new List<List<Tok>> { new() };
+        var seps = new List<string>();
+        for (int k = s; k < t.Count; k++)
+        {
+            var x = t[k];
+            if (x.Is("UNION") || x.Is("EXCEPT") || x.Is("INTERSECT"))
+            {
+                seps.Add(x.Lower + (k + 1 < t.Count && (t[k + 1].Is("ALL") || t[k + 1].Is("DISTINCT")) ? " " + t[++k].Lower : ""));
+                arms.Add(new List<Tok>());
+                continue;
+            }
+            arms[^1].Add(x);
+        }
+        var last = arms[^1];
+        int ob = last.FindIndex(x => x.Is("ORDER"));
+        var tail = ob >= 0 ? last.GetRange(ob, last.Count - ob) : new List<Tok>();
+        if (ob >= 0) last.RemoveRange(ob, last.Count - ob);
+        var sql = arms.Select(Emit).ToList();
+        var cols = sql.Select(TypesOf).ToList();
+        static bool Chars(string ty) => ty is "text" or "unknown" || ty.EndsWith("citext") || ty.StartsWith("character");
+        if (cols.All(c => c != null && c.Count == cols[0].Count))
+        {
+            for (int a = 0; a < sql.Count; a++)
+            {
+                var items = new List<string>();
+                bool wrap = false;
+                for (int k = 0; k < cols[a].Count; k++)
+                {
+                    var others = cols.Select(c => c[k].type).Where(ty => !Chars(ty)).Distinct().ToList();
+                    bool conv = Chars(cols[a][k].type) && others.Count == 1;
+                    wrap |= conv;
+                    items.Add((conv ? "tsql_c(tds_a.c" + k + ", null::" + others[0] + ")" : "tds_a.c" + k) + " as \"" + cols[a][k].name.Replace("\"", "\"\"") + "\"");
+                }
+                if (wrap) sql[a] = "select " + string.Join(", ", items) + " from (" + sql[a] + ") as tds_a(" + string.Join(", ", cols[a].Select((c, k) => "c" + k)) + ")";
+            }
+        }
+        var o = new StringBuilder(s > 0 ? Emit(t.GetRange(0, s)) + " " : "");
+        for (int a = 0; a < sql.Count; a++) o.Append(a > 0 ? " " + seps[a - 1] + " " : "").Append(sql[a]);
+        return o.Append(tail.Count > 0 ? " " + Emit(tail) : "").ToString();
     }
 
     static bool IsPlain(string s) => s.All(c => char.IsLetterOrDigit(c) || c == '_');

@@ -230,3 +230,24 @@ BEGIN
   END IF;
   RETURN r;
 END $$;
+
+-- CASE and UNION over mixed types (the stand-in's second try when PostgreSQL refuses them): as T-SQL's
+-- data-type precedence does, the character side converts to the other type. tsql_t(a, b) is a NULL of
+-- the winning type of its arguments, tsql_c(x, p) is x converted to the winning type of x and p.
+CREATE OR REPLACE FUNCTION tsql_t(a anycompatible, b anycompatible) RETURNS anycompatible LANGUAGE sql IMMUTABLE AS 'SELECT a';
+CREATE OR REPLACE FUNCTION tsql_c(x anycompatible, p anycompatible) RETURNS anycompatible LANGUAGE sql IMMUTABLE AS 'SELECT x';
+DO $$
+DECLARE s text; t text; conv text;
+BEGIN
+  FOREACH s IN ARRAY ARRAY['text', 'citext'] LOOP
+    FOREACH t IN ARRAY ARRAY['uuid', 'integer', 'bigint', 'smallint', 'numeric', 'double precision', 'real', 'timestamp', 'date'] LOOP
+      conv := CASE t WHEN 'uuid' THEN 'btrim(x)::uuid' WHEN 'numeric' THEN 'btrim(x)::numeric'
+        WHEN 'timestamp' THEN 'tsql_todatetime(x::text, 0)' WHEN 'date' THEN 'tsql_todatetime(x::text, 0)::date'
+        ELSE format('CASE WHEN btrim(x) = %L THEN 0 ELSE btrim(x)::%s END', '', t) END;
+      EXECUTE format('CREATE OR REPLACE FUNCTION tsql_t(a %s, b %s) RETURNS %s LANGUAGE sql IMMUTABLE AS %L', s, t, t, 'SELECT NULL::' || t);
+      EXECUTE format('CREATE OR REPLACE FUNCTION tsql_t(a %s, b %s) RETURNS %s LANGUAGE sql IMMUTABLE AS %L', t, s, t, 'SELECT NULL::' || t);
+      EXECUTE format('CREATE OR REPLACE FUNCTION tsql_c(x %s, p %s) RETURNS %s LANGUAGE sql STABLE AS %L', s, t, t, 'SELECT ' || conv);
+      EXECUTE format('CREATE OR REPLACE FUNCTION tsql_c(x %s, p %s) RETURNS %s LANGUAGE sql IMMUTABLE AS %L', t, s, t, 'SELECT x');
+    END LOOP;
+  END LOOP;
+END $$;
