@@ -64,7 +64,11 @@ CREATE TABLE [dbo].[AOSTable] (
 )
 GO
 CREATE TABLE [dbo].[aousers] (
-	[user_id] uniqueidentifier NULL
+	[aouser_id] uniqueidentifier NULL,
+	[user_id] uniqueidentifier NULL,
+	[misc1] nvarchar(255) NULL,
+	[misc2] nvarchar(255) NULL,
+	[logintime] datetime NULL
 )
 GO
 CREATE TABLE [dbo].[calendar_category] (
