@@ -115,6 +115,12 @@ Public Class TimeExpenseTests
         Return id
     End Function
 
+    ''' <summary>Opens the event the way the calendar's frame does.</summary>
+    Private Shared Sub OpenEvent(user As WebUser, eventId As Integer)
+        user.Get("/Cal/CalendarDetailView.aspx?Page=Calendar&SelectedTab=EventDetails&pEventID=" & eventId)
+        user.Get("/Cal/EventDetails.aspx?pEventID=" & eventId)
+    End Sub
+
     Private Shared Function UsDate(d As Date) As String
         Return d.ToString("MM/dd/yyyy", Globalization.CultureInfo.InvariantCulture)
     End Function
@@ -350,8 +356,11 @@ Public Class TimeExpenseTests
         Dim eventId = MakeEvent(t)
         Dim user = NewUser()
 
-        ' the window the event's "create slip" link opens: arguments = project id + "+," + event id
-        user.Get("/Cal/CalendarSlips.aspx?arguments=" & t.Project.ToString() & "+," & eventId)
+        ' the event's "create slip" link opens the slip window for the event
+        OpenEvent(user, eventId)
+        Dim link = Text.RegularExpressions.Regex.Match(user.Html, "window\.open\(&#39;\.\.(/Cal/CalendarSlips\.aspx\?arguments=[^&]*)&#39;")
+        Assert.True(link.Success, "the event page links to the slip window")
+        user.Get(link.Groups(1).Value)
         user.Post(New Dictionary(Of String, String) From {
             {"txt_projectphase", "Design"}, {"Hidden_projectphase", t.Phase.ToString()},
             {"txt_jobcode", "Drafting"}, {"Hidden_jobcode", t.JobCode.ToString()}, {"__EVENTTARGET", "LnkOk"}})
@@ -366,6 +375,19 @@ Public Class TimeExpenseTests
         Assert.Equal(250.0, CDbl(Slip(description, "total")))
         Assert.Equal(40.0, CDbl(Slip(description, "cost_rate")))
         Assert.Contains("slip_complete", Slip(description, "completion_image").ToString())
+    End Sub
+
+    <Fact>
+    Public Sub AnEventWithoutAttendeesOffersNoSlip()
+        Dim t = MakeTeam()
+        Dim eventId = MakeEvent(t)
+        Exec("DELETE FROM event_attendee WHERE event_id = @p0", eventId)
+        Dim user = NewUser()
+
+        OpenEvent(user, eventId)
+
+        Assert.Contains("There are no project team members assigned to this event.", user.Html)
+        Assert.DoesNotContain("CalendarSlips.aspx", user.Html)
     End Sub
 
     <Fact>
