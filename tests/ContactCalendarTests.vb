@@ -5,7 +5,7 @@ Imports System.Text.RegularExpressions
 ''' <summary>
 ''' Contacts and the calendar through HTTP: the contact record (Contact/ContactEdit.aspx) and its
 ''' tabs, the contact handler (Contact/ContactAjax.ashx), the contact list (Contact/ContactList.aspx),
-''' and the calendar (Cal/CalendarDetailView.aspx with Cal/EventDetails.aspx, Cal/CalendarFilter.aspx,
+''' and the calendar (Cal/CalendarDetailView.aspx with Cal/EventDetails.aspx and its repeat window Cal/RepeatEvent.aspx, Cal/CalendarFilter.aspx,
 ''' Cal/CalendarEventSearch.aspx).
 ''' </summary>
 Public Class ContactCalendarTests
@@ -271,7 +271,7 @@ Public Class ContactCalendarTests
         Assert.Equal(1, Count("SELECT COUNT(*) FROM event_attendee WHERE event_id = @p0 AND contact_id = @p1", id, contact.ToString()))
     End Sub
 
-    <Fact(Skip:="the SQL Server stand-in lacks UNION and CASE over uniqueidentifier and nvarchar columns (the event's attendee lists mix event_attendee.contact_id with contact.contact_id)")>
+    <Fact>
     Public Sub ProjectContactTickedOnTheEventBecomesAnAttendee()
         Dim title = Tag("Meeting")
         Dim contact = NewContact("Member " & title)
@@ -301,6 +301,52 @@ Public Class ContactCalendarTests
         user.Post(New Dictionary(Of String, String) From {{"txtEventID", title & " done"}, {"chkstatus", "on"}, {"__EVENTTARGET", "lnkSave"}, {"__EVENTARGUMENT", ""}})
 
         Assert.Equal(1, Count("SELECT COUNT(*) FROM event WHERE event_id = @p0 AND name = @p1 AND clc_eventstatus = 'Done' AND flag_progress_done = 1", id, title & " done"))
+    End Sub
+
+    ''' <summary>Opens the event's repeat window as its repeat link does, with the values the link hands it.</summary>
+    Private Shared Sub OpenRepeatWindow(user As WebUser)
+        Dim args = Regex.Match(Net.WebUtility.HtmlDecode(user.Html), "OpenRepeatEventPopUpWindow\('([^']*)','([^']*)','([^']*)','([^']*)','([^']*)'").Groups
+        user.Get("/Cal/RepeatEvent.aspx?pEventID=" & args(4).Value & "&pRecurrenceID=" & args(5).Value &
+                 "&pDate=" & Uri.EscapeDataString(args(1).Value) & "&pStartTime=" & Uri.EscapeDataString(args(2).Value) & "&pEndTime=" & Uri.EscapeDataString(args(3).Value))
+    End Sub
+
+    <Fact>
+    Public Sub EventRepeatedFromItsRepeatWindowIsListedOnEachDay()
+        Dim title = Tag("Weekly")
+        Dim project = NewProject(Tag("RP"), NewContact(Tag("Client")))
+        Dim user = OpenEvent()
+        SaveNewEvent(user, title, AppointmentType, project, "03/16/2026")
+        Dim id = CInt(Exec("SELECT event_id FROM event WHERE name = @p0", title))
+        user = OpenEvent(id.ToString())
+        OpenRepeatWindow(user)
+
+        user.Post(New Dictionary(Of String, String) From {{"txtFrequency", "7"}, {"txtOccurrences", "3"}}, "cmdSave")
+
+        For Each d In {16, 23, 30}
+            Assert.Equal(1, Count("SELECT COUNT(*) FROM event E INNER JOIN event_recurrence R ON E.event_recurrence_id = R.event_recurrence_id " &
+                                  "WHERE E.name = @p0 AND E.start_datetime = @p1 AND E.end_datetime = @p2 AND R.frequency = '7' AND R.number_of_occurrences = '3'",
+                                  title, New Date(2026, 3, d, 10, 0, 0), New Date(2026, 3, d, 11, 0, 0)))
+        Next
+        user.Get("/Cal/CalendarFilter.aspx")
+        user.Post(New Dictionary(Of String, String) From {{"txtevent", title}, {"__EVENTTARGET", "txtevent"}, {"__EVENTARGUMENT", ""}})
+        For Each d In {"3/16/2026", "3/23/2026", "3/30/2026"}
+            Assert.Matches(">" & d & "[^<]*</td><td>" & title & "<", user.Html)
+        Next
+    End Sub
+
+    <Fact>
+    Public Sub RepeatWithoutANumberOfOccurrencesMakesNoSeries()
+        Dim title = Tag("Once")
+        Dim project = NewProject(Tag("RP"), NewContact(Tag("Client")))
+        Dim user = OpenEvent()
+        SaveNewEvent(user, title, AppointmentType, project, "03/17/2026")
+        user = OpenEvent(CInt(Exec("SELECT event_id FROM event WHERE name = @p0", title)).ToString())
+        OpenRepeatWindow(user)
+
+        user.Post(New Dictionary(Of String, String) From {{"txtFrequency", "1"}, {"txtOccurrences", ""}}, "cmdSave")
+
+        Assert.Contains("Enter the days between occurrences", user.Html)
+        Assert.Equal(1, Count("SELECT COUNT(*) FROM event WHERE name = @p0 AND event_recurrence_id IS NULL", title))
     End Sub
 
     <Fact>
@@ -347,7 +393,7 @@ Public Class ContactCalendarTests
         Assert.Contains(">" & name & "<", user.Html)
     End Sub
 
-    <Fact(Skip:="the search hands over to ../cal/EventList.aspx with Server.Transfer, which Mono does not match to Cal/ whatever the letter case")>
+    <Fact>
     Public Sub EventSearchByNameListsTheEvent()
         Dim name = Tag("Searched")
         NewSeries(name, 1)

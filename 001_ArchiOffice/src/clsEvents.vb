@@ -860,7 +860,8 @@ Public Class clsEvents
             End If
 
             lDr_Events("start_datetime") = CDate(pEvent_Start_TempDateTime).AddDays(pDaillyDayFrequency)
-            lDr_Events("end_datetime") = CDate(pEvent_Start_TempDateTime).AddDays(pDaillyDayFrequency)
+            lDr_Events("end_datetime") = CDate(lDr_Events("end_datetime")).AddDays(pDaillyDayFrequency * (i + 1))
+            lDr_Events("event_date") = lDr_Events("start_datetime")
             ' Guid.Parse accepts the id with or without braces and throws on any other text.
             lDr_Events("event_recurrence_id") = System.Guid.Parse(ls_Recurrence_Id)
             _dt_Events.Rows.Add(lDr_Events)

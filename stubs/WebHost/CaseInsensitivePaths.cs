@@ -3,11 +3,16 @@
 // ProjectRFIDetailview.aspx, ../cal/ and ../Cal/); Linux file names are case-sensitive. This
 // module, registered in each web application's web.config and copied into its bin by
 // run/start.sh, sends a request whose path names no file to the file whose name differs only in
-// letter case.
+// letter case, and reads a query string as Windows does. Server.Transfer and Server.Execute
+// (../cal/EventList.aspx for Cal/) pass no module: they ask the page handler factory for the page, and Mono's page compiler reads the page's file by
+// its own name; so the pages' handler factory (registered in web.config beside the module) asks
+// for the page whose name differs only in letter case.
 using System;
 using System.IO;
 using System.Linq;
+using System.Text.RegularExpressions;
 using System.Web;
+using System.Web.UI;
 
 namespace WebHost
 {
@@ -18,24 +23,47 @@ namespace WebHost
             app.BeginRequest += (sender, e) =>
             {
                 var context = ((HttpApplication)sender).Context;
+                string raw = context.Request.RawUrl, query = raw.Contains("?") ? raw.Substring(raw.IndexOf('?') + 1) : "";
+                // Mono reads "&nbsp;" in a query string as the character it names; Windows reads the "&" as
+                // the start of the next item (a list's empty cell handed on as Project_ID=&nbsp; is empty)
+                string windowsQuery = Regex.Replace(query, "&(#?[A-Za-z0-9]+);", "&$1%3B");
                 string physical = context.Request.PhysicalPath;
-                if (File.Exists(physical) || Directory.Exists(physical)) return;
-                string root = context.Request.PhysicalApplicationPath;
-                string relative = context.Request.AppRelativeCurrentExecutionFilePath.TrimStart('~', '/');
-                string found = root;
-                foreach (string part in relative.Split(new[] { '/' }, StringSplitOptions.RemoveEmptyEntries))
-                {
-                    if (!Directory.Exists(found)) return;
-                    string match = Directory.EnumerateFileSystemEntries(found)
-                        .FirstOrDefault(p => string.Equals(Path.GetFileName(p), part, StringComparison.OrdinalIgnoreCase));
-                    if (match == null) return;
-                    found = match;
-                }
-                string virtualPath = "~/" + found.Substring(root.Length).TrimStart('/');
-                context.RewritePath(virtualPath, context.Request.PathInfo, context.Request.QueryString.ToString());
+                string virtualPath = File.Exists(physical) || Directory.Exists(physical) ? null : Find(context.Request.AppRelativeCurrentExecutionFilePath);
+                if (virtualPath == null && windowsQuery == query) return;
+                context.RewritePath(virtualPath ?? context.Request.FilePath, context.Request.PathInfo, windowsQuery);
             };
         }
 
+        /// <summary>The app-relative path (~/...) of the file whose path differs from the given one only in letter case, or null.</summary>
+        internal static string Find(string virtualPath)
+        {
+            string root = HttpRuntime.AppDomainAppPath;
+            string relative = VirtualPathUtility.ToAppRelative(virtualPath).TrimStart('~', '/');
+            string found = root;
+            foreach (string part in relative.Split(new[] { '/' }, StringSplitOptions.RemoveEmptyEntries))
+            {
+                if (!Directory.Exists(found)) return null;
+                string match = Directory.EnumerateFileSystemEntries(found)
+                    .FirstOrDefault(p => string.Equals(Path.GetFileName(p), part, StringComparison.OrdinalIgnoreCase));
+                if (match == null) return null;
+                found = match;
+            }
+            return "~/" + found.Substring(root.Length).TrimStart('/');
+        }
+
         public void Dispose() { }
+    }
+
+    /// <summary>The pages' handler factory: a page asked for by a name that differs only in letter case is the page on disk.</summary>
+    public class CaseInsensitivePages : IHttpHandlerFactory
+    {
+        public IHttpHandler GetHandler(HttpContext context, string requestType, string url, string pathTranslated)
+        {
+            string found = File.Exists(pathTranslated) ? null : CaseInsensitivePaths.Find(url);
+            if (found != null) pathTranslated = context.Server.MapPath(found);
+            return PageParser.GetCompiledPageInstance(found ?? url, pathTranslated, context);
+        }
+
+        public void ReleaseHandler(IHttpHandler handler) { }
     }
 }

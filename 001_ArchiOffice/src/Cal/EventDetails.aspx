@@ -122,5 +122,10 @@
 <asp:TextBox ID="txtDocPath" runat="server" />
 <asp:LinkButton ID="lnkClose" runat="server" Text="lnkClose" />
 </form>
+<script type="text/javascript">
+function OpenRepeatEventPopUpWindow(date, startTime, endTime, eventId, recurrenceId, enabled) {
+    if (enabled == 'True') window.open('RepeatEvent.aspx?pEventID=' + eventId + '&pRecurrenceID=' + recurrenceId + '&pDate=' + encodeURIComponent(date) + '&pStartTime=' + encodeURIComponent(startTime) + '&pEndTime=' + encodeURIComponent(endTime), 'RepeatEvent', 'width=420,height=200');
+}
+</script>
 </body>
 </html>
