@@ -159,6 +159,84 @@ Public Class ProjectTests
     End Sub
 
     <Fact>
+    Public Sub GeneralTabAddsAMilestone()
+        Dim id = NewProject(Unique("GM"))
+        Dim user = OpenProject(id)
+        user.Get("/Project/ProjectGeneral.aspx")
+
+        user.Post(Fields("hdntxtMilestoneName", "Permit granted"), button:="btnAddMilestones")
+
+        Assert.Equal("Pending", Exec("SELECT clc_eventstatus FROM event WHERE project_id=@p0 AND name='Permit granted' AND event_type_id='00000001-0000-0000-0000-000000000000'", id))
+        Assert.Contains("Permit granted", user.Html)
+    End Sub
+
+    <Fact>
+    Public Sub GeneralTabAddsAFunctionCodeAndAProfileCode()
+        Dim id = NewProject(Unique("GK"))
+        Dim functionCode = NewListValue(15, "Offices"), profileCode = NewListValue(16, "Schools")
+        Dim user = OpenProject(id)
+        user.Get("/Project/ProjectGeneral.aspx")
+        Dim add = Sub(grid As String, code As Guid)
+                      Dim footer = Match(user.Html, "name=""(" & grid & "\$ctl\d+)\$HiddenFooterDescription""")
+                      Dim button = Match(user.Html, "__doPostBack\(&#39;(" & grid & "\$ctl\d+\$ctl\d+)&#39;,&#39;&#39;\)"">Add")
+                      user.Post(Fields("__EVENTTARGET", button, footer & "$HiddenFooterDescription", code.ToString()))
+                  End Sub
+
+        add("gridFunctionCodes", functionCode)
+        add("gridProfileCodes", profileCode)
+
+        Assert.Equal(functionCode, Exec("SELECT function_code_id FROM project_function_codes WHERE project_id=@p0", id))
+        Assert.Equal(profileCode, Exec("SELECT profile_code_id FROM project_profile_code WHERE project_id=@p0", id))
+    End Sub
+
+    <Fact>
+    Public Sub GeneralTabMarksATeamMemberForProposals()
+        Dim id = NewProject(Unique("GT"))
+        Dim member = Guid.NewGuid()
+        Exec("INSERT INTO project_member (project_member_id, project_id, user_id, member_role, ol_client_id, sort_order) VALUES (@p0, @p1, @p2, 'Architect', 1, 1)", member, id, NewEmployee("Eve " & id.ToString("N"), 60D))
+        Dim user = OpenProject(id)
+        user.Get("/Project/ProjectGeneral.aspx")
+
+        Dim row = Match(user.Html, "name=""(gridTeam\$ctl\d+)\$chkFlagUse""")
+        user.Post(Fields("__EVENTTARGET", row & "$ctl00", row & "$chkFlagUse", "on"))
+
+        Assert.Equal(1, CInt(Exec("SELECT flag_use_for_proposal FROM project_member WHERE project_member_id=@p0", member)))
+    End Sub
+
+    <Fact>
+    Public Sub GeneralTabSetsThePhotoFolderChosenInTheFolderTree()
+        Dim id = NewProject(Unique("GF"))
+        Dim user = OpenProject(id)
+        Dim root = Match(user.Get("/Project/ProjectDocuments.aspx"), "id=""hdnDocPath""[^>]*value=""([^^""]*)\^")
+        Directory.CreateDirectory(root & "Photos")
+        Dim folder = Guid.NewGuid(), folderPath = (root & "Photos").Replace("/", "\")
+        Exec("INSERT INTO document (document_id, title, file_unc_path, is_folder, clc_project_id, document_status, ol_client_id) VALUES (@p0, 'Photos', @p1, 1, @p2, 'Active', 1)", folder, folderPath, id)
+        user.Get("/Project/ProjectGeneral.aspx")
+
+        user.Post(Fields("__EVENTTARGET", "tvProjectStructure", "__EVENTARGUMENT", "sel|0_0"))
+        user.Post(Fields("hdnNodePath", folderPath.Replace("\", "*|*")), button:="btnOk")
+
+        Assert.Equal(folder, Exec("SELECT photo_folder_id FROM project_misc WHERE project_id=@p0", id))
+    End Sub
+
+    <Fact>
+    Public Sub GeneralTabShowsCashAndAccruedProfit()
+        Dim id = NewProject(Unique("GP"))
+        Exec("INSERT INTO invoice (invoice_id, project_id, invoice_amount, tax_amount1, tax_amount2) VALUES (@p0, @p1, 1000, 0, 0)", Guid.NewGuid(), id)
+        Exec("INSERT INTO time_expense (time_expense_id, project_id, cost_rate, hours, completion_image, slip_type_id) VALUES (@p0, @p1, 50, 4, 'Complete', 1)", Guid.NewGuid(), id)
+        Dim user = OpenProject(id)
+        user.Get("/Project/ProjectGeneral.aspx")
+        Dim profit = Function() Match(user.Html, "value=""([^""]*)"" name=""txtTotalAccuredProfit""")
+
+        ' cash counts payments received (none), accrual the invoices
+        user.Post(Fields("radioCash", "radioCash"))
+        Assert.Equal("($200.00)", profit())
+        user.Post(Fields("radioAccured", "radioAccured"))
+        Assert.Equal("$800.00", profit())
+        Assert.Contains("value=""80%""", user.Html)
+    End Sub
+
+    <Fact>
     Public Sub LogsTabAddsANoteAndDeletesIt()
         Dim number = Unique("PN")
         Dim id = NewProject(number)
@@ -264,13 +342,15 @@ Public Class ProjectTests
         Assert.Contains("Roof plan", user.Get("/Project/ProjectLogs.aspx"))
     End Sub
 
-    <Fact(Skip:="on a fresh database the second add links the contact a second time: not yet traced (issue 10)")>
+    <Fact>
     Public Sub SubmittalWindowLinksAProjectContactOnceAndUnlinksIt()
         Dim number = Unique("SC")
         Dim id = NewProject(number)
         Dim contact = CType(Exec("SELECT contact_id FROM project WHERE project_id=@p0", id), Guid)
         Exec("INSERT INTO project_contact (project_contact_id, project_id, contact_id, contact_role, is_active, ol_client_id) VALUES (@p0, @p1, @p2, 'Client', 1, 1)", Guid.NewGuid(), id, contact)
         Dim user = OpenProject(id)
+        ' the Logs tab clears the session's contact, which a new submittal would link too
+        user.Get("/Project/ProjectLogs.aspx")
         user.Get("/Project/ProjectSubmittalDetailview.aspx?Page=Project&LogPage=Project&Project_ID=" & id.ToString())
         Dim submittal = Exec("SELECT S.submittal_id FROM submittal S INNER JOIN submittal_project SP ON SP.submittal_id = S.submittal_id WHERE SP.project_id=@p0", id)
         Dim links = Function() CInt(Exec("SELECT COUNT(*) FROM submittal_contact WHERE submittal_id=@p0", submittal))
@@ -302,7 +382,7 @@ Public Class ProjectTests
         Assert.Equal(0, events())
     End Sub
 
-    <Fact(Skip:="The SQL Server stand-in lacks uuid = char comparison (checklist grid) and CASE '' as int (task window)")>
+    <Fact>
     Public Sub ChecklistTaskIsAddedAndCompleted()
         Dim id = NewProject(Unique("PC"))
         Dim phase = Guid.NewGuid(), taskType = Guid.NewGuid()
@@ -321,6 +401,86 @@ Public Class ProjectTests
 
         Assert.Equal("Completed", Exec("SELECT status FROM project_task WHERE project_task_id=@p0", task))
         Assert.Equal("Check door schedule", Exec("SELECT task FROM project_task WHERE project_task_id=@p0", task))
+    End Sub
+
+    <Fact>
+    Public Sub DocumentsTabAddsAFolderAndSavesAFileFoundInIt()
+        Dim id = NewProject(Unique("DF"))
+        Dim user = OpenProject(id)
+        user.Get("/Project/ProjectDocuments.aspx")
+        Dim selectNode = Sub(node As String) user.Post(Fields("__EVENTTARGET", "tvDocuments", "__EVENTARGUMENT", "sel|" & node))
+
+        selectNode("0")
+        user.Post(Fields("__EVENTTARGET", "cmdAddRoot", "hdnNewFolder", "Drawings"))
+        Dim folder = Exec("SELECT document_id FROM document WHERE clc_project_id=@p0 AND is_folder=1 AND title='Drawings'", id)
+        Dim folderPath = CStr(Exec("SELECT file_unc_path FROM document WHERE document_id=@p0", folder)).Replace("\", "/")
+        File.WriteAllText(Path.Combine(folderPath, "plan.txt"), "ground floor")
+
+        ' the folder lists the file found on disk with a button that saves it
+        selectNode("0")
+        selectNode("0_0")
+        Dim save = Match(user.Html, "name=""(grid\$ctl\d+\$lnkEditDoc)""")
+        user.Post(Fields(save & ".x", "1", save & ".y", "1"))
+
+        Assert.Equal("plan", Exec("SELECT title FROM document WHERE parent_id=@p0", folder))
+        Assert.Equal(1, CInt(Exec("SELECT COUNT(*) FROM document_project DP INNER JOIN document D ON D.document_id = DP.document_id WHERE D.parent_id=@p0 AND DP.project_id=@p1", folder, id)))
+    End Sub
+
+    <Fact>
+    Public Sub DocumentsTabRemovesTheRecordAndOnlyWithBothTheFile()
+        Dim id = NewProject(Unique("DR"))
+        Dim files = {Path.GetTempFileName(), Path.GetTempFileName()}
+        Dim docs = files.Select(Function(f)
+                                    Dim docId = Guid.NewGuid()
+                                    Exec("INSERT INTO document (document_id, title, file_unc_path, clc_project_id, document_status, ol_client_id) VALUES (@p0, 'Letter', @p1, @p2, 'Active', 1)", docId, f, id)
+                                    Exec("INSERT INTO document_project (document_project_id, document_id, project_id, ol_client_id) VALUES (@p0, @p1, @p2, 1)", Guid.NewGuid(), docId, id)
+                                    Return docId
+                                End Function).ToArray()
+        Dim user = OpenProject(id)
+        user.Get("/Project/ProjectDocuments.aspx")
+
+        user.Post(Fields("__EVENTTARGET", "Link", "hdnDocumentId", docs(0).ToString() & "^" & files(0)))
+        user.Post(Fields("__EVENTTARGET", "Both", "hdnDocumentId", docs(1).ToString() & "^" & files(1)))
+
+        Assert.Equal(0, CInt(Exec("SELECT COUNT(*) FROM document_project WHERE project_id=@p0", id)))
+        Assert.True(File.Exists(files(0)))
+        Assert.False(File.Exists(files(1)))
+        File.Delete(files(0))
+    End Sub
+
+    <Fact>
+    Public Sub SlipsTabSumsTimeByEmployeeAndListsTheSlipsOfOne()
+        Dim id = NewProject(Unique("SL"))
+        Dim slip = Sub(employee As Guid, hours As Integer, description As String)
+                       Exec("INSERT INTO project_member (project_member_id, project_id, user_id, ol_client_id, sort_order) VALUES (@p0, @p1, @p2, 1, 1)", Guid.NewGuid(), id, employee)
+                       Exec("INSERT INTO time_expense (time_expense_id, project_id, user_id, hours, total, slip_type_id, completion_image, description, ol_client_id) VALUES (@p0, @p1, @p2, @p3, @p4, 1, 'Complete', @p5, 1)",
+                            Guid.NewGuid(), id, employee, hours, hours * 100, description)
+                   End Sub
+        Dim ann = NewEmployee("Ann " & id.ToString("N"), 100D)
+        slip(ann, 3, "Drafting plans")
+        slip(NewEmployee("Bob " & id.ToString("N"), 100D), 5, "Site visit")
+        Dim user = OpenProject(id)
+
+        Dim employees = Regex.Match(user.Get("/Project/ProjectSlips.aspx"), "id=""gridEmployee"".*?</table>", RegexOptions.Singleline).Value
+        Assert.Contains("<td>" & ann.ToString() & "</td><td>Ann " & id.ToString("N") & "</td><td>3</td><td>300</td>", employees)
+
+        Dim slips = user.Get("/Project/ProjectSlipsFilters.aspx?uid=" & ann.ToString() & "&stype=T")
+        Assert.Contains("Drafting plans", slips)
+        Assert.DoesNotContain("Site visit", slips)
+    End Sub
+
+    <Fact>
+    Public Sub SlipsTabSetsAndClearsSlipApproval()
+        Dim id = NewProject(Unique("SA"))
+        Dim user = OpenProject(id)
+        user.Get("/Project/ProjectSlips.aspx")
+        Dim approval = Function() CInt(Exec("SELECT flag_slip_approval FROM project WHERE project_id=@p0", id))
+
+        user.Post(Fields("chkSlipRequireApproval", "on"))
+        Assert.Equal(1, approval())
+        Assert.Contains("Time/Expense updated successfully.", user.Html)
+        user.Post(Fields())
+        Assert.Equal(0, approval())
     End Sub
 
     <Fact>
@@ -358,6 +518,20 @@ Public Class ProjectTests
         Dim copyId = Exec("SELECT project_id FROM project WHERE project_number=@p0", copy)
         Assert.NotNull(copyId)
         Assert.Contains(copy & ":", user.Get("/Project/ProjectDetailView.aspx?pid=" & copyId.ToString()))
+    End Sub
+
+    <Fact>
+    Public Sub PreviousAndNextFollowTheProjectList()
+        Dim number = Unique("PL")
+        Dim first = NewProject(number & "-1"), second = NewProject(number & "-2")
+        Dim user = OpenProject(first)
+
+        user.Post(Fields("__EVENTTARGET", "lnklist"))
+        user.Get("/Project/ProjectDetailView.aspx?pid=" & second.ToString())
+
+        Assert.Equal(second.ToString(), Match(user.Html, "id=""hdncurrentID""[^>]*value=""([^""]*)"""))
+        Dim ids = Match(user.Html, "id=""hdnIDcollection""[^>]*value=""([^""]*)""").Split({"|."}, StringSplitOptions.None)
+        Assert.Equal(first.ToString(), ids(Array.IndexOf(ids, second.ToString()) - 1))
     End Sub
 
     <Fact>

@@ -241,7 +241,6 @@ Partial Public Class ProjectGeneral
             _sql = _sql & "'" & lf_SqlQuote(_pid) & "' ;"
             gridFunctionCodes.DataSource = gf_GetDataTable2(CType(HttpContext.Current.Session("cnGlobal"), SqlConnection), _sql)
             gridFunctionCodes.DataBind()
-            gridFunctionCodes.Width = 400
         Catch ex As Exception
         End Try
     End Sub
@@ -256,7 +255,6 @@ Partial Public Class ProjectGeneral
             _sql = _sql & "'" & lf_SqlQuote(_pid) & "';"
             gridProfileCodes.DataSource = gf_GetDataTable2(CType(HttpContext.Current.Session("cnGlobal"), SqlConnection), _sql)
             gridProfileCodes.DataBind()
-            gridProfileCodes.Width = 400
         Catch ex As Exception
         End Try
     End Sub

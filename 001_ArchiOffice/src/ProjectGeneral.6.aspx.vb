@@ -205,6 +205,7 @@ Partial Public Class ProjectGeneral
 
                 nodePath = gf_ExecuteQueryScalar("SELECT document_id FROM document WHERE file_unc_path ='" & nodePath & "'", CType(HttpContext.Current.Session("cnGlobal"), SqlConnection))
                 Dim objProjMisc As New project_misc(System.Guid.NewGuid.ToString())
+                objProjMisc.project_misc_id = System.Guid.NewGuid
 
                 objProjMisc.project_id = Guid.Parse(projectId)
                 objProjMisc.photo_folder_id = Guid.Parse(nodePath)

@@ -12,7 +12,8 @@ Public Class ProjectList
     Protected WithEvents grdProjects As Global.System.Web.UI.WebControls.GridView
 
     ''' <summary>
-    ''' Lists the projects Billing_Projects left (requestFromSearch), else all projects.
+    ''' Lists the projects Billing_Projects left (requestFromSearch), else all projects, and leaves
+    ''' their ids, in list order, for the project record's previous/next (Session("ProjectListIDs")).
     ''' </summary>
     Protected Sub Page_Load(ByVal sender As Object, ByVal e As System.EventArgs) Handles Me.Load
         If Session("ID") <> Session.SessionID Then
@@ -26,6 +27,7 @@ Public Class ProjectList
             grdProjects.DataSource = TypeHelper.gf_GetDataTable(sSQLALL & " Project ORDER BY project_number")
         End If
         grdProjects.DataBind()
+        Session("ProjectListIDs") = String.Join("|.", CType(grdProjects.DataSource, DataTable).AsEnumerable().Select(Function(r) r("project_id").ToString()))
     End Sub
 
     Private Sub grdProjects_PageIndexChanging(ByVal sender As Object, ByVal e As System.Web.UI.WebControls.GridViewPageEventArgs) Handles grdProjects.PageIndexChanging

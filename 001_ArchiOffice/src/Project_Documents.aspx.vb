@@ -1450,7 +1450,7 @@ Public Class Project_Documents
 
 
             tvDocuments_SelectedNodeChanged("dummy", Nothing)
-            InsertDocument(ls_FolderPath, ls_cust)
+            InsertDocument(ls_FolderPath.Replace("/", "\"), ls_cust)
             fp_checkTreehasNode()
         Catch ex As Exception
 
