@@ -142,6 +142,30 @@ Public Class DocumentSearchTests
     End Sub
 
     ''' <summary>
+    ''' Two drawings found by a search, one of a project and one of none (the list's project cell
+    ''' is then empty): each opens from the list, and the drawing window that the detail view's
+    ''' script loads with the project the view hands it shows the drawing's number and title.
+    ''' </summary>
+    <Fact>
+    Public Sub DrawingOpenedFromTheListShowsItsNumberAndTitle()
+        Dim tag As String = "W" & Guid.NewGuid().ToString("N").Substring(0, 8)
+        Dim ids As List(Of Guid) = LogRows("Drawing", tag)
+        Exec("UPDATE drawing_project SET project_id = NULL WHERE drawing_id = @p0", ids(1))
+        Dim user As New WebUser()
+        user.LogIn()
+        Dim html As String = Search(user, "/Search/DrawingSearch.aspx?page=Project", "txttitle", tag & "1", "btnsearch")
+
+        For Each id In ids.Take(2)
+            Dim view As String = Regex.Match(html, "window\.open\(&#39;\.\.(/Project/ProjectDrawingDetailView\.aspx\?[^#]*?drawingID=" & id.ToString() & "[^#]*)&#39;").Groups(1).Value
+            Dim projectId As String = Regex.Unescape(Regex.Match(user.Get(Net.WebUtility.HtmlDecode(view)), "RefreshbottomGrid\('([^']*)'\)").Groups(1).Value)
+            Dim detail As String = user.Get("/Project/ProjectDrawingDetail.aspx?Project_ID=" & Uri.EscapeDataString(projectId) & "&drawingID=" & id.ToString() & "&LogPage=Project")
+            Dim text As String = If(id = ids(0), tag & "1 A", tag & "1 B")
+            Assert.Contains("value=""" & text & """ name=""txtDrawingNo""", detail)
+            Assert.Contains("value=""" & text & """ name=""txtDrawingTitle""", detail)
+        Next
+    End Sub
+
+    ''' <summary>
     ''' A quick-document template (its file in the templates folder under preferences.doc_link_path_win)
     ''' and a contact; the user opens the contact, then the new-document page, and picks the template.
     ''' </summary>
@@ -226,23 +250,29 @@ Public Class DocumentSearchTests
         Assert.StartsWith("attachment " & tag, download)
     End Sub
 
+    ''' <summary>
+    ''' The project's logs tab leaves the project's contacts in Session("Project_Contact_ajax") for
+    ''' its contact box, whose script asks GetItems(this,event,'Project_Contact_ajax',false).
+    ''' </summary>
     <Fact>
     Public Sub AjaxLookupAnswersWithTheMatchingNames()
         Dim tag As String = "L" & Guid.NewGuid().ToString("N").Substring(0, 8)
+        Dim projectId As Guid = Guid.NewGuid()
+        Exec("INSERT INTO project (project_id, project_number, project_name, ol_client_id) VALUES (@p0, @p1, @p1, 1)", projectId, tag)
         For Each name In {tag & " Adams", tag & " Baker"}
-            Exec("INSERT INTO contact (contact_id, contact_name, ol_client_id) VALUES (@p0, @p1, 1)", Guid.NewGuid(), name)
+            Dim contactId As Guid = Guid.NewGuid()
+            Exec("INSERT INTO contact (contact_id, contact_name, ol_client_id) VALUES (@p0, @p1, 1)", contactId, name)
+            Exec("INSERT INTO project_contact (project_contact_id, project_id, contact_id, is_active, ol_client_id) VALUES (@p0, @p1, @p2, 1, 1)", Guid.NewGuid(), projectId, contactId)
         Next
         Dim user As New WebUser()
         user.LogIn()
+        user.Get("/Project/ProjectDetailView.aspx?pid=" & projectId.ToString())
+        user.Get("/Project/ProjectLogs.aspx")
 
-        Dim answer As String = user.Get("/Ajax/AOAjax.ashx?action=tablelookup&tableName=contact&textFld=contact_name&valueFld=contact_id&q=" & tag)
+        Dim answer As String = user.Get("/Ajax/AOAjax.ashx?action=lookup&sn=Project_Contact_ajax&q=" & tag)
         Assert.Contains(tag & " Adams |. ", answer)
         Assert.Contains(tag & " Baker |. ", answer)
-        Assert.Equal("", user.Get("/Ajax/AOAjax.ashx?action=tablelookup&tableName=contact&textFld=contact_name&valueFld=contact_id&q=" & tag & "x"))
-
-        ' The login page leaves the user names for its autocomplete in Session("user_ajax") and
-        ' names that key in GetItems(this,event,'user_ajax',false).
-        Assert.StartsWith("Admin |. ", user.Get("/Ajax/AOAjax.ashx?action=lookup&sn=user_ajax&q=Adm"))
+        Assert.Equal("", user.Get("/Ajax/AOAjax.ashx?action=lookup&sn=Project_Contact_ajax&q=" & tag & "x"))
     End Sub
 
     <Fact>
