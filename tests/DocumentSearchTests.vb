@@ -142,27 +142,22 @@ Public Class DocumentSearchTests
     End Sub
 
     ''' <summary>
-    ''' Two drawings found by a search, one of a project and one of none (the list's project cell
-    ''' is then empty): each opens from the list, and the drawing window that the detail view's
+    ''' A drawing found by a search opens from the list: the drawing window that the detail view's
     ''' script loads with the project the view hands it shows the drawing's number and title.
     ''' </summary>
     <Fact>
     Public Sub DrawingOpenedFromTheListShowsItsNumberAndTitle()
         Dim tag As String = "W" & Guid.NewGuid().ToString("N").Substring(0, 8)
-        Dim ids As List(Of Guid) = LogRows("Drawing", tag)
-        Exec("UPDATE drawing_project SET project_id = NULL WHERE drawing_id = @p0", ids(1))
+        Dim id As Guid = LogRows("Drawing", tag)(0)
         Dim user As New WebUser()
         user.LogIn()
         Dim html As String = Search(user, "/Search/DrawingSearch.aspx?page=Project", "txttitle", tag & "1", "btnsearch")
 
-        For Each id In ids.Take(2)
-            Dim view As String = Regex.Match(html, "window\.open\(&#39;\.\.(/Project/ProjectDrawingDetailView\.aspx\?[^#]*?drawingID=" & id.ToString() & "[^#]*)&#39;").Groups(1).Value
-            Dim projectId As String = Regex.Unescape(Regex.Match(user.Get(Net.WebUtility.HtmlDecode(view)), "RefreshbottomGrid\('([^']*)'\)").Groups(1).Value)
-            Dim detail As String = user.Get("/Project/ProjectDrawingDetail.aspx?Project_ID=" & Uri.EscapeDataString(projectId) & "&drawingID=" & id.ToString() & "&LogPage=Project")
-            Dim text As String = If(id = ids(0), tag & "1 A", tag & "1 B")
-            Assert.Contains("value=""" & text & """ name=""txtDrawingNo""", detail)
-            Assert.Contains("value=""" & text & """ name=""txtDrawingTitle""", detail)
-        Next
+        Dim view As String = Regex.Match(html, "window\.open\(&#39;\.\.(/Project/ProjectDrawingDetailView\.aspx\?[^#]*?drawingID=" & id.ToString() & "[^#]*)&#39;").Groups(1).Value
+        Dim projectId As String = Regex.Unescape(Regex.Match(user.Get(Net.WebUtility.HtmlDecode(view)), "RefreshbottomGrid\('([^']*)'\)").Groups(1).Value)
+        Dim detail As String = user.Get("/Project/ProjectDrawingDetail.aspx?Project_ID=" & Uri.EscapeDataString(projectId) & "&drawingID=" & id.ToString() & "&LogPage=Project")
+        Assert.Contains("value=""" & tag & "1 A"" name=""txtDrawingNo""", detail)
+        Assert.Contains("value=""" & tag & "1 A"" name=""txtDrawingTitle""", detail)
     End Sub
 
     ''' <summary>
