@@ -1,6 +1,5 @@
 Imports System.Net.Http
 Imports System.Reflection
-Imports System.Text.RegularExpressions
 
 ''' <summary>
 ''' Contacts and the calendar through HTTP: the contact record (Contact/ContactEdit.aspx) and its

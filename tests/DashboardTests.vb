@@ -1,7 +1,6 @@
 Imports System.Globalization
 Imports System.Net
 Imports System.Reflection
-Imports System.Text.RegularExpressions
 
 ''' <summary>
 ''' 001's home page (Main/Dashboard.aspx) and its chart pages (Main/Invoicing.aspx and the others

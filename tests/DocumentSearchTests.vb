@@ -1,7 +1,3 @@
-Imports System.Data.SqlClient
-Imports System.IO
-Imports System.Text.RegularExpressions
-
 ''' <summary>
 ''' Issue 14: the document, checklist-task, note, drawing and submittal searches hand their
 ''' results to the list pages (new, extend, reduce, no match) with links to the detail pages, the

@@ -1,5 +1,4 @@
 Imports System.Net
-Imports System.Text.RegularExpressions
 
 ''' <summary>
 ''' 001's preference frames (Preference/*.aspx), reached from the preferences container

@@ -1,5 +1,3 @@
-Imports System.Text.RegularExpressions
-
 ''' <summary>
 ''' 001's project record (Project/ProjectDetailView.aspx) and its tabs, run as Admin on a project
 ''' and client that each test puts in the database (no page of the program creates a project).

@@ -1,6 +1,5 @@
 Imports System.Net
 Imports System.Net.Http
-Imports System.Text.RegularExpressions
 
 ''' <summary>
 ''' The programs as run/start.sh starts them: the SQL Server stand-in, the database it made and

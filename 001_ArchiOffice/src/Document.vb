@@ -1,5 +1,3 @@
-Imports System.Web
-Imports System.Web.UI
 Imports System.Data.SqlClient
 Imports System.IO
 

@@ -1,5 +1,3 @@
-Imports System.Web.UI
-
 ''' <summary>
 ''' The document list page (ListForms/DocumentList.aspx). DocumentsSearch builds its queries from
 ''' its shared SQL: gs_SQL &amp; "Document" &amp; gs_JoinClaus &amp; gs_WhereClaus.

@@ -1,5 +1,3 @@
-Imports System.Web.UI
-
 ''' <summary>
 ''' The event list page (Cal/EventList.aspx). CalendarEventSearch wraps gs_SQL as a subquery
 ''' aliased E and joins event on E.event_id, so gs_SQL is a whole statement.

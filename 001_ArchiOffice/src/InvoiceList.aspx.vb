@@ -1,5 +1,3 @@
-Imports System.Web.UI
-
 ''' <summary>
 ''' The invoice list page (ListForms/InvoiceList.aspx). Search and billing pages build their
 ''' invoice queries from its shared SQL: gs_SQL &amp; " invoice " &amp; gs_JoinClaus.

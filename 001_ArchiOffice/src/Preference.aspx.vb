@@ -1,5 +1,3 @@
-Imports System.Web
-
 ''' <summary>
 ''' The preferences container (Preference/Preference.aspx): it holds the links to the preference
 ''' frames and sets the Session values that the Users frames read: "AccessPreferences" and the

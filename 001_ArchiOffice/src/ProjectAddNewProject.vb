@@ -1,5 +1,3 @@
-Imports System.Web
-
 ''' <summary>
 ''' Set-up steps for a new project.
 ''' </summary>

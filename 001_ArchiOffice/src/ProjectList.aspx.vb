@@ -1,5 +1,3 @@
-Imports System.Web.UI
-
 ''' <summary>
 ''' The project list page (Project/ProjectList.aspx). Billing_Projects reads the listed projects
 ''' with sSQLALL &amp; " Project " and a where clause on project_id, leaves them in

@@ -1,5 +1,3 @@
-Imports System.Web.UI
-
 ''' <summary>
 ''' The task list page (ListForms/TaskList.aspx). ChecklistTask_Search builds its queries from its
 ''' shared SQL: gs_SQL &amp; "project_task" &amp; gs_JoinClaus.

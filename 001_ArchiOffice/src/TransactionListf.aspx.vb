@@ -1,5 +1,3 @@
-Imports System.Web.UI
-
 ''' <summary>
 ''' The transaction list page (ListForms/TransactionList.aspx). Billing pages build their
 ''' transaction queries from its shared SQL: gs_SQL &amp; " transaction_table " &amp; gs_JoinClaus,

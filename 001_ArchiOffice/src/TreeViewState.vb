@@ -1,6 +1,3 @@
-Imports System.Web
-Imports System.Web.UI.WebControls
-
 ''' <summary>
 ''' Keeps which nodes of a TreeView are expanded across a rebuild of the tree. SaveTreeView puts
 ''' the ValuePath of every expanded node in the Session under the given key; RestoreTreeView
