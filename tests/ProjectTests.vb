@@ -32,18 +32,6 @@ Public Class ProjectTests
         Return userId
     End Function
 
-    ''' <summary>Logs in and opens the project record, which makes it the session's project.</summary>
-    Private Shared Function OpenProject(projectId As Guid) As WebUser
-        Dim user As New WebUser()
-        user.LogIn()
-        user.Get("/Project/ProjectDetailView.aspx?pid=" & projectId.ToString())
-        Return user
-    End Function
-
-    Private Shared Function Unique(prefix As String) As String
-        Return prefix & "-" & Guid.NewGuid().ToString("N").Substring(0, 8)
-    End Function
-
     Private Shared Function Fields(ParamArray pairs() As String) As Dictionary(Of String, String)
         Dim d As New Dictionary(Of String, String)
         For i = 0 To pairs.Length - 2 Step 2

@@ -44,6 +44,19 @@ Public Module Stack
         End Using
     End Function
 
+    ''' <summary>A name no other test run has: the prefix, a hyphen and eight hex digits.</summary>
+    Public Function Unique(prefix As String) As String
+        Return prefix & "-" & Guid.NewGuid().ToString("N").Substring(0, 8)
+    End Function
+
+    ''' <summary>Logs in as Admin and opens the project record, which makes it the session's project.</summary>
+    Public Function OpenProject(projectId As Guid) As WebUser
+        Dim user As New WebUser()
+        user.LogIn()
+        user.Get("/Project/ProjectDetailView.aspx?pid=" & projectId.ToString())
+        Return user
+    End Function
+
     Private Function FindRoot() As String
         Dim d = AppDomain.CurrentDomain.BaseDirectory
         While d IsNot Nothing AndAlso Not File.Exists(Path.Combine(d, "AO.sln"))
