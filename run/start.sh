@@ -32,6 +32,10 @@ nohup dotnet stubs/SmtpSink/bin/Release/net10.0/SmtpSink.dll --port "$AO_SMTP_PO
 echo $! > "$AO_RUN/smtp.pid"
 wait_port "$AO_SMTP_PORT"
 
+# the settings it starts with reach the programs: the stand-in's port, the database, the mail port
+sed -i -e "s/^ServerName=.*/ServerName=127.0.0.1,$AO_TDS_PORT/" -e "s/^InitialCatalog=.*/InitialCatalog=$AO_DATABASE/" {001_ArchiOffice,002_GalnoRix,005_ArchiOfficeAdmin}/src/Setting/AO2016Setting.ini
+sed -i "s/key=\"SMTPPort\" value=\"[0-9]*\"/key=\"SMTPPort\" value=\"$AO_SMTP_PORT\"/" 001_ArchiOffice/src/web.config
+
 # the web host stand-in (stubs/WebHost) goes into each web application's bin
 [ -f stubs/WebHost/bin/Release/net48/WebHost.dll ] || dotnet build -c Release stubs/WebHost -v q -nologo
 for app in 001_ArchiOffice 002_GalnoRix 005_ArchiOfficeAdmin; do

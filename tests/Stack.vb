@@ -21,11 +21,12 @@ Public Module Stack
         End Get
     End Property
 
-    Public Function ConnectionString(Optional database As String = "AO2016") As String
+    Public Function ConnectionString(Optional database As String = Nothing) As String
+        database = If(database, If(Environment.GetEnvironmentVariable("AO_DATABASE"), "AO2016"))
         Return "Data Source=" & TdsServer & ";Initial Catalog=" & database & ";User ID=sa;Password=sa;"
     End Function
 
-    Public Function Scalar(sql As String, Optional database As String = "AO2016") As Object
+    Public Function Scalar(sql As String, Optional database As String = Nothing) As Object
         Using cn As New SqlConnection(ConnectionString(database))
             cn.Open()
             Return New SqlCommand(sql, cn).ExecuteScalar()

@@ -2020,7 +2020,7 @@ CREATE TABLE [dbo].[sync_deleted_items] (
 	[contact_id] uniqueidentifier NULL,
 	[delete_date] datetime NULL,
 	[delete_time] datetime NULL,
-	[event_id] uniqueidentifier NULL,
+	[event_id] int NULL,
 	[item_type] nvarchar(255) NULL,
 	[ol_client_id] int NULL,
 	[PATH] nvarchar(255) NULL,

@@ -4,7 +4,7 @@
 -- patch the create-tables script already holds, so DeployDatabaseChanges runs none of them.
 INSERT INTO [ol_client] ([id], [ol_client_id], [company_name], [eo_version], [major_version], [minor_version], [flag_secure_login]) VALUES ('5A0C3B1E-7D2F-4C61-9E48-2B7F0D6A1C93', 1, N'', 0, 2016, 56, 0)
 GO
-INSERT INTO [user_table] ([user_id], [user_logon], [user_password], [is_active], [status], [is_licensed], [ol_client_id]) VALUES ('C1A5E2D4-3B6F-4A87-8D19-6E0F2B4C7A15', 'Admin', 'Admin', 1, 'Active', 1, 1)
+INSERT INTO [user_table] ([user_id], [user_logon], [user_password], [clc_user_name], [security_group_id], [is_active], [status], [is_licensed], [ol_client_id]) VALUES ('C1A5E2D4-3B6F-4A87-8D19-6E0F2B4C7A15', 'Admin', 'Admin', N'Admin', '00000001-0000-0000-0000-000000000000', 1, 'Active', 1, 1)
 GO
 INSERT INTO [security_group] ([security_group_id], [name], [is_default], [ol_client_id], [sort_order]) VALUES ('00000001-0000-0000-0000-000000000000', N'Administrators', 0, 1, 1)
 GO
