@@ -2525,58 +2525,7 @@ Public Class Project
             gf_ExecuteQuery(HttpContext.Current.Session("cnGlobal"), lSql)
 
             If pIsTemplateDupe = False Then
-                Dim isProjectRFP As Integer = CInt(gf_ExecuteQueryScalar("SELECT ISNULL(flag_rfp,0) FROM Project WHERE Project_ID='" & lNewProjectGuid & "';", HttpContext.Current.Session("cnGlobal")))
-                If isProjectRFP = 0 Then
-                    lSql = "SELECT project_number FROM preferences WHERE ol_client_id='" & HttpContext.Current.Session("gs_ol_client") & "';"
-                Else
-                    lSql = "SELECT rfp_number as project_number FROM preferences WHERE ol_client_id='" & HttpContext.Current.Session("gs_ol_client") & "';"
-                End If
-
-                Dim lNextProjNum As String = String.Empty
-
-                Dim isProjectInternal As String = String.Empty
-                isProjectInternal = gf_ExecuteQueryScalar("SELECT ISNULL(flag_internal,0) FROM Project WHERE Project_ID='" & lNewProjectGuid & "';", HttpContext.Current.Session("cnGlobal"))
-
-                If gf_ExecuteQueryScalar(lSql, HttpContext.Current.Session("cnGlobal")) = pNewProjectNumber AndAlso Not isProjectInternal = "1" Then
-                    Dim tempProjectNumber As String = pNewProjectNumber
-                    Dim lDelimiter As String = Nothing
-                    If tempProjectNumber.Contains(" ") Then
-                        lDelimiter = " "
-                    ElseIf tempProjectNumber.Contains("-") Then
-                        lDelimiter = "-"
-                    ElseIf tempProjectNumber.Contains(".") Then
-                        lDelimiter = "."
-                    End If
-
-                    If (lDelimiter = "") And IsNumeric(tempProjectNumber) Then
-                        tempProjectNumber = CInt(tempProjectNumber) + 1
-                    Else
-
-
-                        Dim lDelimIndex As Int16 = tempProjectNumber.LastIndexOf(lDelimiter)
-                        Dim lProjNumStart As String = Left(tempProjectNumber, lDelimIndex + 1)
-
-                        Dim lProjNumLastPart As String = Right(tempProjectNumber, tempProjectNumber.Length - 1 - lDelimIndex)
-                        Dim lNum As Integer = lProjNumLastPart + 1
-                        Dim lcount As Integer
-                        For lcount = 0 To lProjNumLastPart.Length - (Str(lNum)).Length
-                            lProjNumStart += "0"
-                        Next
-                        tempProjectNumber = lProjNumStart & Convert.ToString(lNum)
-                    End If
-                    If isProjectRFP = 0 Then
-                        gf_ExecuteQuery(HttpContext.Current.Session("cnGlobal"), "UPDATE preferences SET project_number='" & gf_SqlText(tempProjectNumber) & "' WHERE ol_client_id='" & HttpContext.Current.Session("gs_ol_client") & "';")
-                    Else
-                        gf_ExecuteQuery(HttpContext.Current.Session("cnGlobal"), "UPDATE preferences SET rfp_number='" & gf_SqlText(tempProjectNumber) & "' WHERE ol_client_id='" & HttpContext.Current.Session("gs_ol_client") & "';")
-                    End If
-                End If
-
-                HttpContext.Current.Session("pid") = lNewProjectGuid
-                HttpContext.Current.Session("pnum") = pNewProjectNumber
-                HttpContext.Current.Session("pname") = gf_ExecuteQueryScalar("SELECT Project_Name FROM Project WHERE Project_Id='" & lNewProjectGuid & "';", HttpContext.Current.Session("cnGlobal"))
-                HttpContext.Current.Session("pagename") = "add_new"
-
-                HttpContext.Current.Response.Redirect("../Project/ProjectDetailView.aspx?page=Project", False)
+                lp_OpenNewProject(lNewProjectGuid, pNewProjectNumber, "../Project/ProjectDetailView.aspx?page=Project")
             End If
 
         Catch ex As Exception
@@ -2584,6 +2533,88 @@ Public Class Project
         End Try
 
     End Function
+    ''' <summary>
+    ''' Makes a new active project with the next project number of the preferences (the number
+    ''' AOAjax NEWPROJECTNUMBER offers), gives it its billing defaults and opens it on its Details tab,
+    ''' where the user types its number, name and client.
+    ''' </summary>
+    Public Shared Sub gp_AddNewProject()
+        Dim objProject As New Project
+        Dim oNative As New SQLNative
+        oNative.AddParameter("@ol_client_id", SqlDbType.Int, CInt(HttpContext.Current.Session("gs_ol_client")))
+        objProject.project_number = oNative.ExecuteScalar("SELECT project_number FROM preferences WHERE ol_client_id = @ol_client_id") & ""
+        objProject.project_id = Guid.NewGuid
+        objProject.status = "Active"
+        objProject.ol_client_id = CShort(HttpContext.Current.Session("gs_ol_client"))
+        objProject.create_date = Date.Now
+        objProject.modify_date = Date.Now
+        objProject.created_by_id = Guid.Parse(HttpContext.Current.Session("gs_user_id").ToString)
+        objProject.modified_by_id = objProject.created_by_id
+        If objProject.Insert_project() = False Then Exit Sub
+        ProjectAddNewProject.Add_Project_InvoiceDefaults(objProject.project_id, "", objProject.ol_client_id)
+        lp_OpenNewProject(objProject.project_id.ToString, objProject.project_number, "../Project/ProjectDetailView.aspx?page=Project&_setTab=ProjectDetails")
+    End Sub
+
+    ''' <summary>
+    ''' A new project took pNewProjectNumber: the preferences' next project (or RFP) number moves on
+    ''' when it was that one, and the project becomes the session's project, opened at pUrl.
+    ''' </summary>
+    Private Shared Sub lp_OpenNewProject(ByVal lNewProjectGuid As String, ByVal pNewProjectNumber As String, ByVal pUrl As String)
+        Dim lSql As String
+        Dim isProjectRFP As Integer = CInt(gf_ExecuteQueryScalar("SELECT ISNULL(flag_rfp,0) FROM Project WHERE Project_ID='" & lNewProjectGuid & "';", HttpContext.Current.Session("cnGlobal")))
+        If isProjectRFP = 0 Then
+            lSql = "SELECT project_number FROM preferences WHERE ol_client_id='" & HttpContext.Current.Session("gs_ol_client") & "';"
+        Else
+            lSql = "SELECT rfp_number as project_number FROM preferences WHERE ol_client_id='" & HttpContext.Current.Session("gs_ol_client") & "';"
+        End If
+
+        Dim lNextProjNum As String = String.Empty
+
+        Dim isProjectInternal As String = String.Empty
+        isProjectInternal = gf_ExecuteQueryScalar("SELECT ISNULL(flag_internal,0) FROM Project WHERE Project_ID='" & lNewProjectGuid & "';", HttpContext.Current.Session("cnGlobal"))
+
+        If pNewProjectNumber <> "" AndAlso gf_ExecuteQueryScalar(lSql, HttpContext.Current.Session("cnGlobal")) = pNewProjectNumber AndAlso Not isProjectInternal = "1" Then
+            Dim tempProjectNumber As String = pNewProjectNumber
+            Dim lDelimiter As String = Nothing
+            If tempProjectNumber.Contains(" ") Then
+                lDelimiter = " "
+            ElseIf tempProjectNumber.Contains("-") Then
+                lDelimiter = "-"
+            ElseIf tempProjectNumber.Contains(".") Then
+                lDelimiter = "."
+            End If
+
+            If (lDelimiter = "") And IsNumeric(tempProjectNumber) Then
+                tempProjectNumber = CInt(tempProjectNumber) + 1
+            Else
+
+
+                Dim lDelimIndex As Int16 = tempProjectNumber.LastIndexOf(lDelimiter)
+                Dim lProjNumStart As String = Left(tempProjectNumber, lDelimIndex + 1)
+
+                Dim lProjNumLastPart As String = Right(tempProjectNumber, tempProjectNumber.Length - 1 - lDelimIndex)
+                Dim lNum As Integer = lProjNumLastPart + 1
+                Dim lcount As Integer
+                For lcount = 0 To lProjNumLastPart.Length - (Str(lNum)).Length
+                    lProjNumStart += "0"
+                Next
+                tempProjectNumber = lProjNumStart & Convert.ToString(lNum)
+            End If
+            If isProjectRFP = 0 Then
+                gf_ExecuteQuery(HttpContext.Current.Session("cnGlobal"), "UPDATE preferences SET project_number='" & gf_SqlText(tempProjectNumber) & "' WHERE ol_client_id='" & HttpContext.Current.Session("gs_ol_client") & "';")
+            Else
+                gf_ExecuteQuery(HttpContext.Current.Session("cnGlobal"), "UPDATE preferences SET rfp_number='" & gf_SqlText(tempProjectNumber) & "' WHERE ol_client_id='" & HttpContext.Current.Session("gs_ol_client") & "';")
+            End If
+        End If
+
+        HttpContext.Current.Session("pid") = lNewProjectGuid
+        HttpContext.Current.Session("pnum") = pNewProjectNumber
+        HttpContext.Current.Session("pname") = gf_ExecuteQueryScalar("SELECT Project_Name FROM Project WHERE Project_Id='" & lNewProjectGuid & "';", HttpContext.Current.Session("cnGlobal"))
+        HttpContext.Current.Session("pagename") = "add_new"
+
+        HttpContext.Current.Response.Redirect(pUrl, False)
+    End Sub
+
     Public Shared Function gf_IsProjectSlipsRequiredApproval(ByVal projectId As Guid) As Boolean
         Using _con As New SqlClient.SqlConnection(New SQLNative().ConnectionString)
             If _con.State <> ConnectionState.Open Then _con.Open()

@@ -189,7 +189,7 @@ Partial Public Class ProjectDetails
                     hdnBillinTab.Value = Request.QueryString("BillingTab")
                 End If
             End If
-            ScriptManager.RegisterStartupScript(Me, Me.GetType(), "tab", "show_Page('" & HttpUtility.JavaScriptStringEncode(strT) & "','" & btnName & "')", True)
+            ScriptManager.RegisterStartupScript(Me, Me.GetType(), "tab", "show_Page('" & HttpUtility.JavaScriptStringEncode(strT) & "','" & btnName & "');", True)
         End If
     End Sub
 
@@ -258,6 +258,10 @@ Partial Public Class ProjectDetails
                 End If
             End If
         End If
+    End Sub
+
+    Protected Sub lnknew_Click(ByVal sender As Object, ByVal e As EventArgs) Handles lnknew.Click
+        Project.gp_AddNewProject()
     End Sub
 
     Protected Sub lnklist_Click(ByVal sender As Object, ByVal e As EventArgs) Handles lnklist.Click
