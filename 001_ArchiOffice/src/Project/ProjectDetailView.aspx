@@ -1,6 +1,7 @@
 <%@ Page AutoEventWireup="false" Inherits="ArchiOffice.ProjectDetails" %>
 <html>
 <head id="Head1" runat="server"><title></title>
+<script type="text/javascript" src="../Scripts/ArchiOffice.js"></script>
 <script type="text/javascript">function show_Page(page, tab) { document.getElementById('tabFrame').src = page; }</script>
 <script type="text/javascript">function fp_Move(step) { var ids = document.getElementById('hdnIDcollection').value.split('|.'); var i = ids.indexOf(document.getElementById('hdncurrentID').value); if (i >= 0 && ids[i + step]) location = 'ProjectDetailView.aspx?pid=' + ids[i + step]; }</script>
 </head>
@@ -49,7 +50,7 @@
   <asp:HiddenField ID="hdnBillinTab" runat="server" />
   <asp:HiddenField ID="hdnAOMode" runat="server" />
   <asp:TextBox ID="txtNewProjectNumber" runat="server" />
-  <asp:LinkButton ID="lnkCreateDuplicateProject" runat="server" Text="Duplicate" OnClientClick="__doPostBack('lnkCreateDuplicateProject', document.getElementById('txtNewProjectNumber').value); return false;" />
+  <asp:LinkButton ID="lnkCreateDuplicateProject" runat="server" Text="Duplicate" OnClientClick="return fp_DuplicateProject();" />
   <asp:Label ID="lblWarning" runat="server" />
   <iframe id="tabFrame" name="tabFrame" width="100%" height="600"></iframe>
 </form>

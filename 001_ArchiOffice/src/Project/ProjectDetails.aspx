@@ -1,6 +1,8 @@
 <%@ Page AutoEventWireup="false" Inherits="ArchiOffice.ProjectAddress" %>
 <html>
-<head id="Head1" runat="server"><title></title></head>
+<head id="Head1" runat="server"><title></title>
+<script type="text/javascript" src="../Scripts/ArchiOffice.js"></script>
+</head>
 <body>
 <form id="form1" runat="server">
   <asp:ScriptManager runat="server" /><%-- without one, Mono drops what ScriptManager.RegisterStartupScript registers --%>
@@ -22,7 +24,7 @@
   <asp:HiddenField ID="hdnParentJojcodeId" runat="server" />
   <asp:HiddenField ID="hdnSelectedJobNodeSortOrder" runat="server" />
   <asp:Panel ID="pnlbox" runat="server"></asp:Panel>
-  <asp:LinkButton ID="lnkSave" runat="server" Text="lnkSave" />
+  <asp:LinkButton ID="lnkSave" runat="server" Text="lnkSave" OnClientClick="return fp_SaveProjectDetails(true);" />
   <asp:TextBox ID="txtPrjNo" runat="server" />
   <asp:Panel ID="divProjectDetail" runat="server"></asp:Panel>
   <asp:Panel ID="pnlProjectDetail" runat="server"></asp:Panel>
@@ -175,8 +177,8 @@
   <asp:Image ID="Image2" runat="server" />
   <asp:Button ID="btnOkInfo" runat="server" Text="btnOkInfo" />
   <asp:Image ID="Image1" runat="server" />
-  <asp:Button ID="btnYes" runat="server" Text="btnYes" />
-  <asp:Button ID="btnNo" runat="server" Text="btnNo" />
+  <asp:Button ID="btnYes" runat="server" Text="btnYes" OnClientClick="return fp_SaveProjectDetails(false);" />
+  <asp:Button ID="btnNo" runat="server" Text="btnNo" OnClientClick="return fp_SaveProjectDetails(false);" />
   <asp:Button ID="btnCancelProjectChange" runat="server" Text="btnCancelProjectChange" />
   <asp:HiddenField ID="hdnPanelToShow" runat="server" />
   <asp:HiddenField ID="hdn_phase" runat="server" />
