@@ -214,7 +214,10 @@ Partial Public Class ProjectAddress
             Dim dt As DataTable = New DataTable
             Dim oldpPath As String
             dt = gf_GetDataTable2(CType(HttpContext.Current.Session("cnGlobal"), SqlConnection), query)
-            oldpPath = dt.Rows(0)("folder")
+            fp_ValidateProjectNumber()
+            ' a project with no folder of its own keeps its documents in the prefix-and-number folder
+            oldpPath = dt.Rows(0)("folder") & ""
+            If oldpPath = "" Then oldpPath = IO.Path.GetFileName(CStr(ViewState("pDocPath")))
 
             Dim DocumentPath As String
             Dim projectFolder As String
@@ -227,8 +230,8 @@ Partial Public Class ProjectAddress
 
             DocumentPath = Document.DocumentPath(Session("pid"), 0)
 
-            DocumentPath = DocumentPath.Replace(oldpPath, objProject.folder)
-            If Directory.Exists(ViewState("pDocPath")) Then
+            If oldpPath <> "" Then DocumentPath = DocumentPath.Replace(oldpPath, objProject.folder)
+            If oldpPath <> "" AndAlso Directory.Exists(ViewState("pDocPath")) Then
                 Dim di As New IO.DirectoryInfo(ViewState("pDocPath"))
                 Rename(ViewState("pDocPath"), DocumentPath)
                 UpdateFileUncPath(oldpPath, objProject.folder)

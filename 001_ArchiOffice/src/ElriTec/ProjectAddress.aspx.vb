@@ -333,6 +333,16 @@ Partial Public Class ProjectAddress
         fp_UpdateProject()
     End Sub
 
+    ''' <summary>The number changed and the user has the project's documents folder renamed with it.</summary>
+    Protected Sub btnYes_Click(sender As Object, e As EventArgs) Handles btnYes.Click
+        fp_UpdateProjectFolder()
+    End Sub
+
+    ''' <summary>The number changed and the documents folder keeps its name.</summary>
+    Protected Sub btnNo_Click(sender As Object, e As EventArgs) Handles btnNo.Click
+        fp_UpdateProject()
+    End Sub
+
     Protected Sub btnActive_Click(sender As Object, e As EventArgs) Handles btnActive.Click
         fp_ActiveInactiveTeam("Active")
     End Sub
