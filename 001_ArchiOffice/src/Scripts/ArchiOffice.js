@@ -41,3 +41,72 @@ function fp_DuplicateProject() {
     return false;
 }
 
+// --- Contacts ---------------------------------------------------------------------------------
+
+// Posts the fields to Contact/ContactAjax.ashx?operation=<operation> and returns its answer.
+function fp_ContactAjax(operation, fields) {
+    var body = [];
+    for (var name in fields) body.push(name + '=' + encodeURIComponent(fields[name]));
+    var xhr = new XMLHttpRequest();
+    xhr.open('POST', 'ContactAjax.ashx?operation=' + operation, false);
+    xhr.setRequestHeader('Content-Type', 'application/x-www-form-urlencoded');
+    xhr.send(body.join('&'));
+    return xhr.responseText;
+}
+
+function fp_Value(id) { return document.getElementById(id).value; }
+
+// The contact's name (Contact/ContactEdit.aspx), with its display form made by the firm's format
+// (hdnNameFormat); ContactAjax answers the name saved as first|middle|last.
+function fp_SaveContactName() {
+    var first = fp_Value('txtFirstName'), middle = fp_Value('txtMiddleInitial'), last = fp_Value('txtLastName');
+    var display = (fp_Value('hdnNameFormat') || '{firstname} {lastname}').replace('{firstname}', first).replace('{lastname}', last)
+        .replace('{first-initial}', first.charAt(0)).replace('{last-initial}', last.charAt(0)).replace('{middle-initial}', middle).trim();
+    var saved = fp_ContactAjax('SAVENEWCONTACTNAME', { hiddenContactId: fp_Value('hiddenContactId'), CFN: first, CMI: middle, CLN: last, IsSave: 'true', Clc_Name: display.replace(/^,|,$/, '') });
+    if (saved) document.getElementById('lblContactName').textContent = saved.split('|').join(' ');
+}
+
+// The Active box: the contact joins or leaves the user's own list.
+function fp_SaveContactActive(box) {
+    fp_ContactAjax('SAVECONTACTACTIVEINACTIVE', { hiddenContactId: fp_Value('hiddenContactId'), clc_flag_active: box.checked, selectedtab: '' });
+}
+
+// The billing, directory, mailing and sync boxes of the address tab shown (hdnTabNumber).
+function fp_SaveContactFlag(box) {
+    fp_ContactAjax('SAVECONTACTBILLINGCHECKBOX', { hiddenContactId: fp_Value('hiddenContactId'), ObjId: box.id, objFlag: box.checked, selectedtab: 'tb' + fp_Value('hdnTabNumber') });
+}
+
+// The address tab shown gets the name typed in txtTabName; the page then shows the tabs anew.
+function fp_RenameAddressTab() {
+    return fp_ContactAjax('RENAMEADDRESSTAB', { ContactId: fp_Value('hiddenContactId'), adressid: fp_Value('ddTab'), tab_name: fp_Value('txtTabName') }) !== '';
+}
+
+// The address tab shown moves one place up.
+function fp_MoveAddressTab() {
+    var list = document.getElementById('ddTab'), i = list.selectedIndex, tabs = [];
+    if (i < 1) return false;
+    for (var j = 0; j < list.options.length; j++) {
+        var k = j === i - 1 ? i : j === i ? i - 1 : j;
+        tabs.push(list.options[k].text, list.options[k].value);
+    }
+    fp_ContactAjax('SWAPADDRESSTABS', { ContactId: fp_Value('hiddenContactId'), Tabs: tabs.join('#') });
+    return true;
+}
+
+// A new address tab: ContactAjax offers the address tab names the contact does not use yet.
+function fp_AddAddressTab() {
+    var left = JSON.parse(fp_ContactAjax('CHECKFORDEFAULTTABNAMES', { ContactId: fp_Value('hiddenContactId') }) || '{}'), names = [];
+    for (var i = 0; left[i] !== undefined; i++) names.push(left[i]);
+    var name = prompt('Name of the new address tab' + (names.length ? ' (' + names.join(', ') + ')' : ''), names.length ? names[0] : '');
+    if (!name) return false;
+    document.getElementById('hdnNewTabName').value = name;
+    return true;
+}
+
+// The address tab shown is deleted unless ContactAjax refuses: the billing address of a contact
+// with invoices or payments stays.
+function fp_DeleteAddressTab() {
+    var answer = JSON.parse(fp_ContactAjax('CANDELETETAB', { ContactId: fp_Value('hiddenContactId'), AddressId: fp_Value('ddTab') }) || '{}');
+    if (answer.canDelete !== 'yes') { alert('This address tab is the billing address of a contact with invoices or payments and cannot be deleted.'); return false; }
+    return confirm('Delete this address tab and its communications?');
+}
