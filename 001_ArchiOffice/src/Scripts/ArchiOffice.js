@@ -57,8 +57,11 @@ function fp_ContactAjax(operation, fields) {
 function fp_Value(id) { return document.getElementById(id).value; }
 
 // The contact's name (Contact/ContactEdit.aspx), with its display form made by the firm's format
-// (hdnNameFormat); ContactAjax answers the name saved as first|middle|last.
-function fp_SaveContactName() {
+// (hdnNameFormat); ContactAjax answers the name saved as first|middle|last. The page's save passes
+// onlyChanged: a name as it was is not written again.
+function fp_SaveContactName(onlyChanged) {
+    if (onlyChanged && ['txtFirstName', 'txtMiddleInitial', 'txtLastName'].every(function (id) {
+        var box = document.getElementById(id); return box.value === box.defaultValue; })) return;
     var first = fp_Value('txtFirstName'), middle = fp_Value('txtMiddleInitial'), last = fp_Value('txtLastName');
     var display = (fp_Value('hdnNameFormat') || '{firstname} {lastname}').replace('{firstname}', first).replace('{lastname}', last)
         .replace('{first-initial}', first.charAt(0)).replace('{last-initial}', last.charAt(0)).replace('{middle-initial}', middle).trim();
