@@ -158,15 +158,21 @@ Public Class NewRecordTests
         Dim user As New WebUser()
         user.LogIn()
         Dim id = NewContact(user)
-        Dim work = Guid.Parse(ShownTab(user.Html))
         Const op As String = "/Contact/ContactAjax.ashx?operation="
 
         ' the communication types the page leaves in the session
         Assert.Contains("""System_ID"":""2""", Ajax(user, op & "GETNEWCOMMUNICATIONTYPE", "Communication_type", "00000002-0000-0000-0000-000000000000"))
 
+        ' a tab the user names, after the others
+        user.Get("/Contact/ContactEdit.aspx?Page=Contact&ContactId=" & id.ToString())
+        user.Post(Fields("hdnNewTabName", "Holiday"), button:="btnAddTab")
+        Dim work = Guid.Parse(ShownTab(user.Html)), number = Hidden(user.Html, "hdnTabNumber")
+        Assert.Equal("Holiday", Exec("SELECT tab_name FROM address WHERE address_id=@p0", work))
+        Assert.Equal(CInt(Exec("SELECT COUNT(*) FROM address WHERE contact_id=@p0", id)), CInt(number))
+
         Assert.Equal("true", Ajax(user, op & "SAVECONTACTACTIVEINACTIVE", "hiddenContactId", id.ToString(), "clc_flag_active", "true", "selectedtab", ""))
         Assert.Equal(1, CInt(Exec("SELECT COUNT(*) FROM user_contact WHERE contact_id=@p0", id)))
-        Assert.Equal("true", Ajax(user, op & "SAVECONTACTBILLINGCHECKBOX", "hiddenContactId", id.ToString(), "ObjId", "chkBilling", "objFlag", "true", "selectedtab", "tb1"))
+        Assert.Equal("true", Ajax(user, op & "SAVECONTACTBILLINGCHECKBOX", "hiddenContactId", id.ToString(), "ObjId", "chkBilling", "objFlag", "true", "selectedtab", "tb" & number))
         Assert.Equal(1, CInt(Exec("SELECT billing_flag FROM address WHERE address_id=@p0", work)))
         Assert.Equal("yellow", Exec("SELECT clc_flag_billing FROM contact WHERE contact_id=@p0", id))
 
@@ -175,13 +181,13 @@ Public Class NewRecordTests
         Exec("INSERT INTO invoice (invoice_id, contact_id, ol_client_id) VALUES (@p0, @p1, 1)", Guid.NewGuid(), id)
         Assert.Contains("""canDelete"":""no""", Ajax(user, op & "CANDELETETAB", "ContactId", id.ToString(), "AddressId", work.ToString()))
 
-        ' a new tab named by the page after the others, then deleted with its communications
+        ' another tab, deleted with its communications
         user.Get("/Contact/ContactEdit.aspx?Page=Contact&ContactId=" & id.ToString())
-        user.Post(Fields("hdnNewTabName", "Holiday"), button:="btnAddTab")
-        Dim holiday = Exec("SELECT address_id FROM address WHERE contact_id=@p0 AND tab_name='Holiday'", id)
-        Assert.Equal(CInt(Exec("SELECT COUNT(*) FROM address WHERE contact_id=@p0", id)), CInt(Exec("SELECT tab_number FROM address WHERE address_id=@p0", holiday)))
-        user.Post(Fields("ddTab", holiday.ToString()), button:="btnDeleteTab")
-        Assert.Equal(0, CInt(Exec("SELECT COUNT(*) FROM address WHERE contact_id=@p0 AND tab_name='Holiday'", id)))
+        user.Post(Fields("hdnNewTabName", "Spare"), button:="btnAddTab")
+        Dim spare = ShownTab(user.Html)
+        user.Post(Fields("ddTab", spare), button:="btnDeleteTab")
+        Assert.Equal(0, CInt(Exec("SELECT COUNT(*) FROM address WHERE contact_id=@p0 AND tab_name='Spare'", id)))
+        Assert.Equal(1, CInt(Exec("SELECT COUNT(*) FROM address WHERE contact_id=@p0 AND tab_name='Office'", id)))
     End Sub
 
     <Fact>
