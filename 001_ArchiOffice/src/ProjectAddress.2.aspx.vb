@@ -214,8 +214,8 @@ Partial Public Class ProjectAddress
             Dim dt As DataTable = New DataTable
             Dim oldpPath As String
             dt = gf_GetDataTable2(CType(HttpContext.Current.Session("cnGlobal"), SqlConnection), query)
-            fp_ValidateProjectNumber()
-            ' a project with no folder of its own keeps its documents in the prefix-and-number folder
+            fp_ValidateProjectNumber() ' the documents folder as it is before the number changes
+            ' a project with no folder stored keeps its documents in the prefix-and-number folder
             oldpPath = dt.Rows(0)("folder") & ""
             If oldpPath = "" Then oldpPath = IO.Path.GetFileName(CStr(ViewState("pDocPath")))
 
