@@ -70,7 +70,7 @@ Public Class NewRecordTests
     Public Sub ANewProjectTakesTheNextNumberOfThePreferencesAndMovesItOn()
         Dim user As New WebUser()
         user.LogIn()
-        Dim number = Unique("NN") & "-0041"
+        Dim number = Unique("NN") & "-0041", before = Exec("SELECT project_number FROM preferences WHERE ol_client_id=1")
         Exec("UPDATE preferences SET project_number=@p0 WHERE ol_client_id=1", number)
         Try
             user.Get("/Main/Dashboard.aspx")
@@ -78,7 +78,7 @@ Public Class NewRecordTests
             Assert.Equal(number, Exec("SELECT project_number FROM project WHERE project_id=@p0", Guid.Parse(Hidden(user.Html, "hdncurrentID"))))
             Assert.Equal(number.Replace("-0041", "-0042"), Exec("SELECT project_number FROM preferences WHERE ol_client_id=1"))
         Finally
-            Exec("UPDATE preferences SET project_number=NULL WHERE ol_client_id=1")
+            Exec("UPDATE preferences SET project_number=@p0 WHERE ol_client_id=1", before)
         End Try
     End Sub
 
