@@ -15,15 +15,19 @@
   <asp:Label ID="lblNetBillPlusMarkup" runat="server" />
   <asp:TextBox ID="txtNetBillPlusMarkup" runat="server" />
   <asp:Label ID="viewType" runat="server" />
-  <asp:RadioButton ID="radioAccured" runat="server" />
-  <asp:RadioButton ID="radioCash" runat="server" />
+  <asp:RadioButton ID="radioAccured" runat="server" GroupName="viewType" />
+  <asp:RadioButton ID="radioCash" runat="server" GroupName="viewType" />
   <asp:Label ID="lblTotalAccuredProfit" runat="server" />
   <asp:TextBox ID="txtTotalAccuredProfit" runat="server" />
   <asp:Label ID="lblProfitability" runat="server" />
   <asp:TextBox ID="txtProfitability" runat="server" />
   <asp:Button ID="btnRefresh" runat="server" Text="btnRefresh" />
-  <asp:GridView ID="gridBasicServices" runat="server" />
-  <asp:GridView ID="gridAdditionalServices" runat="server" />
+  <asp:GridView ID="gridBasicServices" runat="server">
+    <Columns><asp:TemplateField><ItemTemplate><asp:GridView ID="gridBasicServices1" runat="server" /></ItemTemplate></asp:TemplateField></Columns>
+  </asp:GridView>
+  <asp:GridView ID="gridAdditionalServices" runat="server">
+    <Columns><asp:TemplateField><ItemTemplate><asp:GridView ID="gridAdditionalServices1" runat="server" /></ItemTemplate></asp:TemplateField></Columns>
+  </asp:GridView>
   <asp:Label ID="lblBCostToDate" runat="server" />
   <asp:Label ID="lblBBilledToDate" runat="server" />
   <asp:Label ID="lblBTotalBilled" runat="server" />
