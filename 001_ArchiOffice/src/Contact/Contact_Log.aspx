@@ -52,7 +52,22 @@
 <asp:DropDownList ID="dd_Status_filter_sub" runat="server" />
 <asp:Label ID="Label17" runat="server" />
 <asp:DropDownList ID="dd_type_filter_sub" runat="server" />
-<asp:GridView ID="grid_Submittals" runat="server" />
+<asp:GridView ID="grid_Submittals" runat="server" AutoGenerateColumns="false" AllowPaging="true">
+<Columns>
+<asp:BoundField DataField="submittal_id" HeaderText="Submittal" />
+<asp:BoundField DataField="event_date" HeaderText="Date" />
+<asp:BoundField DataField="submittal_nr" HeaderText="Number" />
+<asp:BoundField DataField="clc_project_number" HeaderText="Project" />
+<asp:BoundField DataField="csi_nr" HeaderText="CSI" />
+<asp:BoundField DataField="submittal_type_id" HeaderText="Type" />
+<asp:BoundField DataField="clc_event_description" HeaderText="Description" />
+<asp:BoundField DataField="received_date" HeaderText="Received" />
+<asp:BoundField DataField="status_id" HeaderText="Status" />
+<asp:BoundField DataField="date_returned" HeaderText="Returned" />
+<asp:BoundField DataField="project_id" HeaderText="Project id" />
+<asp:TemplateField><ItemTemplate><asp:HiddenField ID="hdnsubmittaluserid" runat="server" Value='<%# Eval("created_by_id") %>' /><asp:ImageButton ID="cmd_EditSubmittal" runat="server" AlternateText="Edit" /><asp:ImageButton ID="cmd_delete" runat="server" AlternateText="Delete" CommandName="deleterow" CommandArgument='<%# Eval("submittal_id") %>' /></ItemTemplate></asp:TemplateField>
+</Columns>
+</asp:GridView>
 <div id="div_grid_drawings" runat="server"></div>
 <div id="Div_drawing_filter" runat="server"></div>
 <asp:Label ID="Label18" runat="server" />
@@ -66,7 +81,21 @@
 <asp:DropDownList ID="dd_project_filter_drawing" runat="server" />
 <asp:Label ID="Label22" runat="server" />
 <asp:DropDownList ID="dd_Status_filter_drawing" runat="server" />
-<asp:GridView ID="grid_Drawings" runat="server" />
+<asp:GridView ID="grid_Drawings" runat="server" AutoGenerateColumns="false" AllowPaging="true">
+<Columns>
+<asp:BoundField DataField="drawing_id" HeaderText="Drawing" />
+<asp:BoundField DataField="date_issued" HeaderText="Issued" />
+<asp:BoundField DataField="drawing_nr" HeaderText="Number" />
+<asp:BoundField DataField="title" HeaderText="Title" />
+<asp:BoundField DataField="description" HeaderText="Status" />
+<asp:BoundField DataField="clc_project_number" HeaderText="Project" />
+<asp:BoundField DataField="clc_project_name" HeaderText="Project name" />
+<asp:BoundField DataField="status_id" HeaderText="Status id" />
+<asp:BoundField DataField="created_by_id" HeaderText="Created by" />
+<asp:BoundField DataField="project_id" HeaderText="Project id" />
+<asp:TemplateField><ItemTemplate><asp:HiddenField ID="hdndrawinguserid" runat="server" Value='<%# Eval("created_by_id") %>' /><asp:ImageButton ID="cmd_EditDrawing" runat="server" AlternateText="Edit" /><asp:ImageButton ID="cmd_delete" runat="server" AlternateText="Delete" CommandName="deleterow" CommandArgument='<%# Eval("drawing_id") %>' /></ItemTemplate></asp:TemplateField>
+</Columns>
+</asp:GridView>
 <div id="div_grid_RFI" runat="server"></div>
 <div id="Div_RFI_filter" runat="server"></div>
 <asp:Label ID="Label23" runat="server" />
@@ -77,7 +106,22 @@
 <asp:Label ID="Label25" runat="server" />
 <asp:DropDownList ID="dd_project_filter_RFI" runat="server" />
 <asp:DropDownList ID="ddlRfiStatus" runat="server" />
-<asp:GridView ID="grid_RFI" runat="server" />
+<asp:GridView ID="grid_RFI" runat="server" AutoGenerateColumns="false" AllowPaging="true">
+<Columns>
+<asp:BoundField DataField="rfi_id" HeaderText="RFI" />
+<asp:BoundField DataField="date_received" HeaderText="Received" />
+<asp:BoundField DataField="clc_due_date" HeaderText="Due" />
+<asp:BoundField DataField="rfi_number" HeaderText="Number" />
+<asp:BoundField DataField="date_returned" HeaderText="Returned" />
+<asp:BoundField DataField="status" HeaderText="Status" />
+<asp:BoundField DataField="event_date" HeaderText="Date" />
+<asp:BoundField DataField="project_id" HeaderText="Project id" />
+<asp:BoundField DataField="project_number" HeaderText="Project" />
+<asp:BoundField DataField="description" HeaderText="Description" />
+<asp:TemplateField HeaderText="Days overdue"><ItemTemplate><asp:Label ID="lblOverdue" runat="server" Text='<%# Eval("Days_Overdue") %>' /></ItemTemplate></asp:TemplateField>
+<asp:TemplateField><ItemTemplate><asp:HiddenField ID="hdnrfiuserid" runat="server" Value='<%# Eval("created_by_id") %>' /><asp:ImageButton ID="cmd_EditRFI" runat="server" AlternateText="Edit" /><asp:ImageButton ID="cmd_delete" runat="server" AlternateText="Delete" CommandName="deleterow" CommandArgument='<%# Eval("rfi_id") %>' /></ItemTemplate></asp:TemplateField>
+</Columns>
+</asp:GridView>
 <asp:DropDownList ID="ddlAssignProject" runat="server" />
 <asp:Button ID="btnProjectOk" runat="server" Text="btnProjectOk" />
 <asp:Button ID="btnProjectCancel" runat="server" Text="btnProjectCancel" />

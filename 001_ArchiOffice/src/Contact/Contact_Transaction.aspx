@@ -12,7 +12,19 @@
 <asp:Label ID="Label3" runat="server" />
 <asp:DropDownList ID="dd_Transaction_projectfilter" runat="server" />
 <asp:LinkButton ID="lnkList" runat="server" Text="lnkList" />
-<asp:DataGrid ID="grid_Transaction" runat="server" />
+<asp:DataGrid ID="grid_Transaction" runat="server" AutoGenerateColumns="false">
+<Columns>
+<asp:BoundColumn DataField="trans_no" />
+<asp:BoundColumn DataField="transaction_date" DataFormatString="{0:d}" />
+<asp:BoundColumn DataField="project_name" />
+<asp:BoundColumn DataField="notes" />
+<asp:BoundColumn DataField="PAYMENT" />
+<asp:BoundColumn DataField="CREDIT" />
+<asp:BoundColumn DataField="Retainer" />
+<asp:BoundColumn DataField="REFUND" />
+<asp:TemplateColumn><ItemTemplate><asp:ImageButton ID="cmdEdit" runat="server" AlternateText="Edit" /><asp:HiddenField ID="hdntransid" runat="server" Value='<%# Eval("Transaction_id") %>' /><asp:HiddenField ID="hndprojectid" runat="server" Value='<%# Eval("project_id") %>' /></ItemTemplate></asp:TemplateColumn>
+</Columns>
+</asp:DataGrid>
 <asp:Label ID="lblAcctBalance" runat="server" />
 <asp:Label ID="lnkrefundAmount" runat="server" />
 <asp:LinkButton ID="lnkrefund" runat="server" Text="lnkrefund" />

@@ -10,7 +10,19 @@
 <asp:DropDownList ID="DDproj" runat="server" />
 <asp:Label ID="lblNamecreatedby" runat="server" />
 <asp:DropDownList ID="ddcreatedby" runat="server" />
-<asp:DataGrid ID="gridDocument" runat="server" />
+<asp:DataGrid ID="gridDocument" runat="server" AutoGenerateColumns="false">
+<Columns>
+<asp:BoundColumn DataField="document_id" />
+<asp:BoundColumn DataField="file_unc_path" />
+<asp:BoundColumn DataField="title" />
+<asp:TemplateColumn><ItemTemplate><asp:ImageButton ID="lnkimg" runat="server" AlternateText='<%# Eval("clc_file_type") %>' /><asp:HiddenField ID="doctype" runat="server" Value='<%# Eval("clc_file_type") %>' /></ItemTemplate></asp:TemplateColumn>
+<asp:BoundColumn DataField="description" />
+<asp:BoundColumn DataField="c_date" />
+<asp:BoundColumn DataField="clc_project_number" />
+<asp:BoundColumn DataField="clc_user_name" />
+<asp:TemplateColumn><ItemTemplate><asp:ImageButton ID="lnkEditDoc" runat="server" AlternateText="Open" /><asp:ImageButton ID="cmd_deleteDoc" runat="server" AlternateText="Delete" /></ItemTemplate></asp:TemplateColumn>
+</Columns>
+</asp:DataGrid>
 <asp:Panel ID="PanelDeletedocumentAlert" runat="server" />
 <asp:Label ID="lblTextDesc" runat="server" />
 <asp:Button ID="cmdPnlDeletedocumentcancel" runat="server" Text="cmdPnlDeletedocumentcancel" />

@@ -70,7 +70,26 @@
   <asp:TextBox ID="txt_country" runat="server" />
   <asp:CheckBox ID="chkPrincipal" runat="server" Text="chkPrincipal" />
   <div id="divCommunication" runat="server"></div>
-  <asp:GridView ID="gridContactCommunication" runat="server" />
+  <asp:GridView ID="gridContactCommunication" runat="server" AutoGenerateColumns="false" ShowFooter="true">
+    <Columns>
+      <asp:BoundField DataField="communication_type_id" />
+      <asp:BoundField DataField="communication_id" />
+      <asp:TemplateField>
+        <ItemTemplate><asp:DropDownList ID="ddCommunication" runat="server" AutoPostBack="true" OnSelectedIndexChanged="ddCommunication_SelectedIndexChanged" /></ItemTemplate>
+        <FooterTemplate><asp:DropDownList ID="ddCommunicationFooter" runat="server" AutoPostBack="true" OnSelectedIndexChanged="ddCommunicationFooter_SelectedIndexChanged" /></FooterTemplate>
+      </asp:TemplateField>
+      <asp:TemplateField>
+        <ItemTemplate><asp:TextBox ID="txtDescription" runat="server" Text='<%# Eval("description") %>' /></ItemTemplate>
+        <FooterTemplate><asp:TextBox ID="txtDescriptionTypeFooter" runat="server" /></FooterTemplate>
+      </asp:TemplateField>
+      <asp:TemplateField><ItemTemplate><asp:TextBox ID="txtExtension" runat="server" Text='<%# Eval("extension") %>' /></ItemTemplate></asp:TemplateField>
+      <asp:TemplateField><ItemTemplate><asp:ImageButton ID="cmd_CommType" runat="server" AlternateText="Type" /></ItemTemplate></asp:TemplateField>
+      <asp:TemplateField><ItemTemplate><asp:LinkButton runat="server" CommandName="deleterow" Text="Delete" /></ItemTemplate></asp:TemplateField>
+      <asp:BoundField DataField="description" />
+      <asp:BoundField DataField="item_image" />
+      <asp:BoundField DataField="system_type_id" />
+    </Columns>
+  </asp:GridView>
   <asp:ImageButton ID="btnAddRecord" runat="server" AlternateText="btnAddRecord" />
   <asp:Label ID="lblCommunications" runat="server" />
   <asp:ImageButton ID="btnNewComm" runat="server" AlternateText="btnNewComm" />
@@ -78,7 +97,17 @@
   <asp:Image ID="btnAssignProject" runat="server" />
   <asp:UpdatePanel ID="UpdatePanelProjectGrid" runat="server"><ContentTemplate></ContentTemplate></asp:UpdatePanel>
   <div id="divProjectsUsers" runat="server"></div>
-  <asp:DataGrid ID="gridProject" runat="server" />
+  <asp:DataGrid ID="gridProject" runat="server" AutoGenerateColumns="false">
+    <Columns>
+      <asp:BoundColumn DataField="project_member_id" />
+      <asp:BoundColumn DataField="project_number" />
+      <asp:BoundColumn DataField="project_name" />
+      <asp:BoundColumn DataField="project_id" />
+      <asp:BoundColumn DataField="member_role" />
+      <asp:TemplateColumn><ItemTemplate><asp:CheckBox ID="chkActive" runat="server" Checked='<%# Convert.ToString(Eval("flag_active")) == "1" %>' /></ItemTemplate></asp:TemplateColumn>
+      <asp:ButtonColumn CommandName="Delete" Text="Delete" />
+    </Columns>
+  </asp:DataGrid>
   <div id="divUserAdd" runat="server"></div>
   <asp:Panel ID="pnlAddUser" runat="server" />
   <asp:Label ID="Label3" runat="server" />
@@ -88,7 +117,7 @@
   <asp:Label ID="Label6" runat="server" />
   <asp:TextBox ID="txtLoginName" runat="server" />
   <asp:Label ID="Label5" runat="server" />
-  <asp:TextBox ID="txtPassword" runat="server" />
+  <asp:TextBox ID="txtPassword" runat="server" TextMode="Password" />
   <asp:Button ID="btnCancel" runat="server" Text="btnCancel" />
   <asp:Button ID="btnDone" runat="server" Text="btnDone" />
   <div id="divEmail" runat="server"></div>
