@@ -3,6 +3,7 @@
 <head><title>Billing_Drafts</title></head>
 <body>
 <form id="form1" runat="server">
+  <asp:ScriptManager runat="server" />
   <asp:Label ID="Label1" runat="server" />
   <asp:DropDownList ID="ddlprojects" runat="server" />
   <asp:Label ID="Label2" runat="server" />

@@ -3,6 +3,7 @@
 <head id="Head1" runat="server"><title>InvoiceDetail</title></head>
 <body>
 <form id="form1" runat="server">
+  <asp:ScriptManager runat="server" />
   <asp:Label ID="invoicenoLbl" runat="server" />
   <asp:LinkButton ID="lnkSave" runat="server" Text="lnkSave" />
   <asp:LinkButton ID="LnkDel" runat="server" Text="LnkDel" />

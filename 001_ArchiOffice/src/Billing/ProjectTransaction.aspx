@@ -3,6 +3,7 @@
 <head id="Head1" runat="server"><title>ProjectTransaction</title></head>
 <body>
 <form id="form1" runat="server">
+  <asp:ScriptManager runat="server" />
   <asp:TextBox ID="billingclientTxt" runat="server" />
   <asp:Label ID="lbl" runat="server" />
   <asp:TextBox ID="transactionfromdateTxt" runat="server" />

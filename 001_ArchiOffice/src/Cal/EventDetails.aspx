@@ -3,6 +3,7 @@
 <head><title>EventDetails</title></head>
 <body>
 <form id="form1" runat="server">
+<asp:ScriptManager runat="server" />
 <asp:Panel ID="PnlMainPanel" runat="server" />
 <asp:Label ID="lblAppointment" runat="server" />
 <asp:Panel ID="pnlactionstrip" runat="server" />

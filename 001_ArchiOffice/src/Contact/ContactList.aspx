@@ -3,6 +3,7 @@
 <head><title>Contacts</title></head>
 <body>
 <form id="form1" runat="server">
+<asp:ScriptManager runat="server" />
 <asp:Panel ID="pnlBottom" runat="server">
 <asp:TextBox ID="txtFinder" runat="server" />
 <asp:ImageButton ID="cmdFind" runat="server" AlternateText="Find" />

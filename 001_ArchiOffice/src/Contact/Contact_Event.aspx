@@ -3,6 +3,7 @@
 <head><title>Contact_Event</title></head>
 <body>
 <form runat="server"><%-- the designer's field "form" is left unbound: under Mono its ID would clash with Page.Form --%>
+<asp:ScriptManager runat="server" />
 <div id="Div_Filter" runat="server"></div>
 <asp:Label ID="Label1" runat="server" />
 <asp:TextBox ID="EventFilter_FromDate" runat="server" />

@@ -3,6 +3,7 @@
 <head id="Head1" runat="server"><title>contact_projects</title></head>
 <body>
 <form id="form1" runat="server">
+<asp:ScriptManager runat="server" />
 <asp:Label ID="lbl_category" runat="server" />
 <asp:DropDownList ID="DDcategory" runat="server" />
 <asp:Label ID="lbl_projstatus" runat="server" />

@@ -3,12 +3,13 @@
 <head runat="server"><title>Drawings</title></head>
 <body>
 <form id="form1" runat="server">
+  <asp:ScriptManager runat="server" />
   <asp:TextBox ID="txtFind" runat="server" />
   <asp:ImageButton ID="cmdFind" runat="server" AlternateText="cmdFind" />
   <asp:LinkButton ID="lnkPrint" runat="server" Text="lnkPrint" />
   <asp:LinkButton ID="lnk_return" runat="server" Text="lnk_return" />
-  <a id="drawingListFindLink" runat="server"></a>
-  <a id="drawingListReFindLink" runat="server"></a>
+  <a id="drawingListFindLink" runat="server" href="../Search/DrawingSearch.aspx">Find</a>
+  <a id="drawingListReFindLink" runat="server" href="../Search/DrawingSearch.aspx?Refined=true">Refind</a>
   <asp:LinkButton ID="lnkbtnFindAll" runat="server" Text="lnkbtnFindAll" />
   <asp:LinkButton ID="lnkPrintDrawinglist" runat="server" Text="lnkPrintDrawinglist" />
   <asp:GridView ID="grddring" runat="server" AutoGenerateColumns="false" AllowSorting="true">

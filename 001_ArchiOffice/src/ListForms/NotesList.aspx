@@ -3,12 +3,13 @@
 <head runat="server"><title>Notes</title></head>
 <body>
 <form id="form1" runat="server">
+  <asp:ScriptManager runat="server" />
   <asp:TextBox ID="txtFind" runat="server" />
   <asp:ImageButton ID="cmdFind" runat="server" AlternateText="cmdFind" />
   <asp:LinkButton ID="lnkPrint" runat="server" Text="lnkPrint" />
   <asp:LinkButton ID="lnk_return" runat="server" Text="lnk_return" />
-  <a id="notesListFindLink" runat="server"></a>
-  <a id="notesListReFindLink" runat="server"></a>
+  <a id="notesListFindLink" runat="server" href="../Search/NotesSearch.aspx">Find</a>
+  <a id="notesListReFindLink" runat="server" href="../Search/NotesSearch.aspx?Refined=true">Refind</a>
   <asp:LinkButton ID="lnkbtnFindAll" runat="server" Text="lnkbtnFindAll" />
   <asp:LinkButton ID="lnkPrintNotelist" runat="server" Text="lnkPrintNotelist" />
   <asp:GridView ID="GrdNotesList" runat="server" AutoGenerateColumns="false" AllowSorting="true">

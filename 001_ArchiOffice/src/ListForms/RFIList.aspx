@@ -3,12 +3,13 @@
 <head runat="server"><title>RFIs</title></head>
 <body>
 <form id="form1" runat="server">
+  <asp:ScriptManager runat="server" />
   <asp:TextBox ID="txtFind" runat="server" />
   <asp:ImageButton ID="cmdFind" runat="server" AlternateText="cmdFind" />
   <asp:LinkButton ID="lnkPrint" runat="server" Text="lnkPrint" />
   <asp:LinkButton ID="lnk_return" runat="server" Text="lnk_return" />
-  <a id="rfiListFindLink" runat="server"></a>
-  <a id="rfiListReFindLink" runat="server"></a>
+  <a id="rfiListFindLink" runat="server" href="../Search/RFISearch.aspx">Find</a>
+  <a id="rfiListReFindLink" runat="server" href="../Search/RFISearch.aspx?Refined=true">Refind</a>
   <asp:LinkButton ID="lnkbtnFindAll" runat="server" Text="lnkbtnFindAll" />
   <asp:LinkButton ID="lnkPrintRFIlist" runat="server" Text="lnkPrintRFIlist" />
   <asp:GridView ID="grid_RFIList" runat="server" AutoGenerateColumns="false" AllowSorting="true">

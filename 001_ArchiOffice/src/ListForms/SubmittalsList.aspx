@@ -3,12 +3,13 @@
 <head runat="server"><title>Submittals</title></head>
 <body>
 <form id="form1" runat="server">
+  <asp:ScriptManager runat="server" />
   <asp:TextBox ID="txtFind" runat="server" />
   <asp:ImageButton ID="cmdFind" runat="server" AlternateText="cmdFind" />
   <asp:LinkButton ID="lnkPrint" runat="server" Text="lnkPrint" />
   <asp:LinkButton ID="lnk_return" runat="server" Text="lnk_return" />
-  <a id="submittalsListFindLink" runat="server"></a>
-  <a id="submittalsListReFindLink" runat="server"></a>
+  <a id="submittalsListFindLink" runat="server" href="../Search/SubmittalsSearch.aspx">Find</a>
+  <a id="submittalsListReFindLink" runat="server" href="../Search/SubmittalsSearch.aspx?Refined=true">Refind</a>
   <asp:LinkButton ID="lnkbtnFindAll" runat="server" Text="lnkbtnFindAll" />
   <asp:LinkButton ID="lnkPrintSubmittallist" runat="server" Text="lnkPrintSubmittallist" />
   <asp:GridView ID="GridSubmittalsList" runat="server" AutoGenerateColumns="false" AllowSorting="true">

@@ -3,6 +3,7 @@
 <head id="Head1" runat="server"><title>Time and Expense list</title></head>
 <body>
 <form id="form1" runat="server">
+  <asp:ScriptManager runat="server" />
   <asp:TextBox ID="txtFind" runat="server" />
   <asp:ImageButton ID="cmdFind" runat="server" AlternateText="Find" />
   <asp:LinkButton ID="lnkPrint" runat="server" Text="Print" />
