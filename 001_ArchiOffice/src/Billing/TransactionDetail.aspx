@@ -3,6 +3,7 @@
 <head id="Head1" runat="server"><title>TransactionDetail</title></head>
 <body>
 <form id="TransactionDetailFrm" runat="server">
+  <asp:ScriptManager runat="server" />
   <asp:LinkButton ID="lnklist" runat="server" Text="lnklist" />
   <asp:LinkButton ID="lnkfind" runat="server" Text="lnkfind" />
   <asp:TextBox ID="transnoTxt" runat="server" />
@@ -13,16 +14,18 @@
   <asp:TextBox ID="transDate" runat="server" />
   <asp:CheckBox ID="chkexported" runat="server" />
   <asp:HiddenField ID="selectedtranstype1" runat="server" />
-  <asp:RadioButton ID="paymentRdo" runat="server" />
-  <asp:RadioButton ID="retainerRdo" runat="server" />
-  <asp:RadioButton ID="creditRdo" runat="server" />
-  <asp:RadioButton ID="refundRdo" runat="server" />
+  <asp:RadioButton ID="paymentRdo" runat="server" GroupName="transType" />
+  <asp:RadioButton ID="retainerRdo" runat="server" GroupName="transType" />
+  <asp:RadioButton ID="creditRdo" runat="server" GroupName="transType" />
+  <asp:RadioButton ID="refundRdo" runat="server" GroupName="transType" />
   <asp:TextBox ID="amountbalanceTxt" runat="server" />
   <asp:TextBox ID="amountTxt" runat="server" />
   <asp:TextBox ID="retainerbalanceTxt" runat="server" />
   <asp:TextBox ID="amountremaingTxt" runat="server" />
   <asp:HiddenField ID="hiddenamountremain" runat="server" />
   <asp:TextBox ID="amounttoapplyTxt" runat="server" />
+  <iframe id="frmInvoiceList" name="frmInvoiceList" src="TransactionDetailInvoiceList.aspx"></iframe>
+  <iframe id="frmProjectList" name="frmProjectList" src="TransactionDetailPojectList.aspx"></iframe>
   <asp:Button ID="donBtn" runat="server" Text="donBtn" />
   <asp:RadioButtonList ID="creditaccountlst" runat="server" />
   <asp:Label ID="Label1" runat="server" />

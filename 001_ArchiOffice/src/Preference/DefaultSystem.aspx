@@ -8,7 +8,7 @@
   <asp:Panel ID="Panel1" runat="server" />
   <asp:DropDownList ID="DropDownList1" runat="server" AutoPostBack="true">
     <asp:ListItem Value="11" Text="Countries" />
-    <asp:ListItem Value="12" Text="States" />
+    <asp:ListItem Value="18" Text="States" />
     <asp:ListItem Value="21" Text="Phone Number Formats" />
   </asp:DropDownList>
   <asp:ImageButton ID="btnNew" runat="server" AlternateText="btnNew" />

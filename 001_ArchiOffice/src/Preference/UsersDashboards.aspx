@@ -75,7 +75,7 @@
   <asp:Label ID="Label6" runat="server" />
   <asp:TextBox ID="txtLoginName" runat="server" />
   <asp:Label ID="Label5" runat="server" />
-  <asp:TextBox ID="txtPassword" runat="server" />
+  <asp:TextBox ID="txtPassword" runat="server" TextMode="Password" />
   <asp:Button ID="btnCancel" runat="server" Text="btnCancel" />
   <asp:Button ID="btnDone" runat="server" Text="btnDone" />
   <asp:HiddenField ID="hdnSecChk" runat="server" />

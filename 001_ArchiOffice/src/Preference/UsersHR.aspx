@@ -85,7 +85,7 @@
   <asp:Label ID="Label6" runat="server" />
   <asp:TextBox ID="txtLoginName" runat="server" />
   <asp:Label ID="Label5" runat="server" />
-  <asp:TextBox ID="txtPassword" runat="server" />
+  <asp:TextBox ID="txtPassword" runat="server" TextMode="Password" />
   <asp:Button ID="btnCancel" runat="server" Text="btnCancel" />
   <asp:Button ID="btnDone" runat="server" Text="btnDone" />
   <div id="divEmail" runat="server"></div>
@@ -101,7 +101,7 @@
   <asp:Label ID="Label15" runat="server" />
   <asp:TextBox ID="txtLogonPnl" runat="server" />
   <asp:Label ID="Label2" runat="server" />
-  <asp:TextBox ID="txtPasswordPnl" runat="server" />
+  <asp:TextBox ID="txtPasswordPnl" runat="server" TextMode="Password" />
   <asp:Label ID="Label16" runat="server" />
   <asp:TextBox ID="txtInitialsPnl" runat="server" />
   <asp:Label ID="Label17" runat="server" />

@@ -68,7 +68,7 @@
   <asp:Label ID="Label6" runat="server" />
   <asp:TextBox ID="txtLoginName" runat="server" />
   <asp:Label ID="Label5" runat="server" />
-  <asp:TextBox ID="txtPassword" runat="server" />
+  <asp:TextBox ID="txtPassword" runat="server" TextMode="Password" />
   <asp:Button ID="btnCancel" runat="server" Text="btnCancel" />
   <asp:Button ID="btnDone" runat="server" Text="btnDone" />
   <div id="divEmail" runat="server"></div>
@@ -81,9 +81,9 @@
   <asp:Button ID="btnEmailSave" runat="server" Text="btnEmailSave" />
   <asp:Panel ID="pnlResetPassword" runat="server" />
   <asp:Label ID="Label2" runat="server" />
-  <asp:TextBox ID="txtRPassword" runat="server" />
+  <asp:TextBox ID="txtRPassword" runat="server" TextMode="Password" />
   <asp:Label ID="Label7" runat="server" />
-  <asp:TextBox ID="txtRRPassword" runat="server" />
+  <asp:TextBox ID="txtRRPassword" runat="server" TextMode="Password" />
   <asp:Button ID="btnRPCancel" runat="server" Text="btnRPCancel" />
   <asp:Button ID="btnRPOk" runat="server" Text="btnRPOk" />
   <asp:Panel ID="pnlChangeUserName" runat="server" />
