@@ -45,9 +45,9 @@
   </asp:GridView>
   <asp:Label ID="lblNo" runat="server" />
   <asp:Label ID="lblTotals" runat="server" />
-  <asp:RadioButton ID="rbProjectLeader" runat="server" />
-  <asp:RadioButton ID="rbPrincipal" runat="server" />
-  <asp:RadioButton ID="rbBoth" runat="server" />
+  <asp:RadioButton ID="rbProjectLeader" runat="server" GroupName="emailTo" />
+  <asp:RadioButton ID="rbPrincipal" runat="server" GroupName="emailTo" />
+  <asp:RadioButton ID="rbBoth" runat="server" GroupName="emailTo" />
   <asp:HiddenField ID="hdnPrintFinalizeInvoice" runat="server" />
   <asp:HiddenField ID="hdnViewInv" runat="server" />
 </form>

@@ -49,10 +49,10 @@
   <asp:Label ID="lblBalanceDue" runat="server" />
   <asp:HiddenField ID="hdnPrintInvoice" runat="server" />
   <asp:HiddenField ID="hdnViewInv" runat="server" />
-  <asp:RadioButton ID="rbClient" runat="server" />
-  <asp:RadioButton ID="rbProjectLeader" runat="server" />
-  <asp:RadioButton ID="rbPrincipal" runat="server" />
-  <asp:RadioButton ID="rbAll" runat="server" />
+  <asp:RadioButton ID="rbClient" runat="server" GroupName="emailTo" />
+  <asp:RadioButton ID="rbProjectLeader" runat="server" GroupName="emailTo" />
+  <asp:RadioButton ID="rbPrincipal" runat="server" GroupName="emailTo" />
+  <asp:RadioButton ID="rbAll" runat="server" GroupName="emailTo" />
 </form>
 </body>
 </html>

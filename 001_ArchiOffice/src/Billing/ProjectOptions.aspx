@@ -153,8 +153,8 @@
   <asp:CheckBox ID="invoiceexpenceChk" runat="server" />
   <asp:DropDownList ID="invoiceexpenceLst" runat="server"><asp:ListItem Value="0">0</asp:ListItem><asp:ListItem Value="1">1</asp:ListItem><asp:ListItem Value="2">2</asp:ListItem></asp:DropDownList>
   <asp:CheckBox ID="showquntyrateChk" runat="server" />
-  <asp:RadioButton ID="showprojectbalanceRdo" runat="server" />
-  <asp:RadioButton ID="showinvoicetotalRdo" runat="server" />
+  <asp:RadioButton ID="showprojectbalanceRdo" runat="server" GroupName="balanceDue" />
+  <asp:RadioButton ID="showinvoicetotalRdo" runat="server" GroupName="balanceDue" />
   <asp:CheckBox ID="showTaskForTime" runat="server" />
   <asp:Label ID="Label30" runat="server" />
   <asp:TextBox ID="invoicetitleTxt" runat="server" />
@@ -164,9 +164,9 @@
   <asp:Label ID="formatin" runat="server" />
   <asp:DropDownList ID="invoicetemplateLst" runat="server" />
   <asp:Label ID="lbo" runat="server" />
-  <asp:RadioButton ID="VwrRdo" runat="server" />
-  <asp:RadioButton ID="PdfRdo" runat="server" />
-  <asp:RadioButton ID="rtfRdo" runat="server" />
+  <asp:RadioButton ID="VwrRdo" runat="server" GroupName="outputFormat" />
+  <asp:RadioButton ID="PdfRdo" runat="server" GroupName="outputFormat" />
+  <asp:RadioButton ID="rtfRdo" runat="server" GroupName="outputFormat" />
   <asp:TextBox ID="txtBillingNotes" runat="server" />
   <asp:Label ID="Label39" runat="server" />
   <asp:Label ID="Label40" runat="server" />

@@ -26,7 +26,18 @@
   <asp:Label ID="Label4" runat="server" />
   <asp:TextBox ID="txtInvDescription" runat="server" />
   <asp:ImageButton ID="imgAddInvoice" runat="server" AlternateText="imgAddInvoice" />
-  <asp:DataGrid ID="gridInvoices" runat="server" />
+  <asp:DataGrid ID="gridInvoices" runat="server" AutoGenerateColumns="false">
+    <Columns>
+      <asp:BoundColumn DataField="report_file_id" />
+      <asp:BoundColumn DataField="name" />
+      <asp:BoundColumn DataField="report_file" />
+      <asp:TemplateColumn><ItemTemplate><asp:CheckBox ID="chkIsCaller" runat="server" Checked='<%# Convert.ToString(Eval("is_caller")) == "1" %>' /></ItemTemplate></asp:TemplateColumn>
+      <asp:TemplateColumn><ItemTemplate><asp:LinkButton runat="server" CommandName="Update" Text="Update" /> <asp:LinkButton runat="server" CommandName="Delete" Text="Delete" /></ItemTemplate></asp:TemplateColumn>
+      <asp:BoundColumn DataField="report_id" />
+      <asp:BoundColumn DataField="is_system_file" />
+      <asp:BoundColumn DataField="report_file_join_id" />
+    </Columns>
+  </asp:DataGrid>
   <asp:Panel ID="pnlTopControls" runat="server" />
   <asp:TextBox ID="txtTitle" runat="server" />
   <asp:Label ID="lblTitle" runat="server" />

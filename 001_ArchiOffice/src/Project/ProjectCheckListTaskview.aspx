@@ -58,7 +58,7 @@
   <asp:GridView ID="gridcontact" runat="server" AutoGenerateColumns="false">
   <Columns>
   <asp:TemplateField><ItemTemplate><asp:CheckBox ID="chkAssign" runat="server" Checked='<%# Convert.ToString(Eval("chk")) == "1" %>' /><asp:Label ID="lblContact_id" runat="server" Text='<%# Eval("contact_id") %>' /><asp:HiddenField ID="hdnPTCId" runat="server" Value='<%# Eval("project_task_contact_id") %>' /></ItemTemplate></asp:TemplateField>
-  <asp:BoundField DataField="contact_name" HeaderText="Contact" />
+  <asp:TemplateField HeaderText="Contact"><ItemTemplate><asp:Label ID="lblContact" runat="server" Text='<%# Eval("contact_name") %>' /></ItemTemplate></asp:TemplateField>
   <asp:BoundField DataField="contact_role" HeaderText="Role" />
   </Columns>
   </asp:GridView>
@@ -66,7 +66,7 @@
   <asp:GridView ID="gridprojectteam" runat="server" AutoGenerateColumns="false">
   <Columns>
   <asp:TemplateField><ItemTemplate><asp:CheckBox ID="chkprjAssign" runat="server" Checked='<%# Convert.ToString(Eval("chk")) == "1" %>' /><asp:Label ID="lbluser_id" runat="server" Text='<%# Eval("user_id") %>' /><asp:Label ID="lblproject_task_user_id" runat="server" Text='<%# Eval("project_task_user_id") %>' /></ItemTemplate></asp:TemplateField>
-  <asp:BoundField DataField="clc_user_name" HeaderText="Team member" />
+  <asp:TemplateField HeaderText="Team member"><ItemTemplate><asp:Label ID="lblemployee" runat="server" Text='<%# Eval("clc_user_name") %>' /></ItemTemplate></asp:TemplateField>
   <asp:BoundField DataField="member_role" HeaderText="Role" />
   </Columns>
   </asp:GridView>
