@@ -84,8 +84,6 @@ Partial Public Class ProjectGeneral
             cnOptions = HttpContext.Current.Session("cnGlobal")
             gridInfoprjcontacts.DataSource = gf_GetDataTable2(cnOptions, strSQLString)
             gridInfoprjcontacts.DataBind()
-            ' Following sets the width of the datagrid. To expand the width of the colums when new data is inserted 5/23/15
-            gridInfoprjcontacts.Width = 400
             cnOptions = HttpContext.Current.Session("cnGlobal")
             grid_active.DataSource = gf_GetDataTable2(cnOptions, strSQLString)
             grid_active.DataBind()
@@ -158,8 +156,6 @@ Partial Public Class ProjectGeneral
 
             gridInfoprjMilestone.DataSource = dtEvents
             gridInfoprjMilestone.DataBind()
-            'To expand the width of the colums when new data is inserted.
-            gridInfoprjMilestone.Width = 400
 
         Catch ex As Exception
             gridInfoprjMilestone.CurrentPageIndex = gridInfoprjMilestone.CurrentPageIndex - 1

@@ -105,7 +105,7 @@
   <asp:Panel ID="pnlInfoprjcontacts" runat="server"></asp:Panel>
   <asp:Panel ID="pncontactsTop" runat="server"></asp:Panel>
   <asp:LinkButton ID="linkbtnAddContacts" runat="server" Text="linkbtnAddContacts" />
-  <asp:DataGrid ID="gridInfoprjcontacts" runat="server" AutoGenerateColumns="false" EnableViewState="false"><%-- its code sets Width, which Mono's DataGrid fails to reload from view state --%>
+  <asp:DataGrid ID="gridInfoprjcontacts" runat="server" AutoGenerateColumns="false">
     <Columns>
       <asp:BoundColumn DataField="project_contact_id" />
       <asp:TemplateColumn><ItemTemplate><asp:LinkButton ID="linkbtnContact_Name" runat="server" Text='<%# Eval("contact_name") %>' /></ItemTemplate></asp:TemplateColumn>
@@ -122,7 +122,7 @@
   <asp:Panel ID="pnlInfoprjmilestones" runat="server"></asp:Panel>
   <asp:Panel ID="pnlmilestoneTop" runat="server"></asp:Panel>
   <asp:LinkButton ID="lnkbtnAddMilestones" runat="server" Text="lnkbtnAddMilestones" />
-  <asp:DataGrid ID="gridInfoprjMilestone" runat="server" AutoGenerateColumns="false" EnableViewState="false"><%-- its code sets Width, which Mono's DataGrid fails to reload from view state --%>
+  <asp:DataGrid ID="gridInfoprjMilestone" runat="server" AutoGenerateColumns="false">
     <Columns>
       <asp:TemplateColumn><ItemTemplate><asp:TextBox ID="txtname" runat="server" Text='<%# Eval("name") %>' /></ItemTemplate></asp:TemplateColumn>
       <asp:TemplateColumn><ItemTemplate><asp:TextBox ID="txtdate" runat="server" Text='<%# Eval("event_date", "{0:MM/dd/yyyy}") %>' /></ItemTemplate></asp:TemplateColumn>
