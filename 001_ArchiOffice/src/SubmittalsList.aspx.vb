@@ -64,7 +64,7 @@ Partial Public Class SubmittalsList
             Search.gf_BindGrid(Me, GridSubmittalsList, "submittal", True, gs_SQL & " submittal " & gs_JoinClaus & lsFilter, 15)
         ElseIf pFind = True Then
             Dim fieldsArray() As String = {"user_table.clc_user_Name", "submittal.submittal_nr", "value_lists_values.description", _
-                                           "project.project_number", "project.project.project_name", "submittal.clc_event_description"}
+                                           "project.project_number", "project.project_name", "submittal.clc_event_description"}
             Dim fromSql As String = gs_SQL & " submittal " & gs_JoinClaus
             Dim joinClause As String = " submittal"
             GridSubmittalsList.DataSource = gf_QuickSearchTable(fromSql, joinClause, fieldsArray, txtFind.Text.Trim)
