@@ -91,8 +91,6 @@ Public Class ProjectSlipsFilters
                 sSql &= " CASE WHEN ISNULL(T.clc_display_taskname, '') = '' THEN T.description ELSE T.clc_display_taskname END As description,T.Completion_Image,pjc.flag_cap FROM time_expense T"
                 sSql &= " LEFT OUTER JOIN user_table U "
                 sSql &= " on U.[user_id]=T.user_id"
-                sSql &= " LEFT OUTER JOIN project_job_code pjc"
-                sSql &= " ON T.job_code_id = pjc.project_job_code_id"
 
 
             Else
@@ -100,6 +98,8 @@ Public Class ProjectSlipsFilters
                 sSql &= " LEFT OUTER JOIN account_code A "
                 sSql &= " on T.account_code_id=A.account_code_id"
             End If
+            sSql &= " LEFT OUTER JOIN project_job_code pjc"
+            sSql &= " ON T.job_code_id = pjc.project_job_code_id"
             sSql &= " where T.project_id= "
             sSql &= "'" & pid & "'"
 
