@@ -96,14 +96,14 @@ Public Class Contact_Miscellaneous : Inherits System.Web.UI.Page
                         Return
                     End If
                 End If
-                If Not Directory.Exists(Server.MapPath("~\AOPhotos\ContactMisc")) Then
-                    Directory.CreateDirectory(Server.MapPath("~\AOPhotos\ContactMisc"))
+                If Not Directory.Exists(Server.MapPath("~/AOPhotos\ContactMisc")) Then
+                    Directory.CreateDirectory(Server.MapPath("~/AOPhotos\ContactMisc"))
                 End If
             End If
             If isLineItem = "UploadDoc" Then
                 'save the file to server
-                Dim path As String = Server.MapPath("~\AOPhotos\ContactMisc\" & Session("ContactId") & ext)
-                fileUploaddocument.SaveAs(Server.MapPath("~\AOPhotos\ContactMisc\" & Session("ContactId") & ext))
+                Dim path As String = Server.MapPath("~/AOPhotos\ContactMisc\" & Session("ContactId") & ext)
+                fileUploaddocument.SaveAs(Server.MapPath("~/AOPhotos\ContactMisc\" & Session("ContactId") & ext))
                 LogoPic.ImageUrl = "..\AOPhotos\ContactMisc\" & Session("ContactId") & ext
                 hdn_imgpath.Value = Session("ContactId") & ext
                 ' This also saves the current comments, keywords, referral, account and terms
@@ -112,8 +112,8 @@ Public Class Contact_Miscellaneous : Inherits System.Web.UI.Page
 
             ElseIf isLineItem = "UploadLineItemPic" Then
                 'save the file to server
-                Dim path As String = Server.MapPath("~\AOPhotos\ContactMisc\" & ViewState("contacts_misc_id").ToString & ext)
-                fileUploaddocument.SaveAs(Server.MapPath("~\AOPhotos\ContactMisc\" & ViewState("contacts_misc_id").ToString & ext))
+                Dim path As String = Server.MapPath("~/AOPhotos\ContactMisc\" & ViewState("contacts_misc_id").ToString & ext)
+                fileUploaddocument.SaveAs(Server.MapPath("~/AOPhotos\ContactMisc\" & ViewState("contacts_misc_id").ToString & ext))
                 hdn_imgpath.Value = ViewState("contacts_misc_id").ToString & ext
                 Dim CMD As New ContactMiscellaneousDetails(ViewState("contacts_misc_id"))
                 CMD.image = hdn_imgpath.Value
@@ -126,8 +126,8 @@ Public Class Contact_Miscellaneous : Inherits System.Web.UI.Page
                 grdrow = gridContactMiscellaneous.Rows(intIndex)
                 Dim contatcts_misc_id As String
                 contatcts_misc_id = gridContactMiscellaneous.Rows(intIndex).Cells(0).Text.ToString()
-                Dim path As String = Server.MapPath("~\AOPhotos\ContactMisc\" & contatcts_misc_id & ext)
-                fileUploaddocument.SaveAs(Server.MapPath("~\AOPhotos\ContactMisc\" & contatcts_misc_id & ext))
+                Dim path As String = Server.MapPath("~/AOPhotos\ContactMisc\" & contatcts_misc_id & ext)
+                fileUploaddocument.SaveAs(Server.MapPath("~/AOPhotos\ContactMisc\" & contatcts_misc_id & ext))
                 hdn_imgpath.Value = contatcts_misc_id.ToString & ext
                 Dim CMD As New ContactMiscellaneousDetails(Guid.Parse(contatcts_misc_id))
                 CMD.image = hdn_imgpath.Value

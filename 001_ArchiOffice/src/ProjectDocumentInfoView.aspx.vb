@@ -370,13 +370,13 @@ Partial Public Class ProjectDocumentInfoView
             If txttype.Text.Trim.ToUpper = "IMAGE" Then
                 If txtdocPath.Text.Trim <> "" Then
                     'CHECK IF THE DIRECTORY STRUCTURE EXISTS
-                    Document.gf_Create_Directory(Server.MapPath("~\AOPhotos\Thumbnails"))
+                    Document.gf_Create_Directory(Server.MapPath("~/AOPhotos/Thumbnails"))
 
                     Dim ext As String
                     ext = Path.GetExtension(txtdocPath.Text.Trim)
 
-                    If File.Exists(Server.MapPath("~\AOPhotos\Thumbnails") & "\thumbnail" & ext) Then
-                        File.Delete(Server.MapPath("~\AOPhotos\Thumbnails") & "\thumbnail" & ext)
+                    If File.Exists(Server.MapPath("~/AOPhotos/Thumbnails") & "/thumbnail" & ext) Then
+                        File.Delete(Server.MapPath("~/AOPhotos/Thumbnails") & "/thumbnail" & ext)
                     End If
                     Dim imagethumb As System.Drawing.Image
                     imagethumb = System.Drawing.Image.FromFile(txtdocPath.Text.Trim)
@@ -391,7 +391,7 @@ Partial Public Class ProjectDocumentInfoView
                         imagethumb.RotateFlip(System.Drawing.RotateFlipType.RotateNoneFlipX)
                     End If
 
-                    imagethumb.Save(Server.MapPath("~\AOPhotos\Thumbnails") & "\thumbnail" & ext)
+                    imagethumb.Save(Server.MapPath("~/AOPhotos/Thumbnails") & "/thumbnail" & ext)
 
                     'THIS FUNCTION PASSES THE IMAGE WIDTH AND HEIGHT TO BE ADJUSTED TO FIT THE DISPLAY SPACE ALLOCATED
                     fp_SetProportion(imagethumb.Width, imagethumb.Height)

@@ -635,8 +635,8 @@ Public Class UsersHR
     Private Sub cmdAddPicture_Click(sender As Object, e As EventArgs) Handles cmdAddPicture.Click
         ' V.1.0.87.0 : file size limit 1 MB = 1000 * 1024 = 1024000
         '=====================================================
-        Document.gf_Create_Directory(Server.MapPath("~\AOPhotos\User_Photos"))
-        Dim lstrFilename As String = gp_AddPicture(fuPicture, gridUser.SelectedItem.Cells(0).Text, "~\AOPhotos\User_Photos")
+        Document.gf_Create_Directory(Server.MapPath("~/AOPhotos\User_Photos"))
+        Dim lstrFilename As String = gp_AddPicture(fuPicture, gridUser.SelectedItem.Cells(0).Text, "~/AOPhotos\User_Photos")
         imgPicture.ImageUrl = lstrFilename
 
         Dim objUserHR As New user_hr

@@ -3,7 +3,7 @@ Imports System.Web.UI.WebControls
 Imports System.Data.SqlClient
 
 Module mdlPreference
-    Public Function gp_AddPicture(ByRef pPicture As FileUpload, ByVal pID As String, Optional ByVal pFolderPath As String = "~\AOPhotos\") As String
+    Public Function gp_AddPicture(ByRef pPicture As FileUpload, ByVal pID As String, Optional ByVal pFolderPath As String = "~/AOPhotos\") As String
         Try
             If Not pFolderPath.EndsWith("\") Then pFolderPath = pFolderPath & "\"
             If Not System.IO.Directory.Exists(System.Web.HttpContext.Current.Server.MapPath(pFolderPath)) Then
@@ -125,10 +125,10 @@ Module mdlPreference
                 imgLogo.ImageUrl = "~/Preference/frmDisplayImage.aspx?pField=" & pField
                 _filePath = _filePath.Replace(System.IO.Path.GetFileName(_filePath), pField & ".bmp")
 
-                If Not System.IO.Directory.Exists(System.Web.HttpContext.Current.Server.MapPath("~\AOPhotos\Logos\")) Then
-                    System.IO.Directory.CreateDirectory(System.Web.HttpContext.Current.Server.MapPath("~\AOPhotos\Logos\"))
+                If Not System.IO.Directory.Exists(System.Web.HttpContext.Current.Server.MapPath("~/AOPhotos\Logos\")) Then
+                    System.IO.Directory.CreateDirectory(System.Web.HttpContext.Current.Server.MapPath("~/AOPhotos\Logos\"))
                 End If
-                Dim _Destination As String = System.Web.HttpContext.Current.Server.MapPath("~\AOPhotos\Logos\")
+                Dim _Destination As String = System.Web.HttpContext.Current.Server.MapPath("~/AOPhotos\Logos\")
                 Try
                     If System.IO.File.Exists(_filePath) Then System.IO.File.Delete(_filePath)
                     _myImage.Save(_filePath)
