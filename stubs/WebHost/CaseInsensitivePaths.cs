@@ -7,10 +7,16 @@
 // (../cal/EventList.aspx for Cal/) pass no module: they ask the page handler factory for the page, and Mono's page compiler reads the page's file by
 // its own name; so the pages' handler factory (registered in web.config beside the module) asks
 // for the page whose name differs only in letter case.
+// Response.End (and Server.Transfer and Response.Redirect, which call it) stops a page with a
+// ThreadAbortException; a Catch may take it, and at the Catch's end it is thrown again. Mono throws it
+// again there only when a check of the stack position against the one it noted when the Catch took it
+// passes, which here often fails: the abort stays requested (ThreadState.AbortRequested) while the page
+// goes on and renders after the file or page it sent. The module ends such a page at its next step.
 using System;
 using System.IO;
 using System.Linq;
 using System.Text.RegularExpressions;
+using System.Threading;
 using System.Web;
 using System.Web.UI;
 
@@ -31,6 +37,21 @@ namespace WebHost
                 string virtualPath = File.Exists(physical) || Directory.Exists(physical) ? null : Find(context.Request.AppRelativeCurrentExecutionFilePath);
                 if (virtualPath == null && windowsQuery == query) return;
                 context.RewritePath(virtualPath ?? context.Request.FilePath, context.Request.PathInfo, windowsQuery);
+            };
+            app.PreRequestHandlerExecute += (sender, e) =>
+            {
+                var context = ((HttpApplication)sender).Context;
+                var page = context.Handler as Page;
+                if (page == null) return;
+                // an abort still pending after the page's own code: end the page as Windows would have
+                EventHandler endIfAborted = (s, a) =>
+                {
+                    if ((Thread.CurrentThread.ThreadState & ThreadState.AbortRequested) == 0) return;
+                    Thread.ResetAbort();
+                    context.Response.End();
+                };
+                page.LoadComplete += endIfAborted;
+                page.SaveStateComplete += endIfAborted;
             };
         }
 
