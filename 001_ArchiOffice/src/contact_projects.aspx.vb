@@ -194,7 +194,9 @@ Public Class contact_projects
     End Sub
     Private Sub ddprjno_SelectedIndexChanged(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles ddprjno.SelectedIndexChanged
         ' Both project lists share the same project_id values and the blank entry, so the other
-        ' list can always select the same project.
+        ' list can always select the same project. The index the post gave it goes first: Mono keeps it
+        ' beside the value, and the lists' rebind after a save would find the two apart.
+        ddprjname.SelectedIndex = -1
         ddprjname.SelectedValue = ddprjno.SelectedItem.Value
         fp_getprojectdetails()
         If ddprjname.SelectedItem IsNot Nothing Then
@@ -206,6 +208,7 @@ Public Class contact_projects
         fp_getprojectdetails()
     End Sub
     Private Sub ddprjname_SelectedIndexChanged(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles ddprjname.SelectedIndexChanged
+        ddprjno.SelectedIndex = -1
         ddprjno.SelectedValue = ddprjname.SelectedItem.Value
         fp_getprojectdetails()
         If ddprjno.SelectedItem IsNot Nothing Then
