@@ -156,6 +156,24 @@ Public Class EmailInfo
 
         End Try
     End Sub
+
+    ''' <summary>The contact list in assign mode; the contact picked there is linked to this email and the email opens again.</summary>
+    Private Sub lnkAssignContact_Click(sender As Object, e As EventArgs) Handles lnkAssignContact.Click
+        Response.Redirect("../Contact/ContactList.aspx?AssignContact=y&LogID=" & hdnEmail_id.Value & "&PName=EmailInfo.aspx")
+    End Sub
+
+    ''' <summary>Deletes the email: its document, links, attachments and the email row (fp_DeleteDocument's "Both").</summary>
+    Private Sub LnkDel_Click(sender As Object, e As EventArgs) Handles LnkDel.Click
+        fp_DeleteDocument("Both")
+    End Sub
+
+    ''' <summary>Opens the email's project in the window that opened this one and closes this one.</summary>
+    Private Sub lnkProject_Click(sender As Object, e As EventArgs) Handles lnkProject.Click
+        If hdnProject_id.Value <> "" Then
+            ClientScript.RegisterStartupScript(Page.GetType(), "project", "<script> window.close();window.opener.parent.location = '../Project/ProjectDetailView.aspx?pid=" & hdnProject_id.Value & "&Page=Project';</script>")
+        End If
+    End Sub
+
     Public Sub gf_GetAttachment(attachment As Guid, Optional delete As Boolean = False)
         Dim MyFiles As String()
         Dim projectPath As String = "Project Docs"
