@@ -215,13 +215,13 @@ Public Class DocumentSearchTests
         Assert.Equal(0, CInt(Stack.Scalar("SELECT COUNT(*) FROM document WHERE title = '" & tag & " to Smith'")))
     End Sub
 
-    <Fact>
-    Public Sub StoredEmailShowsAndHandsOutItsAttachment()
-        Dim tag As String = "E" & Guid.NewGuid().ToString("N").Substring(0, 8)
+    ''' <summary>A stored email of a new project with one attachment file; returns the email's document id.</summary>
+    Private Shared Function NewEmail(tag As String, ByRef projectId As Guid) As Guid
         ' The document folders are read from preferences; an empty setting is pointed at this machine.
         Exec("UPDATE preferences SET doc_link_path_win = @p0 WHERE ISNULL(doc_link_path_win, '') = ''", Path.Combine(Path.GetTempPath(), "ao-docs"))
         Dim root As String = CStr(Stack.Scalar("SELECT doc_link_path_win FROM preferences"))
-        Dim docId As Guid = Guid.NewGuid(), projectId As Guid = Guid.NewGuid(), emailId As Guid = Guid.NewGuid()
+        Dim docId As Guid = Guid.NewGuid(), emailId As Guid = Guid.NewGuid()
+        projectId = Guid.NewGuid()
         Exec("INSERT INTO project (project_id, project_number, project_name, folder, ol_client_id) VALUES (@p0, @p1, @p2, @p1, 1)", projectId, tag, tag & " project")
         Exec("INSERT INTO document (document_id, title, is_folder) VALUES (@p0, @p1, 0)", docId, tag & " mail")
         Exec("INSERT INTO document_project (document_project_id, document_id, project_id, ol_client_id) VALUES (@p0, @p1, @p2, 1)", Guid.NewGuid(), docId, projectId)
@@ -230,6 +230,13 @@ Public Class DocumentSearchTests
         Dim folder As String = Path.Combine(root.Replace("\", "/"), "Storage", "Project Docs", tag, "att")
         Directory.CreateDirectory(folder)
         IO.File.WriteAllText(Path.Combine(folder, tag & ".txt"), "attachment " & tag)
+        Return docId
+    End Function
+
+    <Fact>
+    Public Sub StoredEmailShowsAndHandsOutItsAttachment()
+        Dim tag As String = "E" & Guid.NewGuid().ToString("N").Substring(0, 8)
+        Dim docId As Guid = NewEmail(tag, Nothing)
         Dim user As New WebUser()
         user.LogIn()
 
@@ -239,6 +246,96 @@ Public Class DocumentSearchTests
 
         Dim download As String = user.Post(New Dictionary(Of String, String) From {{"__EVENTTARGET", "grid_attachment"}, {"__EVENTARGUMENT", "Select$0"}})
         Assert.StartsWith("attachment " & tag, download)
+    End Sub
+
+    <Fact>
+    Public Sub SubmittalListFindsByProjectNameAndNumber()
+        Dim tag As String = "F" & Guid.NewGuid().ToString("N").Substring(0, 8)
+        LogRows("Submittals", tag)
+        Dim user As New WebUser()
+        user.LogIn()
+        user.Get("/ListForms/SubmittalsList.aspx")
+
+        Dim html As String = user.Post(New Dictionary(Of String, String) From {{"txtFind", tag & " project"}}, imageButton:="cmdFind")
+        Assert.Contains(tag & "1 A", html)
+        Assert.Contains(tag & "2 C", html)
+        html = user.Post(New Dictionary(Of String, String) From {{"txtFind", tag & "1"}}, imageButton:="cmdFind")
+        Assert.Contains(tag & "1 B", html)
+        Assert.DoesNotContain(tag & "2 C", html)
+    End Sub
+
+    <Fact>
+    Public Sub ChecklistTaskSearchFindsTheTasksOfAPhase()
+        Dim tag As String = "H" & Guid.NewGuid().ToString("N").Substring(0, 8)
+        Dim projectId As Guid = Guid.NewGuid()
+        Exec("INSERT INTO project (project_id, project_number, project_name, ol_client_id) VALUES (@p0, @p1, @p1, 1)", projectId, tag)
+        For Each phaseTasks In {({"Design", "sketch", "model"}), ({"Build", "pour"})}
+            Dim phaseId As Guid = Guid.NewGuid()
+            Exec("INSERT INTO project_phase (project_phase_id, project_id, phase_name, ol_client_id) VALUES (@p0, @p1, @p2, 1)", phaseId, projectId, tag & " " & phaseTasks(0))
+            For Each task In phaseTasks.Skip(1)
+                Exec("INSERT INTO project_task (project_task_id, task, project_id, phase_id, ol_client_id) VALUES (@p0, @p1, @p2, @p3, 1)", Guid.NewGuid(), tag & " " & task, projectId, phaseId)
+            Next
+        Next
+        Dim user As New WebUser()
+        user.LogIn()
+
+        Dim html As String = Search(user, "/Search/ChecklistTask_Search.aspx", "txtphase_name_ft", tag & " Design", "btnsearch")
+        Assert.Contains(tag & " sketch", html)
+        Assert.Contains(tag & " model", html)
+        Assert.DoesNotContain(tag & " pour", html)
+        html = Search(user, "/Search/ChecklistTask_Search.aspx", "txtphase_name_ft", tag & " Build", "btnsearch")
+        Assert.Contains(tag & " pour", html)
+        Assert.DoesNotContain(tag & " sketch", html)
+    End Sub
+
+    ''' <summary>
+    ''' Response.End (the attachment download) and Server.Transfer (a search handing on to its list)
+    ''' inside a Try end the page each time: the answer is the file alone, the list alone.
+    ''' </summary>
+    <Fact>
+    Public Sub EndedResponseCarriesNothingOfThePageAfterIt()
+        Dim tag As String = "Q" & Guid.NewGuid().ToString("N").Substring(0, 8)
+        Dim docId As Guid = NewEmail(tag, Nothing)
+        LogRows("Notes", tag)
+        Dim user As New WebUser()
+        user.LogIn()
+        For i As Integer = 1 To 20
+            user.Get("/DocumentManagement/EmailInfo.aspx?id=" & docId.ToString())
+            Assert.Equal("attachment " & tag, user.Post(New Dictionary(Of String, String) From {{"__EVENTTARGET", "grid_attachment"}, {"__EVENTARGUMENT", "Select$0"}}))
+            Dim html As String = Search(user, "/Search/NotesSearch.aspx?page=Project", "txtnote_comment", tag & "1", "btnsearch")
+            Assert.Contains(tag & "1 A", html)
+            Assert.Equal(1, Regex.Matches(html, "<html").Count)
+            Assert.DoesNotContain("name=""btnsearch""", html)
+        Next
+    End Sub
+
+    <Fact>
+    Public Sub EmailLinksOpenItsProjectAssignAContactAndDeleteIt()
+        Dim tag As String = "K" & Guid.NewGuid().ToString("N").Substring(0, 8)
+        Dim projectId As Guid
+        Dim docId As Guid = NewEmail(tag, projectId)
+        Exec("INSERT INTO contact (contact_id, contact_name, ol_client_id) VALUES (@p0, @p1, 1)", Guid.NewGuid(), tag & " Jones")
+        Dim user As New WebUser()
+        user.LogIn()
+        Dim page As String = "/DocumentManagement/EmailInfo.aspx?id=" & docId.ToString()
+
+        user.Get(page)
+        Assert.Contains("window.opener.parent.location = '../Project/ProjectDetailView.aspx?pid=" & projectId.ToString() & "&Page=Project'",
+                        user.Post(New Dictionary(Of String, String) From {{"__EVENTTARGET", "lnkProject"}, {"__EVENTARGUMENT", ""}}))
+
+        user.Get(page)
+        Dim list As String = user.Post(New Dictionary(Of String, String) From {{"__EVENTTARGET", "lnkAssignContact"}, {"__EVENTARGUMENT", ""}})
+        Assert.EndsWith("/Contact/ContactList.aspx?AssignContact=y&LogID=" & docId.ToString() & "&PName=EmailInfo.aspx", user.Url.ToString())
+        ' the list's first contact (a page of the list holds 25) is assigned
+        Dim row As Match = Regex.Match(list, "name=""(gridContacts\$ctl\d+\$)chkStatus""[^>]*ContactActiveInactive\(&#39;[^&]*&#39;,&#39;([0-9a-f-]{36})&#39;")
+        user.Post(New Dictionary(Of String, String), imageButton:=row.Groups(1).Value & "cmdAssign")
+        Assert.Equal(1, CInt(Stack.Scalar("SELECT COUNT(*) FROM document_contact WHERE document_id = '" & docId.ToString() & "' AND contact_id = '" & row.Groups(2).Value & "'")))
+
+        user.Get(page)
+        user.Post(New Dictionary(Of String, String) From {{"__EVENTTARGET", "LnkDel"}, {"__EVENTARGUMENT", ""}})
+        Assert.Contains("window.close();", user.Html)
+        Assert.Equal(0, CInt(Stack.Scalar("SELECT COUNT(*) FROM email WHERE document_id = '" & docId.ToString() & "'")))
+        Assert.Equal(0, CInt(Stack.Scalar("SELECT COUNT(*) FROM document WHERE document_id = '" & docId.ToString() & "'")))
     End Sub
 
     ''' <summary>

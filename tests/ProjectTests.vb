@@ -456,6 +456,28 @@ Public Class ProjectTests
     End Sub
 
     <Fact>
+    Public Sub SlipsListFiltersExpenseSlipsByBasicAndAdditionalServices()
+        Dim id = NewProject(Unique("SX"))
+        Dim slip = Sub(basic As Integer, description As String)
+                       Dim jobCode = Guid.NewGuid()
+                       Exec("INSERT INTO project_job_code (project_job_code_id, project_id, flag_cap, ol_client_id) VALUES (@p0, @p1, @p2, 1)", jobCode, id, basic)
+                       Exec("INSERT INTO time_expense (time_expense_id, project_id, job_code_id, total, slip_type_id, description, ol_client_id) VALUES (@p0, @p1, @p2, 10, 2, @p3, 1)",
+                            Guid.NewGuid(), id, jobCode, description)
+                   End Sub
+        slip(1, "Basic mileage")
+        slip(0, "Extra printing")
+        Dim user = OpenProject(id)
+        user.Get("/Project/ProjectSlipsFilters.aspx?stype=E")
+
+        user.Post(Fields("radAdditional", "radAdditional", "__EVENTTARGET", "radAdditional"))
+        Assert.Contains("Extra printing", user.Html)
+        Assert.DoesNotContain("Basic mileage", user.Html)
+        user.Post(Fields("radBasic", "radBasic", "__EVENTTARGET", "radBasic"))
+        Assert.Contains("Basic mileage", user.Html)
+        Assert.DoesNotContain("Extra printing", user.Html)
+    End Sub
+
+    <Fact>
     Public Sub SlipsTabSetsAndClearsSlipApproval()
         Dim id = NewProject(Unique("SA"))
         Dim user = OpenProject(id)

@@ -1,0 +1,130 @@
+''' <summary>
+''' Issue 28: pictures uploaded on the contact, document and user pages are served by the site, and
+''' a contact's projects tab adds the project picked in both its lists.
+''' </summary>
+Public Class ContactTests
+
+    ''' <summary>A 4 x 3 PNG.</summary>
+    Private Shared ReadOnly Picture As Byte() = Convert.FromBase64String("iVBORw0KGgoAAAANSUhEUgAAAAQAAAADCAIAAAA7ljmRAAAAEElEQVR4nGP4z8AARww4OQD1MQv1NXv7ggAAAABJRU5ErkJggg==")
+
+    ''' <summary>A contact as the contact page saves one; returns its id.</summary>
+    Private Shared Function NewContact(name As String) As Guid
+        Dim id = Guid.NewGuid()
+        Stack.Exec("INSERT INTO contact (contact_id, contact_name, create_date, modify_date, ol_client_id) VALUES (@p0, @p1, @p2, @p2, 1)", id, name, DateTime.Now)
+        Return id
+    End Function
+
+    ''' <summary>
+    ''' A browser session that posts its forms as multipart/form-data, as a page with a file box
+    ''' does (the hidden fields of the current page, the given fields, one file).
+    ''' </summary>
+    Private Class UploadUser
+        Private ReadOnly _client As New Net.Http.HttpClient(New Net.Http.HttpClientHandler With {.CookieContainer = New Net.CookieContainer()})
+        Public Html As String = "", Url As Uri
+
+        Public Sub New()
+            [Get]("/Default.aspx")
+            Post(New Dictionary(Of String, String) From {{"txtUserName", "Admin"}, {"txtPassword", "Admin"}, {"ibOk.x", "1"}, {"ibOk.y", "1"}})
+        End Sub
+
+        Public Function [Get](path As String) As String
+            Dim response = _client.GetAsync(New Uri(New Uri(Stack.WebBase), path)).Result
+            Url = response.RequestMessage.RequestUri
+            Html = response.Content.ReadAsStringAsync().Result
+            Return Html
+        End Function
+
+        Public Function Post(fields As Dictionary(Of String, String), Optional fileBox As String = Nothing) As String
+            Dim form As New Net.Http.MultipartFormDataContent()
+            For Each m As Match In Regex.Matches(Html, "<input[^>]*type=""hidden""[^>]*>")
+                Dim name = Regex.Match(m.Value, "name=""([^""]*)""").Groups(1).Value
+                If name <> "" AndAlso Not fields.ContainsKey(name) Then form.Add(New Net.Http.StringContent(Net.WebUtility.HtmlDecode(Regex.Match(m.Value, "value=""([^""]*)""").Groups(1).Value)), name)
+            Next
+            For Each f In fields
+                form.Add(New Net.Http.StringContent(f.Value), f.Key)
+            Next
+            If fileBox IsNot Nothing Then form.Add(New Net.Http.ByteArrayContent(Picture), fileBox, "picture.png")
+            Dim response = _client.PostAsync(Url, form).Result
+            Url = response.RequestMessage.RequestUri
+            Html = response.Content.ReadAsStringAsync().Result
+            Return Html
+        End Function
+
+        ''' <summary>The bytes the site answers for the src of the page's image imageId, as a browser reads it (backslashes as slashes).</summary>
+        Public Function ImageOf(imageId As String) As Byte()
+            Dim src = Regex.Match(Html, "<img id=""" & imageId & """ src=""([^""]+)""").Groups(1).Value
+            Assert.NotEqual("", src)
+            Dim response = _client.GetAsync(New Uri(Url, src.Replace("\", "/"))).Result
+            Assert.Equal(Net.HttpStatusCode.OK, response.StatusCode)
+            Return response.Content.ReadAsByteArrayAsync().Result
+        End Function
+    End Class
+
+    <Fact>
+    Public Sub UploadedPicturesAreServedBySite()
+        Dim tag = Unique("Pic")
+        Dim user As New UploadUser()
+
+        ' the contact's logo on its miscellaneous tab
+        Dim contactId = NewContact(tag)
+        user.Get("/Contact/ContactEdit.aspx?ContactId=" & contactId.ToString())
+        user.Get("/Contact/Contact_Miscellaneous.aspx")
+        user.Post(New Dictionary(Of String, String) From {{"__EVENTTARGET", "UploadDoc"}, {"__EVENTARGUMENT", ""}}, "fileUploaddocument")
+        Assert.Equal(Picture, user.ImageOf("LogoPic"))
+        Assert.Equal(contactId.ToString() & ".png", Stack.Exec("SELECT misc_image FROM contact WHERE contact_id = @p0", contactId))
+
+        ' the thumbnail of an image document
+        Dim file = Path.Combine(Path.GetTempPath(), tag & ".png")
+        IO.File.WriteAllBytes(file, Picture)
+        Dim docId = Guid.NewGuid()
+        Stack.Exec("INSERT INTO document (document_id, title, file_name, file_unc_path, clc_file_type, is_folder, ol_client_id) VALUES (@p0, @p1, @p1, @p2, 'Image', 0, 1)", docId, tag, file)
+        IO.File.Delete(Path.Combine(Stack.Root, "001_ArchiOffice", "src", "AOPhotos", "Thumbnails", "thumbnail.png")) ' the last one made
+        user.Get("/Project/ProjectDocumentInfoView.aspx?docId=" & docId.ToString())
+        user.Post(New Dictionary(Of String, String) From {{"loadThumbnailBtn", "loadThumbnailBtn"}})
+        Assert.Equal(4, user.ImageOf("imgLoadDoc")(19)) ' the picture's width, from its PNG header
+        Assert.Equal(1, CInt(Stack.Exec("SELECT thumbnail FROM document WHERE document_id = @p0", docId)))
+        IO.File.Delete(file)
+
+        ' a user's photo on the users' HR tab
+        Dim userId = Guid.NewGuid(), hrId = Guid.NewGuid()
+        Stack.Exec("INSERT INTO user_hr (user_hr_id, user_id, ol_client_id) VALUES (@p0, @p1, 1)", hrId, userId)
+        Stack.Exec("INSERT INTO user_table (user_id, clc_user_name, user_hr_id, contact_id, status, is_active, ol_client_id) VALUES (@p0, @p1, @p2, @p3, 'Active', 1, 1)", userId, tag, hrId, contactId)
+        user.Get("/Preference/Preference.aspx")
+        user.Get("/Preference/UsersHR.aspx")
+        Dim selectRow = Regex.Match(user.Html, "fp_SelRow\(\d+\)"">" & tag & "</td>.*?__doPostBack\(&#39;(gridUser\$ctl\d+\$ctl00)&#39;", RegexOptions.Singleline).Groups(1).Value
+        user.Post(New Dictionary(Of String, String) From {{"__EVENTTARGET", selectRow}, {"__EVENTARGUMENT", ""}})
+        user.Post(New Dictionary(Of String, String) From {{"cmdAddPicture", "cmdAddPicture"}}, "fuPicture")
+        Assert.Equal(Picture, user.ImageOf("imgPicture"))
+        Assert.EndsWith(userId.ToString() & ".png", CStr(Stack.Exec("SELECT picture_image FROM user_hr WHERE user_hr_id = @p0", hrId)))
+    End Sub
+
+    <Fact>
+    Public Sub ProjectsTabAddsTheProjectPickedInBothLists()
+        Dim tag = Unique("CP")
+        Dim contactId = NewContact(tag)
+        ' projects whose client is the contact: the tab lists the projects linked to it of a client linked to them
+        Dim projects = {"A", "B"}.Select(Function(n)
+                                             Dim id = Guid.NewGuid()
+                                             Stack.Exec("INSERT INTO project (project_id, project_number, project_name, contact_id, status, ol_client_id) VALUES (@p0, @p1, @p2, @p3, 'Active', 1)", id, tag & n, tag & " house " & n, contactId)
+                                             Return id
+                                         End Function).ToArray()
+        Dim user As New WebUser()
+        user.LogIn()
+        user.Get("/Contact/ContactEdit.aspx?ContactId=" & contactId.ToString())
+
+        For Each projectId In projects
+            user.Get("/Contact/contact_projects.aspx")
+            Dim html = user.Post(New Dictionary(Of String, String) From {
+                {"ddprjno", projectId.ToString()}, {"ddprjname", projectId.ToString()}, {"__EVENTTARGET", "cmd_addProject"}, {"__EVENTARGUMENT", ""}})
+            Assert.Contains("<td>" & projectId.ToString() & "</td>", html)
+            Assert.Matches("<select name=""ddprjname""[^>]*>\s*(<option value=""[^""]*"">[^<]*</option>\s*)*<option selected=""selected"" value=""" & projectId.ToString() & """", html)
+        Next
+        Assert.Equal(2, CInt(Stack.Exec("SELECT COUNT(*) FROM project_contact WHERE contact_id = @p0", contactId)))
+
+        ' the same project again adds no row
+        user.Get("/Contact/contact_projects.aspx")
+        user.Post(New Dictionary(Of String, String) From {{"ddprjno", projects(0).ToString()}, {"__EVENTTARGET", "cmd_addProject"}, {"__EVENTARGUMENT", ""}})
+        Assert.Equal(2, CInt(Stack.Exec("SELECT COUNT(*) FROM project_contact WHERE contact_id = @p0", contactId)))
+    End Sub
+
+End Class
