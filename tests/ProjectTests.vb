@@ -215,9 +215,9 @@ Public Class ProjectTests
         Dim profit = Function() Match(user.Html, "value=""([^""]*)"" name=""txtTotalAccuredProfit""")
 
         ' cash counts payments received (none), accrual the invoices
-        user.Post(Fields("radioCash", "radioCash"))
+        user.Post(Fields("viewType", "radioCash"))
         Assert.Equal("($200.00)", profit())
-        user.Post(Fields("radioAccured", "radioAccured"))
+        user.Post(Fields("viewType", "radioAccured"))
         Assert.Equal("$800.00", profit())
         Assert.Contains("value=""80%""", user.Html)
     End Sub
@@ -448,7 +448,7 @@ Public Class ProjectTests
         Dim user = OpenProject(id)
 
         Dim employees = Regex.Match(user.Get("/Project/ProjectSlips.aspx"), "id=""gridEmployee"".*?</table>", RegexOptions.Singleline).Value
-        Assert.Contains("<td>" & ann.ToString() & "</td><td>Ann " & id.ToString("N") & "</td><td>3</td><td>300</td>", employees)
+        Assert.Matches(">Ann " & id.ToString("N") & "</a>.*?<td>" & ann.ToString() & "</td><td><span[^>]*>3</span></td><td><span[^>]*>300</span>", employees)
 
         Dim slips = user.Get("/Project/ProjectSlipsFilters.aspx?uid=" & ann.ToString() & "&stype=T")
         Assert.Contains("Drafting plans", slips)
@@ -469,10 +469,10 @@ Public Class ProjectTests
         Dim user = OpenProject(id)
         user.Get("/Project/ProjectSlipsFilters.aspx?stype=E")
 
-        user.Post(Fields("radAdditional", "radAdditional", "__EVENTTARGET", "radAdditional"))
+        user.Post(Fields("view", "radAdditional", "__EVENTTARGET", "radAdditional"))
         Assert.Contains("Extra printing", user.Html)
         Assert.DoesNotContain("Basic mileage", user.Html)
-        user.Post(Fields("radBasic", "radBasic", "__EVENTTARGET", "radBasic"))
+        user.Post(Fields("view", "radBasic", "__EVENTTARGET", "radBasic"))
         Assert.Contains("Basic mileage", user.Html)
         Assert.DoesNotContain("Extra printing", user.Html)
     End Sub
