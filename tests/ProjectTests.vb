@@ -215,9 +215,9 @@ Public Class ProjectTests
         Dim profit = Function() Match(user.Html, "value=""([^""]*)"" name=""txtTotalAccuredProfit""")
 
         ' cash counts payments received (none), accrual the invoices
-        user.Post(Fields("radioCash", "radioCash"))
+        user.Post(Fields("viewType", "radioCash"))
         Assert.Equal("($200.00)", profit())
-        user.Post(Fields("radioAccured", "radioAccured"))
+        user.Post(Fields("viewType", "radioAccured"))
         Assert.Equal("$800.00", profit())
         Assert.Contains("value=""80%""", user.Html)
     End Sub
@@ -448,11 +448,33 @@ Public Class ProjectTests
         Dim user = OpenProject(id)
 
         Dim employees = Regex.Match(user.Get("/Project/ProjectSlips.aspx"), "id=""gridEmployee"".*?</table>", RegexOptions.Singleline).Value
-        Assert.Contains("<td>" & ann.ToString() & "</td><td>Ann " & id.ToString("N") & "</td><td>3</td><td>300</td>", employees)
+        Assert.Matches(">Ann " & id.ToString("N") & "</a>.*?<td>" & ann.ToString() & "</td><td><span[^>]*>3</span></td><td><span[^>]*>300</span>", employees)
 
         Dim slips = user.Get("/Project/ProjectSlipsFilters.aspx?uid=" & ann.ToString() & "&stype=T")
         Assert.Contains("Drafting plans", slips)
         Assert.DoesNotContain("Site visit", slips)
+    End Sub
+
+    <Fact>
+    Public Sub SlipsListFiltersExpenseSlipsByBasicAndAdditionalServices()
+        Dim id = NewProject(Unique("SX"))
+        Dim slip = Sub(basic As Integer, description As String)
+                       Dim jobCode = Guid.NewGuid()
+                       Exec("INSERT INTO project_job_code (project_job_code_id, project_id, flag_cap, ol_client_id) VALUES (@p0, @p1, @p2, 1)", jobCode, id, basic)
+                       Exec("INSERT INTO time_expense (time_expense_id, project_id, job_code_id, total, slip_type_id, description, ol_client_id) VALUES (@p0, @p1, @p2, 10, 2, @p3, 1)",
+                            Guid.NewGuid(), id, jobCode, description)
+                   End Sub
+        slip(1, "Basic mileage")
+        slip(0, "Extra printing")
+        Dim user = OpenProject(id)
+        user.Get("/Project/ProjectSlipsFilters.aspx?stype=E")
+
+        user.Post(Fields("view", "radAdditional", "__EVENTTARGET", "radAdditional"))
+        Assert.Contains("Extra printing", user.Html)
+        Assert.DoesNotContain("Basic mileage", user.Html)
+        user.Post(Fields("view", "radBasic", "__EVENTTARGET", "radBasic"))
+        Assert.Contains("Basic mileage", user.Html)
+        Assert.DoesNotContain("Extra printing", user.Html)
     End Sub
 
     <Fact>
