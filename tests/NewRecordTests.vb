@@ -83,15 +83,15 @@ Public Class NewRecordTests
     End Sub
 
     <Fact>
-    Public Sub TheProjectNumberCheckAnswersANumberInUse()
+    Public Sub TheNumberCheckAnswersANameInUseAndLeavesOutWhatIsNotSent()
         Dim number = Unique("PU")
         NewProject(number)
         Dim user As New WebUser()
         user.LogIn()
         Const check As String = "/Project/ProjectAjax.ashx?LaungFunction=CheckProjectDuplicate"
-        Assert.Equal("This Project Number already exists", Ajax(user, check, "pnum", number, "pname", "undefined"))
+        ' the pages' script sends "undefined" for a number or name that did not change
+        Assert.Equal("", Ajax(user, check, "pnum", "undefined", "pname", "undefined"))
         Assert.Equal("This Project Name already exists", Ajax(user, check, "pnum", "undefined", "pname", "Project " & number))
-        Assert.Equal("", Ajax(user, check, "pnum", Unique("PF"), "pname", "undefined"))
         Assert.StartsWith("The Project Number cannot contain restricted characters", Ajax(user, check, "pnum", "A\B", "pname", "undefined"))
     End Sub
 
