@@ -98,16 +98,20 @@ class Parser
                 if (first != null && (first.Is("INSERT") || first.Is("WITH")) && !cur.Skip(1).Any(t => t.Is("SELECT") || t.Is("VALUES"))) return false;
                 return true;
             case "INSERT":
-                return true;
+                return !CteHead(first, cur);
             case "UPDATE": case "DELETE":
-                return !(prev != null && (prev.Is("ON") || prev.Is("FOR")));
+                return !(prev != null && (prev.Is("ON") || prev.Is("FOR"))) && !CteHead(first, cur);
             case "SET":
                 if (prev != null && (prev.Is("UPDATE") || prev.Is("DELETE"))) return false;
-                if (first != null && first.Is("UPDATE") && !cur.Any(t => t.Is("SET"))) return false;
+                if (first != null && (first.Is("UPDATE") || first.Is("WITH") && cur.Any(t => t.Is("UPDATE"))) && !cur.Any(t => t.Is("SET"))) return false;
                 return true;
             case "WITH":
                 return At(i + 1) is Tok n && n.IsIdent && !(first != null && (first.Is("ALTER") || first.Is("CREATE")));
         }
         return false;
     }
+
+    /// <summary>Whether cur is a WITH clause whose statement (SELECT, INSERT, UPDATE, DELETE) has not begun yet.</summary>
+    static bool CteHead(Tok first, List<Tok> cur) =>
+        first != null && first.Is("WITH") && !cur.Skip(1).Any(t => t.Is("SELECT") || t.Is("INSERT") || t.Is("UPDATE") || t.Is("DELETE"));
 }

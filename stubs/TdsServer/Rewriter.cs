@@ -36,11 +36,14 @@ class Rewriter
         if (w0.Is("INSERT") && t.Count > 1 && !t[1].Is("INTO")) { t = new List<Tok>(t); t.Insert(1, new Tok(TK.Word, "INTO")); }
         if (w0.Is("WITH") && t.Count > 1 && !t[1].Is("RECURSIVE"))
         {
-            // a CTE that names itself in its body needs RECURSIVE
+            // a CTE that names itself in its body needs RECURSIVE; an UPDATE, DELETE or INSERT after it is rewritten as one
             string name = t[1].T;
             bool rec = false;
             for (int i = 2; i < t.Count; i++)
                 if (t[i].K == TK.Group && i > 0 && (t[i - 1].Is("AS")) && Mentions(t[i].Kids, name)) rec = true;
+            int m = t.FindIndex(x => x.Is("UPDATE") || x.Is("DELETE") || x.Is("INSERT"));
+            if (m > 0 && !t.GetRange(0, m).Any(x => x.Is("SELECT")))
+                return (rec ? "WITH RECURSIVE " : "with ") + Emit(t.GetRange(1, m - 1)) + " " + Statement(t.GetRange(m, t.Count - m));
             if (rec) return "WITH RECURSIVE " + Emit(t.GetRange(1, t.Count - 1));
         }
         return Emit(t);
@@ -411,6 +414,9 @@ class Rewriter
                         bool aliasPos = selectList && prev != null && !(i > 1 && t[i - 2].Is("TOP")) && (next == null || next.K == TK.Comma || next.Is("FROM") || next.Is("INTO"))
                             && (prev.K == TK.QIdent || prev.K == TK.Group || prev.K == TK.Num || (prev.K == TK.Word && (prev.Is("END") || !Reserved.Contains(prev.T) && !prev.Is("SELECT") && !prev.Is("DISTINCT") && !prev.Is("THEN") && !prev.Is("ELSE") && !prev.Is("WHEN"))));
                         if (aliasPos) { Aliases[x.T.ToLowerInvariant()] = x.T; o.Add(Ident(x.T)); continue; }
+                        // '' compared with another type converts to it (0 for a number) as T-SQL's data-type precedence does
+                        if (Precedence && x.T == "" && prev is { K: TK.Op, T: "=" or "<>" or "!=" or "<" or ">" or "<=" or ">=" } && o.Count > 1 && !Untyped(t.GetRange(i - 2, 1)))
+                        { o.Add("tsql_c(''::citext, case when false then " + o[^2] + " end)"); continue; }
                         o.Add("'" + x.T.Replace("'", "''") + "'"); continue;
                     }
                 case TK.Var:
@@ -515,6 +521,9 @@ class Rewriter
         return o.Append(tail.Count > 0 ? " " + Emit(tail) : "").ToString();
     }
 
+    /// <summary>NULL or a variable alone: an argument whose type PostgreSQL takes from its surroundings.</summary>
+    static bool Untyped(List<Tok> a) => a.Count == 1 && (a[0].Is("NULL") || a[0].K == TK.Var);
+
     static bool IsPlain(string s) => s.All(c => char.IsLetterOrDigit(c) || c == '_');
 
     static string DatePart(Tok p) => "'" + p.T.ToLowerInvariant().Replace("'", "") + "'";
@@ -531,7 +540,10 @@ class Rewriter
                 i++;
                 if (args.Count == 2 && args[1].Count == 1 && args[1][0].K == TK.Str && args[1][0].T == "")
                     return "coalesce(" + Emit(args[0]) + ", tsql_blank(" + Emit(args[0]) + "))";
+                if (Precedence && args.Count == 2 && !Untyped(args[0]) && !Untyped(args[1]))   // the first argument's type (tsql_as in Setup.sql)
+                    return "coalesce(" + Emit(args[0]) + ", tsql_as(" + Emit(args[1]) + (args[1].Count == 1 && args[1][0].K == TK.Str ? "::citext" : "") + ", case when false then " + Emit(args[0]) + " end))";
                 return "coalesce(" + Emit(kids) + ")";
+            case "replace": i++; return "tsql_replace(" + Emit(kids) + ")";
             case "getdate": case "getutcdate": case "sysdatetime": i++; return name == "getutcdate" ? "(getdate() at time zone 'UTC')" : "getdate()";
             case "scope_identity": i++; return "lastval()";
             case "newid": i++; return "gen_random_uuid()";

@@ -236,6 +236,8 @@ END $$;
 -- the winning type of its arguments, tsql_c(x, p) is x converted to the winning type of x and p.
 CREATE OR REPLACE FUNCTION tsql_t(a anycompatible, b anycompatible) RETURNS anycompatible LANGUAGE sql IMMUTABLE AS 'SELECT a';
 CREATE OR REPLACE FUNCTION tsql_c(x anycompatible, p anycompatible) RETURNS anycompatible LANGUAGE sql IMMUTABLE AS 'SELECT x';
+-- ISNULL(a, b) takes a's type: tsql_as(b, a) is b converted to a's type
+CREATE OR REPLACE FUNCTION tsql_as(x anycompatible, p anycompatible) RETURNS anycompatible LANGUAGE sql IMMUTABLE AS 'SELECT x';
 DO $$
 DECLARE s text; t text; conv text;
 BEGIN
@@ -248,6 +250,24 @@ BEGIN
       EXECUTE format('CREATE OR REPLACE FUNCTION tsql_t(a %s, b %s) RETURNS %s LANGUAGE sql IMMUTABLE AS %L', t, s, t, 'SELECT NULL::' || t);
       EXECUTE format('CREATE OR REPLACE FUNCTION tsql_c(x %s, p %s) RETURNS %s LANGUAGE sql STABLE AS %L', s, t, t, 'SELECT ' || conv);
       EXECUTE format('CREATE OR REPLACE FUNCTION tsql_c(x %s, p %s) RETURNS %s LANGUAGE sql IMMUTABLE AS %L', t, s, t, 'SELECT x');
+      EXECUTE format('CREATE OR REPLACE FUNCTION tsql_as(x %s, p %s) RETURNS %s LANGUAGE sql STABLE AS %L', s, t, t, 'SELECT ' || conv);
+      EXECUTE format('CREATE OR REPLACE FUNCTION tsql_as(x %s, p %s) RETURNS %s LANGUAGE sql IMMUTABLE AS %L', t, s, s, 'SELECT tsql_tochar(x, 0)::' || s);
     END LOOP;
   END LOOP;
 END $$;
+
+-- REPLACE: every match of the pattern, letter case aside, replaced by the plain text of the third argument
+CREATE OR REPLACE FUNCTION tsql_replace(s text, f text, r text) RETURNS text LANGUAGE plpgsql IMMUTABLE AS $$
+DECLARE o text := ''; p integer;
+BEGIN
+  IF s IS NULL OR f IS NULL OR r IS NULL THEN RETURN NULL; END IF;
+  IF f = '' THEN RETURN s; END IF;
+  LOOP
+    p := strpos(lower(s), lower(f));
+    EXIT WHEN p = 0;
+    o := o || left(s, p - 1) || r;
+    s := substr(s, p + length(f));
+  END LOOP;
+  RETURN o || s;
+END $$;
+CREATE OR REPLACE FUNCTION tsql_replace(s citext, f citext, r citext) RETURNS citext LANGUAGE sql IMMUTABLE AS 'SELECT tsql_replace(s::text, f::text, r::text)::citext';
