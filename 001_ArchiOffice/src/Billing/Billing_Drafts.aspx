@@ -3,6 +3,7 @@
 <head><title>Billing_Drafts</title></head>
 <body>
 <form id="form1" runat="server">
+  <asp:ScriptManager runat="server" />
   <asp:Label ID="Label1" runat="server" />
   <asp:DropDownList ID="ddlprojects" runat="server" />
   <asp:Label ID="Label2" runat="server" />
@@ -44,9 +45,9 @@
   </asp:GridView>
   <asp:Label ID="lblNo" runat="server" />
   <asp:Label ID="lblTotals" runat="server" />
-  <asp:RadioButton ID="rbProjectLeader" runat="server" />
-  <asp:RadioButton ID="rbPrincipal" runat="server" />
-  <asp:RadioButton ID="rbBoth" runat="server" />
+  <asp:RadioButton ID="rbProjectLeader" runat="server" GroupName="emailTo" />
+  <asp:RadioButton ID="rbPrincipal" runat="server" GroupName="emailTo" />
+  <asp:RadioButton ID="rbBoth" runat="server" GroupName="emailTo" />
   <asp:HiddenField ID="hdnPrintFinalizeInvoice" runat="server" />
   <asp:HiddenField ID="hdnViewInv" runat="server" />
 </form>
