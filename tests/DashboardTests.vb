@@ -5,7 +5,7 @@ Imports System.Reflection
 ''' <summary>
 ''' 001's home page (Main/Dashboard.aspx) and its chart pages (Main/Invoicing.aspx and the others
 ''' the dashboard's frames open): the slips, events, to-dos and projects of the user, completing a
-''' to-do, saving chart filters, grid sorting, and each chart drawn from its chart_series queries.
+''' to-do, saving chart filters, grid sorting, and each chart drawn by the shipped chart_series queries.
 ''' </summary>
 Public Class DashboardTests
 
@@ -197,63 +197,6 @@ Public Class DashboardTests
 
     ' ---- the chart pages ----
 
-    ' The master rows hold the seven charts but not their series (the queries of the master file):
-    ' these series rows are test data, one fixed id per series so that a run replaces its own rows.
-    Const Month_ As String = "CONVERT(varchar(100), YEAR({0})) + '-' + CONVERT(varchar(100), MONTH({0}))"
-
-    Private Shared Sub Series(chart As String, number As Integer, label As String, sql As String)
-        Dim id = New Guid(chart.Substring(0, 24) & number.ToString("D12"))
-        Exec("DELETE FROM chart_series WHERE series_id = @p0", id)
-        Exec("INSERT INTO chart_series (series_id, chart_id, series_label, series_sql_query) VALUES (@p0, @p1, @p2, @p3)", id, New Guid(chart), label, sql)
-    End Sub
-
-    Private Shared Function M(column As String) As String
-        Return String.Format(Month_, column)
-    End Function
-
-    Private Shared Sub PutChartSeries()
-        Dim te = " FROM time_expense TE LEFT JOIN project P ON P.project_id = TE.project_id WHERE  TE.ol_client_id = 1"
-        Dim teGroup = " GROUP BY YEAR(TE.slip_date), MONTH(TE.slip_date)"
-        Dim teMonths = "SELECT DISTINCT " & M("TE.slip_date") & " AS MyMonthName" & te
-        Dim inv = " FROM invoice I LEFT JOIN project P ON P.project_id = I.project_id WHERE  I.ol_client_id = 1"
-        Dim invGroup = " GROUP BY YEAR(I.invoice_date), MONTH(I.invoice_date)"
-
-        ' Invoicing
-        Series("DE8315BC-5331-4B88-BAF3-D5A51A4C8D3D", 1, "Invoices", "SELECT " & M("I.invoice_date") & " AS MyMonthName, SUM(I.invoice_amount) AS Amount" & inv & invGroup)
-        ' Accounts receivable: remaining amounts of finalized invoices by age
-        Dim ar = "SELECT ISNULL(SUM(I.invoice_remaining), 0) AS TOTAL" & inv & " AND I.flag_finalized = 1 AND "
-        Dim ages = {"Current", "31-60", "61-90", ">90"}
-        For i = 0 To 3
-            Series("3B3B98B5-875A-40C0-8699-CFB5E29BA0A7", i + 1, ages(i), ar & If(i = 3, "", "I.invoice_date > DATEADD(day, " & (-30 * (i + 1)) & ", GETDATE()) AND ") & "I.invoice_date <= DATEADD(day, " & (-30 * i) & ", GETDATE())")
-        Next
-        ' Hours (charge status 1 charge, 2 no charge, 3 internal)
-        Series("8F517A2F-664D-493F-8126-39B14DEEB9BE", 1, "UnionQuery", teMonths)
-        Series("8F517A2F-664D-493F-8126-39B14DEEB9BE", 2, "Charge", "SELECT " & M("TE.slip_date") & " AS MyMonthName, SUM(TE.hours) AS Hours" & te & " AND TE.charge_status_id = 1" & teGroup)
-        Series("8F517A2F-664D-493F-8126-39B14DEEB9BE", 3, "No Charge", "SELECT " & M("TE.slip_date") & " AS MyMonthName, SUM(TE.hours) AS Hours" & te & " AND TE.charge_status_id = 2" & teGroup)
-        Series("8F517A2F-664D-493F-8126-39B14DEEB9BE", 4, "Internal", "SELECT " & M("TE.slip_date") & " AS MyMonthName, SUM(TE.hours) AS FEES" & te & " AND TE.charge_status_id = 3" & teGroup)
-        ' Time and expense amounts
-        Series("281CD783-2A42-4F31-ADAB-7F29CC6C61CA", 1, "UnionQuery", teMonths)
-        Series("281CD783-2A42-4F31-ADAB-7F29CC6C61CA", 2, "Charge", "SELECT " & M("TE.slip_date") & " AS MyMonthName, SUM(TE.total) AS FEES" & te & " AND TE.slip_type_id = 1 AND TE.charge_status_id = 1" & teGroup)
-        Series("281CD783-2A42-4F31-ADAB-7F29CC6C61CA", 3, "No Charge", "SELECT " & M("TE.slip_date") & " AS MyMonthName, SUM(TE.total) AS FEES" & te & " AND TE.slip_type_id = 1 AND TE.charge_status_id = 2" & teGroup)
-        Series("281CD783-2A42-4F31-ADAB-7F29CC6C61CA", 4, "Internal", "SELECT " & M("TE.slip_date") & " AS MyMonthName, SUM(TE.total) AS FEES" & te & " AND TE.slip_type_id = 1 AND TE.charge_status_id = 3" & teGroup)
-        Series("281CD783-2A42-4F31-ADAB-7F29CC6C61CA", 5, "Reimb. - Expenses", "SELECT " & M("TE.slip_date") & " AS MyMonthName, SUM(TE.total) AS FEES" & te & " AND TE.slip_type_id = 2 AND TE.flag_reimbursable = 1" & teGroup)
-        Series("281CD783-2A42-4F31-ADAB-7F29CC6C61CA", 6, "Non-Reimb. - Expenses", "SELECT " & M("TE.slip_date") & " AS MyMonthName, SUM(TE.total) AS FEES" & te & " AND TE.slip_type_id = 2 AND ISNULL(TE.flag_reimbursable, 0) = 0" & teGroup)
-        ' Realisation: share of billed hours
-        Series("1987C174-A270-481B-851C-950A984BC779", 1, "UnionQuery", teMonths)
-        Series("1987C174-A270-481B-851C-950A984BC779", 2, "Charge", "SELECT " & M("TE.slip_date") & " AS MyMonthName, 100 AS EFFICIENCY" & te & " AND TE.charge_status_id = 1" & teGroup)
-        Series("1987C174-A270-481B-851C-950A984BC779", 3, "No Charge", "SELECT " & M("TE.slip_date") & " AS MyMonthName, 100 AS EFFICIENCY" & te & " AND TE.charge_status_id = 2" & teGroup)
-        ' Profitability: invoiced against slip cost
-        Series("969EA518-5D3C-4FC1-AAF7-629D435A1206", 1, "UnionQuery", "SELECT DISTINCT " & M("I.invoice_date") & " AS MyMonthName" & inv & " AND I.invoice_amount > 0")
-        Series("969EA518-5D3C-4FC1-AAF7-629D435A1206", 2, "Gross", "SELECT " & M("I.invoice_date") & " AS MyMonthName, SUM(I.invoice_amount) AS MyRevenue" & inv & invGroup)
-        Series("969EA518-5D3C-4FC1-AAF7-629D435A1206", 3, "Cost", "SELECT " & M("TE.slip_date") & " AS MyMonthName, SUM(TE.cost_rate * TE.hours) AS TOTALCOST" & te & " AND TE.cost_rate > 0" & teGroup)
-        ' Payments
-        Dim pay = " FROM transaction_table T LEFT JOIN project P ON P.project_id = T.project_id WHERE  T.ol_client_id = 1"
-        Dim payGroup = " GROUP BY YEAR(T.transaction_date), MONTH(T.transaction_date)"
-        Series("C369D719-AC6D-4004-96A3-5DE1B76E67B6", 1, "UnionQuery", "SELECT DISTINCT " & M("T.transaction_date") & " AS MyMonthName" & pay)
-        Series("C369D719-AC6D-4004-96A3-5DE1B76E67B6", 2, "Payments", "SELECT " & M("T.transaction_date") & " AS MyMonthName, SUM(T.amount) AS amount" & pay & " AND T.flag_payment = 1" & payGroup)
-        Series("C369D719-AC6D-4004-96A3-5DE1B76E67B6", 3, "Retainer Payments", "SELECT " & M("T.transaction_date") & " AS MyMonthName, SUM(T.amount) AS amount" & pay & " AND T.flag_retainer = 1" & payGroup)
-    End Sub
-
     ''' <summary>Pixels of the chart's PNG near the colour given (the series' bars).</summary>
     Private Shared Function PixelsNear(html As String, chartId As String, rgb As Integer) As Integer
         Dim data = Regex.Match(html, "id=""" & chartId & """ src=""data:image/png;base64,([^""]+)""").Groups(1).Value
@@ -274,9 +217,8 @@ Public Class DashboardTests
 
     <Fact>
     Public Sub AChartKeepsToTheDateRangeSavedInItsFilters()
-        PutChartSeries()
         Dim invoicing = New Guid("DE8315BC-5331-4B88-BAF3-D5A51A4C8D3D")
-        Exec("INSERT INTO invoice (invoice_id, ol_client_id, invoice_date, invoice_amount) VALUES (@p0, 1, @p1, 9000000)", Guid.NewGuid(), Date.Today)
+        Exec("INSERT INTO invoice (invoice_id, ol_client_id, invoice_date, invoice_amount, flag_finalized) VALUES (@p0, 1, @p1, 9000000, 1)", Guid.NewGuid(), Date.Today)
         Dim user As New WebUser()
         user.LogIn()
         Assert.True(PixelsNear(user.Get("/Main/Invoicing.aspx"), "Invoicing_Chart", &H2F9143) > 300)
@@ -297,7 +239,6 @@ Public Class DashboardTests
 
     <Fact>
     Public Sub EachChartPageDrawsItsSeriesFromTheDataEntered()
-        PutChartSeries()
         Dim tag = "h09-" & Guid.NewGuid().ToString("N").Substring(0, 8)
         Dim project = NewProject(tag)
         Dim today = Date.Today
