@@ -107,6 +107,18 @@ GO
 -- the phone number format the system formats page restores as its default
 INSERT INTO [value_lists_values] ([vl_values_id], [sort_order], [description], [ol_client_id], [vl_id]) VALUES ('5A7C1E93-2B64-4D08-8F31-9C2E7A4B6D21', 1, '(###) ###-####', 1, 21)
 GO
+-- the address tabs (list 19) each new user's contact gets: Work (it takes the firm's address; synced contacts' default) and Home
+INSERT INTO [value_lists_values] ([vl_values_id], [sort_order], [description], [addflag], [ol_client_id], [vl_id]) VALUES ('1A9D3F60-5B27-4E81-A4C3-7D2E9B0F1A01', 1, 'Work', 1, 1, 19)
+GO
+INSERT INTO [value_lists_values] ([vl_values_id], [sort_order], [description], [addflag], [ol_client_id], [vl_id]) VALUES ('1A9D3F60-5B27-4E81-A4C3-7D2E9B0F1A02', 2, 'Home', 0, 1, 19)
+GO
+-- the milestones a billable project's General tab offers (no page of the program makes them)
+INSERT INTO [pref_milestones] ([pref_milestone_id], [pref_project_types_id], [description], [add_flag], [sort_order], [ol_client_id]) VALUES ('2C7E1B94-3D58-4A06-9F21-6B8D0E4C7A01', '00000001-0000-0000-0000-000000000000', N'Schematic Design', 1, 1, 1)
+GO
+INSERT INTO [pref_milestones] ([pref_milestone_id], [pref_project_types_id], [description], [add_flag], [sort_order], [ol_client_id]) VALUES ('2C7E1B94-3D58-4A06-9F21-6B8D0E4C7A02', '00000001-0000-0000-0000-000000000000', N'Design Development', 1, 2, 1)
+GO
+INSERT INTO [pref_milestones] ([pref_milestone_id], [pref_project_types_id], [description], [add_flag], [sort_order], [ol_client_id]) VALUES ('2C7E1B94-3D58-4A06-9F21-6B8D0E4C7A03', '00000001-0000-0000-0000-000000000000', N'Construction Documents', 1, 3, 1)
+GO
 INSERT INTO [value_lists_values] ([vl_values_id], [sort_order], [description], [ol_client_id], [vl_id]) VALUES ('6B2E9D41-7C3A-4F58-9E12-0A4D8C6F2B01', 1, '15', 1, 6)
 GO
 INSERT INTO [value_lists_values] ([vl_values_id], [sort_order], [description], [ol_client_id], [vl_id]) VALUES ('6B2E9D41-7C3A-4F58-9E12-0A4D8C6F2B02', 2, '30', 1, 6)
