@@ -2518,3 +2518,31 @@ UPDATE [invoice] SET [previous_balance] =
 		AND ISNULL(TI.[flag_retainer_payment_to], 0) = 0 AND ISNULL(TI.[amount], 0) > 0 AND TI.[trans_type] <> 'Overpayment' AND TI.[trans_type] <> 'Refund'), 0)
 WHERE [project_id] = @in_proj
 GO
+-- The report centre's standard reports run their report row's sql_query as a procedure: each selects the columns its report shows.
+CREATE PROCEDURE [dbo].[rpt_NoteList] AS
+SELECT CONVERT(nvarchar(36), note.note_id) AS NOTEID, note.create_date AS NOTEDATE, value_lists_values.description AS NOTETYPE, project.project_number AS PROJNO, project.project_name AS PROJNAME, contact.last_name AS CONLAST, contact.first_name AS CONFIRST, user_table.clc_user_name AS CREATEDBY, CONVERT(nvarchar(MAX), note.note_comment) AS NOTE FROM note LEFT JOIN note_project ON note_project.note_id = note.note_id LEFT JOIN project ON project.project_id = note_project.project_id LEFT JOIN note_contact ON note_contact.note_id = note.note_id LEFT JOIN contact ON contact.contact_id = note_contact.contact_id LEFT JOIN user_table ON user_table.user_id = note.created_by_id LEFT JOIN value_lists_values ON value_lists_values.vl_values_id = note.pref_note_type_id
+GO
+CREATE PROCEDURE [dbo].[rpt_TimeCard] AS
+SELECT CONVERT(nvarchar(36), te.time_expense_id) AS TEID, te.slip_date AS SLIPDATE, te.slip_type_id AS SLIPTYPE, ut.clc_user_name AS EMPLOYEE, p.project_number AS PROJNO, p.project_name AS PROJNAME, pp.phase_name AS PHASE, jc.job_code_name AS SERVICETYPE, te.hours AS HOURS, te.bill_rate AS RATE, te.total AS TOTAL, CONVERT(nvarchar(MAX), te.description) AS DESCRIPTION FROM time_expense te LEFT JOIN user_table ut ON ut.user_id = te.user_id LEFT JOIN project p ON p.project_id = te.project_id LEFT JOIN project_phase pp ON pp.project_phase_id = te.phase_id LEFT JOIN project_job_code jc ON jc.project_job_code_id = te.job_code_id WHERE te.slip_type_id = 1
+GO
+CREATE PROCEDURE [dbo].[rpt_TimeExpenseList] AS
+SELECT CONVERT(nvarchar(36), te.time_expense_id) AS TEID, te.slip_date AS SLIPDATE, te.slip_type_id AS SLIPTYPE, ut.clc_user_name AS EMPLOYEE, p.project_number AS PROJNO, p.project_name AS PROJNAME, pp.phase_name AS PHASE, jc.job_code_name AS SERVICETYPE, te.hours AS HOURS, te.bill_rate AS RATE, te.total AS TOTAL, CONVERT(nvarchar(MAX), te.description) AS DESCRIPTION FROM time_expense te LEFT JOIN user_table ut ON ut.user_id = te.user_id LEFT JOIN project p ON p.project_id = te.project_id LEFT JOIN project_phase pp ON pp.project_phase_id = te.phase_id LEFT JOIN project_job_code jc ON jc.project_job_code_id = te.job_code_id
+GO
+CREATE PROCEDURE [dbo].[rpt_RFILog] AS
+SELECT CONVERT(nvarchar(36), r.rfi_id) AS RFIID, r.rfi_number AS RFINO, p.project_number AS PROJNO, p.project_name AS PROJNAME, r.clc_contact_name AS CONTACT, CONVERT(nvarchar(MAX), r.description) AS DESCRIPTION, r.date_received AS RECEIVED, r.clc_due_date AS DUE, r.date_returned AS RETURNED, vlv.description AS STATUS FROM rfi r LEFT JOIN rfi_project rp ON rp.rfi_id = r.rfi_id LEFT JOIN project p ON p.project_id = rp.project_id LEFT JOIN value_lists_values vlv ON vlv.vl_values_id = r.status_id
+GO
+CREATE PROCEDURE [dbo].[rpt_SubmittalList] AS
+SELECT CONVERT(nvarchar(36), s.submittal_id) AS SUBMITTALID, s.submittal_nr AS SUBMITTALNO, p.project_number AS PROJNO, p.project_name AS PROJNAME, lu.clc_user_name AS LEADER, rc.last_name AS RESPLAST, rc.first_name AS RESPFIRST, c.last_name AS CONLAST, c.first_name AS CONFIRST, s.received_date AS SDATE, vlv.description AS STATUS FROM submittal s LEFT JOIN submittal_project sp ON sp.submittal_id = s.submittal_id LEFT JOIN project p ON p.project_id = sp.project_id LEFT JOIN user_table lu ON lu.user_id = p.project_leader_id LEFT JOIN user_table ru ON ru.user_id = s.responsible_user_id LEFT JOIN contact rc ON rc.contact_id = ru.contact_id LEFT JOIN contact c ON c.contact_id = p.contact_id LEFT JOIN value_lists_values vlv ON vlv.vl_values_id = s.status_id
+GO
+CREATE PROCEDURE [dbo].[rpt_DrawingRegister] AS
+SELECT CONVERT(nvarchar(36), d.drawing_id) AS DRAWINGID, d.drawing_nr AS DRAWINGNO, d.title AS TITLE, d.latest_revision AS REVISION, d.date_issued AS ISSUED, vlv.description AS STATUS, p.project_number AS PROJNO, p.project_name AS PROJNAME FROM drawing d LEFT JOIN drawing_project dp ON dp.drawing_id = d.drawing_id LEFT JOIN project p ON p.project_id = dp.project_id LEFT JOIN value_lists_values vlv ON vlv.vl_values_id = d.status_id
+GO
+CREATE PROCEDURE [dbo].[rpt_ProjectSummary] AS
+SELECT CONVERT(nvarchar(36), p.project_id) AS PROJID, p.project_number AS PROJNO, p.project_name AS PROJNAME, c.contact_name AS CLIENT, p.status AS STATUS, pu.clc_user_name AS PRINCIPAL, lu.clc_user_name AS LEADER, (SELECT ISNULL(SUM(i.invoice_amount), 0) FROM invoice i WHERE i.project_id = p.project_id AND i.flag_finalized = 1) AS INVOICED, (SELECT ISNULL(SUM(i.invoice_remaining), 0) FROM invoice i WHERE i.project_id = p.project_id AND i.flag_finalized = 1) AS BALANCE FROM project p LEFT JOIN contact c ON c.contact_id = p.contact_id LEFT JOIN user_table pu ON pu.user_id = p.principle_id LEFT JOIN user_table lu ON lu.user_id = p.project_leader_id
+GO
+CREATE PROCEDURE [dbo].[rpt_InvoiceStatement] AS
+SELECT CONVERT(nvarchar(36), i.invoice_id) AS INVID, i.invoice_number AS INVNO, i.invoice_date AS INVDATE, p.project_number AS PROJNO, p.project_name AS PROJNAME, CONVERT(nvarchar(36), i.contact_id) AS CONID, c.contact_name AS CLIENT, i.invoice_amount AS AMOUNT, i.invoice_paid AS PAID, i.invoice_remaining AS BALANCE FROM invoice i LEFT JOIN project p ON p.project_id = i.project_id LEFT JOIN contact c ON c.contact_id = i.contact_id WHERE i.flag_finalized = 1
+GO
+CREATE PROCEDURE [dbo].[rpt_ContactList] AS
+SELECT CONVERT(nvarchar(36), c.contact_id) AS CONID, c.last_name AS CONLAST, c.first_name AS CONFIRST, c.company_name AS COMPANY, a.tab_number AS TABNO, a.tab_name AS TABNAME, a.address1 AS ADDRESS, a.city AS CONCITY, a.state AS CONSTATE, a.zip AS CONZIP FROM contact c LEFT JOIN address a ON a.contact_id = c.contact_id
+GO

@@ -372,10 +372,69 @@ INSERT INTO [security_group_privilege] ([security_group_privilege_id], [security
 GO
 INSERT INTO [user_security_privilege] ([user_security_privilege_id], [security_privilege_id], [is_allowed], [user_id], [ol_client_id], [is_custom]) SELECT NEWID(), [security_privilege_id], 1, [user_id], 1, NULL FROM [security_privilege] CROSS JOIN [user_table]
 GO
--- The standard reports that 001's pages print by name (report.PrintReport): Note List (the notes list's
--- print, filtered by NOTEID) and Time Card (the time sheet's print; its SPExeCommand takes the
--- employee and week that the page puts in front of its WHERE condition). Their queries live in the master data file.
-INSERT INTO [report] ([report_id], [name], [base_table_name], [sql_query], [SPExeCommand], [flag_system], [IsCustom], [sort_order], [ol_client_id], [output_format]) VALUES ('00000040-0000-0000-0000-000000000000', N'Note List', N'note', N'SELECT CONVERT(nvarchar(36), note.note_id) AS NOTEID, note.create_date AS NOTEDATE, value_lists_values.description AS NOTETYPE, project.project_number AS PROJNO, project.project_name AS PROJNAME, contact.last_name AS CONLAST, contact.first_name AS CONFIRST, user_table.clc_user_name AS CREATEDBY, CONVERT(nvarchar(MAX), note.note_comment) AS NOTE FROM note LEFT JOIN note_project ON note_project.note_id = note.note_id LEFT JOIN project ON project.project_id = note_project.project_id LEFT JOIN note_contact ON note_contact.note_id = note.note_id LEFT JOIN contact ON contact.contact_id = note_contact.contact_id LEFT JOIN user_table ON user_table.user_id = note.created_by_id LEFT JOIN value_lists_values ON value_lists_values.vl_values_id = note.pref_note_type_id', NULL, 1, 0, 40, 1, N'PDF')
+-- The report centre's groups (report categories, each a heading row of the tree) and the reports 001's pages print by
+-- name; each runs the procedure its sql_query names. The Time Card and Project Summary prints of 001 run the SELECT
+-- of SPExeCommand, narrowed by the page (an employee's week, @PROJID).
+INSERT INTO [report_category] ([report_category_id], [name]) VALUES ('00000066-0000-0000-0000-000000000000', N'Time & Expense')
 GO
-INSERT INTO [report] ([report_id], [name], [base_table_name], [sql_query], [SPExeCommand], [flag_system], [IsCustom], [sort_order], [ol_client_id], [output_format]) VALUES ('00000041-0000-0000-0000-000000000000', N'Time Card', N'time_expense', N'SELECT te.slip_date AS SLIPDATE, te.slip_type_id AS SLIPTYPE, ut.clc_user_name AS EMPLOYEE, p.project_number AS PROJNO, p.project_name AS PROJNAME, pp.phase_name AS PHASE, jc.job_code_name AS SERVICETYPE, te.hours AS HOURS, te.bill_rate AS RATE, te.total AS TOTAL, CONVERT(nvarchar(MAX), te.description) AS DESCRIPTION FROM time_expense te LEFT JOIN user_table ut ON ut.user_id = te.user_id LEFT JOIN project p ON p.project_id = te.project_id LEFT JOIN project_phase pp ON pp.project_phase_id = te.phase_id LEFT JOIN project_job_code jc ON jc.project_job_code_id = te.job_code_id WHERE te.slip_type_id = 1', N'SELECT te.slip_date AS SLIPDATE, te.slip_type_id AS SLIPTYPE, ut.clc_user_name AS EMPLOYEE, p.project_number AS PROJNO, p.project_name AS PROJNAME, pp.phase_name AS PHASE, jc.job_code_name AS SERVICETYPE, te.hours AS HOURS, te.bill_rate AS RATE, te.total AS TOTAL, CONVERT(nvarchar(MAX), te.description) AS DESCRIPTION FROM time_expense te LEFT JOIN user_table ut ON ut.user_id = te.user_id LEFT JOIN project p ON p.project_id = te.project_id LEFT JOIN project_phase pp ON pp.project_phase_id = te.phase_id LEFT JOIN project_job_code jc ON jc.project_job_code_id = te.job_code_id WHERE te.slip_type_id = 1', 1, 0, 41, 1, N'PDF')
+INSERT INTO [report_category] ([report_category_id], [name]) VALUES ('0000006A-0000-0000-0000-000000000000', N'Contacts')
+GO
+INSERT INTO [report_category] ([report_category_id], [name]) VALUES ('0000006B-0000-0000-0000-000000000000', N'Projects')
+GO
+INSERT INTO [report_category] ([report_category_id], [name]) VALUES ('0000006C-0000-0000-0000-000000000000', N'Billing')
+GO
+INSERT INTO [report_category] ([report_category_id], [name]) VALUES ('0000006D-0000-0000-0000-000000000000', N'Notes')
+GO
+INSERT INTO [report_category] ([report_category_id], [name]) VALUES ('0000006E-0000-0000-0000-000000000000', N'RFIs')
+GO
+INSERT INTO [report_category] ([report_category_id], [name]) VALUES ('0000006F-0000-0000-0000-000000000000', N'Submittals')
+GO
+INSERT INTO [report_category] ([report_category_id], [name]) VALUES ('00000070-0000-0000-0000-000000000000', N'Drawings')
+GO
+INSERT INTO [report] ([report_id], [name], [flag_system], [IsCustom], [sort_order], [ol_client_id]) VALUES ('00000066-0000-0000-0000-000000000000', N'Time & Expense', 1, 0, 1, 1)
+GO
+INSERT INTO [report] ([report_id], [name], [flag_system], [IsCustom], [sort_order], [ol_client_id]) VALUES ('0000006A-0000-0000-0000-000000000000', N'Contacts', 1, 0, 2, 1)
+GO
+INSERT INTO [report] ([report_id], [name], [flag_system], [IsCustom], [sort_order], [ol_client_id]) VALUES ('0000006B-0000-0000-0000-000000000000', N'Projects', 1, 0, 3, 1)
+GO
+INSERT INTO [report] ([report_id], [name], [flag_system], [IsCustom], [sort_order], [ol_client_id]) VALUES ('0000006C-0000-0000-0000-000000000000', N'Billing', 1, 0, 4, 1)
+GO
+INSERT INTO [report] ([report_id], [name], [flag_system], [IsCustom], [sort_order], [ol_client_id]) VALUES ('0000006D-0000-0000-0000-000000000000', N'Notes', 1, 0, 5, 1)
+GO
+INSERT INTO [report] ([report_id], [name], [flag_system], [IsCustom], [sort_order], [ol_client_id]) VALUES ('0000006E-0000-0000-0000-000000000000', N'RFIs', 1, 0, 6, 1)
+GO
+INSERT INTO [report] ([report_id], [name], [flag_system], [IsCustom], [sort_order], [ol_client_id]) VALUES ('0000006F-0000-0000-0000-000000000000', N'Submittals', 1, 0, 7, 1)
+GO
+INSERT INTO [report] ([report_id], [name], [flag_system], [IsCustom], [sort_order], [ol_client_id]) VALUES ('00000070-0000-0000-0000-000000000000', N'Drawings', 1, 0, 8, 1)
+GO
+INSERT INTO [report] ([report_id], [parent_id], [report_category_id], [name], [base_table_name], [sql_query], [SPExeCommand], [flag_system], [IsCustom], [sort_order], [ol_client_id], [output_format]) VALUES ('00000040-0000-0000-0000-000000000000', '0000006D-0000-0000-0000-000000000000', '0000006D-0000-0000-0000-000000000000', N'Note List', N'note', N'rpt_NoteList', NULL, 1, 0, 1, 1, N'PDF')
+GO
+INSERT INTO [report] ([report_id], [parent_id], [report_category_id], [name], [base_table_name], [sql_query], [SPExeCommand], [flag_system], [IsCustom], [sort_order], [ol_client_id], [output_format]) VALUES ('00000042-0000-0000-0000-000000000000', '0000006D-0000-0000-0000-000000000000', '0000006D-0000-0000-0000-000000000000', N'Note Detail', N'note', N'rpt_NoteList', NULL, 1, 0, 2, 1, N'PDF')
+GO
+INSERT INTO [report] ([report_id], [parent_id], [report_category_id], [name], [base_table_name], [sql_query], [SPExeCommand], [flag_system], [IsCustom], [sort_order], [ol_client_id], [output_format]) VALUES ('00000041-0000-0000-0000-000000000000', '00000066-0000-0000-0000-000000000000', '00000066-0000-0000-0000-000000000000', N'Time Card', N'time_expense', N'rpt_TimeCard', N'SELECT CONVERT(nvarchar(36), te.time_expense_id) AS TEID, te.slip_date AS SLIPDATE, te.slip_type_id AS SLIPTYPE, ut.clc_user_name AS EMPLOYEE, p.project_number AS PROJNO, p.project_name AS PROJNAME, pp.phase_name AS PHASE, jc.job_code_name AS SERVICETYPE, te.hours AS HOURS, te.bill_rate AS RATE, te.total AS TOTAL, CONVERT(nvarchar(MAX), te.description) AS DESCRIPTION FROM time_expense te LEFT JOIN user_table ut ON ut.user_id = te.user_id LEFT JOIN project p ON p.project_id = te.project_id LEFT JOIN project_phase pp ON pp.project_phase_id = te.phase_id LEFT JOIN project_job_code jc ON jc.project_job_code_id = te.job_code_id WHERE te.slip_type_id = 1', 1, 0, 3, 1, N'PDF')
+GO
+INSERT INTO [report] ([report_id], [parent_id], [report_category_id], [name], [base_table_name], [sql_query], [SPExeCommand], [flag_system], [IsCustom], [sort_order], [ol_client_id], [output_format]) VALUES ('00000043-0000-0000-0000-000000000000', '00000066-0000-0000-0000-000000000000', '00000066-0000-0000-0000-000000000000', N'Time Expense List', N'time_expense', N'rpt_TimeExpenseList', NULL, 1, 0, 4, 1, N'PDF')
+GO
+INSERT INTO [report] ([report_id], [parent_id], [report_category_id], [name], [base_table_name], [sql_query], [SPExeCommand], [flag_system], [IsCustom], [sort_order], [ol_client_id], [output_format]) VALUES ('00000044-0000-0000-0000-000000000000', '0000006E-0000-0000-0000-000000000000', '0000006E-0000-0000-0000-000000000000', N'Request for Information (RFI) Log', N'rfi', N'rpt_RFILog', NULL, 1, 0, 5, 1, N'PDF')
+GO
+INSERT INTO [report] ([report_id], [parent_id], [report_category_id], [name], [base_table_name], [sql_query], [SPExeCommand], [flag_system], [IsCustom], [sort_order], [ol_client_id], [output_format]) VALUES ('00000045-0000-0000-0000-000000000000', '0000006F-0000-0000-0000-000000000000', '0000006F-0000-0000-0000-000000000000', N'Submittal List', N'submittal', N'rpt_SubmittalList', NULL, 1, 0, 6, 1, N'PDF')
+GO
+INSERT INTO [report] ([report_id], [parent_id], [report_category_id], [name], [base_table_name], [sql_query], [SPExeCommand], [flag_system], [IsCustom], [sort_order], [ol_client_id], [output_format]) VALUES ('00000046-0000-0000-0000-000000000000', '00000070-0000-0000-0000-000000000000', '00000070-0000-0000-0000-000000000000', N'Drawing Register', N'drawing', N'rpt_DrawingRegister', NULL, 1, 0, 7, 1, N'PDF')
+GO
+INSERT INTO [report] ([report_id], [parent_id], [report_category_id], [name], [base_table_name], [sql_query], [SPExeCommand], [flag_system], [IsCustom], [sort_order], [ol_client_id], [output_format]) VALUES ('00000119-0000-0000-0000-000000000000', '0000006B-0000-0000-0000-000000000000', '0000006B-0000-0000-0000-000000000000', N'Project Summary', N'project', N'rpt_ProjectSummary', N'SELECT CONVERT(nvarchar(36), p.project_id) AS PROJID, p.project_number AS PROJNO, p.project_name AS PROJNAME, c.contact_name AS CLIENT, p.status AS STATUS, pu.clc_user_name AS PRINCIPAL, lu.clc_user_name AS LEADER, (SELECT ISNULL(SUM(i.invoice_amount), 0) FROM invoice i WHERE i.project_id = p.project_id AND i.flag_finalized = 1) AS INVOICED, (SELECT ISNULL(SUM(i.invoice_remaining), 0) FROM invoice i WHERE i.project_id = p.project_id AND i.flag_finalized = 1) AS BALANCE FROM project p LEFT JOIN contact c ON c.contact_id = p.contact_id LEFT JOIN user_table pu ON pu.user_id = p.principle_id LEFT JOIN user_table lu ON lu.user_id = p.project_leader_id WHERE p.project_id = @PROJID', 1, 0, 8, 1, N'PDF')
+GO
+INSERT INTO [report] ([report_id], [parent_id], [report_category_id], [name], [base_table_name], [sql_query], [SPExeCommand], [flag_system], [IsCustom], [sort_order], [ol_client_id], [output_format]) VALUES ('00000047-0000-0000-0000-000000000000', '0000006C-0000-0000-0000-000000000000', '0000006C-0000-0000-0000-000000000000', N'Invoice Statement', N'invoice', N'rpt_InvoiceStatement', NULL, 1, 0, 9, 1, N'PDF')
+GO
+INSERT INTO [report] ([report_id], [parent_id], [report_category_id], [name], [base_table_name], [sql_query], [SPExeCommand], [flag_system], [IsCustom], [sort_order], [ol_client_id], [output_format]) VALUES ('00000048-0000-0000-0000-000000000000', '0000006C-0000-0000-0000-000000000000', '0000006C-0000-0000-0000-000000000000', N'Print Summary', N'invoice', N'rpt_InvoiceStatement', NULL, 1, 0, 10, 1, N'PDF')
+GO
+INSERT INTO [report] ([report_id], [parent_id], [report_category_id], [name], [base_table_name], [sql_query], [SPExeCommand], [flag_system], [IsCustom], [sort_order], [ol_client_id], [output_format]) VALUES ('00000049-0000-0000-0000-000000000000', '0000006C-0000-0000-0000-000000000000', '0000006C-0000-0000-0000-000000000000', N'Invoice Statement by Client', N'invoice', N'rpt_InvoiceStatement', NULL, 1, 0, 11, 1, N'PDF')
+GO
+INSERT INTO [report] ([report_id], [parent_id], [report_category_id], [name], [base_table_name], [sql_query], [SPExeCommand], [flag_system], [IsCustom], [sort_order], [ol_client_id], [output_format]) VALUES ('0000004A-0000-0000-0000-000000000000', '0000006A-0000-0000-0000-000000000000', '0000006A-0000-0000-0000-000000000000', N'Contact List', N'contact', N'rpt_ContactList', NULL, 1, 0, 12, 1, N'PDF')
+GO
+-- Every workgroup has each report, allowed for Administrators; Admin has them allowed, with his saved filters (PDF).
+INSERT INTO [security_group_report] ([security_group_report_id], [report_id], [security_group_id], [is_allowed], [ol_client_id]) SELECT NEWID(), [report_id], [security_group_id], CASE WHEN [security_group_id] = '00000001-0000-0000-0000-000000000000' THEN 1 ELSE 0 END, 1 FROM [report], [security_group] WHERE [report].[parent_id] IS NOT NULL
+GO
+INSERT INTO [user_security_report] ([users_security_report_id], [report_id], [user_id], [is_allowed], [ol_client_id]) SELECT NEWID(), [report_id], 'C1A5E2D4-3B6F-4A87-8D19-6E0F2B4C7A15', 1, 1 FROM [report] WHERE [parent_id] IS NOT NULL
+GO
+INSERT INTO [report_filters] ([report_filters_id], [user_id], [report_id], [report_output]) SELECT NEWID(), 'C1A5E2D4-3B6F-4A87-8D19-6E0F2B4C7A15', [report_id], 'PDF' FROM [report]
 GO
