@@ -107,6 +107,8 @@ partial class Session
             case "ROLLBACK": if (_tx != null) { _tx.Rollback(); _tx = null; } return;
             case "EXEC": case "EXECUTE": ExecStmt(t); return;
         }
+        // a batch that is only a procedure's name runs the procedure, as EXEC does
+        if (t.Count == 1 && w.K is TK.Word or TK.QIdent) { ExecStmt(new List<Tok> { new Tok(TK.Word, "EXEC"), w }); return; }
         if ((w0 == "CREATE" || w0 == "ALTER" || w0 == "DROP") && (w1 is "LOGIN" or "USER" or "ROLE" or "SCHEMA")) { DoneOnly(); return; }
         if (w0 == "CREATE" && w1 == "DATABASE") { CreateDatabase(t); return; }
         if (w0 == "DROP" && w1 == "DATABASE")
