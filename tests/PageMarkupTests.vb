@@ -235,16 +235,15 @@ Public Class PageMarkupTests
     Public Sub UsersDetailsSavesTheCommunicationOfAUser()
         Dim name = Unique("Comm")
         Dim contact = CType(Exec("SELECT contact_id FROM user_table WHERE user_id=@p0", NewUser(name, Unique("cm"))), Guid)
-        Dim address = Guid.NewGuid()
-        Exec("INSERT INTO address (address_id, contact_id, tab_name, tab_number, ol_client_id) VALUES (@p0, @p1, 'Work', 1, 1)", address, contact)
+        Dim address = Exec("SELECT address_id FROM address WHERE contact_id=@p0 AND tab_name='Work'", contact), communication = Guid.NewGuid()
         Exec("INSERT INTO communications (communication_id, communication_type_id, contact_id, address_id, description, extension, ol_client_id, system_type_id) VALUES (@p0, '00000002-0000-0000-0000-000000000000', @p1, @p2, '555-1234', '12', 1, 1)",
-             Guid.NewGuid(), contact, address)
+             communication, contact, address)
         Dim user = OnUserRow("/Preference/UsersDetails.aspx", name)
         Assert.Contains("value=""555-1234""", user.Html)
 
-        user.Post(Fields(RowOf(user.Html, "gridContactCommunication", "txtDescription") & "$txtDescription", "555-9999", "__EVENTTARGET", "cmdSave"))
+        user.Post(Fields(Find(user.Html, "value=""555-1234"" name=""(gridContactCommunication\$ctl\d+\$txtDescription)"""), "555-9999", "__EVENTTARGET", "cmdSave"))
 
-        Assert.Equal("555-9999", Exec("SELECT description FROM communications WHERE contact_id=@p0", contact))
+        Assert.Equal("555-9999", Exec("SELECT description FROM communications WHERE communication_id=@p0", communication))
         Assert.Contains("Details saved successfully.", user.Html)
     End Sub
 
