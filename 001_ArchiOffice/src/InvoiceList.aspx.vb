@@ -12,7 +12,9 @@ Public Class InvoiceList
     Protected WithEvents grdInvoices As Global.System.Web.UI.WebControls.GridView
 
     ''' <summary>
-    ''' Lists the rows a search left (requestFromSearch), else all rows.
+    ''' Lists what the caller handed over: the invoices of the project (pid) or client (Contact_id)
+    ''' it names, else the rows its search or List button left (requestFromSearch, ReturnPage),
+    ''' else all rows.
     ''' </summary>
     Protected Sub Page_Load(ByVal sender As Object, ByVal e As System.EventArgs) Handles Me.Load
         If Session("ID") <> Session.SessionID Then
@@ -20,7 +22,17 @@ Public Class InvoiceList
             Response.Write(gs_SessionExpireMessageRoot)
             Response.End()
         End If
-        Search.gf_BindGrid(Me, grdInvoices, "Invoice", Request.QueryString("requestFromSearch") Is Nothing, gs_SQL & " invoice " & gs_JoinClaus)
+        Dim lsId As String = Request.QueryString("pid") & "", lsField As String = "project_id"
+        If lsId = "" Then
+            lsId = Request.QueryString("Contact_id") & ""
+            lsField = "contact_id"
+        End If
+        If lsId <> "" Then
+            Dim cmd As New SqlClient.SqlCommand(gs_SQL & " invoice " & gs_JoinClaus & " WHERE invoice." & lsField & " = @id")
+            cmd.Parameters.AddWithValue("@id", New Guid(lsId))
+            SearchedResultSet.FillSearchedResultSet(Me, "Invoice", TypeHelper.gf_GetDataTable(cmd))
+        End If
+        Search.gf_BindGrid(Me, grdInvoices, "Invoice", Request.QueryString("requestFromSearch") Is Nothing AndAlso Request.QueryString("ReturnPage") Is Nothing, gs_SQL & " invoice " & gs_JoinClaus)
     End Sub
 
     Private Sub grdInvoices_PageIndexChanging(ByVal sender As Object, ByVal e As System.Web.UI.WebControls.GridViewPageEventArgs) Handles grdInvoices.PageIndexChanging

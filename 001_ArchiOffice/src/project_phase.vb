@@ -56,9 +56,11 @@ Public Class project_phase
 
         Dim sqlClass As New SQLNative()
         Dim cn As New SqlConnection
+        Dim wasClosed As Boolean
         Try
             cn = HttpContext.Current.Session("cnGlobal")
-            If cn.State = ConnectionState.Closed Then
+            wasClosed = (cn.State = ConnectionState.Closed)
+            If wasClosed Then
                 cn.Open()
             End If
             da = New SqlDataAdapter(sSQL, cn)
@@ -67,7 +69,7 @@ Public Class project_phase
         Catch ex As Exception
             Throw ex
         Finally
-            cn.Close()
+            If wasClosed Then cn.Close()
         End Try
     End Function
     Shared Function gf_getFixedFees(ByVal _projctID As Guid) As DataTable
@@ -77,6 +79,7 @@ Public Class project_phase
         Dim da As SqlDataAdapter
         Dim sqlClass As New SQLNative()
         Dim cn As New SqlConnection
+        Dim wasClosed As Boolean
         Try
             cn = HttpContext.Current.Session("cnGlobal")
             sSQL = " Select  PP.project_phase_id, " & _
@@ -105,7 +108,8 @@ Public Class project_phase
         " (SELECT PP2.project_phase_id FROM project_phase PP2 WHERE PP2.node_expanded_for_billing = 1 and PP2.project_id = @project_id AND PP2.ol_client_id = 1))) " & _
         " ORDER BY PP.sort_order ASC"
 
-            If cn.State = ConnectionState.Closed Then
+            wasClosed = (cn.State = ConnectionState.Closed)
+            If wasClosed Then
                 cn.Open()
             End If
             cmd = New SqlCommand(sSQL, cn)
@@ -116,7 +120,7 @@ Public Class project_phase
         Catch ex As Exception
             Throw ex
         Finally
-            cn.Close()
+            If wasClosed Then cn.Close()
         End Try
     End Function
 

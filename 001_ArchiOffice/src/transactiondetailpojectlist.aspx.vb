@@ -268,7 +268,7 @@ Partial Public Class TransactionDetailPojectList
                     transitem.account_code = _transaction.account_code
                     transitem.account_text = _transaction.account_name
                 ElseIf _transactionType = TransactionType.Retainer Then
-                    transitem.trans_type = "Retainer'"
+                    transitem.trans_type = "Retainer"
                     transitem.flag_retainer = 1
                     transitem.flag_retainer_payment_to = _transaction.flag_payment_to_retainer
                 Else
