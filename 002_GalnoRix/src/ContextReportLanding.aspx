@@ -1,1 +1,8 @@
 <%@ Page AutoEventWireup="false" Inherits="GalnoRix.ContextReportLanding" %>
+<html>
+<head><title>Report Center</title></head>
+<body>
+<form id="form1" runat="server">
+</form>
+</body>
+</html>

@@ -5,7 +5,8 @@
 ''' of 001 has made that report with its own filter (report.PrintReport exports it to the report
 ''' centre's ReportExport folder, which 001 reaches as ReportCenter\ReportExport); ReportView opens
 ''' that document by the report's template. INVOICE gives InvoiceNo, IsEmail and EmailString: the
-''' invoice is made here and ReportView opens it.
+''' invoice is made here and ReportView opens it. BULKINVOICE gives InvoiceNos: the invoices are made
+''' here, one report a template, and this page opens ReportView for each.
 ''' </summary>
 Public Class ContextReportLanding
     Inherits System.Web.UI.Page
@@ -31,6 +32,13 @@ Public Class ContextReportLanding
                     Response.Redirect("ReportCenter/ReportView.aspx")
                 End If
                 Response.Write(HttpUtility.HtmlEncode("The invoice " & lcInfo("InvoiceNo") & " could not be made."))
+            Case "BULKINVOICE"
+                ' InvoiceNos names the setting where the caller wrote the invoice numbers; the page
+                ' then opens a viewer window for each template's invoices
+                Session("PAGECALLEDFROM") = Request.QueryString("PAGECALLEDFROM")
+                If Not Invoice.gf_BulkPreviewInvoice(Split(gf_GetSettings("", lcInfo("InvoiceNos") & ""), ",")) Then
+                    Response.Write(HttpUtility.HtmlEncode("The invoices could not be made."))
+                End If
         End Select
     End Sub
 End Class

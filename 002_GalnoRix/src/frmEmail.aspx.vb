@@ -107,13 +107,13 @@ Partial Public Class frmEmail
 
                 Case "0"
                     f_EmailFormat = "PDF"
-                    If Session("gbAttachInvtoSingleEmail") = False Then txtAttachment.Text = strFileName + ".pdf"
+                    If Session("gbAttachInvtoSingleEmail") = False AndAlso Not IsPostBack Then txtAttachment.Text = strFileName + ".pdf"
                 Case "1"
                     f_EmailFormat = "EXCEL"
-                    If Session("gbAttachInvtoSingleEmail") = False Then txtAttachment.Text = strFileName + ".xls"
+                    If Session("gbAttachInvtoSingleEmail") = False AndAlso Not IsPostBack Then txtAttachment.Text = strFileName + ".xls"
                 Case "2"
                     f_EmailFormat = "WORD"
-                    If Session("gbAttachInvtoSingleEmail") = False Then txtAttachment.Text = strFileName + ".doc"
+                    If Session("gbAttachInvtoSingleEmail") = False AndAlso Not IsPostBack Then txtAttachment.Text = strFileName + ".doc"
             End Select
         End If
 

@@ -190,6 +190,8 @@ Module mdlReportCenterConnector
             myResponse.End()
         End If
 
+        ' the connection an earlier opening of this session left is closed before the new one takes its place
+        If TypeOf HttpContext.Current.Session("cnGlobal") Is SqlConnection Then CType(HttpContext.Current.Session("cnGlobal"), SqlConnection).Close()
         cn = New SqlConnection
         cn.ConnectionString = HttpContext.Current.Session("gs_ConnectString")
         HttpContext.Current.Session.Item("cnGlobal") = cn

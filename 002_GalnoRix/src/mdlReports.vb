@@ -129,10 +129,10 @@ Public Module mdlReports
 
     End Sub
 
-    ''' <summary>The folder of this session's report exports (mail attachments, uploads) under the site's ReportExport folder.</summary>
+    ''' <summary>The folder of this session's report exports (mail attachments, uploads) under the site's ReportExport folder, made if missing.</summary>
     Public Function gf_GetReportExportsPhysicalFolderPath(ByVal pSessionFolder As Boolean) As String
         Dim ls_Path As String = HttpContext.Current.Server.MapPath("~/ReportExport")
-        If pSessionFolder Then ls_Path = System.IO.Path.Combine(ls_Path, HttpContext.Current.Session.SessionID)
+        If pSessionFolder Then ls_Path = System.IO.Directory.CreateDirectory(System.IO.Path.Combine(ls_Path, HttpContext.Current.Session.SessionID)).FullName
         Return ls_Path
     End Function
 

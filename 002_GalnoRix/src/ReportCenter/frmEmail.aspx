@@ -14,10 +14,10 @@
     <asp:Label ID="lblBCC" runat="server" Text="BCC" /> <asp:TextBox ID="txtBCC" runat="server" />
     <asp:Label ID="lblSubject" runat="server" Text="Subject" /> <asp:TextBox ID="txtSubject" runat="server" />
     <asp:Label ID="lblAttachment" runat="server" Text="Attachment" /> <asp:TextBox ID="txtAttachment" runat="server" />
-    <asp:Panel ID="pnlUserAttachments" runat="server" />
+    <asp:Panel ID="pnlUserAttachments" runat="server" Height="20px" />
     <asp:HiddenField ID="AttachmentTempName" runat="server" />
     <asp:HiddenField ID="DynamicCheckBoxState" runat="server" />
-    <asp:TextBox ID="txtMessage" runat="server" TextMode="MultiLine" />
+    <asp:TextBox ID="txtMessage" runat="server" TextMode="MultiLine" style="top:0px;height:200px" />
     <asp:Button ID="btnCancel" runat="server" Text="Cancel" />
     <asp:Button ID="btnSend" runat="server" Text="Send" />
     <asp:HiddenField ID="hdnChangeInMailMsg" runat="server" Value="false" />
