@@ -1,7 +1,7 @@
 <%@ Page AutoEventWireup="false" Inherits="GalnoRix.Reports" %>
 <%@ Register TagPrefix="uc" TagName="DateTimeRangeSelector" Src="~/DateTimeRangeSelector.ascx" %>
 <html>
-<head><title>Report Center</title></head>
+<head><title>Report Center</title><script type="text/javascript" src="../Scripts/ReportCenter.js"></script></head>
 <body>
 <form id="form1" runat="server">
 <asp:Panel ID="pnlMain" runat="server">
@@ -85,7 +85,7 @@
   <asp:Label ID="lblCustomName" runat="server" />
   <asp:TextBox ID="txtCustomName" runat="server" />
   <asp:CheckBox ID="chkSharedReport" runat="server" />
-  <asp:Button ID="btnSaveCustomReport" runat="server" Text="Save" UseSubmitBehavior="false" />
+  <asp:Button ID="btnSaveCustomReport" runat="server" Text="Save" UseSubmitBehavior="false" OnClientClick="SaveCustomReport();" />
   <asp:Button ID="btnCancelCustomReport" runat="server" Text="Cancel" />
 </asp:Panel>
 <asp:HiddenField ID="hdnCustomReportName" runat="server" />
