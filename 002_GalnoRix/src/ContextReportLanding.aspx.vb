@@ -34,8 +34,11 @@ Public Class ContextReportLanding
                 Response.Write(HttpUtility.HtmlEncode("The invoice " & lcInfo("InvoiceNo") & " could not be made."))
             Case "BULKINVOICE"
                 ' InvoiceNos names the setting where the caller wrote the invoice numbers; the page
-                ' then opens a viewer window for each template's invoices
+                ' then opens a viewer window for each template's invoices. Their exports are named by
+                ' template and calling page, as the viewer reads them, not by a single invoice an
+                ' earlier preview left.
                 Session("PAGECALLEDFROM") = Request.QueryString("PAGECALLEDFROM")
+                Session("IR_InvNum") = Nothing
                 If Not Invoice.gf_BulkPreviewInvoice(Split(gf_GetSettings("", lcInfo("InvoiceNos") & ""), ",")) Then
                     Response.Write(HttpUtility.HtmlEncode("The invoices could not be made."))
                 End If
