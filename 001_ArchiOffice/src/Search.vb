@@ -115,6 +115,7 @@ Public Class Search
                 arlySessions.Add(tablename)
                 System.Web.HttpContext.Current.Session("CurrentReportCenterSession") = arlySessions
                 SearchedResultSet.FillSearchedResultSet(searchform, tablename, SearchedDataTable)
+                lf_SaveReportFoundSet(searchform, SQLQUERYSTR, SearchedDataTable.Rows.Count)
                 Return SearchedDataTable
             End If
         Catch ex As Exception
@@ -123,6 +124,66 @@ Public Class Search
 
 
     End Function
+
+    ''' <summary>
+    ''' The report centre is a web application of its own, with its own session: a search it opens
+    ''' (with its report's id as ReportID) leaves its query and count as the user's found set of
+    ''' that report, which the report centre reads when it shows and runs the report.
+    ''' </summary>
+    Private Shared Sub lf_SaveReportFoundSet(ByVal searchform As System.Web.UI.Page, ByVal pQuery As String, ByVal pCount As Integer)
+        Dim reportId, userId As Guid
+        If Not Guid.TryParse(searchform.Request.QueryString("ReportID"), reportId) OrElse Not Guid.TryParse(searchform.Session("gs_user_id") & "", userId) Then Exit Sub
+        Dim cmd As New SqlCommand("UPDATE report_filters SET foundset_pks = @pks, foundset_size = @size WHERE report_id = @report AND user_id = @user")
+        cmd.Parameters.AddWithValue("@pks", pQuery)
+        cmd.Parameters.AddWithValue("@size", pCount)
+        cmd.Parameters.AddWithValue("@report", reportId)
+        cmd.Parameters.AddWithValue("@user", userId)
+        Using cn As New SqlConnection(New SQLNative().ConnectionString)
+            cn.Open()
+            cmd.Connection = cn
+            cmd.ExecuteNonQuery()
+        End Using
+    End Sub
+
+    ''' <summary>
+    ''' Opens a search page with no extend or reduce (projects, contacts, RFIs): the session check
+    ''' every page makes and, on the first request, the criteria of the last search (Refind).
+    ''' </summary>
+    Public Shared Sub gp_OpenSearchPage(ByVal searchform As System.Web.UI.Page, ByVal pName As String)
+        If searchform.Session("ID") <> searchform.Session.SessionID Then
+            searchform.MaintainScrollPositionOnPostBack = False
+            gp_DisplaySessionTimeOutMessage()
+            searchform.Response.Write(gs_SessionExpireMessageRoot)
+            searchform.Response.End()
+        End If
+        JS.RegisterHiddenField("hdnFlavor", TimeLockRegLic.gs_ProdFlavorFullName)
+        JS.RegisterHiddenField("hdnMode", gs_ProductMode)
+        If Not searchform.IsPostBack Then gf_InitilizeControlsValues(searchform, pName & "SearchFindControl")
+    End Sub
+
+    ''' <summary>
+    ''' A new search of the form's fields for the search pages with no extend or reduce (projects,
+    ''' contacts, RFIs): keeps its query as Session("PreviousSearchQuery" &amp; pName), which the
+    ''' report centre saves as a report's found set, and its criteria as pName &amp;
+    ''' "SearchFindControl", which Refind puts back in the form; then hands the rows to the list
+    ''' page (listUrl, with requestFromSearch) or, opened from the report centre, their count to it.
+    ''' </summary>
+    Public Shared Sub gp_SearchToList(ByVal searchform As System.Web.UI.Page, ByVal pName As String, ByVal query As String, ByVal tablename As String, ByVal joinstmt As String, ByVal whereclaus As String, ByVal relations As String(), ByVal listUrl As String)
+        Dim lo_search As New Search
+        lo_search.ListOfRelation.AddRange(relations)
+        Dim bRequestFromReport As Boolean = gb_RequestFromReportCenter
+        Dim lsFinalSQL As String = String.Empty
+        Dim ldt As Data.DataTable = lo_search.SearchResultSet(searchform, query, tablename, joinstmt, whereclaus, lsFinalSQL)
+        searchform.Session("PreviousSearchQuery" & pName) = lsFinalSQL
+        searchform.Session(pName & "SearchFindControl") = lo_search.PageControlsWithValues
+        searchform.Session(pName & "SearchFindControlHidden") = lo_search.PageControlsWithHiddenFields
+        If bRequestFromReport Then
+            searchform.ClientScript.RegisterStartupScript(searchform.GetType, "close", "<script>fp_SetRecordCount(" & If(ldt Is Nothing, 0, ldt.Rows.Count) & ");</script>")
+            gb_RequestFromReportCenter = False
+        Else
+            searchform.Server.Transfer(listUrl)
+        End If
+    End Sub
 
     Public Shared Function GetHiddenFieldValue(control As System.Web.UI.Control, searchControls As List(Of Object), ByRef PageControlsWithHiddenFields As System.Collections.Generic.Dictionary(Of String, String)) As String
         Select Case control.[GetType]().Name
@@ -766,6 +827,9 @@ LoopFinish:
 
         End If
 
+
+        ' The report centre, a web application of its own, opens a search with its report's id.
+        If Not searchForm.Request.QueryString("ReportID") Is Nothing Then gb_RequestFromReportCenter = True
 
         If Not searchForm.Request.QueryString("cancel") Is Nothing Then
             Dim requestCancel As New WebControls.HiddenField()

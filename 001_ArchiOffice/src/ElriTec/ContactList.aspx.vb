@@ -403,6 +403,14 @@ Partial Public Class ContactList
     Private Sub lnknew_Click(ByVal sender As Object, ByVal e As System.EventArgs) Handles lnknew.Click
         Response.Redirect("ContactEdit.aspx?Page=Contact")
     End Sub
+
+    Private Sub lnkfind_Click(ByVal sender As Object, ByVal e As System.EventArgs) Handles lnkfind.Click
+        Response.Redirect("../Search/ContactSearch.aspx?Page=Contact")
+    End Sub
+
+    Private Sub lnkrefind_Click(ByVal sender As Object, ByVal e As System.EventArgs) Handles lnkrefind.Click
+        Response.Redirect("../Search/ContactSearch.aspx?Page=Contact&Refined=true")
+    End Sub
     Private Sub cmdFind_Click(ByVal sender As System.Object, ByVal e As System.Web.UI.ImageClickEventArgs) Handles cmdFind.Click
         If ViewState("sortBy") Is Nothing Then 'sorting assignment
             ViewState("ContactSortField") = "contact_name"
@@ -682,7 +690,7 @@ lbl_skip:
 
     End Sub
 
-    Private Sub lnkPrintContactlist_Click(ByVal sender As Object, ByVal e As System.EventArgs) Handles lnkPrintContactlist.Click
+    Private Sub lnkPrintContactlist_Click(ByVal sender As Object, ByVal e As System.EventArgs) Handles lnkPrintContactlist.Click, lnkPrint.Click
         Dim _strError As String
         Try
             Dim strActionWhereClause As String
