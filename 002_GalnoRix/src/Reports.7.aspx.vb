@@ -23,29 +23,29 @@ Partial Public Class Reports
         ' BillingSearch.aspx.
         Select Case strBaseName.ToUpper
             Case "CONTACT"
-                strSearchPage = "../Search/contactsearch.aspx"
+                strSearchPage = "../../Search/ContactSearch.aspx"
             Case "DOCUMENT"
-                strSearchPage = "../Search/DocumentsSearch.aspx"
+                strSearchPage = "../../Search/DocumentsSearch.aspx"
             Case "DRAWING"
-                strSearchPage = "../Search/DrawingSearch.aspx"
+                strSearchPage = "../../Search/DrawingSearch.aspx"
             Case "EVENT"
-                strSearchPage = "../Search/CalendarEventSearch.aspx"
+                strSearchPage = "../../Cal/CalendarEventSearch.aspx"
             Case "INVOICE"
-                strSearchPage = "../Search/BillingSearch.aspx"
+                strSearchPage = "../../Search/BillingSearch.aspx"
             Case "NOTE"
-                strSearchPage = "../Search/NotesSearch.aspx"
+                strSearchPage = "../../Search/NotesSearch.aspx"
             Case "PROJECT"
-                strSearchPage = "../Search/ProjectSearch.aspx"
+                strSearchPage = "../../Search/ProjectSearch.aspx"
             Case "SUBMITTAL"
-                strSearchPage = "../Search/SubmittalsSearch.aspx"
+                strSearchPage = "../../Search/SubmittalsSearch.aspx"
             Case "TIME_EXPENSE"
-                strSearchPage = "../Search/TimeSearch.aspx"
+                strSearchPage = "../../TimeExpense/TimeSearch.aspx"
             Case "TRANSACTION"
-                strSearchPage = "../Search/TransactionSearch.aspx"
+                strSearchPage = "../../Search/TransactionSearch.aspx"
             Case "TASK"
-                strSearchPage = "../Search/ChecklistTaskSearch.aspx"
+                strSearchPage = "../../Search/ChecklistTask_Search.aspx"
             Case "RFI"
-                strSearchPage = "../Search/RFISearch.aspx"
+                strSearchPage = "../../Search/RFISearch.aspx"
             Case Else
                 ' An unmatched table returns here, before the flag below is set and before any
                 ' window script is registered.
@@ -54,6 +54,10 @@ Partial Public Class Reports
         End Select
 
 
+        ' The search pages are 001's, a web application of its own beside the report centre's
+        ' folder: the report's id puts the search in the report centre's mode there, and its found
+        ' set reaches the report as the user's saved found set of the report.
+        strSearchPage &= "?ReportID=" & Server.UrlEncode(CStr(Session("Reports_report_id")))
         'open search window
         Search.gb_RequestFromReportCenter = True
         ' The page path goes straight into the script, so it must hold no single quote.
