@@ -26,7 +26,7 @@ Public Class projectInvoicesList
         JS.RegisterHiddenField("hdnFlavor", TimeLockRegLic.gs_ProdFlavorFullName)
         JS.RegisterHiddenField("hdnMode", gs_ProductMode)
         If (Session("pid") Is Nothing) Then
-            Response.Redirect("ProjectList.asp")
+            Response.Redirect("../Project/ProjectList.aspx")
         End If
         If Not Page.IsPostBack Then
             lf_FillInvoiceGrid()

@@ -10,8 +10,9 @@ Public Class ProjectList
     Protected WithEvents grdProjects As Global.System.Web.UI.WebControls.GridView
 
     ''' <summary>
-    ''' Lists the projects Billing_Projects left (requestFromSearch), else all projects, and leaves
-    ''' their ids, in list order, for the project record's previous/next (Session("ProjectListIDs")).
+    ''' Lists the projects a search left (requestFromSearch), the user's own (ListType MyList: those
+    ''' the user made), else all projects, and leaves their ids, in list order, for the project
+    ''' record's previous/next (Session("ProjectListIDs")).
     ''' </summary>
     Protected Sub Page_Load(ByVal sender As Object, ByVal e As System.EventArgs) Handles Me.Load
         If Session("ID") <> Session.SessionID Then
@@ -21,6 +22,10 @@ Public Class ProjectList
         End If
         If Request.QueryString("requestFromSearch") IsNot Nothing AndAlso Search.currentTable = "Project" Then
             grdProjects.DataSource = Search.SearchedDataTable
+        ElseIf Request.QueryString("ListType") = "MyList" Then
+            Dim cmd As New SqlClient.SqlCommand(sSQLALL & " Project WHERE created_by_id = @user ORDER BY project_number")
+            cmd.Parameters.AddWithValue("@user", Guid.Parse(Session("gs_user_id").ToString()))
+            grdProjects.DataSource = TypeHelper.gf_GetDataTable(cmd)
         Else
             grdProjects.DataSource = TypeHelper.gf_GetDataTable(sSQLALL & " Project ORDER BY project_number")
         End If

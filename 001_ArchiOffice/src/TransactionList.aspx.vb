@@ -35,7 +35,7 @@ Public Class TransactionList
         ' Response.Redirect with only a URL ends the response, so the grid is never filled without
         ' a project.
         If Session("pid") Is Nothing Then
-            Response.Redirect("ProjectList.aspx")
+            Response.Redirect("../Project/ProjectList.aspx")
 
         End If
         ' The grid is bound only on the first request; paging rebinds it itself.
