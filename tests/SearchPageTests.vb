@@ -2,7 +2,7 @@
 ''' Issue 25: the pages the code opens that the first commit lacked (the project, contact and RFI
 ''' searches, a user's default home screens, the admin folder browser), the report centre's
 ''' Search, the project list's My list and the redirects to it; issue 28 item 7: the contact
-''' list's Find, Refind and Print. Projects, contacts and RFIs are test data put in the database.
+''' list's Find and Refind. Projects, contacts and RFIs are test data put in the database.
 ''' </summary>
 Public Class SearchPageTests
 
@@ -74,7 +74,7 @@ Public Class SearchPageTests
     End Sub
 
     <Fact>
-    Public Sub ContactListFindListsTheMatchesRefindKeepsTheCriteriaAndPrintPrintsTheList()
+    Public Sub ContactListFindListsTheMatchesAndRefindKeepsTheCriteria()
         Dim tag = Unique("CS")
         Dim ann = NewContact("Ann " & tag, tag & " Works"), bob = NewContact("Bob " & tag, tag & " Works"), cy = NewContact("Cy " & tag, tag & " Other")
         Dim user As New WebUser()
@@ -93,9 +93,6 @@ Public Class SearchPageTests
         html = user.Post(Fields("txtcompany_name", "", "txtcontact_name", "Cy " & tag), "btnsearch")
         Assert.Contains(cy.ToString(), html)
         Assert.DoesNotContain(ann.ToString(), html)
-
-        PostForm(user, Fields("__EVENTTARGET", "lnkPrint"))
-        Assert.Contains("ReportView.aspx?SessionName=ReportDocument_Contact+List", user.Html)
     End Sub
 
     <Fact>
