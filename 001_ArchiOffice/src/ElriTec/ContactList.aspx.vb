@@ -699,8 +699,9 @@ lbl_skip:
             Dim sSessionName As String = "ReportDocument_" & strReportName
             Dim strError As String = report.PrintReport(strReportName, 0, _strError, Nothing, Nothing, Nothing, False, strActionWhereClause, "CONLAST")
             If strError = String.Empty AndAlso Not Session(sSessionName) Is Nothing Then
+                ' The report centre shows it, as it does the other lists' prints.
                 Page.ClientScript.RegisterClientScriptBlock(Me.GetType(), "MyWin", "<script language=Javascript>" & _
-                    "window.open('../ReportCenter/ReportView.aspx?SessionName=" & Server.UrlEncode(sSessionName) & "','_Blank','status=0,top=20,left=70,toolbar=0,height=800,scrollbars=1,resizable=1, width=900');" & _
+                    "window.open('../Main/ReportCenter.aspx?LoadApp=CONTEXTREPORT&SessionName=" & Server.UrlEncode(sSessionName) & "','_Blank','status=0,top=20,left=70,toolbar=0,height=800,scrollbars=1,resizable=1, width=900');" & _
                     "</script>")
             End If
         Catch ex As Exception
