@@ -2,7 +2,7 @@
 ''' Issue 25: the pages the code opens that the first commit lacked (the project, contact and RFI
 ''' searches, a user's default home screens, the admin folder browser), the report centre's
 ''' Search, the project list's My list and the redirects to it; issue 28 item 7: the contact
-''' list's Find and Refind. Projects, contacts and RFIs are test data put in the database.
+''' list's Find, Refind and Print. Projects, contacts and RFIs are test data put in the database.
 ''' </summary>
 Public Class SearchPageTests
 
@@ -28,7 +28,7 @@ Public Class SearchPageTests
     ''' <summary>A contact with a billing address (a project's billing client must have one).</summary>
     Private Shared Function NewContact(name As String, company As String) As Guid
         Dim id = Guid.NewGuid()
-        Exec("INSERT INTO contact (contact_id, contact_name, clc_contact_name_display, company_name, ol_client_id) VALUES (@p0, @p1, @p1, @p2, 1)", id, name, company)
+        Exec("INSERT INTO contact (contact_id, contact_name, clc_contact_name_display, last_name, company_name, ol_client_id) VALUES (@p0, @p1, @p1, @p1, @p2, 1)", id, name, company)
         Exec("INSERT INTO address (address_id, contact_id, billing_flag, tab_number, ol_client_id) VALUES (@p0, @p1, 1, 1, 1)", Guid.NewGuid(), id)
         Return id
     End Function
@@ -38,6 +38,19 @@ Public Class SearchPageTests
         Dim action = Regex.Match(user.Html, "<form[^>]*action=""([^""]*)""").Groups(1).Value
         user.Url = New Uri(user.Url, Net.WebUtility.HtmlDecode(action))
         Return user.Post(fields, imageButton:=imageButton)
+    End Function
+
+    ''' <summary>Opens a page that leads into the report centre, with the report centre's address of this machine set as the office would.</summary>
+    Private Shared Function GetThroughReportCentre(user As WebUser, page As String) As String
+        Dim url = Exec("SELECT ParamValue FROM AOSTable WHERE ParamName = 'REPORTCENTER_URL'")
+        Exec("DELETE FROM AOSTable WHERE ParamName = 'REPORTCENTER_URL'")
+        Exec("INSERT INTO AOSTable (ParamName, ParamValue) VALUES ('REPORTCENTER_URL', @p0)", Stack.WebBase & "/ReportCenter/Default.aspx")
+        Try
+            Return user.Get(page)
+        Finally
+            Exec("DELETE FROM AOSTable WHERE ParamName = 'REPORTCENTER_URL'")
+            If url IsNot Nothing Then Exec("INSERT INTO AOSTable (ParamName, ParamValue) VALUES ('REPORTCENTER_URL', @p0)", url)
+        End Try
     End Function
 
     ''' <summary>Presses the assign button of the list's row that shows the contact.</summary>
@@ -93,6 +106,24 @@ Public Class SearchPageTests
         html = user.Post(Fields("txtcompany_name", "", "txtcontact_name", "Cy " & tag), "btnsearch")
         Assert.Contains(cy.ToString(), html)
         Assert.DoesNotContain(ann.ToString(), html)
+    End Sub
+
+    <Fact>
+    Public Sub ContactListPrintPrintsTheContactsListed()
+        Dim tag = Unique("CP")
+        NewContact("Ann " & tag, tag & " Works")
+        NewContact("Bob " & tag, tag & " Other")
+        Dim user As New WebUser()
+        user.LogIn()
+        user.Get("/Search/ContactSearch.aspx?Page=Contact")
+        user.Post(Fields("txtcompany_name", tag & " Works"), "btnsearch")
+
+        PostForm(user, Fields("__EVENTTARGET", "lnkPrint"))
+        Dim window = Regex.Match(user.Html, "window\.open\('\.\.(/Main/ReportCenter\.aspx\?LoadApp=CONTEXTREPORT&SessionName=ReportDocument_Contact\+List)'")
+        Assert.True(window.Success, "the contact list report opens in the report centre")
+        Dim document = GetThroughReportCentre(user, window.Groups(1).Value)
+        Assert.Contains("Ann " & tag, document)
+        Assert.DoesNotContain("Bob " & tag, document)
     End Sub
 
     <Fact>
@@ -220,17 +251,12 @@ Public Class SearchPageTests
         Dim tag = Unique("RC")
         NewProject(tag & "-1", tag & " one")
         NewProject(tag & "-2", tag & " two")
-        Dim reportId = Guid.NewGuid(), name = "Rpt" & tag
-        Exec("INSERT INTO report (report_id, name, sql_query, base_table_name, flag_system, IsCustom, sort_order, ol_client_id, output_format) VALUES (@p0, @p1, @p1, 'project', 1, 0, 1, 1, 'PDF')", reportId, name)
-        Exec("INSERT INTO report_filters (report_filters_id, user_id, report_id, report_output) SELECT NEWID(), user_id, @p0, 'PDF' FROM user_table WHERE user_logon = 'Admin'", reportId)
-        Dim url = Exec("SELECT ParamValue FROM AOSTable WHERE ParamName = 'REPORTCENTER_URL'")
+        Dim filters = Exec("SELECT report_filters_id FROM report_filters f JOIN report r ON r.report_id = f.report_id WHERE r.name = 'Project Summary' AND f.user_id = @p0", AdminId())
         Try
-            Exec("DELETE FROM AOSTable WHERE ParamName = 'REPORTCENTER_URL'")
-            Exec("INSERT INTO AOSTable (ParamName, ParamValue) VALUES ('REPORTCENTER_URL', @p0)", Stack.WebBase & "/ReportCenter/Default.aspx")
             Dim user As New WebUser()
             user.LogIn()
-            user.Get("/Main/ReportCenter.aspx?LoadApp=ReportCenter")
-            Dim node = Regex.Match(user.Html, "__doPostBack\(&#39;tvStandardReports&#39;,&#39;([^&]+)&#39;\)""[^>]*>" & name & "<").Groups(1).Value
+            GetThroughReportCentre(user, "/Main/ReportCenter.aspx?LoadApp=ReportCenter")
+            Dim node = Regex.Match(user.Html, "__doPostBack\(&#39;tvStandardReports&#39;,&#39;([^&]+)&#39;\)""[^>]*>Project Summary<").Groups(1).Value
             user.Post(Fields("__EVENTTARGET", "tvStandardReports", "__EVENTARGUMENT", node))
             user.Post(New Dictionary(Of String, String), "btnSearch")
             Dim open = Regex.Match(user.Html, "window\.open\('([^']*)','Search'")
@@ -239,18 +265,15 @@ Public Class SearchPageTests
             Assert.Equal("/Search/ProjectSearch.aspx", window.AbsolutePath)
 
             Assert.Contains("fp_SetRecordCount(2)", SearchFromReportCentre(user, window, tag))
-            Assert.Equal(2, CInt(Exec("SELECT foundset_size FROM report_filters WHERE report_id = @p0", reportId)))
+            Assert.Equal(2, CInt(Exec("SELECT foundset_size FROM report_filters WHERE report_filters_id = @p0", filters)))
             user.Get("/ReportCenter/ReportCenter/Reports.aspx")
             user.Post(Fields("__EVENTTARGET", "tvStandardReports", "__EVENTARGUMENT", node))
             Assert.Contains("2 Records found", user.Html)
 
             Assert.Contains("fp_SetRecordCount(0)", SearchFromReportCentre(user, window, tag & " none"))
-            Assert.Equal(0, CInt(Exec("SELECT foundset_size FROM report_filters WHERE report_id = @p0", reportId)))
+            Assert.Equal(0, CInt(Exec("SELECT foundset_size FROM report_filters WHERE report_filters_id = @p0", filters)))
         Finally
-            Exec("DELETE FROM report_filters WHERE report_id = @p0", reportId)
-            Exec("DELETE FROM report WHERE report_id = @p0", reportId)
-            Exec("DELETE FROM AOSTable WHERE ParamName = 'REPORTCENTER_URL'")
-            If url IsNot Nothing Then Exec("INSERT INTO AOSTable (ParamName, ParamValue) VALUES ('REPORTCENTER_URL', @p0)", url)
+            Exec("UPDATE report_filters SET foundset_pks = NULL, foundset_size = NULL WHERE report_filters_id = @p0", filters)
         End Try
     End Sub
 
