@@ -196,7 +196,7 @@ Public Class NewRecordTests
         user.LogIn()
         Dim links As New Dictionary(Of String, String) From {
             {"LinkButton3", "/Contact/ContactList.aspx?Page=Contact"},
-            {"LinkButton2", "/Search/ContactSearch.aspx?Page=Contact&requestFrom=../Contact/ContactList.aspx"},
+            {"LinkButton2", "/Search/ContactSearch.aspx?Page=Contact"},
             {"lnk_NewAppointment", "/Cal/CalendarDetailView.aspx?Page=Calendar&SelectedTab=EventDetails&pEventType=Appointment"},
             {"lnk_ListAppointment", "/Cal/EventList.aspx?Page=Calendar"},
             {"lnk_FindAppointment", "/Cal/CalendarEventSearch.aspx?Page=Calendar"},
@@ -211,6 +211,7 @@ Public Class NewRecordTests
             user.Get("/Main/Dashboard.aspx")
             user.Post(Fields("__EVENTTARGET", link.Key))
             Assert.Equal(link.Value, user.Url.PathAndQuery)
+            Assert.DoesNotMatch("<title>\s*Error \d+", user.Html)
         Next
     End Sub
 End Class

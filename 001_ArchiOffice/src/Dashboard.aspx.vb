@@ -49,7 +49,7 @@ Partial Public Class Dashboard
         Select Case CType(sender, LinkButton).ID
             Case "LinkButton1" : Response.Redirect("../Contact/ContactEdit.aspx?Page=Contact")
             Case "LinkButton3" : Response.Redirect("../Contact/ContactList.aspx?Page=Contact")
-            Case "LinkButton2" : Response.Redirect("../Search/ContactSearch.aspx?Page=Contact&requestFrom=../Contact/ContactList.aspx")
+            Case "LinkButton2" : Response.Redirect("../Search/ContactSearch.aspx?Page=Contact")
             Case "lnk_NewAppointment" : Response.Redirect("../Cal/CalendarDetailView.aspx?Page=Calendar&SelectedTab=EventDetails&pEventType=Appointment")
             Case "lnk_NewToDo" : Response.Redirect("../Cal/CalendarDetailView.aspx?Page=Calendar&SelectedTab=EventDetails&pEventType=To%20Do")
             Case "lnk_ListAppointment", "lnk_ListToDo" : Response.Redirect("../Cal/EventList.aspx?Page=Calendar")
