@@ -52,6 +52,8 @@ namespace WebHost
                 };
                 page.LoadComplete += endIfAborted;
                 page.SaveStateComplete += endIfAborted;
+                // each registered script in a block of its own, as on Windows (StartupScripts.cs)
+                page.SaveStateComplete += (s, a) => StartupScripts.OwnBlocks(page);
             };
         }
 
