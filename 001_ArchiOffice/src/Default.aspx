@@ -1,6 +1,8 @@
 <%@ Page AutoEventWireup="false" Inherits="ArchiOffice._Default" %>
 <html>
-<head><title>Login</title></head>
+<head><title>Login</title>
+<script type="text/javascript" src="Scripts/ArchiOffice.js"></script>
+</head>
 <body>
 <form runat="server"><%-- the designer's field "form" is left unbound: under Mono its ID would clash with Page.Form --%>
   <div id="info" runat="server"><asp:Label ID="lblPatchUpdateMessage" runat="server" /></div>

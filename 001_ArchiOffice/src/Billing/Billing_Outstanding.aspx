@@ -1,6 +1,8 @@
 <%@ Page AutoEventWireup="false" Inherits="ArchiOffice.Billing_Outstanding" %>
 <html>
-<head><title>Billing_Outstanding</title></head>
+<head><title>Billing_Outstanding</title>
+<script type="text/javascript" src="../Scripts/ArchiOffice.js"></script>
+</head>
 <body>
 <form id="form1" runat="server">
   <asp:ScriptManager runat="server" />

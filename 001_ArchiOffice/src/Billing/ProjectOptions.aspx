@@ -1,6 +1,8 @@
 <%@ Page AutoEventWireup="false" Inherits="ArchiOffice.ProjectOptions" %>
 <html>
-<head id="Head1" runat="server"><title>ProjectOptions</title></head>
+<head id="Head1" runat="server"><title>ProjectOptions</title>
+<script type="text/javascript" src="../Scripts/ArchiOffice.js"></script>
+</head>
 <body>
 <form id="form1" runat="server">
   <asp:DropDownList ID="InvoiceMethodLst" runat="server"><asp:ListItem Value="HourlyRate">Hourly Rate</asp:ListItem><asp:ListItem Value="ss">Stipulated Sum</asp:ListItem><asp:ListItem Value="mod/DPE">Multiple of DSE/DPE</asp:ListItem><asp:ListItem Value="poc">Percent of Construction</asp:ListItem><asp:ListItem Value="UnitCost">Unit Cost</asp:ListItem></asp:DropDownList>

@@ -1,6 +1,8 @@
 <%@ Page AutoEventWireup="false" Inherits="ArchiOffice.CalendarDetailView" %>
 <html>
-<head id="Head1" runat="server"><title>CalendarDetailView</title></head>
+<head id="Head1" runat="server"><title>CalendarDetailView</title>
+<script type="text/javascript" src="../Scripts/ArchiOffice.js"></script>
+</head>
 <body>
 <form id="EventDetailsNextPrevious" runat="server">
 <div id="Body1" runat="server"></div>

@@ -1,6 +1,8 @@
 <%@ Page AutoEventWireup="false" Inherits="ArchiOffice.EventDetails" %>
 <html>
-<head><title>EventDetails</title></head>
+<head><title>EventDetails</title>
+<script type="text/javascript" src="../Scripts/ArchiOffice.js"></script>
+</head>
 <body>
 <form id="form1" runat="server">
 <asp:ScriptManager runat="server" />

@@ -1,6 +1,8 @@
 <%@ Page AutoEventWireup="false" Inherits="ArchiOffice.ContactList" %>
 <html>
-<head><title>Contacts</title></head>
+<head><title>Contacts</title>
+<script type="text/javascript" src="../Scripts/ArchiOffice.js"></script>
+</head>
 <body>
 <form id="form1" runat="server">
 <asp:ScriptManager runat="server" />

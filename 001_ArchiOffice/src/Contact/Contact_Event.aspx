@@ -1,6 +1,8 @@
 <%@ Page AutoEventWireup="false" Inherits="ArchiOffice.Contact_Event" %>
 <html>
-<head><title>Contact_Event</title></head>
+<head><title>Contact_Event</title>
+<script type="text/javascript" src="../Scripts/ArchiOffice.js"></script>
+</head>
 <body>
 <form runat="server"><%-- the designer's field "form" is left unbound: under Mono its ID would clash with Page.Form --%>
 <asp:ScriptManager runat="server" />

@@ -1,6 +1,8 @@
 <%@ Page AutoEventWireup="false" Inherits="ArchiOffice.Contact_Invoice" %>
 <html>
-<head><title>Contact_Invoice</title></head>
+<head><title>Contact_Invoice</title>
+<script type="text/javascript" src="../Scripts/ArchiOffice.js"></script>
+</head>
 <body>
 <form id="form1" runat="server">
 <asp:Label ID="Label1" runat="server" />

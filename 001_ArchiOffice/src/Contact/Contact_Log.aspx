@@ -1,6 +1,8 @@
 <%@ Page AutoEventWireup="false" Inherits="ArchiOffice.Contact_Log" %>
 <html>
-<head id="Head1" runat="server"><title>Contact_Log</title></head>
+<head id="Head1" runat="server"><title>Contact_Log</title>
+<script type="text/javascript" src="../Scripts/ArchiOffice.js"></script>
+</head>
 <body>
 <form id="form1" runat="server">
 <div id="div_grid_notes" runat="server"></div>

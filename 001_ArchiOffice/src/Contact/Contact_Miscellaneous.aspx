@@ -1,6 +1,8 @@
 <%@ Page AutoEventWireup="false" Inherits="ArchiOffice.Contact_Miscellaneous" %>
 <html>
-<head><title>Contact_Miscellaneous</title></head>
+<head><title>Contact_Miscellaneous</title>
+<script type="text/javascript" src="../Scripts/ArchiOffice.js"></script>
+</head>
 <body>
 <form id="form1" runat="server">
 <asp:Panel ID="pnlTB" runat="server" />

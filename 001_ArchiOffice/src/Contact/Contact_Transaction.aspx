@@ -1,6 +1,8 @@
 <%@ Page AutoEventWireup="false" Inherits="ArchiOffice.Contact_Transaction" %>
 <html>
-<head><title>Contact_Transaction</title></head>
+<head><title>Contact_Transaction</title>
+<script type="text/javascript" src="../Scripts/ArchiOffice.js"></script>
+</head>
 <body>
 <form id="form1" runat="server">
 <div id="Div_Notes_filter" runat="server"></div>

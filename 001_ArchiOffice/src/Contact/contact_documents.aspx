@@ -1,6 +1,8 @@
 <%@ Page AutoEventWireup="false" Inherits="ArchiOffice.contact_documents" %>
 <html>
-<head><title>contact_documents</title></head>
+<head><title>contact_documents</title>
+<script type="text/javascript" src="../Scripts/ArchiOffice.js"></script>
+</head>
 <body>
 <form id="form1" runat="server">
 <asp:Panel ID="pnlactionstrip" runat="server" />

@@ -1,6 +1,8 @@
 <%@ Page AutoEventWireup="false" Inherits="ArchiOffice.contact_projects" %>
 <html>
-<head id="Head1" runat="server"><title>contact_projects</title></head>
+<head id="Head1" runat="server"><title>contact_projects</title>
+<script type="text/javascript" src="../Scripts/ArchiOffice.js"></script>
+</head>
 <body>
 <form id="form1" runat="server">
 <asp:ScriptManager runat="server" />

@@ -1,6 +1,8 @@
 <%@ Page AutoEventWireup="false" Inherits="ArchiOffice.DrawingList" %>
 <html>
-<head runat="server"><title>Drawings</title></head>
+<head runat="server"><title>Drawings</title>
+<script type="text/javascript" src="../Scripts/ArchiOffice.js"></script>
+</head>
 <body>
 <form id="form1" runat="server">
   <asp:ScriptManager runat="server" />

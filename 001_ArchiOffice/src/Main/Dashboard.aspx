@@ -1,7 +1,9 @@
 <%@ Page AutoEventWireup="false" Inherits="ArchiOffice.Dashboard" %>
 <%@ Register TagPrefix="uc" TagName="DateTimeRangeSelector" Src="~/DateTimeRangeSelector.ascx" %>
 <html>
-<head><title>Home</title></head>
+<head><title>Home</title>
+<script type="text/javascript" src="../Scripts/ArchiOffice.js"></script>
+</head>
 <body>
 <form id="form1" runat="server">
   <asp:HiddenField ID="CrDecimalSeperator" runat="server" />

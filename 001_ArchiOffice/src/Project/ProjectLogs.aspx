@@ -1,7 +1,7 @@
 <%@ Page AutoEventWireup="false" Inherits="ArchiOffice.ProjectLogs" %>
 <html>
 <head id="Head1" runat="server"><title></title>
-<script type="text/javascript">function refreshPage(log) { __doPostBack(log, ''); }</script>
+<script type="text/javascript" src="../Scripts/ArchiOffice.js"></script>
 </head>
 <body>
 <form id="form1" runat="server">

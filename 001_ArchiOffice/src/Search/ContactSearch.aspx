@@ -1,6 +1,8 @@
 <%@ Page AutoEventWireup="false" Inherits="ArchiOffice.ContactSearch" %>
 <html>
-<head runat="server"><title>Contact search</title></head>
+<head runat="server"><title>Contact search</title>
+<script type="text/javascript" src="../Scripts/ArchiOffice.js"></script>
+</head>
 <body>
 <form id="form1" runat="server">
 <asp:Panel ID="pnlmain" runat="server">

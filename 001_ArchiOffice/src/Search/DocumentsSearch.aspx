@@ -1,6 +1,8 @@
 <%@ Page AutoEventWireup="false" Inherits="ArchiOffice.DocumentsSearch" %>
 <html>
-<head runat="server"><title>Document search</title></head>
+<head runat="server"><title>Document search</title>
+<script type="text/javascript" src="../Scripts/ArchiOffice.js"></script>
+</head>
 <body>
 <form id="form1" runat="server">
   <asp:LinkButton ID="lnkPrint" runat="server" Text="lnkPrint" />

@@ -1,7 +1,9 @@
 <%@ Page AutoEventWireup="false" Inherits="ArchiOffice.DrawingSearch" %>
 <%@ Register TagPrefix="uc" TagName="DateTimeRangeSelector" Src="~/DateTimeRangeSelector.ascx" %>
 <html>
-<head runat="server"><title>Drawing search</title></head>
+<head runat="server"><title>Drawing search</title>
+<script type="text/javascript" src="../Scripts/ArchiOffice.js"></script>
+</head>
 <body>
 <form id="form1" runat="server">
   <asp:LinkButton ID="lnkPrint" runat="server" Text="lnkPrint" />

@@ -1,7 +1,9 @@
 <%@ Page AutoEventWireup="false" Inherits="ArchiOffice.RFISearch" %>
 <%@ Register TagPrefix="uc" TagName="DateTimeRangeSelector" Src="~/DateTimeRangeSelector.ascx" %>
 <html>
-<head runat="server"><title>RFI search</title></head>
+<head runat="server"><title>RFI search</title>
+<script type="text/javascript" src="../Scripts/ArchiOffice.js"></script>
+</head>
 <body>
 <form id="form1" runat="server">
 <asp:Panel ID="pnlmain" runat="server">

@@ -1,6 +1,8 @@
 <%@ Page AutoEventWireup="false" Inherits="ArchiOffice.TEDetail" %>
 <html>
-<head><title>Time and Expense slip</title></head>
+<head><title>Time and Expense slip</title>
+<script type="text/javascript" src="../Scripts/ArchiOffice.js"></script>
+</head>
 <body>
 <form id="TeDeailForm" runat="server" enctype="multipart/form-data">
   <div id="Main" runat="server"></div>

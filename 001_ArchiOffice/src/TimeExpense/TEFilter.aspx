@@ -1,7 +1,9 @@
 <%@ Page AutoEventWireup="false" Inherits="ArchiOffice.TEFilter" %>
 <%@ Register TagPrefix="uc" TagName="DateTimeRangeSelector" Src="~/DateTimeRangeSelector.ascx" %>
 <html>
-<head><title>Time and Expense filter</title></head>
+<head><title>Time and Expense filter</title>
+<script type="text/javascript" src="../Scripts/ArchiOffice.js"></script>
+</head>
 <body>
 <form id="form1" runat="server">
   <asp:Label ID="Label3" runat="server" />

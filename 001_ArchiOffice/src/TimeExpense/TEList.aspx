@@ -1,6 +1,8 @@
 <%@ Page AutoEventWireup="false" Inherits="ArchiOffice.TEList" %>
 <html>
-<head id="Head1" runat="server"><title>Time and Expense list</title></head>
+<head id="Head1" runat="server"><title>Time and Expense list</title>
+<script type="text/javascript" src="../Scripts/ArchiOffice.js"></script>
+</head>
 <body>
 <form id="form1" runat="server">
   <asp:ScriptManager runat="server" />

@@ -1,6 +1,8 @@
 <%@ Page AutoEventWireup="false" Inherits="ArchiOffice.Time1" %>
 <html>
-<head><title>Time card</title></head>
+<head><title>Time card</title>
+<script type="text/javascript" src="../Scripts/ArchiOffice.js"></script>
+</head>
 <body>
 <form id="TimeCard" runat="server">
   <asp:HiddenField ID="hdnBufferState" runat="server" />
