@@ -3,6 +3,7 @@
 <html>
 <head runat="server">
     <title></title>
+    <script type="text/javascript" src="Scripts/Admin.js"></script>
 </head>
 <body>
     <asp:HyperLink ID="Hyperlink1" runat="server" />
