@@ -348,32 +348,56 @@ Public Class ContactCalendarTests
         Assert.Equal(1, Count("SELECT COUNT(*) FROM event WHERE name = @p0 AND event_recurrence_id IS NULL", title))
     End Sub
 
+    ''' <summary>Opens the event on the event form and saves it under a new name, as a user edits it (each save
+    ''' of an existing event writes the user's sync row of it), then opens the calendar's frame on it.</summary>
+    Private Shared Function EditThenOpenCalendar(eventId As Integer) As WebUser
+        Dim user = OpenEvent(eventId.ToString())
+        user.Post(New Dictionary(Of String, String) From {{"txtEventID", "edited " & eventId}, {"__EVENTTARGET", "lnkSave"}, {"__EVENTARGUMENT", ""}})
+        Assert.Equal("edited " & eventId, Exec("SELECT name FROM event WHERE event_id = @p0", eventId).ToString())
+        user.Get("/Cal/CalendarDetailView.aspx?Page=Calendar&SelectedTab=EventDetails&pEventID=" & eventId)
+        Return user
+    End Function
+
     <Fact>
-    Public Sub DeletingOneOccurrenceLeavesTheRestOfTheSeries()
+    Public Sub DeletingAnEditedOccurrenceLeavesTheRestOfTheSeries()
         Dim name = Tag("Series")
         Dim ids = NewSeries(name, 3)
-        Dim user As New WebUser()
-        user.LogIn()
-        user.Get("/Cal/CalendarDetailView.aspx?Page=Calendar&SelectedTab=EventDetails&pEventID=" & ids(1))
+        Dim user = EditThenOpenCalendar(ids(1))
 
         user.Post(New Dictionary(Of String, String), "cmdPnlDeleteCurrentEvent")
 
         Assert.Equal(0, Count("SELECT COUNT(*) FROM event WHERE event_id = @p0", ids(1)))
         Assert.Equal(2, Count("SELECT COUNT(*) FROM event WHERE name = @p0", name))
+        Assert.Equal(1, Count("SELECT COUNT(*) FROM sync_deleted_items WHERE event_id = @p0", ids(1)))
     End Sub
 
     <Fact>
-    Public Sub DeletingTheSeriesRemovesEveryOccurrence()
-        Dim name = Tag("Series")
-        Dim ids = NewSeries(name, 3)
+    Public Sub DeletingTheEditedSeriesRemovesEveryOccurrence()
+        Dim ids = NewSeries(Tag("Series"), 3)
+        Dim series = Exec("SELECT event_recurrence_id FROM event WHERE event_id = @p0", ids(0))
+        Dim user = EditThenOpenCalendar(ids(0))
+
+        user.Post(New Dictionary(Of String, String), "cmdPnlDeletewholeSeries")
+
+        Assert.Equal(0, Count("SELECT COUNT(*) FROM event WHERE event_recurrence_id = @p0", series))
+        Assert.Equal(0, Count("SELECT COUNT(*) FROM event_recurrence WHERE event_recurrence_id = @p0", series))
+        Assert.Equal(3, Count("SELECT COUNT(*) FROM sync_deleted_items WHERE event_id IN (@p0, @p1, @p2)", ids(0), ids(1), ids(2)))
+    End Sub
+
+    <Fact>
+    Public Sub TheCalendarsNewAndMyListOpenANewEventAndTheEventList()
+        Dim ids = NewSeries(Tag("Listed"), 1)
         Dim user As New WebUser()
         user.LogIn()
         user.Get("/Cal/CalendarDetailView.aspx?Page=Calendar&SelectedTab=EventDetails&pEventID=" & ids(0))
 
-        user.Post(New Dictionary(Of String, String), "cmdPnlDeletewholeSeries")
+        user.Post(New Dictionary(Of String, String) From {{"__EVENTTARGET", "LnkNew"}})
+        Assert.Contains("name=""hdnSelectedTab"" value=""EventDetails""", user.Html)
+        Assert.Contains("name=""hdnEventId"" />", user.Html)
 
-        Assert.Equal(0, Count("SELECT COUNT(*) FROM event WHERE name = @p0", name))
-        Assert.Equal(0, Count("SELECT COUNT(*) FROM event_recurrence WHERE event_recurrence_id = (SELECT event_recurrence_id FROM event WHERE event_id = @p0)", ids(0)))
+        user.Post(New Dictionary(Of String, String) From {{"__EVENTTARGET", "lnkMyList"}})
+        Assert.EndsWith("/Cal/EventList.aspx?Page=Calendar", user.Url.ToString())
+        Assert.Matches("href=""CalendarDetailView\.aspx\?SelectedTab=EventDetails&amp;pEventID=\d+""", user.Html)
     End Sub
 
     <Fact>
@@ -404,6 +428,31 @@ Public Class ContactCalendarTests
 
         Assert.Contains(name, user.Html)
         Assert.Contains("CalendarDetailView.aspx?SelectedTab=EventDetails", user.Html)
+    End Sub
+
+    <Fact>
+    Public Sub EventSearchExtendAddsToTheFoundEventsAndReduceTakesAway()
+        Dim first = Tag("Extended"), second = Tag("Extended")
+        NewSeries(first, 1)
+        NewSeries(second, 1)
+        Dim user As New WebUser()
+        user.LogIn()
+        Dim search = Sub(name As String, button As String)
+                         user.Get("/Cal/CalendarEventSearch.aspx")
+                         user.Post(New Dictionary(Of String, String) From {{"txtname", name}}, button)
+                     End Sub
+
+        search(first, "btnsearch")
+        Assert.Contains(first, user.Html)
+        Assert.DoesNotContain(second, user.Html)
+
+        search(second, "btnextend")
+        Assert.Contains(first, user.Html)
+        Assert.Contains(second, user.Html)
+
+        search(first, "btnreduce")
+        Assert.DoesNotContain(first, user.Html)
+        Assert.Contains(second, user.Html)
     End Sub
 
 End Class

@@ -40,10 +40,10 @@ Public Class CalendarDetailView
 
             Dim varEventId As String = gf_ExecuteQueryScalar("SELECT event_recurrence_id FROM event WHERE event_id = " & fp_SqlNumber(hdnEventId.Value) & ";", CType(System.Web.HttpContext.Current.Session("cnGlobal"), SqlConnection))
             hdnRepeating.Value = varEventId
-            ScriptManager.RegisterStartupScript(Me, Me.GetType, "key", "selectTab()", True)
+            ScriptManager.RegisterStartupScript(Me, Me.GetType, "key", "selectTab();", True)
         Else
             hdnSelectedTab.Value = "Calendar"
-            ScriptManager.RegisterStartupScript(Me, Me.GetType, "key", "selectTab()", True)
+            ScriptManager.RegisterStartupScript(Me, Me.GetType, "key", "selectTab();", True)
         End If
         hdncurrentID.Value = hdnEventId.Value
         '' for next previous:
@@ -198,6 +198,17 @@ Public Class CalendarDetailView
         Else
             Response.Redirect("~/cal/CalendarDetailView.aspx?Page=Calendar&pEventID=" & value & "&SelectedTab=EventDetails")
         End If
+    End Sub
+
+    'New: the event tab with no event, as after the last event of the list is deleted
+    Protected Sub LnkNew_Click(ByVal sender As Object, ByVal e As System.EventArgs) Handles LnkNew.Click
+        Response.Redirect("~/cal/CalendarDetailView.aspx?Page=Calendar&SelectedTab=EventDetails")
+    End Sub
+
+    'My list: the event list, kept as the calendar's saved view (AOCulture.gf_SetUserPageView opens MyList there)
+    Protected Sub lnkMyList_Click(ByVal sender As Object, ByVal e As System.EventArgs) Handles lnkMyList.Click
+        AOCulture.gf_SaveUserPageView(Me, Security.SecModules.Calendar, "MyList", "")
+        Response.Redirect("~/Cal/EventList.aspx?Page=Calendar")
     End Sub
 
     Private Sub Page_PreRender(ByVal sender As Object, ByVal e As System.EventArgs) Handles Me.PreRender

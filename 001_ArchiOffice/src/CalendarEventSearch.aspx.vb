@@ -139,7 +139,7 @@ Public Class CalendarEventSearch
                 End If
             ElseIf pSearchType = "NEW" Then
                 Session("PreviousSearchQueryCal") = Nothing
-                dtSearchedResult = objSearch.SearchResultSet(Me, gs_SQL, "event", "", "", , "")
+                dtSearchedResult = objSearch.SearchResultSet(Me, gs_SQL, "event", "", "", strSQLQuery, "")
                 Session("PreviousSearchQueryCal") = strSQLQuery
                 Session("dtPreviousSearchTableCal") = Nothing
                 Search.SearchedDataTable = dtSearchedResult

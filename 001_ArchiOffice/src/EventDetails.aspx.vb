@@ -417,11 +417,22 @@ Partial Public Class EventDetails
         End If
 
         If fsSQL = "" Or fsSQL = "0" Or fsSQL = "1" Then
-            LnkCreateSlip.Attributes.Add("OnClick", "javascript: var Nwnd= window.open('../Cal/CalendarSlips.aspx?arguments=" + DDProjectID.SelectedValue + "+," + ViewState("sEventID") + "','calenderslipDailogue','status=0,top=120,left=70,toolbar=0,width=630,height=350,scrollbars=0,resizable=0');Nwnd.focus(); return false;")
+            LnkCreateSlip.Attributes.Add("OnClick", "javascript: " & ff_SlipWindowScript("") & " return false;")
         Else
             LnkCreateSlip.Attributes.Add("OnClick", "javascript: ShowConfirmationDialog(this);  return false;")
         End If
     End Sub
+    'Opens the slip window for the event's attendees; pChooseMember ",True" makes it ask for one team member
+    Private Function ff_SlipWindowScript(ByVal pChooseMember As String) As String
+        Return "var Nwnd= window.open('../Cal/CalendarSlips.aspx?arguments=" + DDProjectID.SelectedValue + "," + ViewState("sEventID") + pChooseMember + "','calenderslipDailogue','status=0,top=120,left=70,toolbar=0,width=630,height=350,scrollbars=0,resizable=0');Nwnd.focus();"
+    End Function
+
+    'The create-slip dialog (pnlCS) that LnkCreateSlip opens when more than one team member attends:
+    'All makes a slip for every attendee, One for the team member chosen in the slip window
+    Protected Sub cmdAll_Click(sender As Object, e As EventArgs) Handles cmdAll.Click, cmdOne.Click
+        ScriptManager.RegisterStartupScript(Me, Me.GetType(), "slip", ff_SlipWindowScript(If(sender Is cmdOne, ",True", "")), True)
+    End Sub
+
     Private Sub fp_CheckAssigned(ByVal pgridAttendee As DataGrid, ByVal pgridOtherThanAttendee As DataGrid, ByVal ChkBxName As String, ByVal firstcellID As String)
         Try
             Dim i, j As Integer
@@ -863,7 +874,7 @@ Partial Public Class EventDetails
             End If
 
             'Reload the calendar page and the current event details page
-            ScriptManager.RegisterStartupScript(Me, Me.GetType(), "refreshparent", "window.close; window.parent.location ='../Cal/CalendarDetailView.aspx?SelectedTab=EventDetails&pEventID=" & ViewState("sEventID").ToString() & "&Page=Calendar'", True)
+            ScriptManager.RegisterStartupScript(Me, Me.GetType(), "refreshparent", "window.close; window.parent.location ='../Cal/CalendarDetailView.aspx?SelectedTab=EventDetails&pEventID=" & ViewState("sEventID").ToString() & "&Page=Calendar';", True)
         Else
             With newEvent
                 If DDProjectID.SelectedValue IsNot Nothing AndAlso DDProjectID.SelectedValue <> "" Then
