@@ -267,6 +267,63 @@ Public Class TimeExpenseTests
         Assert.NotNull(Slip(t.Tag & " billed", "time_expense_id"))
     End Sub
 
+    ''' <summary>Logs in and enters the team's time slip (2 h x 100) and expense slip (50).</summary>
+    Private Shared Function EnterTimeAndExpense(t As Team) As WebUser
+        Dim user = NewUser()
+        EnterSlip(user, SlipFields(t, "2", "100", t.Tag & " time"))
+        EnterSlip(user, SlipFields(t, "1", "50", t.Tag & " expense", expense:=True))
+        Return user
+    End Function
+
+    <Fact>
+    Public Sub DeleteOnTheListDeletesOnlyTheTickedSlip()
+        Dim t = MakeTeam()
+        Dim user = EnterTimeAndExpense(t)
+        Dim id = Slip(t.Tag & " time", "time_expense_id")
+        FindSlips(user, t.Tag)
+
+        ' the list's script keeps the ticked slips' ids in teselectedid
+        Tick(user, "gridTE", "hiddenTEid", id, New Dictionary(Of String, String) From {{"teselectedid", id.ToString()}, {"__EVENTTARGET", "btnDelete"}})
+
+        Assert.Null(Slip(t.Tag & " time", "time_expense_id"))
+        Assert.NotNull(Slip(t.Tag & " expense", "time_expense_id"))
+    End Sub
+
+    <Fact>
+    Public Sub MyListTotalsTheTimeSlipsAndTheExpenseSlipsApart()
+        Dim user = EnterTimeAndExpense(MakeTeam())
+        ' a new sign-in: no search or filter of an earlier visit is in force
+        user.Get("/Default.aspx?loginaction=destroy")
+        user.LogIn()
+
+        user.Get("/TimeExpense/TEList.aspx?Page=Time")
+
+        Dim us = Globalization.CultureInfo.GetCultureInfo("en-US")
+        Dim sum = Function(column As String, type As Integer) CDec(Exec("SELECT COALESCE(SUM(" & column & "), 0) FROM time_expense WHERE slip_type_id = @p0", type))
+        Assert.Equal(sum("hours", 1).ToString("f2", us), Shown(user.Html, "txthours"))
+        Assert.Equal(sum("total", 1).ToString("c2", us), Shown(user.Html, "txttime"))
+        Assert.Equal(sum("total", 2).ToString("c2", us), Shown(user.Html, "txtexpense"))
+    End Sub
+
+    <Fact>
+    Public Sub TheListPutsTheTickedSlipOnAnotherJobCode()
+        Dim t = MakeTeam()
+        Dim code = Guid.NewGuid()
+        Exec("INSERT INTO project_job_code (project_job_code_id, project_id, parent_id, job_code_name, bill_rate, flag_active, ol_client_id) VALUES (@p0, @p1, @p2, 'Detailing', 120, 1, 1)", code, t.Project, t.Phase)
+        Dim user = NewUser()
+        EnterSlip(user, SlipFields(t, "2", "100", t.Tag & " time"))
+        Dim id = Slip(t.Tag & " time", "time_expense_id")
+        FindSlips(user, t.Tag)
+
+        ' Job code chooses what the dialog's Update changes; the code picker fills newJobCode
+        Tick(user, "gridTE", "hiddenTEid", id, New Dictionary(Of String, String) From {{"__EVENTTARGET", "lnkJobCode"}})
+        Tick(user, "gridTE", "hiddenTEid", id, New Dictionary(Of String, String) From {{"txtjobCode", "Detailing"}, {"newJobCode", code.ToString()}}, "btnUpdatePhJb")
+
+        Assert.Equal(code, CType(Slip(t.Tag & " time", "job_code_id"), Guid))
+        Assert.Equal(t.Phase, CType(Slip(t.Tag & " time", "phase_id"), Guid))
+        Assert.Equal(240.0, CDbl(Slip(t.Tag & " time", "total")))
+    End Sub
+
     <Fact>
     Public Sub TheFilterPageShowsAProjectsSlipsAndUpdatesTheTickedOnes()
         Dim t = MakeTeam()
@@ -358,12 +415,7 @@ Public Class TimeExpenseTests
 
         ' the event's "create slip" link opens the slip window for the event
         OpenEvent(user, eventId)
-        Dim link = Text.RegularExpressions.Regex.Match(user.Html, "window\.open\(&#39;\.\.(/Cal/CalendarSlips\.aspx\?arguments=[^&]*)&#39;")
-        Assert.True(link.Success, "the event page links to the slip window")
-        user.Get(link.Groups(1).Value)
-        user.Post(New Dictionary(Of String, String) From {
-            {"txt_projectphase", "Design"}, {"Hidden_projectphase", t.Phase.ToString()},
-            {"txt_jobcode", "Drafting"}, {"Hidden_jobcode", t.JobCode.ToString()}, {"__EVENTTARGET", "LnkOk"}})
+        SaveSlipWindow(user, t, "window\.open\(&#39;\.\.(/Cal/CalendarSlips\.aspx\?arguments=[^&]*)&#39;")
 
         Dim description = t.Tag & " site meeting"
         Assert.Equal(t.Member, CType(Slip(description, "user_id"), Guid))
@@ -375,6 +427,73 @@ Public Class TimeExpenseTests
         Assert.Equal(250.0, CDbl(Slip(description, "total")))
         Assert.Equal(40.0, CDbl(Slip(description, "cost_rate")))
         Assert.Contains("slip_complete", Slip(description, "completion_image").ToString())
+    End Sub
+
+    ''' <summary>Opens the slip window whose address the page's script holds (pattern's group 1) and saves it
+    ''' with the team's phase and code, for the team member chosen there when one is given.</summary>
+    Private Shared Sub SaveSlipWindow(user As WebUser, t As Team, pattern As String, Optional member As String = Nothing)
+        Dim link = Text.RegularExpressions.Regex.Match(user.Html, pattern)
+        Assert.True(link.Success, "the page opens the slip window")
+        user.Get(link.Groups(1).Value)
+        user.Post(New Dictionary(Of String, String) From {
+            {"ddTeamMembers", member}, {"txt_projectphase", "Design"}, {"Hidden_projectphase", t.Phase.ToString()},
+            {"txt_jobcode", "Drafting"}, {"Hidden_jobcode", t.JobCode.ToString()}, {"__EVENTTARGET", "LnkOk"}})
+    End Sub
+
+    ''' <summary>Admin enters the team's event of 12/16/2026, 9:00 to 12:00, on the event form and ticks both
+    ''' team members (Admin and the member) as attendees; returns its event_id.</summary>
+    Private Shared Function EnterTeamEvent(user As WebUser, t As Team) As Integer
+        user.Get("/Cal/CalendarDetailView.aspx?Page=Calendar&SelectedTab=EventDetails&pEventID=")
+        user.Get("/Cal/EventDetails.aspx?pEventID=")
+        user.Post(New Dictionary(Of String, String) From {
+            {"txtEventID", t.Tag & " meeting"}, {"DDType", "00000003-0000-0000-0000-000000000000"}, {"DDProjectID", t.Project.ToString()}, {"ddProjectName", t.Project.ToString()},
+            {"txtDate", "12/16/2026"}, {"txtStartTime", "09:00 AM"}, {"txtEndTime", "12:00 PM"}, {"txtHrs", "3"}, {"txtDescription", t.Tag & " site meeting"}, {"__EVENTTARGET", "lnkSave"}})
+        Dim id = CInt(Exec("SELECT event_id FROM event WHERE name = @p0", t.Tag & " meeting"))
+        OpenEvent(user, id)
+        Dim ticks As New Dictionary(Of String, String) From {{"__EVENTTARGET", "LnkAssignTeam"}}
+        For Each m As Text.RegularExpressions.Match In Text.RegularExpressions.Regex.Matches(user.Html, "name=""(gridteam_projects\$\w+\$chkAssignTeam)""")
+            ticks(m.Groups(1).Value) = "on"
+        Next
+        user.Post(ticks)
+        Return id
+    End Function
+
+    <Fact>
+    Public Sub ASlipIsMadeFromAnEnteredEventForEachTeamAttendee()
+        Dim t = MakeTeam()
+        Exec("UPDATE project_job_code SET bill_rate = 110 WHERE project_job_code_id = @p0", t.JobCode)
+        Dim user = NewUser()
+        EnterTeamEvent(user, t)
+
+        ' two team members attend: Create slip asks for one member or all; All opens the slip window for every attendee
+        Assert.Contains("ShowConfirmationDialog(this)", user.Html)
+        user.Post(New Dictionary(Of String, String), "cmdAll")
+        SaveSlipWindow(user, t, "window\.open\('\.\.(/Cal/CalendarSlips\.aspx\?arguments=[^']*)'")
+
+        For Each member In {t.Member, New Guid(AdminId)}
+            Dim slipOf = Function(column As String) Exec("SELECT " & column & " FROM time_expense WHERE description = @p0 AND user_id = @p1", t.Tag & " site meeting", member)
+            Assert.Equal(3.0, CDbl(slipOf("hours")))
+            Assert.Equal(330.0, CDbl(slipOf("total")))
+            Assert.Equal(t.Phase, CType(slipOf("phase_id"), Guid))
+            Assert.Equal(t.JobCode, CType(slipOf("job_code_id"), Guid))
+        Next
+    End Sub
+
+    <Fact>
+    Public Sub OneOfTheCreateSlipDialogMakesTheSlipForTheChosenTeamMember()
+        Dim t = MakeTeam()
+        Dim contact = Guid.NewGuid()
+        Exec("INSERT INTO contact (contact_id, contact_name, last_name, ol_client_id, user_id) VALUES (@p0, @p1, @p1, 1, @p2)", contact, t.Tag & " member", t.Member)
+        Exec("UPDATE user_table SET contact_id = @p0 WHERE user_id = @p1", contact, t.Member)
+        Dim user = NewUser()
+        EnterTeamEvent(user, t)
+
+        user.Post(New Dictionary(Of String, String), "cmdOne")
+        SaveSlipWindow(user, t, "window\.open\('\.\.(/Cal/CalendarSlips\.aspx\?arguments=[^']*,True)'", t.Member.ToString())
+
+        Assert.Contains("value=""" & t.Member.ToString() & """>" & t.Tag & " member<", user.Html)
+        Assert.Equal(t.Member, CType(Slip(t.Tag & " site meeting", "user_id"), Guid))
+        Assert.Equal(1, CInt(Exec("SELECT COUNT(*) FROM time_expense WHERE description = @p0", t.Tag & " site meeting")))
     End Sub
 
     <Fact>

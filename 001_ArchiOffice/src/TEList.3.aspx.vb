@@ -315,13 +315,11 @@ Partial Public Class TEList
             whereSQL = Session("TeFilerBY")
         End If
 
-        If Not String.IsNullOrEmpty(whereSQL) Then
-            If whereSQL.ToUpper().IndexOf("SLIP_TYPE_ID") = -1 Then
-                localSQL = localSQL & If(String.IsNullOrWhiteSpace(whereSQL), " WHERE SLIP_TYPE_ID = 1 ", whereSQL) & " AND SLIP_TYPE_ID = 1"
-            Else
-                localSQL &= whereSQL
+        If (whereSQL & "").ToUpper().IndexOf("SLIP_TYPE_ID") = -1 Then
+            localSQL = localSQL & If(String.IsNullOrWhiteSpace(whereSQL), " WHERE SLIP_TYPE_ID = 1 ", whereSQL) & " AND SLIP_TYPE_ID = 1"
+        Else
+            localSQL &= whereSQL
 
-            End If
         End If
 
         resultTable = gf_GetDataTable2(CType(Session("cnGlobal"), SqlConnection), localSQL)
@@ -340,13 +338,11 @@ Partial Public Class TEList
                    " LEFT JOIN project_task pt ON time_expense.task_id = pt.project_task_id" &
                    " LEFT JOIN project p ON p.project_id = time_expense.project_id "
 
-        If Not String.IsNullOrEmpty(whereSQL) Then
-            If whereSQL.ToUpper().IndexOf("SLIP_TYPE_ID") = -1 Then
-                localSQL = localSQL & If(String.IsNullOrWhiteSpace(whereSQL), " WHERE SLIP_TYPE_ID = 2 ", whereSQL) & " AND SLIP_TYPE_ID = 2"
-            Else
-                localSQL &= whereSQL
+        If (whereSQL & "").ToUpper().IndexOf("SLIP_TYPE_ID") = -1 Then
+            localSQL = localSQL & If(String.IsNullOrWhiteSpace(whereSQL), " WHERE SLIP_TYPE_ID = 2 ", whereSQL) & " AND SLIP_TYPE_ID = 2"
+        Else
+            localSQL &= whereSQL
 
-            End If
         End If
 
         time_agg_exp_total = New Decimal?(CDec(gf_ExecuteQueryScalar(localSQL, CType(Session("cnGlobal"), SqlConnection))))

@@ -348,6 +348,16 @@ Partial Class TEList
     End Sub
 
     ''' <summary>
+    ''' lnkPahse_Click: Phase, Job code or Phase and code, the choice btnUpdatePhJb_Click reads from
+    ''' hdnoptionChose (1 phase, 2 job code, 0 both)
+    ''' </summary>
+    ''' <param name="sender"></param>
+    ''' <param name="e"></param>
+    Protected Sub lnkPahse_Click(sender As Object, e As EventArgs) Handles lnkPahse.Click, lnkJobCode.Click, lnkBoth.Click
+        hdnoptionChose.Value = If(sender Is lnkPahse, "1", If(sender Is lnkJobCode, "2", "0"))
+    End Sub
+
+    ''' <summary>
     ''' btnUpdatePhJb_Click
     ''' </summary>
     ''' <param name="sender"></param>

@@ -387,6 +387,16 @@ Public Class TimeAndExpense
 
     End Sub
 
+    ''' <summary>
+    ''' Prints the slip loaded in the frame, the one Delete and Duplicate act on, as the Time Expense
+    ''' List.
+    ''' </summary>
+    Protected Sub lnkPrint_Click(sender As Object, e As EventArgs) Handles lnkPrint.Click
+        If Session("_timeExpObj") IsNot Nothing Then
+            TEList.gp_PrintTimeExpenseList(Me, "'" & CType(Session("_timeExpObj"), Time_Expense).time_expense_id.ToString() & "'")
+        End If
+    End Sub
+
     Structure UserTESetting
         Public time_expense_slip_date As DateTime
         Public time_expense_slip_emp As Guid

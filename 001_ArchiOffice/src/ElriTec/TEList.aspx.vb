@@ -18,10 +18,10 @@ Partial Public Class TEList
             If SelectedIDs <> Nothing Then
                 Dim laIDs As New List(Of String)
                 For Each lsID As String In SelectedIDs.Split(","c)
-                    Dim lnID As Long
-                    ' Only entries that parse as Long are kept, rewritten in invariant digits, so
-                    ' just plain numbers reach the IN list.
-                    If Long.TryParse(lsID.Trim(), lnID) Then laIDs.Add(lnID.ToString(CultureInfo.InvariantCulture))
+                    Dim lnID As Guid
+                    ' Only entries that parse as a Guid (a slip id) are kept, quoted, so just slip
+                    ' ids reach the IN list.
+                    If Guid.TryParse(lsID.Trim(), lnID) Then laIDs.Add("'" & lnID.ToString() & "'")
                 Next
                 ' Only selected rows whose completion_image contains COMPLETE, NOCHARGE or HOLD,
                 ' in any case, are deleted; other selected IDs stay untouched.
@@ -80,19 +80,27 @@ Partial Public Class TEList
 #End Region
 
 
-    Private Sub lnkPrintTElist_Click(sender As Object, e As EventArgs) Handles lnkPrintTElist.Click
+    Private Sub lnkPrintTElist_Click(sender As Object, e As EventArgs) Handles lnkPrintTElist.Click, lnkPrint.Click
+        ' The report covers only the entry IDs held in Session("slipsNavigationID").
+        gp_PrintTimeExpenseList(Me, Session("slipsNavigationID"))
+    End Sub
+
+    ''' <summary>
+    ''' Prints the Time Expense List of the slips pSlipIDs names ('id','id') and opens it in the
+    ''' report centre's window: the list's Print and the slip frame page's Print.
+    ''' </summary>
+    Public Shared Sub gp_PrintTimeExpenseList(ByVal pPage As Page, ByVal pSlipIDs As String)
         Dim ReportVariables As String
         Try
             Dim codeReportName As String = "Time Expense List"
-            ' The report covers only the entry IDs held in Session("slipsNavigationID").
-            Dim codeReportQuerySelection As String = "TEID IN (" & Session("slipsNavigationID") & ")"
+            Dim codeReportQuerySelection As String = "TEID IN (" & pSlipIDs & ")"
             Dim codeReportSessionFullName As String = "ReportDocument_" & codeReportName
 
             If report.PrintReport(codeReportName, 0, ReportVariables, Nothing, Nothing, Nothing, Nothing, codeReportQuerySelection, "") = String.Empty Then
                 ' The window opens only if printing returned an empty string and left a report
                 ' document in session under this name.
-                If Session(codeReportSessionFullName) IsNot Nothing Then
-                    Me.Page.ClientScript.RegisterClientScriptBlock(Me.GetType(), "MyWin", "<script language=Javascript>window.open('../Main/ReportCenter.aspx?LoadApp=CONTEXTREPORT&SessionName=" & Server.UrlEncode(codeReportSessionFullName) & "','_Blank','status=0,top=20,left=70,toolbar=0,height=800,scrollbars=1,resizable=1, width=900');</script>")
+                If pPage.Session(codeReportSessionFullName) IsNot Nothing Then
+                    pPage.ClientScript.RegisterClientScriptBlock(pPage.GetType(), "MyWin", "<script language=Javascript>window.open('../Main/ReportCenter.aspx?LoadApp=CONTEXTREPORT&SessionName=" & pPage.Server.UrlEncode(codeReportSessionFullName) & "','_Blank','status=0,top=20,left=70,toolbar=0,height=800,scrollbars=1,resizable=1, width=900');</script>")
                 End If
             End If
         Catch ex As Exception
