@@ -324,6 +324,42 @@ Public Class TimeExpenseTests
         Assert.Equal(240.0, CDbl(Slip(t.Tag & " time", "total")))
     End Sub
 
+    ''' <summary>Follows the report window the page opened (the report centre on the Time Expense List); returns what it shows.</summary>
+    Private Shared Function PrintedList(user As WebUser) As String
+        Dim window = Text.RegularExpressions.Regex.Match(user.Html, "window\.open\('\.\.(/Main/ReportCenter\.aspx\?LoadApp=CONTEXTREPORT&SessionName=ReportDocument_Time\+Expense\+List)'")
+        Assert.True(window.Success, "Print opens the report window")
+        ' the report centre's address as the system page saves it
+        Exec("DELETE FROM AOSTable WHERE ParamName = 'REPORTCENTER_URL'; INSERT INTO AOSTable (ParamName, ParamValue) VALUES ('REPORTCENTER_URL', @p0)", Stack.WebBase & "/ReportCenter/Default.aspx")
+        Try
+            Return user.Get(window.Groups(1).Value)
+        Finally
+            Exec("DELETE FROM AOSTable WHERE ParamName = 'REPORTCENTER_URL'")
+        End Try
+    End Function
+
+    <Fact>
+    Public Sub PrintOnTheListAndOnTheSlipPagePrintTheirSlips()
+        Dim t = MakeTeam()
+        Dim user = EnterTimeAndExpense(t)
+        Dim id = Slip(t.Tag & " time", "time_expense_id").ToString()
+
+        FindSlips(user, t.Tag)
+        user.Post(New Dictionary(Of String, String) From {{"__EVENTTARGET", "lnkPrint"}})
+        Dim list = PrintedList(user)
+        Assert.Contains(t.Tag & " time", list)
+        Assert.Contains(t.Tag & " expense", list)
+
+        ' the slip page prints the slip loaded in its frame
+        Dim frame = user.Get("/TimeExpense/TimeAndExpense.aspx?Page=Time&id=" & id)
+        Dim frameUrl = user.Url
+        user.Get("/TimeExpense/TEDetail.aspx?SlipID=" & id)
+        user.Html = frame : user.Url = frameUrl
+        user.Post(New Dictionary(Of String, String) From {{"__EVENTTARGET", "lnkPrint"}})
+        Dim one = PrintedList(user)
+        Assert.Contains(t.Tag & " time", one)
+        Assert.DoesNotContain(t.Tag & " expense", one)
+    End Sub
+
     <Fact>
     Public Sub TheFilterPageShowsAProjectsSlipsAndUpdatesTheTickedOnes()
         Dim t = MakeTeam()
