@@ -107,7 +107,8 @@ Public Class ClientScriptTests
         user.Post(New Dictionary(Of String, String) From {{"txtTEWeek", week}, {"ddEmployee", employee}, {"__EVENTTARGET", "RUNREPORT"}, {"__EVENTARGUMENT", ""}})
         user.Get("/Main/ReportCenter.aspx?LoadApp=CONTEXTREPORT&SessionName=" & Uri.EscapeDataString("ReportDocument_Time Card"))
 
-        Assert.Contains("/ReportCenter/ReportExport/Time_Card_", user.Url.AbsolutePath)
+        ' the card, exported or shown in the viewer as the user's output choice has it
+        Assert.StartsWith("Time Card", user.Html.TrimStart(ChrW(&HFEFF)))
         Assert.Contains(text, user.Html)
     End Sub
 
