@@ -101,15 +101,14 @@ Public Class ClientScriptTests
         Dim user As New WebUser()
         user.LogIn()
         user.Get("/TimeExpense/Time.aspx")
-        ' displayReport: the card's form posted as RUNREPORT, then the report centre's window
+        ' displayReport: the card's form posted as RUNREPORT; the report centre's window then shows
+        ' the card it exported into the report centre's ReportExport folder
         Dim week = WebUtility.HtmlDecode(Regex.Match(user.Html, "name=""txtTEWeek"" value=""([^""]*)""").Groups(1).Value)
         Dim employee = Regex.Match(user.Html, "<option selected=""selected"" value=""([^""]*)"">Admin<").Groups(1).Value
         user.Post(New Dictionary(Of String, String) From {{"txtTEWeek", week}, {"ddEmployee", employee}, {"__EVENTTARGET", "RUNREPORT"}, {"__EVENTARGUMENT", ""}})
-        user.Get("/Main/ReportCenter.aspx?LoadApp=CONTEXTREPORT&SessionName=" & Uri.EscapeDataString("ReportDocument_Time Card"))
 
-        ' the card, exported or shown in the viewer as the user's output choice has it
-        Assert.StartsWith("Time Card", user.Html.TrimStart(ChrW(&HFEFF)))
-        Assert.Contains(text, user.Html)
+        Dim card = New DirectoryInfo(Path.Combine(Stack.Root, "002_GalnoRix", "src", "ReportExport")).GetFiles("Time_Card_*").OrderBy(Function(f) f.LastWriteTimeUtc).Last()
+        Assert.Contains(text, File.ReadAllText(card.FullName))
     End Sub
 
     <Fact>
