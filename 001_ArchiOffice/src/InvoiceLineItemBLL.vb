@@ -87,7 +87,7 @@ Partial Public Class Invoice
 
         '--- Begin call to new GT window ---
         If pInvNo.Length > 0 Then
-            strSql = "SELECT TOP 1 ParamName FROM AOSTable WHERE ParamName LIKE 'INV_LIST_" & Replace(CStr(HttpContext.Current.Session("gs_UserID")), "'", "''") & "_%' ORDER BY CAST(ParamValue AS NVARCHAR(MAX)) DESC"
+            strSql = "SELECT TOP 1 ParamName FROM AOSTable WHERE ParamName LIKE 'INV_NUMS_" & Replace(CStr(HttpContext.Current.Session("gs_UserID")), "'", "''") & "_%' ORDER BY CAST(ParamValue AS NVARCHAR(MAX)) DESC"
             strSql = gf_ExecuteQueryScalar(strSql, _
                                            HttpContext.Current.Session("cnGlobal"))
 

@@ -4,7 +4,8 @@
 ''' CONTEXTREPORT gives the report's SessionName ("ReportDocument_" and the report name): the page
 ''' of 001 has made that report with its own filter (report.PrintReport exports it to the report
 ''' centre's ReportExport folder, which 001 reaches as ReportCenter\ReportExport); ReportView opens
-''' that document by the report's template. INVOICE gives InvoiceNo, IsEmail and EmailString: the
+''' that document by the report's template, and mail exports the report that 001's Main/ReportCenter
+''' saved with its rows in the user's folder there. INVOICE gives InvoiceNo, IsEmail and EmailString: the
 ''' invoice is made here and ReportView opens it. BULKINVOICE gives InvoiceNos: the invoices are made
 ''' here, one report a template, and this page opens ReportView for each.
 ''' </summary>
@@ -19,7 +20,9 @@ Public Class ContextReportLanding
                 Dim lsTemplate As String = Server.MapPath("Reports/" & Replace(lsSessionName, "ReportDocument_", "", 1, 1) & ".rpt")
                 If lsSessionName.StartsWith("ReportDocument_") AndAlso IO.File.Exists(lsTemplate) Then
                     Dim lcReport As New CrystalDecisions.CrystalReports.Engine.ReportDocument
-                    lcReport.Load(lsTemplate)
+                    ' the report the caller saved with its rows (001's Main/ReportCenter) in the user's folder
+                    Dim lsSaved As String = Server.MapPath("ReportExport/" & Session("gs_User_ID") & "/" & IO.Path.GetFileName(lsTemplate))
+                    lcReport.Load(If(IO.File.Exists(lsSaved), lsSaved, lsTemplate))
                     Session(lsSessionName) = lcReport
                     Session("currentReport") = lcReport
                     Session("CalledFrom") = "Reports"

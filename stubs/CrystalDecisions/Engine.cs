@@ -4,7 +4,8 @@
 // plain text (comma-separated for ExcelRecord / CharacterSeparatedValues). A report given no data set
 // (an invoice template) reads the tables its template file names, one a line, through the log-on info
 // the code applies to them, keeping the rows that its selection formula's {table.field} = 'value'
-// terms name.
+// terms name, joined by AND or OR as the formula joins them. SaveAs writes what a report keeps (its
+// rows with saveDataWithReport) as XML, and Load reads such a file back.
 using System;
 using System.Collections;
 using System.Collections.Generic;
@@ -34,11 +35,33 @@ namespace CrystalDecisions.CrystalReports.Engine
         public ExportOptions ExportOptions { get; } = new ExportOptions();
         public ReportAppServer.ClientDoc.ISCDReportClientDocument ReportClientDocument { get; } = new ReportAppServer.ClientDoc.ISCDReportClientDocument();
 
-        /// <summary>Remembers the report file (the caller has checked that it exists) and the tables it names.</summary>
+        /// <summary>
+        /// Remembers the report file (the caller has checked that it exists) and the tables it names; a
+        /// report that SaveAs wrote comes back with what it kept.
+        /// </summary>
         public void Load(string filename)
         {
             FileName = filename ?? "";
+            if (File.ReadAllText(FileName).StartsWith("<"))
+            {
+                var saved = new DataSet();
+                saved.ReadXml(FileName, XmlReadMode.ReadSchema);
+                foreach (string key in saved.ExtendedProperties.Keys)
+                    if (key.StartsWith("Formula.")) DataDefinition.FormulaFields[key.Substring(8)].Text = (string)saved.ExtendedProperties[key];
+                RecordSelectionFormula = (string)saved.ExtendedProperties["RecordSelectionFormula"] ?? "";
+                SetDataSource(saved);
+                return;
+            }
             Database.Tables.Reset(File.ReadAllLines(FileName).Select(l => l.Trim()).Where(l => Regex.IsMatch(l, @"^\w+$")).Select(l => new Table(l)));
+        }
+
+        /// <summary>Writes the report's selection formula, formula texts and data set (its rows only with saveDataWithReport) as XML that Load reads back.</summary>
+        public void SaveAs(string filename, bool saveDataWithReport)
+        {
+            var saved = saveDataWithReport ? _data.Copy() : _data.Clone();
+            saved.ExtendedProperties["RecordSelectionFormula"] = RecordSelectionFormula;
+            foreach (FormulaFieldDefinition f in DataDefinition.FormulaFields) saved.ExtendedProperties["Formula." + f.Name] = f.Text;
+            saved.WriteXml(filename, XmlWriteMode.WriteSchema);
         }
 
         /// <summary>Takes a DataSet, DataTable or DataView; its tables become the report's tables.</summary>
@@ -101,13 +124,14 @@ namespace CrystalDecisions.CrystalReports.Engine
                 if (string.IsNullOrEmpty(ci.ServerName)) continue;
                 var cmd = new SqlCommand();
                 var where = new List<string>();
-                foreach (Match m in Regex.Matches(DataDefinition.RecordSelectionFormula ?? "", @"\{(\w+)\.(\w+)\}\s*=\s*(['""])(.*?)\3"))
+                // each term joined to the one before as the formula joins it (AND unless OR)
+                foreach (Match m in Regex.Matches(DataDefinition.RecordSelectionFormula ?? "", @"(?:\b(AND|OR)\b[\s(]*)?\{(\w+)\.(\w+)\}\s*=\s*(['""])(.*?)\4", RegexOptions.IgnoreCase))
                 {
-                    if (!string.Equals(m.Groups[1].Value, t.Name, StringComparison.OrdinalIgnoreCase)) continue;
-                    cmd.Parameters.AddWithValue("@p" + where.Count, m.Groups[4].Value);
-                    where.Add("[" + m.Groups[2].Value + "] = @p" + where.Count);
+                    if (!string.Equals(m.Groups[2].Value, t.Name, StringComparison.OrdinalIgnoreCase)) continue;
+                    cmd.Parameters.AddWithValue("@p" + where.Count, m.Groups[5].Value);
+                    where.Add((where.Count == 0 ? "" : m.Groups[1].Value.ToUpper() == "OR" ? " OR " : " AND ") + "[" + m.Groups[3].Value + "] = @p" + where.Count);
                 }
-                cmd.CommandText = "SELECT * FROM [" + t.Name + "]" + (where.Count > 0 ? " WHERE " + string.Join(" AND ", where) : "");
+                cmd.CommandText = "SELECT * FROM [" + t.Name + "]" + (where.Count > 0 ? " WHERE " + string.Concat(where) : "");
                 var cs = new SqlConnectionStringBuilder { DataSource = ci.ServerName, InitialCatalog = ci.DatabaseName ?? "", UserID = ci.UserID ?? "", Password = ci.Password ?? "" };
                 using (var cn = new SqlConnection(cs.ConnectionString))
                 {
