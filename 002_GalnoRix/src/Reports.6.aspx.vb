@@ -251,22 +251,22 @@ Partial Public Class Reports
                         ElseIf reportTypeNew = "Document" Then
                             Dim pk_colNumber As Integer = dt_CurrentSearchtable.Columns.IndexOf("document_id")
                             sIdColumnCaption = dt_CurrentSearchtable.Columns(pk_colNumber).Caption
-                            sIDList = String.Join(",", dt_CurrentSearchtable.AsEnumerable().Select(Function(row) row.Field(Of String)(sIdColumnCaption)).ToArray())
+                            sIDList = String.Join(",", dt_CurrentSearchtable.AsEnumerable().Select(Function(row) row(sIdColumnCaption).ToString()).ToArray())
                         ElseIf reportTypeNew = "submittal" Then
                             Dim pk_colNumber As Integer = dt_CurrentSearchtable.Columns.IndexOf("submittal_id")
                             sIdColumnCaption = dt_CurrentSearchtable.Columns(pk_colNumber).Caption
-                            sIDList = String.Join(",", dt_CurrentSearchtable.AsEnumerable().Select(Function(row) row.Field(Of String)(sIdColumnCaption)).ToArray())
+                            sIDList = String.Join(",", dt_CurrentSearchtable.AsEnumerable().Select(Function(row) row(sIdColumnCaption).ToString()).ToArray())
                         ElseIf reportTypeNew = "rfi" Then
                             Dim pk_colNumber As Integer = dt_CurrentSearchtable.Columns.IndexOf("rfi_id")
                             sIdColumnCaption = dt_CurrentSearchtable.Columns(pk_colNumber).Caption
-                            sIDList = String.Join(",", dt_CurrentSearchtable.AsEnumerable().Select(Function(row) row.Field(Of String)(sIdColumnCaption)).ToArray())
+                            sIDList = String.Join(",", dt_CurrentSearchtable.AsEnumerable().Select(Function(row) row(sIdColumnCaption).ToString()).ToArray())
                         ElseIf reportTypeNew = "note" Then
                             Dim pk_colNumber As Integer = dt_CurrentSearchtable.Columns.IndexOf("note_id")
                             sIdColumnCaption = dt_CurrentSearchtable.Columns(pk_colNumber).Caption
-                            sIDList = String.Join(",", dt_CurrentSearchtable.AsEnumerable().Select(Function(row) row.Field(Of String)(sIdColumnCaption)).ToArray())
+                            sIDList = String.Join(",", dt_CurrentSearchtable.AsEnumerable().Select(Function(row) row(sIdColumnCaption).ToString()).ToArray())
                         Else
                             sIdColumnCaption = dt_CurrentSearchtable.Columns(0).Caption
-                            sIDList = String.Join(",", dt_CurrentSearchtable.AsEnumerable().Select(Function(row) row.Field(Of String)(sIdColumnCaption)).ToArray())
+                            sIDList = String.Join(",", dt_CurrentSearchtable.AsEnumerable().Select(Function(row) row(sIdColumnCaption).ToString()).ToArray())
                         End If
 
                         If sIDList <> "" Then
