@@ -122,6 +122,21 @@ Public Class WebUser
         Return Take(_client.PostAsync(Url, New StringContent(body, Text.Encoding.UTF8, "application/x-www-form-urlencoded")).Result)
     End Function
 
+    ''' <summary>
+    ''' Posts the current page back with a file chosen in its file field (a multipart form, as the browser
+    ''' sends an upload) and the button pressed.
+    ''' </summary>
+    Public Function PostFile(fileField As String, fileName As String, content As String, button As String) As String
+        Using form As New MultipartFormDataContent()
+            For Each m As Match In Regex.Matches(Html, "<input[^>]*type=""hidden""[^>]*name=""([^""]*)""[^>]*value=""([^""]*)""")
+                form.Add(New StringContent(WebUtility.HtmlDecode(m.Groups(2).Value)), m.Groups(1).Value)
+            Next
+            form.Add(New StringContent(button), button)
+            form.Add(New ByteArrayContent(Text.Encoding.UTF8.GetBytes(content)), fileField, fileName)
+            Return Take(_client.PostAsync(Url, form).Result)
+        End Using
+    End Function
+
     ''' <summary>Logs in on 001's login page; the session cookie stays with this user.</summary>
     Public Function LogIn(Optional logon As String = "Admin", Optional password As String = "Admin") As String
         Dim site As New Uri(Stack.WebBase)
