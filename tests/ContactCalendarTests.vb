@@ -1,5 +1,4 @@
 Imports System.Net.Http
-Imports System.Reflection
 
 ''' <summary>
 ''' Contacts and the calendar through HTTP: the contact record (Contact/ContactEdit.aspx) and its
@@ -72,34 +71,12 @@ Public Class ContactCalendarTests
         Return user
     End Function
 
-    Private Shared Function Client(user As WebUser) As HttpClient
-        ' the browser's own requests besides page posts (script calls, file uploads), with the session cookie
-        Return CType(GetType(WebUser).GetField("_client", BindingFlags.NonPublic Or BindingFlags.Instance).GetValue(user), HttpClient)
-    End Function
-
     ''' <summary>The call the contact record's active box makes to the contact handler; returns its answer.</summary>
     Private Shared Function SetActive(user As WebUser, id As Guid, active As Boolean) As String
         Dim form As New FormUrlEncodedContent(New Dictionary(Of String, String) From {
             {"hiddenContactId", id.ToString()}, {"clc_flag_active", active.ToString().ToLowerInvariant()}, {"selectedtab", ""}})
-        Return Client(user).PostAsync(Stack.WebBase & "/Contact/ContactAjax.ashx?operation=SAVECONTACTACTIVEINACTIVE", form).Result.Content.ReadAsStringAsync().Result
+        Return user.Client.PostAsync(Stack.WebBase & "/Contact/ContactAjax.ashx?operation=SAVECONTACTACTIVEINACTIVE", form).Result.Content.ReadAsStringAsync().Result
     End Function
-
-    ''' <summary>Posts the page back as a multipart form with one file, as a browser sends a page with a file box.</summary>
-    Private Shared Sub PostWithFile(user As WebUser, fields As IDictionary(Of String, String), fileField As String, fileName As String, data As Byte())
-        Dim form As New MultipartFormDataContent()
-        For Each m As Match In Regex.Matches(user.Html, "<input[^>]*type=""hidden""[^>]*>", RegexOptions.IgnoreCase)
-            Dim name = Regex.Match(m.Value, "name=""([^""]*)""").Groups(1).Value
-            If name <> "" AndAlso Not fields.ContainsKey(name) Then
-                form.Add(New StringContent(Net.WebUtility.HtmlDecode(Regex.Match(m.Value, "value=""([^""]*)""").Groups(1).Value)), name)
-            End If
-        Next
-        For Each f In fields
-            form.Add(New StringContent(f.Value), f.Key)
-        Next
-        form.Add(New ByteArrayContent(data), fileField, fileName)
-        Dim response = Client(user).PostAsync(user.Url, form).Result
-        user.Html = response.Content.ReadAsStringAsync().Result
-    End Sub
 
     ''' <summary>The event form filled in for a new event and saved.</summary>
     Private Shared Sub SaveNewEvent(user As WebUser, title As String, type As String, project As Guid, day As String)
@@ -179,7 +156,7 @@ Public Class ContactCalendarTests
         user.Get("/Contact/Contact_Miscellaneous.aspx")
 
         ' the picture box's upload posts the page back with the action name as its event source
-        PostWithFile(user, New Dictionary(Of String, String) From {
+        user.PostFile(New Dictionary(Of String, String) From {
             {"__EVENTTARGET", "UploadDoc"}, {"__EVENTARGUMENT", ""},
             {"txt_Comments", text}, {"txt_Keywords", "fair"}, {"txt_Referred", "Bob"}, {"txt_Acct", "A-13"}},
             "fileUploaddocument", "logo.png", New Byte() {&H89, &H50, &H4E, &H47, 13, 10, 26, 10})
@@ -195,7 +172,7 @@ Public Class ContactCalendarTests
         Dim user = OpenContact(id)
         user.Get("/Contact/Contact_Miscellaneous.aspx")
 
-        PostWithFile(user, New Dictionary(Of String, String) From {{"__EVENTTARGET", "UploadDoc"}, {"__EVENTARGUMENT", ""}},
+        user.PostFile(New Dictionary(Of String, String) From {{"__EVENTTARGET", "UploadDoc"}, {"__EVENTARGUMENT", ""}},
                      "fileUploaddocument", "notes.txt", Text.Encoding.ASCII.GetBytes("no picture"))
 
         Assert.Equal(0, Count("SELECT COUNT(*) FROM contact WHERE contact_id = @p0 AND misc_image IS NOT NULL", id))

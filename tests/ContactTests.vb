@@ -14,63 +14,27 @@ Public Class ContactTests
         Return id
     End Function
 
-    ''' <summary>
-    ''' A browser session that posts its forms as multipart/form-data, as a page with a file box
-    ''' does (the hidden fields of the current page, the given fields, one file).
-    ''' </summary>
-    Private Class UploadUser
-        Private ReadOnly _client As New Net.Http.HttpClient(New Net.Http.HttpClientHandler With {.CookieContainer = New Net.CookieContainer()})
-        Public Html As String = "", Url As Uri
-
-        Public Sub New()
-            [Get]("/Default.aspx")
-            Post(New Dictionary(Of String, String) From {{"txtUserName", "Admin"}, {"txtPassword", "Admin"}, {"ibOk.x", "1"}, {"ibOk.y", "1"}})
-        End Sub
-
-        Public Function [Get](path As String) As String
-            Dim response = _client.GetAsync(New Uri(New Uri(Stack.WebBase), path)).Result
-            Url = response.RequestMessage.RequestUri
-            Html = response.Content.ReadAsStringAsync().Result
-            Return Html
-        End Function
-
-        Public Function Post(fields As Dictionary(Of String, String), Optional fileBox As String = Nothing) As String
-            Dim form As New Net.Http.MultipartFormDataContent()
-            For Each m As Match In Regex.Matches(Html, "<input[^>]*type=""hidden""[^>]*>")
-                Dim name = Regex.Match(m.Value, "name=""([^""]*)""").Groups(1).Value
-                If name <> "" AndAlso Not fields.ContainsKey(name) Then form.Add(New Net.Http.StringContent(Net.WebUtility.HtmlDecode(Regex.Match(m.Value, "value=""([^""]*)""").Groups(1).Value)), name)
-            Next
-            For Each f In fields
-                form.Add(New Net.Http.StringContent(f.Value), f.Key)
-            Next
-            If fileBox IsNot Nothing Then form.Add(New Net.Http.ByteArrayContent(Picture), fileBox, "picture.png")
-            Dim response = _client.PostAsync(Url, form).Result
-            Url = response.RequestMessage.RequestUri
-            Html = response.Content.ReadAsStringAsync().Result
-            Return Html
-        End Function
-
-        ''' <summary>The bytes the site answers for the src of the page's image imageId, as a browser reads it (backslashes as slashes).</summary>
-        Public Function ImageOf(imageId As String) As Byte()
-            Dim src = Regex.Match(Html, "<img id=""" & imageId & """ src=""([^""]+)""").Groups(1).Value
-            Assert.NotEqual("", src)
-            Dim response = _client.GetAsync(New Uri(Url, src.Replace("\", "/"))).Result
-            Assert.Equal(Net.HttpStatusCode.OK, response.StatusCode)
-            Return response.Content.ReadAsByteArrayAsync().Result
-        End Function
-    End Class
+    ''' <summary>The bytes the site answers for the src of the page's image imageId, as a browser reads it (backslashes as slashes).</summary>
+    Private Shared Function ImageOf(user As WebUser, imageId As String) As Byte()
+        Dim src = Regex.Match(user.Html, "<img id=""" & imageId & """ src=""([^""]+)""").Groups(1).Value
+        Assert.NotEqual("", src)
+        Dim response = user.Client.GetAsync(New Uri(user.Url, src.Replace("\", "/"))).Result
+        Assert.Equal(Net.HttpStatusCode.OK, response.StatusCode)
+        Return response.Content.ReadAsByteArrayAsync().Result
+    End Function
 
     <Fact>
     Public Sub UploadedPicturesAreServedBySite()
         Dim tag = Unique("Pic")
-        Dim user As New UploadUser()
+        Dim user As New WebUser()
+        user.LogIn()
 
         ' the contact's logo on its miscellaneous tab
         Dim contactId = NewContact(tag)
         user.Get("/Contact/ContactEdit.aspx?ContactId=" & contactId.ToString())
         user.Get("/Contact/Contact_Miscellaneous.aspx")
-        user.Post(New Dictionary(Of String, String) From {{"__EVENTTARGET", "UploadDoc"}, {"__EVENTARGUMENT", ""}}, "fileUploaddocument")
-        Assert.Equal(Picture, user.ImageOf("LogoPic"))
+        user.PostFile(Fields("__EVENTTARGET", "UploadDoc", "__EVENTARGUMENT", ""), "fileUploaddocument", "picture.png", Picture)
+        Assert.Equal(Picture, ImageOf(user, "LogoPic"))
         Assert.Equal(contactId.ToString() & ".png", Stack.Exec("SELECT misc_image FROM contact WHERE contact_id = @p0", contactId))
 
         ' the thumbnail of an image document
@@ -81,7 +45,7 @@ Public Class ContactTests
         IO.File.Delete(Path.Combine(Stack.Root, "001_ArchiOffice", "src", "AOPhotos", "Thumbnails", "thumbnail.png")) ' the last one made
         user.Get("/Project/ProjectDocumentInfoView.aspx?docId=" & docId.ToString())
         user.Post(New Dictionary(Of String, String) From {{"loadThumbnailBtn", "loadThumbnailBtn"}})
-        Assert.Equal(4, user.ImageOf("imgLoadDoc")(19)) ' the picture's width, from its PNG header
+        Assert.Equal(4, ImageOf(user, "imgLoadDoc")(19)) ' the picture's width, from its PNG header
         Assert.Equal(1, CInt(Stack.Exec("SELECT thumbnail FROM document WHERE document_id = @p0", docId)))
         IO.File.Delete(file)
 
@@ -93,8 +57,8 @@ Public Class ContactTests
         user.Get("/Preference/UsersHR.aspx")
         Dim selectRow = Regex.Match(user.Html, "fp_SelRow\(\d+\)"">" & tag & "</td>.*?__doPostBack\(&#39;(gridUser\$ctl\d+\$ctl00)&#39;", RegexOptions.Singleline).Groups(1).Value
         user.Post(New Dictionary(Of String, String) From {{"__EVENTTARGET", selectRow}, {"__EVENTARGUMENT", ""}})
-        user.Post(New Dictionary(Of String, String) From {{"cmdAddPicture", "cmdAddPicture"}}, "fuPicture")
-        Assert.Equal(Picture, user.ImageOf("imgPicture"))
+        user.PostFile(Fields("cmdAddPicture", "cmdAddPicture"), "fuPicture", "picture.png", Picture)
+        Assert.Equal(Picture, ImageOf(user, "imgPicture"))
         Assert.EndsWith(userId.ToString() & ".png", CStr(Stack.Exec("SELECT picture_image FROM user_hr WHERE user_hr_id = @p0", hrId)))
     End Sub
 

@@ -1,6 +1,5 @@
 Imports System.Globalization
 Imports System.Net
-Imports System.Reflection
 
 ''' <summary>
 ''' 001's home page (Main/Dashboard.aspx) and its chart pages (Main/Invoicing.aspx and the others
@@ -97,9 +96,8 @@ Public Class DashboardTests
 
     Private Shared Function PageMethod(user As WebUser, path As String, json As String) As HttpStatusCode
         ' the browser's call of a page method: JSON posted with the session cookie
-        Dim client = CType(GetType(WebUser).GetField("_client", BindingFlags.NonPublic Or BindingFlags.Instance).GetValue(user), Net.Http.HttpClient)
         Dim content As New Net.Http.StringContent(json, Text.Encoding.UTF8, "application/json")
-        Return client.PostAsync(Stack.WebBase & path, content).Result.StatusCode
+        Return user.Client.PostAsync(Stack.WebBase & path, content).Result.StatusCode
     End Function
 
     <Fact>
@@ -202,7 +200,7 @@ Public Class DashboardTests
         Dim data = Regex.Match(html, "id=""" & chartId & """ src=""data:image/png;base64,([^""]+)""").Groups(1).Value
         Assert.NotEqual("", data)
         ' System.Drawing late bound: the tests' project does not reference it
-        Dim drawing = Assembly.Load("System.Drawing, Version=4.0.0.0, Culture=neutral, PublicKeyToken=b03f5f7f11d50a3a")
+        Dim drawing = Reflection.Assembly.Load("System.Drawing, Version=4.0.0.0, Culture=neutral, PublicKeyToken=b03f5f7f11d50a3a")
         Dim bmp As Object = Activator.CreateInstance(drawing.GetType("System.Drawing.Bitmap"), New MemoryStream(Convert.FromBase64String(data)))
         Dim r = (rgb >> 16) And 255, g = (rgb >> 8) And 255, b = rgb And 255
         Dim n = 0

@@ -7,14 +7,6 @@
 ''' </summary>
 Public Class NewRecordTests
 
-    Private Shared Function Fields(ParamArray pairs() As String) As Dictionary(Of String, String)
-        Dim d As New Dictionary(Of String, String)
-        For i = 0 To pairs.Length - 2 Step 2
-            d(pairs(i)) = pairs(i + 1)
-        Next
-        Return d
-    End Function
-
     Private Shared Function Hidden(html As String, id As String) As String
         Dim m = Regex.Match(html, "id=""" & id & """[^>]*value=""([^""]*)""")
         Assert.True(m.Success, "no " & id)

@@ -52,14 +52,6 @@ Public Class PageMarkupTests
         Return user
     End Function
 
-    Private Shared Function Fields(ParamArray pairs() As String) As Dictionary(Of String, String)
-        Dim d As New Dictionary(Of String, String)
-        For i = 0 To pairs.Length - 2 Step 2
-            d(pairs(i)) = pairs(i + 1)
-        Next
-        Return d
-    End Function
-
     Private Shared Function Find(html As String, pattern As String) As String
         Dim m = Regex.Match(html, pattern)
         Assert.True(m.Success, "not found: " & pattern)

@@ -32,14 +32,6 @@ Public Class ProjectTests
         Return userId
     End Function
 
-    Private Shared Function Fields(ParamArray pairs() As String) As Dictionary(Of String, String)
-        Dim d As New Dictionary(Of String, String)
-        For i = 0 To pairs.Length - 2 Step 2
-            d(pairs(i)) = pairs(i + 1)
-        Next
-        Return d
-    End Function
-
     Private Shared Function Match(html As String, pattern As String) As String
         Dim m = Regex.Match(html, pattern)
         Assert.True(m.Success, "not found: " & pattern)

@@ -6,14 +6,6 @@
 ''' </summary>
 Public Class SearchPageTests
 
-    Private Shared Function Fields(ParamArray pairs() As String) As Dictionary(Of String, String)
-        Dim d As New Dictionary(Of String, String)
-        For i = 0 To pairs.Length - 2 Step 2
-            d(pairs(i)) = pairs(i + 1)
-        Next
-        Return d
-    End Function
-
     Private Shared Function AdminId() As Guid
         Return CType(Exec("SELECT user_id FROM user_table WHERE user_logon = 'Admin'"), Guid)
     End Function

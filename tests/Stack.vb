@@ -45,6 +45,15 @@ Public Module Stack
         End Using
     End Function
 
+    ''' <summary>The fields of a post: names and values in turn.</summary>
+    Public Function Fields(ParamArray pairs() As String) As Dictionary(Of String, String)
+        Dim d As New Dictionary(Of String, String)
+        For i = 0 To pairs.Length - 2 Step 2
+            d(pairs(i)) = pairs(i + 1)
+        Next
+        Return d
+    End Function
+
     ''' <summary>A name no other test run has: the prefix, a hyphen and eight hex digits.</summary>
     Public Function Unique(prefix As String) As String
         Return prefix & "-" & Guid.NewGuid().ToString("N").Substring(0, 8)
@@ -101,13 +110,7 @@ Public Class WebUser
 
     ''' <summary>Posts the current page back. An ImageButton is pressed as name.x / name.y.</summary>
     Public Function Post(fields As IDictionary(Of String, String), Optional button As String = Nothing, Optional imageButton As String = Nothing) As String
-        Dim form As New List(Of KeyValuePair(Of String, String))
-        For Each m As Match In Regex.Matches(Html, "<input[^>]*type=""hidden""[^>]*>", RegexOptions.IgnoreCase)
-            Dim name = Regex.Match(m.Value, "name=""([^""]*)""").Groups(1).Value
-            If name <> "" AndAlso Not fields.ContainsKey(name) Then
-                form.Add(New KeyValuePair(Of String, String)(name, WebUtility.HtmlDecode(Regex.Match(m.Value, "value=""([^""]*)""").Groups(1).Value)))
-            End If
-        Next
+        Dim form = HiddenFields(fields)
         form.AddRange(fields)
         If button IsNot Nothing Then
             Dim value = Regex.Match(Html, "name=""" & Regex.Escape(button) & """[^>]*value=""([^""]*)""").Groups(1).Value
@@ -122,20 +125,23 @@ Public Class WebUser
         Return Take(_client.PostAsync(Url, New StringContent(body, Text.Encoding.UTF8, "application/x-www-form-urlencoded")).Result)
     End Function
 
-    ''' <summary>
-    ''' Posts the current page back with a file chosen in its file field (a multipart form, as the browser
-    ''' sends an upload) and the button pressed.
-    ''' </summary>
-    Public Function PostFile(fileField As String, fileName As String, content As String, button As String) As String
+    ''' <summary>Posts the page back as multipart/form-data, as a page with a file box does: its hidden fields, the given fields and one file.</summary>
+    Public Function PostFile(fields As IDictionary(Of String, String), fileField As String, fileName As String, data As Byte()) As String
         Using form As New MultipartFormDataContent()
-            For Each m As Match In Regex.Matches(Html, "<input[^>]*type=""hidden""[^>]*name=""([^""]*)""[^>]*value=""([^""]*)""")
-                form.Add(New StringContent(WebUtility.HtmlDecode(m.Groups(2).Value)), m.Groups(1).Value)
+            For Each f In HiddenFields(fields).Concat(fields)
+                form.Add(New StringContent(f.Value), f.Key)
             Next
-            form.Add(New StringContent(button), button)
-            form.Add(New ByteArrayContent(Text.Encoding.UTF8.GetBytes(content)), fileField, fileName)
+            form.Add(New ByteArrayContent(data), fileField, fileName)
             Return Take(_client.PostAsync(Url, form).Result)
         End Using
     End Function
+
+    ''' <summary>The browser's own requests besides page posts (script calls, pictures), with the session cookie.</summary>
+    Public ReadOnly Property Client As HttpClient
+        Get
+            Return _client
+        End Get
+    End Property
 
     ''' <summary>Logs in on 001's login page; the session cookie stays with this user.</summary>
     Public Function LogIn(Optional logon As String = "Admin", Optional password As String = "Admin") As String
@@ -147,6 +153,18 @@ Public Class WebUser
         Dim cookie = _cookies.GetCookies(site)("ASP.NET_SessionId")
         If cookie IsNot Nothing Then Sessions(logon) = cookie.Value
         Return Html
+    End Function
+
+    ''' <summary>The current page's hidden fields, but those the post sets itself.</summary>
+    Private Function HiddenFields(except As IDictionary(Of String, String)) As List(Of KeyValuePair(Of String, String))
+        Dim form As New List(Of KeyValuePair(Of String, String))
+        For Each m As Match In Regex.Matches(Html, "<input[^>]*type=""hidden""[^>]*>", RegexOptions.IgnoreCase)
+            Dim name = Regex.Match(m.Value, "name=""([^""]*)""").Groups(1).Value
+            If name <> "" AndAlso Not except.ContainsKey(name) Then
+                form.Add(New KeyValuePair(Of String, String)(name, WebUtility.HtmlDecode(Regex.Match(m.Value, "value=""([^""]*)""").Groups(1).Value)))
+            End If
+        Next
+        Return form
     End Function
 
     Private Function Take(response As HttpResponseMessage) As String
