@@ -461,7 +461,6 @@ Public Class ProjectPhasesJobCodes
         If _inCheckChanged OrElse e.Node.Checked = fp_GetCheckState(e.Node.Value) Then Exit Sub
         _inCheckChanged = True
 
-        e.Node.Selected = True
         If Not treeviewPhases.SelectedNode Is Nothing Then
             AssignParents(e.Node.Checked, e.Node.Value, e.Node)
 
@@ -484,6 +483,8 @@ Public Class ProjectPhasesJobCodes
                 dbPhasescodes.Delete_pref_phase_job_code_By_PhaseID(Guid.Parse(pPhaseId), Guid.Parse(e.Node.Value))
             End If
 
+            ' selected after the write: Mono raises SelectedNodeChanged here, which reloads every box from the database
+            e.Node.Selected = True
             treeviewJobCodes_SelectedNodeChanged(sender, Nothing)
         End If
         _inCheckChanged = False
@@ -591,12 +592,9 @@ Public Class ProjectPhasesJobCodes
                 Next
             End If
             selectnode.Selected = True
-            Dim n As TreeNode = treeviewPhases.SelectedNode
-            If n.Depth = 0 Then
-                treeviewPhases.Nodes.Remove(n)
-            Else
-                n.Parent.ChildNodes.Remove(n)
-            End If
+            ' built again: Mono's Remove leaves the later nodes' indices, which the rendered links name
+            treeviewPhases.Nodes.Clear()
+            fp_PopulateRootLevel()
             fp_ClearControls()
             LoadTemplatePhases()
         End If
@@ -982,12 +980,8 @@ Public Class ProjectPhasesJobCodes
                         ' if deleted child node exist then update child count check ,change ends
                     End If
 
-                    Dim n As TreeNode = treeviewJobCodes.SelectedNode
-                    If n.Depth = 0 Then
-                        treeviewJobCodes.Nodes.Remove(n)
-                    Else
-                        n.Parent.ChildNodes.Remove(n)
-                    End If
+                    treeviewJobCodes.Nodes.Clear()
+                    PopulateJobCodeRootLevel()
                     fp_JobCodeClearControls()
                     LoadTemplateJobcodes()
                 End If
