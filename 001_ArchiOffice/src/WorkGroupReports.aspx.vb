@@ -270,7 +270,7 @@ Public Class WorkGroupReports
                 lc_User_Object.is_allowed = If(CType(gridReport.Items(iCounter).FindControl("chkAllowed"), CheckBox).Checked = True, 1, 0)
                 lc_User_Object.is_custom = 0
                 ' Users' rows for this report take the group's value and is_custom is reset to 0.
-                lc_User_Object.Update_by_security_report_id(Guid.Parse(gridReport.Items(iCounter).Cells(3).Text), Guid.Parse(gridReport.Items(iCounter).Cells(0).Text))
+                lc_User_Object.Update_by_security_report_id(Guid.Parse(gridReport.Items(iCounter).Cells(3).Text), Guid.Parse(gridGroup.SelectedItem.Cells(0).Text))
             End If
         Next
 
