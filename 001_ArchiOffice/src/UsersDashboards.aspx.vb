@@ -184,7 +184,7 @@ Public Class UsersDashboards
         Call bindGridUser()
         If gridUser.Items.Count > 0 Then
             Call gp_gridUserRefresh(gridUser)
-            Call fp_FillControls(gridUser.SelectedItem.Cells(9).Text)
+            Call fp_FillControls(gridUser.SelectedItem.Cells(0).Text)
         End If
     End Sub
 
@@ -335,7 +335,7 @@ Public Class UsersDashboards
             tmpUserActiveChartCategory.Insert_user_chart_categories()
         Else
             'Remove from user active chart category
-            tmpUserActiveChartCategory.Delete_user_chart_categories_by_chart_category_id(System.Guid.Parse(e.Item.Cells(0).Text))
+            tmpUserActiveChartCategory.Delete_user_chart_categories_by_chart_category_id(System.Guid.Parse(e.Item.Cells(0).Text), System.Guid.Parse(gridUser.SelectedItem.Cells(0).Text))
         End If
 
         Call fp_bindChartCategoryGrid()

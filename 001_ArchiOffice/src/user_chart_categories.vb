@@ -145,14 +145,15 @@ Public Class user_chart_categories
     End Function
 
     ''' <summary>
-    ''' Removes every user's link to one chart category. A result of False only means no user had
+    ''' Removes one user's link to one chart category. A result of False only means that user had not
     ''' chosen that category.
     ''' </summary>
-    Public Function Delete_user_chart_categories_by_chart_category_id(ByVal p_id As System.Guid) As Boolean
+    Public Function Delete_user_chart_categories_by_chart_category_id(ByVal p_id As System.Guid, ByVal p_user_id As System.Guid) As Boolean
         Dim strSql As String
         Dim iNumRows As Integer
-        strSql = "DELETE FROM user_chart_categories WHERE chart_category_id = '" & p_id.ToString & "';"
+        strSql = "DELETE FROM user_chart_categories WHERE chart_category_id = '" & p_id.ToString & "' AND user_id = @user_id;"
         Dim objSql As New SQLNative()
+        objSql.AddParameter("@user_id", SqlDbType.UniqueIdentifier, p_user_id)
         iNumRows = objSql.ExecuteSql(strSql, False)
         objSql = Nothing
         If (iNumRows = 0) Then
