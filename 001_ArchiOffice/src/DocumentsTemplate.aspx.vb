@@ -984,15 +984,8 @@ Partial Public Class DocumentsTemplate
         Try
             If tvTemplate.SelectedNode Is Nothing Then Exit Sub
 
-            Dim lsFileName As String = fp_SelectFile()
-            If lsFileName = Nothing Then Exit Sub
-            lsFileName = lsFileName.Replace("/", "\")
-            Dim lsChildFileName As String = lsFileName.Substring(lsFileName.LastIndexOf("/") + 1, lsFileName.Length - lsFileName.LastIndexOf("/") - 1)
-
-            Dim lsFileExt As String = lsChildFileName.Substring(lsChildFileName.LastIndexOf(".") + 1, lsChildFileName.Length - lsChildFileName.LastIndexOf(".") - 1)
-
-            lsFileExt = pref_document_type.gf_GetDocType(lsFileExt, False)
-            ff_New(False, lsChildFileName, lsFileName, lsFileExt)
+            ' saves the file and writes its one template row
+            fp_SelectFile()
 
         Catch ex As Exception
         End Try
@@ -1078,7 +1071,7 @@ Partial Public Class DocumentsTemplate
         For Each objDir In Dirs
             lblIsSystemFolder = False
             If "Labels Envelopes Monarch Invoices General".Contains(objDir.Name) Then lblIsSystemFolder = True
-            fp_SaveAllDocuments(objDir.Name, objDir.CreationTime, objDir.FullName.Replace("/", "\"), objDir.FullName.Replace("\" & objDir.Name, ""), "Folder", lblIsSystemFolder)
+            fp_SaveAllDocuments(objDir.Name, objDir.CreationTime, objDir.FullName.Replace("/", "\"), objDir.Parent.FullName, "Folder", lblIsSystemFolder)
             fp_GetPhysicalSubFolders(objDir.FullName.Replace("/", "\"))
             fp_GetFiles(objDir.FullName.Replace("/", "\"), lblIsSystemFolder)
         Next
@@ -1089,7 +1082,7 @@ Partial Public Class DocumentsTemplate
         Dim lDirectory As DirectoryInfo = New DirectoryInfo(pPath)
         Dim Dirs As DirectoryInfo() = lDirectory.GetDirectories
         For Each objDir In Dirs
-            fp_SaveAllDocuments(objDir.Name, objDir.CreationTime, objDir.FullName.Replace("/", "\"), objDir.FullName.Replace("\" & objDir.Name, ""), "Folder")
+            fp_SaveAllDocuments(objDir.Name, objDir.CreationTime, objDir.FullName.Replace("/", "\"), objDir.Parent.FullName, "Folder")
             fp_GetFiles(objDir.FullName.Replace("/", "\"), False)
             fp_GetPhysicalSubFolders(objDir.FullName.Replace("/", "\"))
         Next
@@ -1103,7 +1096,7 @@ Partial Public Class DocumentsTemplate
             Dim Dirs As FileInfo() = lDirectory.GetFiles
             For Each objDir In Dirs
                 Dim objNode As TreeNode = New TreeNode(objDir.Name)
-                fp_SaveAllDocuments(objDir.Name, objDir.CreationTime, objDir.FullName.Replace("/", "\"), objDir.FullName.Replace("\" & objDir.Name, ""), "File", lblIsSystemFolder)
+                fp_SaveAllDocuments(objDir.Name, objDir.CreationTime, objDir.FullName.Replace("/", "\"), objDir.DirectoryName, "File", lblIsSystemFolder)
             Next
         Catch ex As Exception
 
