@@ -179,8 +179,8 @@ Public Partial Class BillingDefaults
         ' In HOST mode the PC path button gets no click handler.
         If HttpContext.Current.Session("Mode") = "HOST" Then Exit Sub
         ' Builds the settings URL by swapping the admin page name for frmOtherSettings.aspx with
-        ' the invoice-path mode.
-        strSpecialPage = HttpContext.Current.Session("strAdminPage").ToString.Replace("frmStartupOptions.aspx", "frmOtherSettings.aspx?Mode=SavePrefInvoicePaths&DataProviderType=SQL")
+        ' the invoice-path mode and the folder of this program's settings file, which the admin pages read.
+        strSpecialPage = HttpContext.Current.Session("strAdminPage").ToString.Replace("frmStartupOptions.aspx?", "frmOtherSettings.aspx?Mode=SavePrefInvoicePaths&DataProviderType=SQL&SettingPath=" & HttpUtility.UrlEncode(HttpContext.Current.Session("gs_SettingPath").ToString.Replace("AO2016Setting.ini", "")) & "&")
         ImgPC.Attributes.Add("onclick", "javascript:OpenCustomizedPage('" & strSpecialPage & "&sfromPage=Preferences','frmOtherSettings','status=1,top=20,left=70,toolbar=0,width=850,height=650,scrollbars=1,resizable=1');")
     End Sub
 
