@@ -189,8 +189,6 @@ Public Class BillingAccounting
 
         If gridExpense.Visible Then
 
-            lobjData = New account_code
-
             For llngCtr = 0 To gridExpense.Items.Count - 1
                 lobjHdnField = DirectCast(gridExpense.Items(llngCtr).FindControl("hdnRowChanged"), HiddenField)
                 ' Only rows flagged by fpSetRowChangedState on the client are written back. The
@@ -198,6 +196,8 @@ Public Class BillingAccounting
                 If lobjHdnField.Value = "RowChanged" Then
                     'The row has been modified, so now update
                     lobjHdnField.Value = ""
+                    ' one a row: a field left empty keeps the row's stored value, not the last row's
+                    lobjData = New account_code
 
                     lobjData.name = DirectCast(gridExpense.Items(llngCtr).FindControl("txtName"), TextBox).Text
                     If Not String.IsNullOrEmpty(DirectCast(gridExpense.Items(llngCtr).FindControl("txtPrice"), TextBox).Text) Then
