@@ -1,6 +1,9 @@
+Imports System.Net
+
 ''' <summary>
 ''' 005's frmNewdatabase through HTTP, as the admin link opens it (?Mode=...&amp;DataProviderType=SQL):
-''' open an existing database, make a new one, the checks before either.
+''' open an existing database, make a new one, the checks before either; and frmOtherSettings as 001's
+''' billing defaults open it.
 ''' </summary>
 Public Class AdminTests
 
@@ -72,6 +75,27 @@ Public Class AdminTests
         Finally
             File.WriteAllText(SettingFile, kept)
             NewDatabaseTests.DropDatabase(name)
+        End Try
+    End Sub
+
+    <Fact>
+    Public Sub TheInvoicePathButtonOfBillingDefaultsOpensTheFolderSettings()
+        Dim before = Exec("SELECT invoices_path_pc FROM invoice_defaults WHERE ol_client_id = 1")
+        Dim path = "\\office\invoices " & Guid.NewGuid().ToString("N").Substring(0, 8)
+        Dim user As New WebUser()
+        user.LogIn()
+        user.Get("/Preference/Preference.aspx")
+        user.Get("/Preference/BillingDefaults.aspx")
+        Dim link = WebUtility.HtmlDecode(Regex.Match(user.Html, "OpenCustomizedPage\(&#39;([^']*?)&#39;,&#39;frmOtherSettings").Groups(1).Value)
+        ' the admin pages keep a session of their own: here one that has not met them yet
+        Dim settings As New WebUser()
+        settings.Get(New Uri(link).PathAndQuery)
+        Try
+            settings.Post(New Dictionary(Of String, String) From {{"txtLegacyInvoicesLoc", path}}, "cmdSave")
+
+            Assert.Equal(path, Exec("SELECT invoices_path_pc FROM invoice_defaults WHERE ol_client_id = 1"))
+        Finally
+            Exec("UPDATE invoice_defaults SET invoices_path_pc = @p0 WHERE ol_client_id = 1", before)
         End Try
     End Sub
 

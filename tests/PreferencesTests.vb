@@ -80,6 +80,33 @@ Public Class PreferencesTests
     End Sub
 
     <Fact>
+    Public Sub EachExpenseAccountKeepsItsOwnPrice()
+        Dim names = {"Fare " & Unique(), "Toll " & Unique()}
+        For Each name In names
+            Exec("INSERT INTO account_code (account_code_id, name, account_type, ol_client_id, default_amount, default_quantity, cost_rate) VALUES (@p0, @p1, 'expense', 1, 0.65, 1, 0)", Guid.NewGuid(), name)
+        Next
+        Dim user = Admin()
+        user.Get("/Preference/BillingAccounting.aspx")
+        Try
+            ' both rows changed: the first one's price raised, the second one's cleared
+            Dim fields As New Dictionary(Of String, String) From {{"__EVENTTARGET", "lnkSave"}}
+            For Each account In {(names(0), "2.50"), (names(1), "")}
+                Dim row = RowPrefix(user.Html, "gridExpense", account.Item1)
+                fields(row & "txtname") = account.Item1
+                fields(row & "txtPrice") = account.Item2
+                fields(row & "txtQuantity") = "1"
+                fields(row & "hdnRowChanged") = "RowChanged"
+            Next
+            user.Post(fields)
+
+            Assert.Equal(2.5, CDbl(Exec("SELECT default_amount FROM account_code WHERE name = @p0", names(0))))
+            Assert.Equal(0.65, CDbl(Exec("SELECT default_amount FROM account_code WHERE name = @p0", names(1))))
+        Finally
+            Exec("DELETE FROM account_code WHERE name IN (@p0, @p1)", names(0), names(1))
+        End Try
+    End Sub
+
+    <Fact>
     Public Sub AddsAWorkgroupAndAllowsAPrivilege()
         Dim name = "Group " & Unique()
         Dim user = Admin()
@@ -143,23 +170,50 @@ Public Class PreferencesTests
     End Sub
 
     <Fact>
-    Public Sub AddsPhaseAndJobCodeTemplatesAndAssignsTheCodeToThePhase()
+    Public Sub AddsJobCodeTemplatesAndTicksThemOntoThePhase()
         Dim name = Unique()
         Dim user = Admin()
         Try
             AddPhase(user, "Phase " & name)
-            user.Post(New Dictionary(Of String, String) From {{"__EVENTTARGET", "linkAddMainJobcode"}})
-            user.Post(New Dictionary(Of String, String) From {{"txtJobCodeDetails", "Code " & name}, {"txtBillRate", "85"}, {"__EVENTTARGET", "lnkbtnSaveJobcodes"}})
-            Dim box = Regex.Match(user.Html, "name=""(treeviewJobCodes_cs_\d+)"" type=""checkbox"" /><a[^>]*>Code " & name & "<").Groups(1).Value
-            user.Post(New Dictionary(Of String, String) From {{box, "on"}})
+            For Each code In {"A", "B"}
+                user.Post(New Dictionary(Of String, String) From {{"__EVENTTARGET", "linkAddMainJobcode"}})
+                user.Post(New Dictionary(Of String, String) From {{"txtJobCodeDetails", code & " " & name}, {"txtBillRate", "85"}, {"__EVENTTARGET", "lnkbtnSaveJobcodes"}})
+            Next
+            ' B, saved last, is the selected code: A is ticked first, then B beside it
+            Dim ticked As New Dictionary(Of String, String)
+            For Each code In {"A", "B"}
+                Dim box = Regex.Match(user.Html, "name=""(treeviewJobCodes_cs_\d+)"" type=""checkbox"" /><a[^>]*>" & code & " " & name & "<").Groups(1).Value
+                ticked(box) = "on"
+                user.Post(ticked)
 
-            Assert.Contains(">Phase " & name & "<", user.Html)
-            Assert.Contains("name=""" & box & """ type=""checkbox"" checked=""checked""", user.Html)
-            Assert.Equal("Code " & name, Exec("SELECT j.description FROM pref_phases_job_codes x JOIN pref_phases p ON p.pref_phase_id = x.pref_phase_id JOIN pref_job_codes j ON j.pref_job_code_id = x.pref_job_code_id WHERE p.description = @p0 AND j.bill_rate = 85", "Phase " & name))
+                Assert.Contains(">Phase " & name & "<", user.Html)
+                Assert.Contains("name=""" & box & """ type=""checkbox"" checked=""checked""", user.Html)
+                Assert.Equal(1, CInt(Exec("SELECT COUNT(*) FROM pref_phases_job_codes x JOIN pref_phases p ON p.pref_phase_id = x.pref_phase_id JOIN pref_job_codes j ON j.pref_job_code_id = x.pref_job_code_id WHERE p.description = @p0 AND j.description = @p1 AND j.bill_rate = 85", "Phase " & name, code & " " & name)))
+            Next
         Finally
             Exec("DELETE FROM pref_phases_job_codes WHERE pref_phase_id IN (SELECT pref_phase_id FROM pref_phases WHERE description = @p0)", "Phase " & name)
             Exec("DELETE FROM pref_phases WHERE description = @p0", "Phase " & name)
-            Exec("DELETE FROM pref_job_codes WHERE description = @p0", "Code " & name)
+            Exec("DELETE FROM pref_job_codes WHERE description IN (@p0, @p1)", "A " & name, "B " & name)
+        End Try
+    End Sub
+
+    <Fact>
+    Public Sub APhaseClickedAfterADeleteIsTheOneSelected()
+        Dim phases = {"A " & Unique(), "B " & Unique(), "C " & Unique()}
+        Dim user = Admin()
+        Try
+            For Each phase In phases
+                AddPhase(user, phase)
+            Next
+            ClickNode(user, "treeviewPhases", phases(0))
+            user.Post(New Dictionary(Of String, String), imageButton:="imgbtnDeletePhases")
+            ClickNode(user, "treeviewPhases", phases(1))
+
+            Assert.Contains("value=""" & phases(1) & """ name=""txtPhaseDetails""", user.Html)
+            user.Post(New Dictionary(Of String, String), imageButton:="imgbtnDeletePhases")
+            Assert.Equal(phases(2), Exec("SELECT description FROM pref_phases WHERE description IN (@p0, @p1, @p2)", phases(0), phases(1), phases(2)))
+        Finally
+            Exec("DELETE FROM pref_phases WHERE description IN (@p0, @p1, @p2)", phases(0), phases(1), phases(2))
         End Try
     End Sub
 
@@ -231,39 +285,78 @@ Public Class PreferencesTests
     End Sub
 
     <Fact>
+    Public Sub EachUploadedTemplateIsOneRow()
+        Dim name = "Folder " & Unique()
+        Dim user = Admin()
+        user.Get("/Preference/DocumentsTemplate.aspx")
+        user.Post(New Dictionary(Of String, String) From {{"hdnNewFolder", name}}, imageButton:="cmdAddRoot")
+        Dim folder = CStr(Exec("SELECT file_unc_path FROM pref_document_template WHERE file_title = @p0", name))
+        Try
+            For Each file In {"letter.txt", "memo.txt"}
+                ClickNode(user, "tvTemplate", name)
+                Upload(user, "btnUploadDoc", "dlgFileUpload", file)
+
+                Assert.Contains(">" & file & "<", user.Html)
+                Assert.Equal(1, CInt(Exec("SELECT COUNT(*) FROM pref_document_template WHERE file_unc_path = @p0", folder & "\" & file)))
+            Next
+        Finally
+            Exec("DELETE FROM pref_document_template WHERE file_unc_path LIKE @p0", folder & "%")
+            Directory.Delete(folder.Replace("\", "/"), True)
+        End Try
+    End Sub
+
+    <Fact>
+    Public Sub SaveAllStoresEachSubFolderUnderItsParent()
+        Dim names = {"Top " & Unique(), "Sub " & Unique(), "Inner " & Unique()}
+        Dim top = CStr(Exec("SELECT TOP 1 doc_link_path_win FROM preferences")).Replace("\", "/").TrimEnd("/"c) & "/Storage/Templates/" & names(0)
+        Directory.CreateDirectory(top & "/" & names(1) & "/" & names(2))
+        Try
+            Dim user = Admin()
+            user.Get("/Preference/DocumentsTemplate.aspx")
+            user.Post(New Dictionary(Of String, String) From {{"__EVENTTARGET", "lnkSaveAllTemplates"}})
+
+            For i = 1 To 2
+                Assert.Equal(names(i - 1), Exec("SELECT p.file_name FROM pref_document_template t JOIN pref_document_template p ON p.pref_document_template_id = t.parent_id WHERE t.file_name = @p0", names(i)))
+            Next
+        Finally
+            Exec("DELETE FROM pref_document_template WHERE file_name IN (@p0, @p1, @p2)", names(0), names(1), names(2))
+            Directory.Delete(top, True)
+        End Try
+    End Sub
+
+    <Fact>
+    Public Sub AWorkgroupsReportRightReachesItsUsers()
+        Dim name = Unique()
+        Dim userId = Guid.Parse(NewUser("Rights " & name, "r" & name, "pw"))
+        Dim user = Admin()
+        Dim group = AddWorkgroup(user, "Group " & name)
+        PutInWorkgroup(user, "Rights " & name, group)
+
+        ' the group's right, given and then taken back, reaches the user
+        For Each allowed In {1, 0}
+            SetWorkgroupReport(user, "Group " & name, allowed = 1)
+
+            Assert.Equal(allowed, CInt(Exec("SELECT is_allowed FROM user_security_report WHERE user_id = @p0 AND report_id = @p1", userId, NoteList().Item1)))
+        Next
+    End Sub
+
+    <Fact>
     Public Sub AWorkgroupsReportRightsPassToItsUserWhoseOwnCanDiffer()
         Dim name = Unique()
-        Dim report = Guid.NewGuid()
-        Exec("INSERT INTO report_category (report_category_id, name) VALUES (@p0, @p1)", "C" & name, "Category " & name)
-        Exec("INSERT INTO report (report_id, name, report_category_id, ol_client_id) VALUES (@p0, @p1, @p2, 1)", report, "Report " & name, "C" & name)
         Dim userId = NewUser("Rights " & name, "r" & name, "pw")
         Dim user = Admin()
-        Try
-            ' a new workgroup allowed the report
-            user.Get("/Preference/WorkGroupReports.aspx")
-            user.Post(New Dictionary(Of String, String), imageButton:="btnAddRecord")
-            Dim row = EmptyTextBox(user.Html, "txtname").Replace("txtname", "")
-            user.Post(New Dictionary(Of String, String) From {{row & "txtname", "Group " & name}, {row & "hdnRowChanged", "RowChanged"}, {"ddType", "C" & name}, {"__EVENTTARGET", "ddType"}})
-            user.Post(New Dictionary(Of String, String) From {{"ddType", "C" & name}, {RowPrefix(user.Html, "gridReport", "Report " & name) & "chkAllowed", "on"}, {"__EVENTTARGET", "lnkSave"}})
-            Dim group = Exec("SELECT security_group_id FROM security_group WHERE name = @p0", "Group " & name).ToString
+        ' a new workgroup allowed the report
+        Dim group = AddWorkgroup(user, "Group " & name)
+        SetWorkgroupReport(user, "Group " & name, True)
 
-            ' the user put in that workgroup gets the report, then loses it alone
-            user.Get("/Preference/UsersReports.aspx")
-            user.Post(New Dictionary(Of String, String) From {{"__EVENTTARGET", RowTargets(user.Html, "Rights " & name)(0)}})
-            row = RowPrefix(user.Html, "gridUser", "Rights " & name)
-            user.Post(New Dictionary(Of String, String) From {{row & "ddGroup", group}, {row & "hdnRowChanged", "RowChanged"}, {"hdngridUserUpdated", "True"}, {"ddType", "C" & name}, {"__EVENTTARGET", "lnkSave"}})
-            Assert.Contains("checked=""checked""", RowHtml(user.Html, "Report " & name))
-            user.Post(New Dictionary(Of String, String) From {{"ddType", "C" & name}, {"__EVENTTARGET", "lnkSave"}})
+        ' the user put in that workgroup gets the report, then loses it alone
+        PutInWorkgroup(user, "Rights " & name, group)
+        Assert.Contains("checked=""checked""", RowHtml(user.Html, "Note List"))
+        user.Post(New Dictionary(Of String, String) From {{"ddType", NoteList().Item2}, {"__EVENTTARGET", "lnkSave"}})
 
-            Assert.Contains("Custom security settings based on Security Workgroup: Group " & name, user.Html)
-            Assert.Equal("0|1", Exec("SELECT CAST(is_allowed AS varchar(5)) + '|' + CAST(is_custom AS varchar(5)) FROM user_security_report WHERE user_id = @p0 AND report_id = @p1", Guid.Parse(userId), report))
-            Assert.Equal(1, CInt(Exec("SELECT is_allowed FROM security_group_report WHERE security_group_id = @p0 AND report_id = @p1", Guid.Parse(group), report)))
-        Finally
-            Exec("DELETE FROM user_security_report WHERE report_id = @p0", report)
-            Exec("DELETE FROM security_group_report WHERE report_id = @p0", report)
-            Exec("DELETE FROM report WHERE report_id = @p0", report)
-            Exec("DELETE FROM report_category WHERE report_category_id = @p0", "C" & name)
-        End Try
+        Assert.Contains("Custom security settings based on Security Workgroup: Group " & name, user.Html)
+        Assert.Equal("0|1", Exec("SELECT CAST(is_allowed AS varchar(5)) + '|' + CAST(is_custom AS varchar(5)) FROM user_security_report WHERE user_id = @p0 AND report_id = @p1", Guid.Parse(userId), NoteList().Item1))
+        Assert.Equal(1, CInt(Exec("SELECT is_allowed FROM security_group_report WHERE security_group_id = @p0 AND report_id = @p1", Guid.Parse(group), NoteList().Item1)))
     End Sub
 
     <Fact>
@@ -324,24 +417,40 @@ Public Class PreferencesTests
     End Sub
 
     <Fact>
-    Public Sub SavesAUsersHomeScreenAndChartCategory()
+    Public Sub SavesAUsersHomeScreen()
         Dim name = "Home " & Unique()
         Dim id = NewUser(name, "h" & Unique(), "pw")
-        Dim category = "Chart " & Unique()
         Dim user = OnUserRow("/Preference/UsersDashboards.aspx", name)
-        Try
-            Dim invoicing = Regex.Match(user.Html, "value=""([^""]*)"">\*Invoicing<").Groups(1).Value
-            user.Post(New Dictionary(Of String, String) From {{"ddHomeDefault", invoicing}, {"__EVENTTARGET", "cmdSaveHomeDefault"}})
-            Assert.Contains("Information saved successfully.", user.Html)
+        Dim invoicing = Regex.Match(user.Html, "value=""([^""]*)"">\*Invoicing<").Groups(1).Value
+        user.Post(New Dictionary(Of String, String) From {{"ddHomeDefault", invoicing}, {"__EVENTTARGET", "cmdSaveHomeDefault"}})
 
+        Assert.Contains("Information saved successfully.", user.Html)
+        Assert.Equal("Invoicing", Exec("SELECT h.home_name FROM user_table u JOIN home h ON h.home_id = u.home_screen_id WHERE u.user_id = @p0", Guid.Parse(id)))
+    End Sub
+
+    <Fact>
+    Public Sub EachUsersDashboardsAreTheirOwn()
+        Dim ann = "Ann " & Unique()
+        Dim annId = NewUser(ann, "ann" & Unique(), "pw")
+        Dim bob = "Bob " & Unique()
+        Dim bobId = NewUser(bob, "bob" & Unique(), "pw")
+        Dim category = "Chart " & Unique()
+        Dim user = OnUserRow("/Preference/UsersDashboards.aspx", bob)
+        Try
+            ' the category is added and switched on for Bob, then for Ann
             Dim footer = Regex.Match(user.Html, "name=""(gridChartCategory\$ctl\d+\$)txtFooterChartCategory""").Groups(1).Value
             user.Post(New Dictionary(Of String, String) From {{footer & "txtFooterChartCategory", category}, {"__EVENTTARGET", footer & "ctl00"}})
-            Dim row = RowPrefix(user.Html, "gridChartCategory", category)
-            user.Post(New Dictionary(Of String, String) From {{row & "txtChartCategory", category}, {row & "chkActive", "on"}, {"__EVENTTARGET", RowTargets(user.Html, category).Last()}})
+            SwitchChartCategory(user, category, True)
+            user.Post(New Dictionary(Of String, String) From {{"__EVENTTARGET", RowTargets(user.Html, ann)(0)}})
+            SwitchChartCategory(user, category, True)
 
-            Assert.Contains("checked=""checked""", RowHtml(user.Html, category))
-            Assert.Equal("Invoicing", Exec("SELECT h.home_name FROM user_table u JOIN home h ON h.home_id = u.home_screen_id WHERE u.user_id = @p0", Guid.Parse(id)))
-            Assert.Equal(1, CInt(Exec("SELECT COUNT(*) FROM chart_categories c JOIN user_chart_categories u ON u.chart_category_id = c.chart_category_id WHERE c.name = @p0 AND u.user_id = @p1", category, Guid.Parse(id))))
+            ' the page opens again on Ann's own home screens; her category goes off, Bob's stays on
+            user.Get("/Preference/UsersDashboards.aspx")
+            Assert.Contains("value=""" & Exec("SELECT home_id FROM home WHERE user_id = @p0 AND home_name = 'Invoicing'", Guid.Parse(annId)).ToString() & """", user.Html)
+            SwitchChartCategory(user, category, False)
+            Dim owners = "SELECT COUNT(*) FROM chart_categories c JOIN user_chart_categories u ON u.chart_category_id = c.chart_category_id WHERE c.name = @p0 AND u.user_id = @p1"
+            Assert.Equal(0, CInt(Exec(owners, category, Guid.Parse(annId))))
+            Assert.Equal(1, CInt(Exec(owners, category, Guid.Parse(bobId))))
         Finally
             Exec("DELETE FROM user_chart_categories WHERE chart_category_id IN (SELECT chart_category_id FROM chart_categories WHERE name = @p0)", category)
             Exec("DELETE FROM chart_categories WHERE name = @p0", category)
@@ -407,6 +516,65 @@ Public Class PreferencesTests
         user.Get("/Preference/ProjectPhasesJobCodes.aspx?ID=1")
         user.Post(New Dictionary(Of String, String) From {{"__EVENTTARGET", "linkAddMainphase"}})
         user.Post(New Dictionary(Of String, String) From {{"txtPhaseDetails", name}, {"__EVENTTARGET", "lnkbtnSavePhases"}})
+    End Sub
+
+    ''' <summary>Clicks the node of a tree that shows the label, as the tree's link posts it back.</summary>
+    Private Shared Sub ClickNode(user As WebUser, tree As String, label As String)
+        Dim node = Regex.Match(user.Html, "__doPostBack\(&#39;" & tree & "&#39;,&#39;([^&]*)&#39;\)""[^>]*>" & Regex.Escape(label) & "<").Groups(1).Value
+        user.Post(New Dictionary(Of String, String) From {{"__EVENTTARGET", tree}, {"__EVENTARGUMENT", node}})
+    End Sub
+
+    ''' <summary>Saves a chart category's row of the dashboards frame with its box ticked or not.</summary>
+    Private Shared Sub SwitchChartCategory(user As WebUser, category As String, active As Boolean)
+        Dim row = RowPrefix(user.Html, "gridChartCategory", category)
+        Dim fields As New Dictionary(Of String, String) From {{row & "txtChartCategory", category}, {"__EVENTTARGET", RowTargets(user.Html, category).Last()}}
+        If active Then fields(row & "chkActive") = "on"
+        user.Post(fields)
+    End Sub
+
+    ''' <summary>Posts the page back as a browser does when a file is chosen in its file box and the button pressed.</summary>
+    Private Shared Sub Upload(user As WebUser, button As String, fileBox As String, fileName As String)
+        Dim form As New Net.Http.MultipartFormDataContent()
+        For Each m As Match In Regex.Matches(user.Html, "<input type=""hidden"" name=""([^""]*)""[^>]*?(?:value=""([^""]*)"")?\s*/>")
+            form.Add(New Net.Http.StringContent(WebUtility.HtmlDecode(m.Groups(2).Value)), m.Groups(1).Value)
+        Next
+        form.Add(New Net.Http.StringContent(button), button)
+        form.Add(New Net.Http.ByteArrayContent(Text.Encoding.ASCII.GetBytes("text of " & fileName)), fileBox, fileName)
+        Dim client = CType(GetType(WebUser).GetField("_client", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).GetValue(user), Net.Http.HttpClient)
+        user.Html = client.PostAsync(user.Url, form).Result.Content.ReadAsStringAsync().Result
+    End Sub
+
+    ''' <summary>A report the program ships, and its category.</summary>
+    Private Shared Function NoteList() As (Guid, String)
+        Dim report = CType(Exec("SELECT report_id FROM report WHERE name = 'Note List'"), Guid)
+        Return (report, Exec("SELECT report_category_id FROM report WHERE report_id = @p0", report).ToString)
+    End Function
+
+    ''' <summary>Adds a named workgroup through the report rights frame; returns its id.</summary>
+    Private Shared Function AddWorkgroup(user As WebUser, name As String) As String
+        user.Get("/Preference/WorkGroupReports.aspx")
+        user.Post(New Dictionary(Of String, String), imageButton:="btnAddRecord")
+        Dim row = EmptyTextBox(user.Html, "txtname").Replace("txtname", "")
+        user.Post(New Dictionary(Of String, String) From {{row & "txtname", name}, {row & "hdnRowChanged", "RowChanged"}, {"__EVENTTARGET", "lnkSave"}})
+        Return Exec("SELECT security_group_id FROM security_group WHERE name = @p0", name).ToString
+    End Function
+
+    ''' <summary>Allows the workgroup the Note List or not, on the workgroups' report rights frame.</summary>
+    Private Shared Sub SetWorkgroupReport(user As WebUser, group As String, allowed As Boolean)
+        user.Get("/Preference/WorkGroupReports.aspx")
+        user.Post(New Dictionary(Of String, String) From {{"__EVENTTARGET", RowTargets(user.Html, group)(0)}})
+        user.Post(New Dictionary(Of String, String) From {{"ddType", NoteList().Item2}, {"__EVENTTARGET", "ddType"}})
+        Dim fields As New Dictionary(Of String, String) From {{"ddType", NoteList().Item2}, {"__EVENTTARGET", "lnkSave"}}
+        If allowed Then fields(RowPrefix(user.Html, "gridReport", "Note List") & "chkAllowed") = "on"
+        user.Post(fields)
+    End Sub
+
+    ''' <summary>Puts the user in the workgroup on the users' report rights frame, which then lists the Note List's category.</summary>
+    Private Shared Sub PutInWorkgroup(user As WebUser, name As String, group As String)
+        user.Get("/Preference/UsersReports.aspx")
+        user.Post(New Dictionary(Of String, String) From {{"__EVENTTARGET", RowTargets(user.Html, name)(0)}})
+        Dim row = RowPrefix(user.Html, "gridUser", name)
+        user.Post(New Dictionary(Of String, String) From {{row & "ddGroup", group}, {row & "hdnRowChanged", "RowChanged"}, {"hdngridUserUpdated", "True"}, {"ddType", NoteList().Item2}, {"__EVENTTARGET", "lnkSave"}})
     End Sub
 
     ''' <summary>Puts a setting of AOSTable back as it was (Nothing: it was not there).</summary>
