@@ -1,6 +1,6 @@
 -- Master rows for a new data file, run after AO2016_CreateTables.sql, batch by batch like it.
--- Only the rows the code names by fixed id or reads as the firm's single settings row; the rest
--- of the master data file cannot be read on this machine. minor_version 56 is the last schema
+-- The rows the code names by fixed id, reads as the firm's single settings row or needs for a job on a
+-- fresh database; the rest of the master data file cannot be read on this machine. minor_version 56 is the last schema
 -- patch the create-tables script already holds, so DeployDatabaseChanges runs none of them.
 INSERT INTO [ol_client] ([id], [ol_client_id], [company_name], [eo_version], [major_version], [minor_version], [flag_secure_login]) VALUES ('5A0C3B1E-7D2F-4C61-9E48-2B7F0D6A1C93', 1, N'', 0, 2016, 56, 0)
 GO
@@ -107,6 +107,18 @@ GO
 -- the phone number format the system formats page restores as its default
 INSERT INTO [value_lists_values] ([vl_values_id], [sort_order], [description], [ol_client_id], [vl_id]) VALUES ('5A7C1E93-2B64-4D08-8F31-9C2E7A4B6D21', 1, '(###) ###-####', 1, 21)
 GO
+-- the address tabs (list 19) each new user's contact gets: Work (it takes the firm's address; synced contacts' default) and Home
+INSERT INTO [value_lists_values] ([vl_values_id], [sort_order], [description], [addflag], [ol_client_id], [vl_id]) VALUES ('1A9D3F60-5B27-4E81-A4C3-7D2E9B0F1A01', 1, 'Work', 1, 1, 19)
+GO
+INSERT INTO [value_lists_values] ([vl_values_id], [sort_order], [description], [addflag], [ol_client_id], [vl_id]) VALUES ('1A9D3F60-5B27-4E81-A4C3-7D2E9B0F1A02', 2, 'Home', 0, 1, 19)
+GO
+-- the milestones a billable project's General tab offers (no page of the program makes them)
+INSERT INTO [pref_milestones] ([pref_milestone_id], [pref_project_types_id], [description], [add_flag], [sort_order], [ol_client_id]) VALUES ('2C7E1B94-3D58-4A06-9F21-6B8D0E4C7A01', '00000001-0000-0000-0000-000000000000', N'Schematic Design', 1, 1, 1)
+GO
+INSERT INTO [pref_milestones] ([pref_milestone_id], [pref_project_types_id], [description], [add_flag], [sort_order], [ol_client_id]) VALUES ('2C7E1B94-3D58-4A06-9F21-6B8D0E4C7A02', '00000001-0000-0000-0000-000000000000', N'Design Development', 1, 2, 1)
+GO
+INSERT INTO [pref_milestones] ([pref_milestone_id], [pref_project_types_id], [description], [add_flag], [sort_order], [ol_client_id]) VALUES ('2C7E1B94-3D58-4A06-9F21-6B8D0E4C7A03', '00000001-0000-0000-0000-000000000000', N'Construction Documents', 1, 3, 1)
+GO
 INSERT INTO [value_lists_values] ([vl_values_id], [sort_order], [description], [ol_client_id], [vl_id]) VALUES ('6B2E9D41-7C3A-4F58-9E12-0A4D8C6F2B01', 1, '15', 1, 6)
 GO
 INSERT INTO [value_lists_values] ([vl_values_id], [sort_order], [description], [ol_client_id], [vl_id]) VALUES ('6B2E9D41-7C3A-4F58-9E12-0A4D8C6F2B02', 2, '30', 1, 6)
@@ -128,6 +140,56 @@ GO
 INSERT INTO [chart] ([chart_id], [chart_name]) VALUES ('DE8315BC-5331-4B88-BAF3-D5A51A4C8D3D', N'Invoicing')
 GO
 INSERT INTO [chart] ([chart_id], [chart_name]) VALUES ('C369D719-AC6D-4004-96A3-5DE1B76E67B6', N'Payments')
+GO
+-- Each chart page's series: month (yyyy-mm) and amount columns by the labels and aliases the page reads; the page
+-- puts its filters in front of each WHERE. Slips by charge status and project kind, finalized invoices, payments.
+INSERT INTO [chart_series] ([series_id], [chart_id], [series_label], [series_sql_query]) VALUES ('5E41E500-0000-4000-8000-000000000001', 'DE8315BC-5331-4B88-BAF3-D5A51A4C8D3D', N'Invoices', N'SELECT CONVERT(char(7), I.invoice_date, 120) AS MyMonthName, SUM(I.invoice_amount) AS Amount FROM invoice I LEFT JOIN project P ON P.project_id = I.project_id WHERE  I.ol_client_id = 1 AND I.flag_finalized = 1 GROUP BY CONVERT(char(7), I.invoice_date, 120) ORDER BY MyMonthName')
+GO
+INSERT INTO [chart_series] ([series_id], [chart_id], [series_label], [series_sql_query]) VALUES ('5E41E500-0000-4000-8000-000000000002', '3B3B98B5-875A-40C0-8699-CFB5E29BA0A7', N'Current', N'SELECT ISNULL(SUM(I.invoice_remaining), 0) AS TOTAL FROM invoice I LEFT JOIN project P ON P.project_id = I.project_id WHERE  I.ol_client_id = 1 AND I.flag_finalized = 1 AND DATEDIFF(day, I.invoice_date, GETDATE()) <= 30')
+GO
+INSERT INTO [chart_series] ([series_id], [chart_id], [series_label], [series_sql_query]) VALUES ('5E41E500-0000-4000-8000-000000000003', '3B3B98B5-875A-40C0-8699-CFB5E29BA0A7', N'31-60', N'SELECT ISNULL(SUM(I.invoice_remaining), 0) AS TOTAL FROM invoice I LEFT JOIN project P ON P.project_id = I.project_id WHERE  I.ol_client_id = 1 AND I.flag_finalized = 1 AND DATEDIFF(day, I.invoice_date, GETDATE()) BETWEEN 31 AND 60')
+GO
+INSERT INTO [chart_series] ([series_id], [chart_id], [series_label], [series_sql_query]) VALUES ('5E41E500-0000-4000-8000-000000000004', '3B3B98B5-875A-40C0-8699-CFB5E29BA0A7', N'61-90', N'SELECT ISNULL(SUM(I.invoice_remaining), 0) AS TOTAL FROM invoice I LEFT JOIN project P ON P.project_id = I.project_id WHERE  I.ol_client_id = 1 AND I.flag_finalized = 1 AND DATEDIFF(day, I.invoice_date, GETDATE()) BETWEEN 61 AND 90')
+GO
+INSERT INTO [chart_series] ([series_id], [chart_id], [series_label], [series_sql_query]) VALUES ('5E41E500-0000-4000-8000-000000000005', '3B3B98B5-875A-40C0-8699-CFB5E29BA0A7', N'>90', N'SELECT ISNULL(SUM(I.invoice_remaining), 0) AS TOTAL FROM invoice I LEFT JOIN project P ON P.project_id = I.project_id WHERE  I.ol_client_id = 1 AND I.flag_finalized = 1 AND DATEDIFF(day, I.invoice_date, GETDATE()) > 90')
+GO
+INSERT INTO [chart_series] ([series_id], [chart_id], [series_label], [series_sql_query]) VALUES ('5E41E500-0000-4000-8000-000000000006', '8F517A2F-664D-493F-8126-39B14DEEB9BE', N'UnionQuery', N'SELECT DISTINCT CONVERT(char(7), TE.slip_date, 120) AS MyMonthName FROM time_expense TE LEFT JOIN project P ON P.project_id = TE.project_id WHERE  TE.ol_client_id = 1 AND TE.slip_type_id = 1 ORDER BY MyMonthName')
+GO
+INSERT INTO [chart_series] ([series_id], [chart_id], [series_label], [series_sql_query]) VALUES ('5E41E500-0000-4000-8000-000000000007', '8F517A2F-664D-493F-8126-39B14DEEB9BE', N'Charge', N'SELECT CONVERT(char(7), TE.slip_date, 120) AS MyMonthName, ISNULL(SUM(TE.hours), 0) AS Hours FROM time_expense TE LEFT JOIN project P ON P.project_id = TE.project_id WHERE  TE.ol_client_id = 1 AND TE.slip_type_id = 1 AND P.flag_billable = 1 AND TE.charge_status_id IN (1, -1) GROUP BY CONVERT(char(7), TE.slip_date, 120)')
+GO
+INSERT INTO [chart_series] ([series_id], [chart_id], [series_label], [series_sql_query]) VALUES ('5E41E500-0000-4000-8000-000000000008', '8F517A2F-664D-493F-8126-39B14DEEB9BE', N'No Charge', N'SELECT CONVERT(char(7), TE.slip_date, 120) AS MyMonthName, ISNULL(SUM(TE.hours), 0) AS Hours FROM time_expense TE LEFT JOIN project P ON P.project_id = TE.project_id WHERE  TE.ol_client_id = 1 AND TE.slip_type_id = 1 AND P.flag_billable = 1 AND TE.charge_status_id = 0 GROUP BY CONVERT(char(7), TE.slip_date, 120)')
+GO
+INSERT INTO [chart_series] ([series_id], [chart_id], [series_label], [series_sql_query]) VALUES ('5E41E500-0000-4000-8000-000000000009', '8F517A2F-664D-493F-8126-39B14DEEB9BE', N'Internal', N'SELECT CONVERT(char(7), TE.slip_date, 120) AS MyMonthName, ISNULL(SUM(TE.hours), 0) AS FEES FROM time_expense TE LEFT JOIN project P ON P.project_id = TE.project_id WHERE  TE.ol_client_id = 1 AND TE.slip_type_id = 1 AND (P.flag_internal = 1 OR P.flag_rfp = 1) GROUP BY CONVERT(char(7), TE.slip_date, 120)')
+GO
+INSERT INTO [chart_series] ([series_id], [chart_id], [series_label], [series_sql_query]) VALUES ('5E41E500-0000-4000-8000-000000000010', '281CD783-2A42-4F31-ADAB-7F29CC6C61CA', N'UnionQuery', N'SELECT DISTINCT CONVERT(char(7), TE.slip_date, 120) AS MyMonthName FROM time_expense TE LEFT JOIN project P ON P.project_id = TE.project_id WHERE  TE.ol_client_id = 1 ORDER BY MyMonthName')
+GO
+INSERT INTO [chart_series] ([series_id], [chart_id], [series_label], [series_sql_query]) VALUES ('5E41E500-0000-4000-8000-000000000011', '281CD783-2A42-4F31-ADAB-7F29CC6C61CA', N'Charge', N'SELECT CONVERT(char(7), TE.slip_date, 120) AS MyMonthName, ISNULL(SUM(TE.total), 0) AS FEES FROM time_expense TE LEFT JOIN project P ON P.project_id = TE.project_id WHERE  TE.ol_client_id = 1 AND TE.slip_type_id = 1 AND P.flag_billable = 1 AND TE.charge_status_id IN (1, -1) GROUP BY CONVERT(char(7), TE.slip_date, 120)')
+GO
+INSERT INTO [chart_series] ([series_id], [chart_id], [series_label], [series_sql_query]) VALUES ('5E41E500-0000-4000-8000-000000000012', '281CD783-2A42-4F31-ADAB-7F29CC6C61CA', N'No Charge', N'SELECT CONVERT(char(7), TE.slip_date, 120) AS MyMonthName, ISNULL(SUM(TE.total), 0) AS FEES FROM time_expense TE LEFT JOIN project P ON P.project_id = TE.project_id WHERE  TE.ol_client_id = 1 AND TE.slip_type_id = 1 AND P.flag_billable = 1 AND TE.charge_status_id = 0 GROUP BY CONVERT(char(7), TE.slip_date, 120)')
+GO
+INSERT INTO [chart_series] ([series_id], [chart_id], [series_label], [series_sql_query]) VALUES ('5E41E500-0000-4000-8000-000000000013', '281CD783-2A42-4F31-ADAB-7F29CC6C61CA', N'Internal', N'SELECT CONVERT(char(7), TE.slip_date, 120) AS MyMonthName, ISNULL(SUM(TE.total), 0) AS FEES FROM time_expense TE LEFT JOIN project P ON P.project_id = TE.project_id WHERE  TE.ol_client_id = 1 AND TE.slip_type_id = 1 AND (P.flag_internal = 1 OR P.flag_rfp = 1) GROUP BY CONVERT(char(7), TE.slip_date, 120)')
+GO
+INSERT INTO [chart_series] ([series_id], [chart_id], [series_label], [series_sql_query]) VALUES ('5E41E500-0000-4000-8000-000000000014', '281CD783-2A42-4F31-ADAB-7F29CC6C61CA', N'Reimb. - Expenses', N'SELECT CONVERT(char(7), TE.slip_date, 120) AS MyMonthName, ISNULL(SUM(TE.total), 0) AS FEES FROM time_expense TE LEFT JOIN project P ON P.project_id = TE.project_id WHERE  TE.ol_client_id = 1 AND TE.slip_type_id = 2 AND TE.flag_reimbursable = 1 GROUP BY CONVERT(char(7), TE.slip_date, 120)')
+GO
+INSERT INTO [chart_series] ([series_id], [chart_id], [series_label], [series_sql_query]) VALUES ('5E41E500-0000-4000-8000-000000000015', '281CD783-2A42-4F31-ADAB-7F29CC6C61CA', N'Non-Reimb. - Expenses', N'SELECT CONVERT(char(7), TE.slip_date, 120) AS MyMonthName, ISNULL(SUM(TE.total), 0) AS FEES FROM time_expense TE LEFT JOIN project P ON P.project_id = TE.project_id WHERE  TE.ol_client_id = 1 AND TE.slip_type_id = 2 AND ISNULL(TE.flag_reimbursable, 0) = 0 GROUP BY CONVERT(char(7), TE.slip_date, 120)')
+GO
+INSERT INTO [chart_series] ([series_id], [chart_id], [series_label], [series_sql_query]) VALUES ('5E41E500-0000-4000-8000-000000000016', '1987C174-A270-481B-851C-950A984BC779', N'UnionQuery', N'SELECT DISTINCT CONVERT(char(7), TE.slip_date, 120) AS MyMonthName FROM time_expense TE LEFT JOIN project P ON P.project_id = TE.project_id WHERE  TE.ol_client_id = 1 AND TE.slip_type_id = 1 AND TE.hours > 0 ORDER BY MyMonthName')
+GO
+INSERT INTO [chart_series] ([series_id], [chart_id], [series_label], [series_sql_query]) VALUES ('5E41E500-0000-4000-8000-000000000017', '1987C174-A270-481B-851C-950A984BC779', N'Charge', N'SELECT CONVERT(char(7), TE.slip_date, 120) AS MyMonthName, ROUND(SUM(CASE WHEN P.flag_billable = 1 AND TE.charge_status_id IN (1, -1) THEN TE.hours ELSE 0 END) * 100 / SUM(TE.hours), 2) AS EFFICIENCY FROM time_expense TE LEFT JOIN project P ON P.project_id = TE.project_id WHERE  TE.ol_client_id = 1 AND TE.slip_type_id = 1 AND TE.hours > 0 GROUP BY CONVERT(char(7), TE.slip_date, 120)')
+GO
+INSERT INTO [chart_series] ([series_id], [chart_id], [series_label], [series_sql_query]) VALUES ('5E41E500-0000-4000-8000-000000000018', '1987C174-A270-481B-851C-950A984BC779', N'No Charge', N'SELECT CONVERT(char(7), TE.slip_date, 120) AS MyMonthName, ROUND(SUM(CASE WHEN P.flag_billable = 1 AND TE.charge_status_id = 0 THEN TE.hours ELSE 0 END) * 100 / SUM(TE.hours), 2) AS EFFICIENCY FROM time_expense TE LEFT JOIN project P ON P.project_id = TE.project_id WHERE  TE.ol_client_id = 1 AND TE.slip_type_id = 1 AND TE.hours > 0 GROUP BY CONVERT(char(7), TE.slip_date, 120)')
+GO
+INSERT INTO [chart_series] ([series_id], [chart_id], [series_label], [series_sql_query]) VALUES ('5E41E500-0000-4000-8000-000000000019', '969EA518-5D3C-4FC1-AAF7-629D435A1206', N'UnionQuery', N'SELECT CONVERT(char(7), I.invoice_date, 120) AS MyMonthName FROM invoice I LEFT JOIN project P ON P.project_id = I.project_id WHERE  I.ol_client_id = 1 AND I.flag_finalized = 1 UNION SELECT CONVERT(char(7), TE.slip_date, 120) FROM time_expense TE LEFT JOIN project P ON P.project_id = TE.project_id WHERE TE.ol_client_id = 1 AND (TE.slip_type_id = 1 OR TE.slip_type_id = 2 AND TE.flag_reimbursable = 1) ORDER BY MyMonthName')
+GO
+INSERT INTO [chart_series] ([series_id], [chart_id], [series_label], [series_sql_query]) VALUES ('5E41E500-0000-4000-8000-000000000020', '969EA518-5D3C-4FC1-AAF7-629D435A1206', N'Gross', N'SELECT CONVERT(char(7), I.invoice_date, 120) AS MyMonthName, ISNULL(SUM(I.invoice_amount), 0) AS MyRevenue FROM invoice I LEFT JOIN project P ON P.project_id = I.project_id WHERE  I.ol_client_id = 1 AND I.flag_finalized = 1 GROUP BY CONVERT(char(7), I.invoice_date, 120)')
+GO
+INSERT INTO [chart_series] ([series_id], [chart_id], [series_label], [series_sql_query]) VALUES ('5E41E500-0000-4000-8000-000000000021', '969EA518-5D3C-4FC1-AAF7-629D435A1206', N'Cost', N'SELECT CONVERT(char(7), TE.slip_date, 120) AS MyMonthName, ISNULL(SUM(TE.cost_rate * TE.hours), 0) AS TOTALCOST FROM time_expense TE LEFT JOIN project P ON P.project_id = TE.project_id WHERE TE.ol_client_id = 1 AND (TE.slip_type_id = 1 OR TE.slip_type_id = 2 AND TE.flag_reimbursable = 1) GROUP BY CONVERT(char(7), TE.slip_date, 120)')
+GO
+INSERT INTO [chart_series] ([series_id], [chart_id], [series_label], [series_sql_query]) VALUES ('5E41E500-0000-4000-8000-000000000022', 'C369D719-AC6D-4004-96A3-5DE1B76E67B6', N'UnionQuery', N'SELECT DISTINCT CONVERT(char(7), T.transaction_date, 120) AS MyMonthName FROM transaction_table T LEFT JOIN project P ON P.project_id = T.project_id WHERE  T.ol_client_id = 1 AND (T.flag_payment = 1 OR T.flag_retainer = 1 AND ISNULL(T.flag_payment_from_retainer, 0) = 0) ORDER BY MyMonthName')
+GO
+INSERT INTO [chart_series] ([series_id], [chart_id], [series_label], [series_sql_query]) VALUES ('5E41E500-0000-4000-8000-000000000023', 'C369D719-AC6D-4004-96A3-5DE1B76E67B6', N'Payments', N'SELECT CONVERT(char(7), T.transaction_date, 120) AS MyMonthName, ISNULL(SUM(T.amount), 0) AS amount FROM transaction_table T LEFT JOIN project P ON P.project_id = T.project_id WHERE  T.ol_client_id = 1 AND T.flag_payment = 1 GROUP BY CONVERT(char(7), T.transaction_date, 120)')
+GO
+INSERT INTO [chart_series] ([series_id], [chart_id], [series_label], [series_sql_query]) VALUES ('5E41E500-0000-4000-8000-000000000024', 'C369D719-AC6D-4004-96A3-5DE1B76E67B6', N'Retainer Payments', N'SELECT CONVERT(char(7), T.transaction_date, 120) AS MyMonthName, ISNULL(SUM(T.amount), 0) AS amount FROM transaction_table T LEFT JOIN project P ON P.project_id = T.project_id WHERE  T.ol_client_id = 1 AND T.flag_retainer = 1 AND ISNULL(T.flag_payment_from_retainer, 0) = 0 GROUP BY CONVERT(char(7), T.transaction_date, 120)')
 GO
 INSERT INTO [home_master] ([home_master_id], [form_name], [description]) VALUES ('7B2E4D10-0000-4000-8000-000000000001', N'Dashboard', N'Dashboard')
 GO
@@ -310,10 +372,69 @@ INSERT INTO [security_group_privilege] ([security_group_privilege_id], [security
 GO
 INSERT INTO [user_security_privilege] ([user_security_privilege_id], [security_privilege_id], [is_allowed], [user_id], [ol_client_id], [is_custom]) SELECT NEWID(), [security_privilege_id], 1, [user_id], 1, NULL FROM [security_privilege] CROSS JOIN [user_table]
 GO
--- The standard reports that 001's pages print by name (report.PrintReport): Note List (the notes list's
--- print, filtered by NOTEID) and Time Card (the time sheet's print; its SPExeCommand takes the
--- employee and week that the page puts in front of its WHERE condition). Their queries live in the master data file.
-INSERT INTO [report] ([report_id], [name], [base_table_name], [sql_query], [SPExeCommand], [flag_system], [IsCustom], [sort_order], [ol_client_id], [output_format]) VALUES ('00000040-0000-0000-0000-000000000000', N'Note List', N'note', N'SELECT CONVERT(nvarchar(36), note.note_id) AS NOTEID, note.create_date AS NOTEDATE, value_lists_values.description AS NOTETYPE, project.project_number AS PROJNO, project.project_name AS PROJNAME, contact.last_name AS CONLAST, contact.first_name AS CONFIRST, user_table.clc_user_name AS CREATEDBY, CONVERT(nvarchar(MAX), note.note_comment) AS NOTE FROM note LEFT JOIN note_project ON note_project.note_id = note.note_id LEFT JOIN project ON project.project_id = note_project.project_id LEFT JOIN note_contact ON note_contact.note_id = note.note_id LEFT JOIN contact ON contact.contact_id = note_contact.contact_id LEFT JOIN user_table ON user_table.user_id = note.created_by_id LEFT JOIN value_lists_values ON value_lists_values.vl_values_id = note.pref_note_type_id', NULL, 1, 0, 40, 1, N'PDF')
+-- The report centre's groups (report categories, each a heading row of the tree) and the reports 001's pages print by
+-- name; each runs the procedure its sql_query names. The Time Card and Project Summary prints of 001 run the SELECT
+-- of SPExeCommand, narrowed by the page (an employee's week, @PROJID).
+INSERT INTO [report_category] ([report_category_id], [name]) VALUES ('00000066-0000-0000-0000-000000000000', N'Time & Expense')
 GO
-INSERT INTO [report] ([report_id], [name], [base_table_name], [sql_query], [SPExeCommand], [flag_system], [IsCustom], [sort_order], [ol_client_id], [output_format]) VALUES ('00000041-0000-0000-0000-000000000000', N'Time Card', N'time_expense', N'SELECT te.slip_date AS SLIPDATE, te.slip_type_id AS SLIPTYPE, ut.clc_user_name AS EMPLOYEE, p.project_number AS PROJNO, p.project_name AS PROJNAME, pp.phase_name AS PHASE, jc.job_code_name AS SERVICETYPE, te.hours AS HOURS, te.bill_rate AS RATE, te.total AS TOTAL, CONVERT(nvarchar(MAX), te.description) AS DESCRIPTION FROM time_expense te LEFT JOIN user_table ut ON ut.user_id = te.user_id LEFT JOIN project p ON p.project_id = te.project_id LEFT JOIN project_phase pp ON pp.project_phase_id = te.phase_id LEFT JOIN project_job_code jc ON jc.project_job_code_id = te.job_code_id WHERE te.slip_type_id = 1', N'SELECT te.slip_date AS SLIPDATE, te.slip_type_id AS SLIPTYPE, ut.clc_user_name AS EMPLOYEE, p.project_number AS PROJNO, p.project_name AS PROJNAME, pp.phase_name AS PHASE, jc.job_code_name AS SERVICETYPE, te.hours AS HOURS, te.bill_rate AS RATE, te.total AS TOTAL, CONVERT(nvarchar(MAX), te.description) AS DESCRIPTION FROM time_expense te LEFT JOIN user_table ut ON ut.user_id = te.user_id LEFT JOIN project p ON p.project_id = te.project_id LEFT JOIN project_phase pp ON pp.project_phase_id = te.phase_id LEFT JOIN project_job_code jc ON jc.project_job_code_id = te.job_code_id WHERE te.slip_type_id = 1', 1, 0, 41, 1, N'PDF')
+INSERT INTO [report_category] ([report_category_id], [name]) VALUES ('0000006A-0000-0000-0000-000000000000', N'Contacts')
+GO
+INSERT INTO [report_category] ([report_category_id], [name]) VALUES ('0000006B-0000-0000-0000-000000000000', N'Projects')
+GO
+INSERT INTO [report_category] ([report_category_id], [name]) VALUES ('0000006C-0000-0000-0000-000000000000', N'Billing')
+GO
+INSERT INTO [report_category] ([report_category_id], [name]) VALUES ('0000006D-0000-0000-0000-000000000000', N'Notes')
+GO
+INSERT INTO [report_category] ([report_category_id], [name]) VALUES ('0000006E-0000-0000-0000-000000000000', N'RFIs')
+GO
+INSERT INTO [report_category] ([report_category_id], [name]) VALUES ('0000006F-0000-0000-0000-000000000000', N'Submittals')
+GO
+INSERT INTO [report_category] ([report_category_id], [name]) VALUES ('00000070-0000-0000-0000-000000000000', N'Drawings')
+GO
+INSERT INTO [report] ([report_id], [name], [flag_system], [IsCustom], [sort_order], [ol_client_id]) VALUES ('00000066-0000-0000-0000-000000000000', N'Time & Expense', 1, 0, 1, 1)
+GO
+INSERT INTO [report] ([report_id], [name], [flag_system], [IsCustom], [sort_order], [ol_client_id]) VALUES ('0000006A-0000-0000-0000-000000000000', N'Contacts', 1, 0, 2, 1)
+GO
+INSERT INTO [report] ([report_id], [name], [flag_system], [IsCustom], [sort_order], [ol_client_id]) VALUES ('0000006B-0000-0000-0000-000000000000', N'Projects', 1, 0, 3, 1)
+GO
+INSERT INTO [report] ([report_id], [name], [flag_system], [IsCustom], [sort_order], [ol_client_id]) VALUES ('0000006C-0000-0000-0000-000000000000', N'Billing', 1, 0, 4, 1)
+GO
+INSERT INTO [report] ([report_id], [name], [flag_system], [IsCustom], [sort_order], [ol_client_id]) VALUES ('0000006D-0000-0000-0000-000000000000', N'Notes', 1, 0, 5, 1)
+GO
+INSERT INTO [report] ([report_id], [name], [flag_system], [IsCustom], [sort_order], [ol_client_id]) VALUES ('0000006E-0000-0000-0000-000000000000', N'RFIs', 1, 0, 6, 1)
+GO
+INSERT INTO [report] ([report_id], [name], [flag_system], [IsCustom], [sort_order], [ol_client_id]) VALUES ('0000006F-0000-0000-0000-000000000000', N'Submittals', 1, 0, 7, 1)
+GO
+INSERT INTO [report] ([report_id], [name], [flag_system], [IsCustom], [sort_order], [ol_client_id]) VALUES ('00000070-0000-0000-0000-000000000000', N'Drawings', 1, 0, 8, 1)
+GO
+INSERT INTO [report] ([report_id], [parent_id], [report_category_id], [name], [base_table_name], [sql_query], [SPExeCommand], [flag_system], [IsCustom], [sort_order], [ol_client_id], [output_format]) VALUES ('00000040-0000-0000-0000-000000000000', '0000006D-0000-0000-0000-000000000000', '0000006D-0000-0000-0000-000000000000', N'Note List', N'note', N'rpt_NoteList', NULL, 1, 0, 1, 1, N'PDF')
+GO
+INSERT INTO [report] ([report_id], [parent_id], [report_category_id], [name], [base_table_name], [sql_query], [SPExeCommand], [flag_system], [IsCustom], [sort_order], [ol_client_id], [output_format]) VALUES ('00000042-0000-0000-0000-000000000000', '0000006D-0000-0000-0000-000000000000', '0000006D-0000-0000-0000-000000000000', N'Note Detail', N'note', N'rpt_NoteList', NULL, 1, 0, 2, 1, N'PDF')
+GO
+INSERT INTO [report] ([report_id], [parent_id], [report_category_id], [name], [base_table_name], [sql_query], [SPExeCommand], [flag_system], [IsCustom], [sort_order], [ol_client_id], [output_format]) VALUES ('00000041-0000-0000-0000-000000000000', '00000066-0000-0000-0000-000000000000', '00000066-0000-0000-0000-000000000000', N'Time Card', N'time_expense', N'rpt_TimeCard', N'SELECT CONVERT(nvarchar(36), te.time_expense_id) AS TEID, te.slip_date AS SLIPDATE, te.slip_type_id AS SLIPTYPE, ut.clc_user_name AS EMPLOYEE, p.project_number AS PROJNO, p.project_name AS PROJNAME, pp.phase_name AS PHASE, jc.job_code_name AS SERVICETYPE, te.hours AS HOURS, te.bill_rate AS RATE, te.total AS TOTAL, CONVERT(nvarchar(MAX), te.description) AS DESCRIPTION FROM time_expense te LEFT JOIN user_table ut ON ut.user_id = te.user_id LEFT JOIN project p ON p.project_id = te.project_id LEFT JOIN project_phase pp ON pp.project_phase_id = te.phase_id LEFT JOIN project_job_code jc ON jc.project_job_code_id = te.job_code_id WHERE te.slip_type_id = 1', 1, 0, 3, 1, N'PDF')
+GO
+INSERT INTO [report] ([report_id], [parent_id], [report_category_id], [name], [base_table_name], [sql_query], [SPExeCommand], [flag_system], [IsCustom], [sort_order], [ol_client_id], [output_format]) VALUES ('00000043-0000-0000-0000-000000000000', '00000066-0000-0000-0000-000000000000', '00000066-0000-0000-0000-000000000000', N'Time Expense List', N'time_expense', N'rpt_TimeExpenseList', NULL, 1, 0, 4, 1, N'PDF')
+GO
+INSERT INTO [report] ([report_id], [parent_id], [report_category_id], [name], [base_table_name], [sql_query], [SPExeCommand], [flag_system], [IsCustom], [sort_order], [ol_client_id], [output_format]) VALUES ('00000044-0000-0000-0000-000000000000', '0000006E-0000-0000-0000-000000000000', '0000006E-0000-0000-0000-000000000000', N'Request for Information (RFI) Log', N'rfi', N'rpt_RFILog', NULL, 1, 0, 5, 1, N'PDF')
+GO
+INSERT INTO [report] ([report_id], [parent_id], [report_category_id], [name], [base_table_name], [sql_query], [SPExeCommand], [flag_system], [IsCustom], [sort_order], [ol_client_id], [output_format]) VALUES ('00000045-0000-0000-0000-000000000000', '0000006F-0000-0000-0000-000000000000', '0000006F-0000-0000-0000-000000000000', N'Submittal List', N'submittal', N'rpt_SubmittalList', NULL, 1, 0, 6, 1, N'PDF')
+GO
+INSERT INTO [report] ([report_id], [parent_id], [report_category_id], [name], [base_table_name], [sql_query], [SPExeCommand], [flag_system], [IsCustom], [sort_order], [ol_client_id], [output_format]) VALUES ('00000046-0000-0000-0000-000000000000', '00000070-0000-0000-0000-000000000000', '00000070-0000-0000-0000-000000000000', N'Drawing Register', N'drawing', N'rpt_DrawingRegister', NULL, 1, 0, 7, 1, N'PDF')
+GO
+INSERT INTO [report] ([report_id], [parent_id], [report_category_id], [name], [base_table_name], [sql_query], [SPExeCommand], [flag_system], [IsCustom], [sort_order], [ol_client_id], [output_format]) VALUES ('00000119-0000-0000-0000-000000000000', '0000006B-0000-0000-0000-000000000000', '0000006B-0000-0000-0000-000000000000', N'Project Summary', N'project', N'rpt_ProjectSummary', N'SELECT CONVERT(nvarchar(36), p.project_id) AS PROJID, p.project_number AS PROJNO, p.project_name AS PROJNAME, c.contact_name AS CLIENT, p.status AS STATUS, pu.clc_user_name AS PRINCIPAL, lu.clc_user_name AS LEADER, (SELECT ISNULL(SUM(i.invoice_amount), 0) FROM invoice i WHERE i.project_id = p.project_id AND i.flag_finalized = 1) AS INVOICED, (SELECT ISNULL(SUM(i.invoice_remaining), 0) FROM invoice i WHERE i.project_id = p.project_id AND i.flag_finalized = 1) AS BALANCE FROM project p LEFT JOIN contact c ON c.contact_id = p.contact_id LEFT JOIN user_table pu ON pu.user_id = p.principle_id LEFT JOIN user_table lu ON lu.user_id = p.project_leader_id WHERE p.project_id = @PROJID', 1, 0, 8, 1, N'PDF')
+GO
+INSERT INTO [report] ([report_id], [parent_id], [report_category_id], [name], [base_table_name], [sql_query], [SPExeCommand], [flag_system], [IsCustom], [sort_order], [ol_client_id], [output_format]) VALUES ('00000047-0000-0000-0000-000000000000', '0000006C-0000-0000-0000-000000000000', '0000006C-0000-0000-0000-000000000000', N'Invoice Statement', N'invoice', N'rpt_InvoiceStatement', NULL, 1, 0, 9, 1, N'PDF')
+GO
+INSERT INTO [report] ([report_id], [parent_id], [report_category_id], [name], [base_table_name], [sql_query], [SPExeCommand], [flag_system], [IsCustom], [sort_order], [ol_client_id], [output_format]) VALUES ('00000048-0000-0000-0000-000000000000', '0000006C-0000-0000-0000-000000000000', '0000006C-0000-0000-0000-000000000000', N'Print Summary', N'invoice', N'rpt_InvoiceStatement', NULL, 1, 0, 10, 1, N'PDF')
+GO
+INSERT INTO [report] ([report_id], [parent_id], [report_category_id], [name], [base_table_name], [sql_query], [SPExeCommand], [flag_system], [IsCustom], [sort_order], [ol_client_id], [output_format]) VALUES ('00000049-0000-0000-0000-000000000000', '0000006C-0000-0000-0000-000000000000', '0000006C-0000-0000-0000-000000000000', N'Invoice Statement by Client', N'invoice', N'rpt_InvoiceStatement', NULL, 1, 0, 11, 1, N'PDF')
+GO
+INSERT INTO [report] ([report_id], [parent_id], [report_category_id], [name], [base_table_name], [sql_query], [SPExeCommand], [flag_system], [IsCustom], [sort_order], [ol_client_id], [output_format]) VALUES ('0000004A-0000-0000-0000-000000000000', '0000006A-0000-0000-0000-000000000000', '0000006A-0000-0000-0000-000000000000', N'Contact List', N'contact', N'rpt_ContactList', NULL, 1, 0, 12, 1, N'PDF')
+GO
+-- Every workgroup has each report, allowed for Administrators; Admin has them allowed, with his saved filters (PDF).
+INSERT INTO [security_group_report] ([security_group_report_id], [report_id], [security_group_id], [is_allowed], [ol_client_id]) SELECT NEWID(), [report_id], [security_group_id], CASE WHEN [security_group_id] = '00000001-0000-0000-0000-000000000000' THEN 1 ELSE 0 END, 1 FROM [report], [security_group] WHERE [report].[parent_id] IS NOT NULL
+GO
+INSERT INTO [user_security_report] ([users_security_report_id], [report_id], [user_id], [is_allowed], [ol_client_id]) SELECT NEWID(), [report_id], 'C1A5E2D4-3B6F-4A87-8D19-6E0F2B4C7A15', 1, 1 FROM [report] WHERE [parent_id] IS NOT NULL
+GO
+INSERT INTO [report_filters] ([report_filters_id], [user_id], [report_id], [report_output]) SELECT NEWID(), 'C1A5E2D4-3B6F-4A87-8D19-6E0F2B4C7A15', [report_id], 'PDF' FROM [report]
 GO
