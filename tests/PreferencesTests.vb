@@ -553,7 +553,9 @@ Public Class PreferencesTests
     ''' <summary>Adds a named workgroup through the report rights frame; returns its id.</summary>
     Private Shared Function AddWorkgroup(user As WebUser, name As String) As String
         user.Get("/Preference/WorkGroupReports.aspx")
-        user.Post(New Dictionary(Of String, String), imageButton:="btnAddRecord")
+        ' the add saves the shown group's reports first: their boxes go as they stand, as a browser sends them
+        Dim ticked = Regex.Matches(user.Html, "<input[^>]*type=""checkbox""[^>]*checked=""checked""[^>]*>").Cast(Of Match).Select(Function(m) Regex.Match(m.Value, "name=""([^""]*)""").Groups(1).Value)
+        user.Post(ticked.ToDictionary(Function(box) box, Function(box) "on"), imageButton:="btnAddRecord")
         Dim row = EmptyTextBox(user.Html, "txtname").Replace("txtname", "")
         user.Post(New Dictionary(Of String, String) From {{row & "txtname", name}, {row & "hdnRowChanged", "RowChanged"}, {"__EVENTTARGET", "lnkSave"}})
         Return Exec("SELECT security_group_id FROM security_group WHERE name = @p0", name).ToString
