@@ -111,7 +111,7 @@ Public Class PreferencesTests
         Dim name = "Group " & Unique()
         Dim user = Admin()
         user.Get("/Preference/WorkGroupSecurity.aspx")
-        user.Post(New Dictionary(Of String, String), imageButton:="btnAddRecord")
+        user.Post(Ticked(user.Html), imageButton:="btnAddRecord")
         Dim row = EmptyTextBox(user.Html, "txtname").Replace("txtname", "")
         user.Post(New Dictionary(Of String, String) From {{row & "txtname", name}, {row & "hdnRowChanged", "RowChanged"}, {"__EVENTTARGET", "lnkSave"}})
         user.Post(New Dictionary(Of String, String) From {{"ddType", SystemCategory}, {"__EVENTTARGET", "ddType"}})
@@ -550,12 +550,18 @@ Public Class PreferencesTests
         Return (report, Exec("SELECT report_category_id FROM report WHERE report_id = @p0", report).ToString)
     End Function
 
+    ''' <summary>
+    ''' The ticked boxes of the page, as a browser posts them: a workgroup frame's add saves the shown
+    ''' group's rights first, and a box left out would take the right from the group and its users (Admin).
+    ''' </summary>
+    Private Shared Function Ticked(html As String) As Dictionary(Of String, String)
+        Return Regex.Matches(html, "<input[^>]*type=""checkbox""[^>]*checked=""checked""[^>]*>").Cast(Of Match).ToDictionary(Function(m) Regex.Match(m.Value, "name=""([^""]*)""").Groups(1).Value, Function(m) "on")
+    End Function
+
     ''' <summary>Adds a named workgroup through the report rights frame; returns its id.</summary>
     Private Shared Function AddWorkgroup(user As WebUser, name As String) As String
         user.Get("/Preference/WorkGroupReports.aspx")
-        ' the add saves the shown group's reports first: their boxes go as they stand, as a browser sends them
-        Dim ticked = Regex.Matches(user.Html, "<input[^>]*type=""checkbox""[^>]*checked=""checked""[^>]*>").Cast(Of Match).Select(Function(m) Regex.Match(m.Value, "name=""([^""]*)""").Groups(1).Value)
-        user.Post(ticked.ToDictionary(Function(box) box, Function(box) "on"), imageButton:="btnAddRecord")
+        user.Post(Ticked(user.Html), imageButton:="btnAddRecord")
         Dim row = EmptyTextBox(user.Html, "txtname").Replace("txtname", "")
         user.Post(New Dictionary(Of String, String) From {{row & "txtname", name}, {row & "hdnRowChanged", "RowChanged"}, {"__EVENTTARGET", "lnkSave"}})
         Return Exec("SELECT security_group_id FROM security_group WHERE name = @p0", name).ToString
