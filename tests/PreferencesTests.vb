@@ -294,7 +294,7 @@ Public Class PreferencesTests
         Try
             For Each file In {"letter.txt", "memo.txt"}
                 ClickNode(user, "tvTemplate", name)
-                Upload(user, "btnUploadDoc", "dlgFileUpload", file)
+                user.PostFile(Fields("btnUploadDoc", "btnUploadDoc"), "dlgFileUpload", file, Text.Encoding.ASCII.GetBytes("text of " & file))
 
                 Assert.Contains(">" & file & "<", user.Html)
                 Assert.Equal(1, CInt(Exec("SELECT COUNT(*) FROM pref_document_template WHERE file_unc_path = @p0", folder & "\" & file)))
@@ -530,18 +530,6 @@ Public Class PreferencesTests
         Dim fields As New Dictionary(Of String, String) From {{row & "txtChartCategory", category}, {"__EVENTTARGET", RowTargets(user.Html, category).Last()}}
         If active Then fields(row & "chkActive") = "on"
         user.Post(fields)
-    End Sub
-
-    ''' <summary>Posts the page back as a browser does when a file is chosen in its file box and the button pressed.</summary>
-    Private Shared Sub Upload(user As WebUser, button As String, fileBox As String, fileName As String)
-        Dim form As New Net.Http.MultipartFormDataContent()
-        For Each m As Match In Regex.Matches(user.Html, "<input type=""hidden"" name=""([^""]*)""[^>]*?(?:value=""([^""]*)"")?\s*/>")
-            form.Add(New Net.Http.StringContent(WebUtility.HtmlDecode(m.Groups(2).Value)), m.Groups(1).Value)
-        Next
-        form.Add(New Net.Http.StringContent(button), button)
-        form.Add(New Net.Http.ByteArrayContent(Text.Encoding.ASCII.GetBytes("text of " & fileName)), fileBox, fileName)
-        Dim client = CType(GetType(WebUser).GetField("_client", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).GetValue(user), Net.Http.HttpClient)
-        user.Html = client.PostAsync(user.Url, form).Result.Content.ReadAsStringAsync().Result
     End Sub
 
     ''' <summary>A report the program ships, and its category.</summary>
