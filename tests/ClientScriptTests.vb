@@ -21,7 +21,7 @@ Public Class ClientScriptTests
         Dim type = Guid.NewGuid()
         Exec("INSERT INTO value_lists_values (vl_values_id, vl_id, description) VALUES (@p0, @p1, @p2)", type, NoteTypes, "Type " & text)
         user.Get("/Project/ProjectLogs.aspx")
-        user.Post(New Dictionary(Of String, String) From {{"txt_date_Entry", Date.Today.ToString("MM/dd/yyyy")}, {"txtType", "Type " & text}, {"HiddenType", type.ToString()}, {"txtDescription", text}}, button:="bt_add")
+        user.Post(Fields("txt_date_Entry", Date.Today.ToString("MM/dd/yyyy"), "txtType", "Type " & text, "HiddenType", type.ToString(), "txtDescription", text), button:="bt_add")
         Return user
     End Function
 
@@ -38,7 +38,7 @@ Public Class ClientScriptTests
         Assert.Contains("return confirm(&#39;Are you sure you want to delete this note?&#39;)", row)
 
         ' OK in the confirm lets the row's delete button post
-        user.Post(New Dictionary(Of String, String), imageButton:=Regex.Match(row, "name=""([^""]*cmd_deleteSlip)""").Groups(1).Value)
+        user.Post(Fields(), imageButton:=Regex.Match(row, "name=""([^""]*cmd_deleteSlip)""").Groups(1).Value)
 
         Assert.Equal("", NoteRow(user.Html, text))
         Assert.Equal(0, CInt(Exec("SELECT COUNT(*) FROM note WHERE note_comment = @p0", text)))
@@ -55,7 +55,7 @@ Public Class ClientScriptTests
         admin.LogIn()
         admin.Get("/Preference/Preference.aspx")
         admin.Get("/Preference/UsersDetails.aspx")
-        admin.Post(New Dictionary(Of String, String) From {{"hdnUserDetails", "User " & logon & "^US^" & logon & "^pw"}}, button:="btnDone")
+        admin.Post(Fields("hdnUserDetails", "User " & logon & "^US^" & logon & "^pw"), button:="btnDone")
         Exec("UPDATE user_table SET is_licensed = 1 WHERE user_logon = @p0", logon)
         Exec("UPDATE user_security_privilege SET is_allowed = 0 WHERE user_id = (SELECT user_id FROM user_table WHERE user_logon = @p0) AND security_privilege_id IN " &
              "(SELECT p.security_privilege_id FROM security_privilege p JOIN security_privilege_category c ON c.security_privilege_category_id = p.security_privilege_category_id WHERE c.name = 'Notes' AND p.code IN ('delete', 'delete_all'))", logon)
@@ -84,7 +84,7 @@ Public Class ClientScriptTests
         user.Get("/Contact/contact_projects.aspx")
 
         ' fp_Delete, after the confirm: the row's project as the "delete" postback's argument
-        user.Post(New Dictionary(Of String, String) From {{"__EVENTTARGET", "delete"}, {"__EVENTARGUMENT", projects(0).ToString()}})
+        user.Post(Fields("__EVENTTARGET", "delete", "__EVENTARGUMENT", projects(0).ToString()))
 
         Dim grid = Regex.Match(user.Html, "id=""gridproject"".*?</table>", RegexOptions.Singleline).Value
         Assert.DoesNotContain(tag & "a", grid)
@@ -105,7 +105,7 @@ Public Class ClientScriptTests
         ' the card it exported into the report centre's ReportExport folder
         Dim week = WebUtility.HtmlDecode(Regex.Match(user.Html, "name=""txtTEWeek"" value=""([^""]*)""").Groups(1).Value)
         Dim employee = Regex.Match(user.Html, "<option selected=""selected"" value=""([^""]*)"">Admin<").Groups(1).Value
-        user.Post(New Dictionary(Of String, String) From {{"txtTEWeek", week}, {"ddEmployee", employee}, {"__EVENTTARGET", "RUNREPORT"}, {"__EVENTARGUMENT", ""}})
+        user.Post(Fields("txtTEWeek", week, "ddEmployee", employee, "__EVENTTARGET", "RUNREPORT", "__EVENTARGUMENT", ""))
 
         Dim card = New DirectoryInfo(Path.Combine(Stack.Root, "002_GalnoRix", "src", "ReportExport")).GetFiles("Time_Card_*").OrderBy(Function(f) f.LastWriteTimeUtc).Last()
         Assert.Contains(text, File.ReadAllText(card.FullName))
