@@ -5,6 +5,7 @@
 </head>
 <body>
 <form id="TimeCard" runat="server">
+  <a href="#" onclick="return displayReport();">Print</a><%-- the time card's print: the page's code runs RUNREPORT posted by displayReport --%>
   <asp:HiddenField ID="hdnBufferState" runat="server" />
   <asp:Label ID="Lbl_Emp" runat="server" />
   <asp:DropDownList ID="ddEmployee" runat="server" AutoPostBack="true" />
