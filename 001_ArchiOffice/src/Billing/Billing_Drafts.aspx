@@ -5,22 +5,22 @@
 <form id="form1" runat="server">
   <asp:ScriptManager runat="server" />
   <asp:Label ID="Label1" runat="server" />
-  <asp:DropDownList ID="ddlprojects" runat="server" />
+  <asp:DropDownList ID="ddlprojects" runat="server" AutoPostBack="true" />
   <asp:Label ID="Label2" runat="server" />
-  <asp:DropDownList ID="ddlclients" runat="server" />
+  <asp:DropDownList ID="ddlclients" runat="server" AutoPostBack="true" />
   <asp:Label ID="Label8" runat="server" />
-  <asp:DropDownList ID="ddlClientCompany" runat="server" />
+  <asp:DropDownList ID="ddlClientCompany" runat="server" AutoPostBack="true" />
   <asp:Label ID="Label4" runat="server" />
-  <asp:DropDownList ID="ddlprincipal" runat="server" />
+  <asp:DropDownList ID="ddlprincipal" runat="server" AutoPostBack="true" />
   <asp:Label ID="Label6" runat="server" />
-  <asp:DropDownList ID="ddProjectLeader" runat="server" />
+  <asp:DropDownList ID="ddProjectLeader" runat="server" AutoPostBack="true" />
   <asp:Label ID="Label7" runat="server" />
-  <asp:DropDownList ID="ddlDepartment" runat="server" />
+  <asp:DropDownList ID="ddlDepartment" runat="server" AutoPostBack="true" />
   <asp:Label ID="Label3" runat="server" />
-  <asp:DropDownList ID="ddlinvmethod" runat="server"><asp:ListItem Value="">All</asp:ListItem><asp:ListItem Value="Hourly Rate">Hourly Rate</asp:ListItem><asp:ListItem Value="Stipulated Sum">Stipulated Sum</asp:ListItem><asp:ListItem Value="Percent of Construction">Percent of Construction</asp:ListItem><asp:ListItem Value="Multiple of DSE/DPE">Multiple of DSE/DPE</asp:ListItem><asp:ListItem Value="Unit Cost">Unit Cost</asp:ListItem></asp:DropDownList>
-  <asp:TextBox ID="startTxt" runat="server" />
+  <asp:DropDownList ID="ddlinvmethod" runat="server" AutoPostBack="true"><asp:ListItem Value="">All</asp:ListItem><asp:ListItem Value="Hourly Rate">Hourly Rate</asp:ListItem><asp:ListItem Value="Stipulated Sum">Stipulated Sum</asp:ListItem><asp:ListItem Value="Percent of Construction">Percent of Construction</asp:ListItem><asp:ListItem Value="Multiple of DSE/DPE">Multiple of DSE/DPE</asp:ListItem><asp:ListItem Value="Unit Cost">Unit Cost</asp:ListItem></asp:DropDownList>
+  <asp:TextBox ID="startTxt" runat="server" AutoPostBack="true" />
   <asp:ImageButton ID="cmdclearfromdate" runat="server" AlternateText="cmdclearfromdate" />
-  <asp:TextBox ID="toTxt" runat="server" />
+  <asp:TextBox ID="toTxt" runat="server" AutoPostBack="true" />
   <asp:ImageButton ID="cmdcleartodate" runat="server" AlternateText="cmdcleartodate" />
   <asp:DropDownList ID="ddlrowsno" runat="server" />
   <asp:LinkButton ID="lnkList" runat="server" Text="lnkList" />

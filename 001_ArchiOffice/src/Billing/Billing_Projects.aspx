@@ -5,26 +5,26 @@
 <form id="form1" runat="server">
   <asp:ScriptManager ID="ScriptManager1" runat="server" />
   <asp:Label ID="Label3" runat="server" />
-  <asp:DropDownList ID="ddlinvmethod" runat="server"><asp:ListItem Value="">All</asp:ListItem><asp:ListItem Value="Hourly Rate">Hourly Rate</asp:ListItem><asp:ListItem Value="Stipulated Sum">Stipulated Sum</asp:ListItem><asp:ListItem Value="Percent of Construction">Percent of Construction</asp:ListItem><asp:ListItem Value="Multiple of DSE/DPE">Multiple of DSE/DPE</asp:ListItem><asp:ListItem Value="Unit Cost">Unit Cost</asp:ListItem></asp:DropDownList>
+  <asp:DropDownList ID="ddlinvmethod" runat="server" AutoPostBack="true"><asp:ListItem Value="">All</asp:ListItem><asp:ListItem Value="Hourly Rate">Hourly Rate</asp:ListItem><asp:ListItem Value="Stipulated Sum">Stipulated Sum</asp:ListItem><asp:ListItem Value="Percent of Construction">Percent of Construction</asp:ListItem><asp:ListItem Value="Multiple of DSE/DPE">Multiple of DSE/DPE</asp:ListItem><asp:ListItem Value="Unit Cost">Unit Cost</asp:ListItem></asp:DropDownList>
   <asp:Label ID="Label5" runat="server" />
-  <asp:DropDownList ID="ddlProjectStatus" runat="server"><asp:ListItem Value="Active">Active</asp:ListItem><asp:ListItem Value="Inactive">Inactive</asp:ListItem><asp:ListItem Value="Awarded">Awarded</asp:ListItem><asp:ListItem Value="Completed">Completed</asp:ListItem></asp:DropDownList>
+  <asp:DropDownList ID="ddlProjectStatus" runat="server" AutoPostBack="true"><asp:ListItem Value="Active">Active</asp:ListItem><asp:ListItem Value="Inactive">Inactive</asp:ListItem><asp:ListItem Value="Awarded">Awarded</asp:ListItem><asp:ListItem Value="Completed">Completed</asp:ListItem></asp:DropDownList>
   <asp:Label ID="Label6" runat="server" />
-  <asp:DropDownList ID="ddlslipStatus" runat="server"><asp:ListItem Value="0">All</asp:ListItem><asp:ListItem Value="1">Unapproved</asp:ListItem><asp:ListItem Value="2">Approved Un-Billed</asp:ListItem><asp:ListItem Value="3">Approved</asp:ListItem><asp:ListItem Value="4">Incomplete</asp:ListItem><asp:ListItem Value="5">On Hold</asp:ListItem></asp:DropDownList>
+  <asp:DropDownList ID="ddlslipStatus" runat="server" AutoPostBack="true"><asp:ListItem Value="0">All</asp:ListItem><asp:ListItem Value="1">Unapproved</asp:ListItem><asp:ListItem Value="2">Approved Un-Billed</asp:ListItem><asp:ListItem Value="3">Approved</asp:ListItem><asp:ListItem Value="4">Incomplete</asp:ListItem><asp:ListItem Value="5">On Hold</asp:ListItem></asp:DropDownList>
   <asp:Label ID="Label10" runat="server" />
-  <asp:DropDownList ID="ddlDepartment" runat="server" />
+  <asp:DropDownList ID="ddlDepartment" runat="server" AutoPostBack="true" />
   <asp:Label ID="Label1" runat="server" />
-  <asp:DropDownList ID="ddlclients" runat="server" />
+  <asp:DropDownList ID="ddlclients" runat="server" AutoPostBack="true" />
   <asp:Label ID="Label7" runat="server" />
-  <asp:DropDownList ID="ddlClientCompany" runat="server" />
+  <asp:DropDownList ID="ddlClientCompany" runat="server" AutoPostBack="true" />
   <asp:Label ID="Label4" runat="server" />
-  <asp:DropDownList ID="ddlleader" runat="server" />
+  <asp:DropDownList ID="ddlleader" runat="server" AutoPostBack="true" />
   <asp:Label ID="Label2" runat="server" />
-  <asp:DropDownList ID="ddlprincipal" runat="server" />
-  <asp:TextBox ID="startTxt" runat="server" />
+  <asp:DropDownList ID="ddlprincipal" runat="server" AutoPostBack="true" />
+  <asp:TextBox ID="startTxt" runat="server" AutoPostBack="true" />
   <asp:ImageButton ID="cmdclearfromdate" runat="server" AlternateText="cmdclearfromdate" />
-  <asp:TextBox ID="toTxt" runat="server" />
+  <asp:TextBox ID="toTxt" runat="server" AutoPostBack="true" />
   <asp:ImageButton ID="cmdcleartodate" runat="server" AlternateText="cmdcleartodate" />
-  <asp:DropDownList ID="ddlrowsno" runat="server"><asp:ListItem Value="25">25</asp:ListItem><asp:ListItem Value="50">50</asp:ListItem><asp:ListItem Value="100">100</asp:ListItem></asp:DropDownList>
+  <asp:DropDownList ID="ddlrowsno" runat="server" AutoPostBack="true"><asp:ListItem Value="25">25</asp:ListItem><asp:ListItem Value="50">50</asp:ListItem><asp:ListItem Value="100">100</asp:ListItem></asp:DropDownList>
   <asp:LinkButton ID="lnkList" runat="server" Text="lnkList" />
   <asp:GridView ID="projectsGrd" runat="server" AutoGenerateColumns="false" AllowPaging="true" AllowSorting="true">
     <Columns>

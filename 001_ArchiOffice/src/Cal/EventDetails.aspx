@@ -10,14 +10,14 @@
 <asp:ImageButton ID="ImageBtnSave" runat="server" AlternateText="ImageBtnSave" />
 <asp:LinkButton ID="lnkSave" runat="server" Text="lnkSave" />
 <asp:Panel ID="PnlContainer" runat="server" />
-<asp:CheckBox ID="chkActiveOnly" runat="server" Text="chkActiveOnly" />
+<asp:CheckBox ID="chkActiveOnly" runat="server" Text="chkActiveOnly" AutoPostBack="true" />
 <asp:HyperLink ID="lblProjectID" runat="server" Text="lblProjectID" />
-<asp:DropDownList ID="DDProjectID" runat="server" />
-<asp:DropDownList ID="ddProjectName" runat="server" />
+<asp:DropDownList ID="DDProjectID" runat="server" AutoPostBack="true" />
+<asp:DropDownList ID="ddProjectName" runat="server" AutoPostBack="true" />
 <asp:Label ID="lblEventID" runat="server" />
 <asp:TextBox ID="txtEventID" runat="server" />
 <asp:Label ID="lblType" runat="server" />
-<asp:DropDownList ID="DDType" runat="server" />
+<asp:DropDownList ID="DDType" runat="server" AutoPostBack="true" />
 <asp:Image ID="imgconflict" runat="server" />
 <asp:Label ID="lblDate" runat="server" />
 <asp:TextBox ID="txtDate" runat="server" />

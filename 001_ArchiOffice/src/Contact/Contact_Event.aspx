@@ -6,12 +6,12 @@
 <asp:ScriptManager runat="server" />
 <div id="Div_Filter" runat="server"></div>
 <asp:Label ID="Label1" runat="server" />
-<asp:TextBox ID="EventFilter_FromDate" runat="server" />
-<asp:TextBox ID="EventFilter_ToDate" runat="server" />
+<asp:TextBox ID="EventFilter_FromDate" runat="server" AutoPostBack="true" />
+<asp:TextBox ID="EventFilter_ToDate" runat="server" AutoPostBack="true" />
 <asp:ImageButton ID="clr_filter" runat="server" AlternateText="clr_filter" />
-<asp:DropDownList ID="dd_Events_projectfilter" runat="server" />
-<asp:DropDownList ID="dd_Assigned" runat="server" />
-<asp:DropDownList ID="dd_typefilter" runat="server" />
+<asp:DropDownList ID="dd_Events_projectfilter" runat="server" AutoPostBack="true" />
+<asp:DropDownList ID="dd_Assigned" runat="server" AutoPostBack="true" />
+<asp:DropDownList ID="dd_typefilter" runat="server" AutoPostBack="true" />
 <asp:LinkButton ID="lnk_New" runat="server" Text="lnk_New" />
 <asp:LinkButton ID="lnk_list" runat="server" Text="lnk_list" />
 <asp:TextBox ID="date_Entry" runat="server" />

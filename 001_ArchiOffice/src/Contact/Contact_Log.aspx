@@ -6,16 +6,16 @@
 <div id="div_grid_notes" runat="server"></div>
 <div id="Div_Notes_filter" runat="server"></div>
 <asp:Label ID="Label1" runat="server" />
-<asp:TextBox ID="datefrom_notesflter" runat="server" />
+<asp:TextBox ID="datefrom_notesflter" runat="server" AutoPostBack="true" />
 <asp:Label ID="Label2" runat="server" />
-<asp:TextBox ID="dateTo_Notesfilter" runat="server" />
+<asp:TextBox ID="dateTo_Notesfilter" runat="server" AutoPostBack="true" />
 <asp:ImageButton ID="clr_filter" runat="server" AlternateText="clr_filter" />
 <asp:Label ID="Label3" runat="server" />
-<asp:DropDownList ID="dd_byfilter_notes" runat="server" />
+<asp:DropDownList ID="dd_byfilter_notes" runat="server" AutoPostBack="true" />
 <asp:Label ID="Label4" runat="server" />
-<asp:DropDownList ID="dd_projectfilter_notes" runat="server" />
+<asp:DropDownList ID="dd_projectfilter_notes" runat="server" AutoPostBack="true" />
 <asp:Label ID="Label5" runat="server" />
-<asp:DropDownList ID="dd_typefilter_notes" runat="server" />
+<asp:DropDownList ID="dd_typefilter_notes" runat="server" AutoPostBack="true" />
 <asp:Label ID="lblDate" runat="server" />
 <asp:TextBox ID="date_notes" runat="server" />
 <asp:Label ID="Label6" runat="server" />
@@ -42,16 +42,16 @@
 <div id="div_grid_submittals" runat="server"></div>
 <div id="Div_submittals_filter" runat="server"></div>
 <asp:Label ID="Label13" runat="server" />
-<asp:TextBox ID="dateFrom_filter_sub" runat="server" />
+<asp:TextBox ID="dateFrom_filter_sub" runat="server" AutoPostBack="true" />
 <asp:Label ID="Label14" runat="server" />
-<asp:TextBox ID="dateto_filter_sub" runat="server" />
+<asp:TextBox ID="dateto_filter_sub" runat="server" AutoPostBack="true" />
 <asp:ImageButton ID="clr_filter_submittals" runat="server" AlternateText="clr_filter_submittals" />
 <asp:Label ID="Label15" runat="server" />
-<asp:DropDownList ID="dd_project_filter_sub" runat="server" />
+<asp:DropDownList ID="dd_project_filter_sub" runat="server" AutoPostBack="true" />
 <asp:Label ID="Label16" runat="server" />
-<asp:DropDownList ID="dd_Status_filter_sub" runat="server" />
+<asp:DropDownList ID="dd_Status_filter_sub" runat="server" AutoPostBack="true" />
 <asp:Label ID="Label17" runat="server" />
-<asp:DropDownList ID="dd_type_filter_sub" runat="server" />
+<asp:DropDownList ID="dd_type_filter_sub" runat="server" AutoPostBack="true" />
 <asp:GridView ID="grid_Submittals" runat="server" AutoGenerateColumns="false" AllowPaging="true">
 <Columns>
 <asp:BoundField DataField="submittal_id" HeaderText="Submittal" />
@@ -71,16 +71,16 @@
 <div id="div_grid_drawings" runat="server"></div>
 <div id="Div_drawing_filter" runat="server"></div>
 <asp:Label ID="Label18" runat="server" />
-<asp:TextBox ID="datefrom_filter_drawing" runat="server" />
+<asp:TextBox ID="datefrom_filter_drawing" runat="server" AutoPostBack="true" />
 <asp:Label ID="Label19" runat="server" />
-<asp:TextBox ID="dateto_filter_drawing" runat="server" />
+<asp:TextBox ID="dateto_filter_drawing" runat="server" AutoPostBack="true" />
 <asp:ImageButton ID="clr_filter_drawing" runat="server" AlternateText="clr_filter_drawing" />
 <asp:Label ID="Label20" runat="server" />
-<asp:DropDownList ID="dd_by_filter_drawing" runat="server" />
+<asp:DropDownList ID="dd_by_filter_drawing" runat="server" AutoPostBack="true" />
 <asp:Label ID="Label21" runat="server" />
-<asp:DropDownList ID="dd_project_filter_drawing" runat="server" />
+<asp:DropDownList ID="dd_project_filter_drawing" runat="server" AutoPostBack="true" />
 <asp:Label ID="Label22" runat="server" />
-<asp:DropDownList ID="dd_Status_filter_drawing" runat="server" />
+<asp:DropDownList ID="dd_Status_filter_drawing" runat="server" AutoPostBack="true" />
 <asp:GridView ID="grid_Drawings" runat="server" AutoGenerateColumns="false" AllowPaging="true">
 <Columns>
 <asp:BoundField DataField="drawing_id" HeaderText="Drawing" />
@@ -99,13 +99,13 @@
 <div id="div_grid_RFI" runat="server"></div>
 <div id="Div_RFI_filter" runat="server"></div>
 <asp:Label ID="Label23" runat="server" />
-<asp:TextBox ID="datefrom_filter_RFI" runat="server" />
+<asp:TextBox ID="datefrom_filter_RFI" runat="server" AutoPostBack="true" />
 <asp:Label ID="Label24" runat="server" />
-<asp:TextBox ID="dateto_filter_RFI" runat="server" />
+<asp:TextBox ID="dateto_filter_RFI" runat="server" AutoPostBack="true" />
 <asp:ImageButton ID="clr_filter_RFI" runat="server" AlternateText="clr_filter_RFI" />
 <asp:Label ID="Label25" runat="server" />
-<asp:DropDownList ID="dd_project_filter_RFI" runat="server" />
-<asp:DropDownList ID="ddlRfiStatus" runat="server" />
+<asp:DropDownList ID="dd_project_filter_RFI" runat="server" AutoPostBack="true" />
+<asp:DropDownList ID="ddlRfiStatus" runat="server" AutoPostBack="true" />
 <asp:GridView ID="grid_RFI" runat="server" AutoGenerateColumns="false" AllowPaging="true">
 <Columns>
 <asp:BoundField DataField="rfi_id" HeaderText="RFI" />

@@ -5,12 +5,12 @@
 <form id="form1" runat="server">
 <div id="Div_Notes_filter" runat="server"></div>
 <asp:Label ID="Label1" runat="server" />
-<asp:TextBox ID="TransFilter_FromDate" runat="server" />
+<asp:TextBox ID="TransFilter_FromDate" runat="server" AutoPostBack="true" />
 <asp:Label ID="Label2" runat="server" />
-<asp:TextBox ID="TransFilter_ToDate" runat="server" />
+<asp:TextBox ID="TransFilter_ToDate" runat="server" AutoPostBack="true" />
 <asp:ImageButton ID="clr_filter" runat="server" AlternateText="clr_filter" />
 <asp:Label ID="Label3" runat="server" />
-<asp:DropDownList ID="dd_Transaction_projectfilter" runat="server" />
+<asp:DropDownList ID="dd_Transaction_projectfilter" runat="server" AutoPostBack="true" />
 <asp:LinkButton ID="lnkList" runat="server" Text="lnkList" />
 <asp:DataGrid ID="grid_Transaction" runat="server" AutoGenerateColumns="false">
 <Columns>

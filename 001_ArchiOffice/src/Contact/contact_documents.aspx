@@ -5,11 +5,11 @@
 <form id="form1" runat="server">
 <asp:Panel ID="pnlactionstrip" runat="server" />
 <asp:Label ID="lblNamedocumenttype0" runat="server" />
-<asp:DropDownList ID="DDType" runat="server" />
+<asp:DropDownList ID="DDType" runat="server" AutoPostBack="true" />
 <asp:Label ID="lblNameproj" runat="server" />
-<asp:DropDownList ID="DDproj" runat="server" />
+<asp:DropDownList ID="DDproj" runat="server" AutoPostBack="true" />
 <asp:Label ID="lblNamecreatedby" runat="server" />
-<asp:DropDownList ID="ddcreatedby" runat="server" />
+<asp:DropDownList ID="ddcreatedby" runat="server" AutoPostBack="true" />
 <asp:DataGrid ID="gridDocument" runat="server" AutoGenerateColumns="false">
 <Columns>
 <asp:BoundColumn DataField="document_id" />

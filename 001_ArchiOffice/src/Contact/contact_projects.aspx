@@ -5,12 +5,12 @@
 <form id="form1" runat="server">
 <asp:ScriptManager runat="server" />
 <asp:Label ID="lbl_category" runat="server" />
-<asp:DropDownList ID="DDcategory" runat="server" />
+<asp:DropDownList ID="DDcategory" runat="server" AutoPostBack="true" />
 <asp:Label ID="lbl_projstatus" runat="server" />
-<asp:DropDownList ID="DDproj_status" runat="server" />
+<asp:DropDownList ID="DDproj_status" runat="server" AutoPostBack="true" />
 <asp:Label ID="lbl_proj" runat="server" />
-<asp:DropDownList ID="ddprjno" runat="server" />
-<asp:DropDownList ID="ddprjname" runat="server" />
+<asp:DropDownList ID="ddprjno" runat="server" AutoPostBack="true" />
+<asp:DropDownList ID="ddprjname" runat="server" AutoPostBack="true" />
 <asp:LinkButton ID="lnknew" runat="server" Text="lnknew" />
 <asp:LinkButton ID="cmd_addProject" runat="server" Text="cmd_addProject" />
 <asp:LinkButton ID="lnkcmd_mylist" runat="server" Text="lnkcmd_mylist" />

@@ -42,7 +42,7 @@
   <div id="divInfoContacts" runat="server">No contacts</div>
 
   <h3 id="Label2" runat="server">Appointments and Milestones</h3>
-  <asp:TextBox ID="txt_AandM" runat="server" />
+  <asp:TextBox ID="txt_AandM" runat="server" AutoPostBack="true" />
   <asp:CheckBox ID="chkbxActiveProjectsOnly" runat="server" Text="Active projects only" />
   <div id="Div12" runat="server"></div>
   <asp:LinkButton ID="lnk_NewAppointment" runat="server" Text="New" />
@@ -54,7 +54,7 @@
   <asp:Label ID="lblTotalEventsDisplay" runat="server" />
 
   <h3 id="lblcurrentform" runat="server">Time and Expense</h3>
-  <asp:TextBox ID="txt_TEDate" runat="server" />
+  <asp:TextBox ID="txt_TEDate" runat="server" AutoPostBack="true" />
   <asp:LinkButton ID="lnk_NewTE" runat="server" Text="New" />
   <asp:LinkButton ID="lnk_ListTE" runat="server" Text="List" />
   <asp:LinkButton ID="lnk_FindTE" runat="server" Text="Find" />
@@ -72,7 +72,7 @@
   <div id="divInfoProjects" runat="server">No projects</div>
 
   <h3 id="Label1" runat="server">To Do</h3>
-  <asp:TextBox ID="txt_TodoDate" runat="server" />
+  <asp:TextBox ID="txt_TodoDate" runat="server" AutoPostBack="true" />
   <asp:CheckBox ID="chkbxActiveProjectsOnly_ToDoList" runat="server" Text="Active projects only" />
   <div id="Div8" runat="server"></div>
   <asp:LinkButton ID="lnk_NewToDo" runat="server" Text="New" />

@@ -48,7 +48,7 @@
   <asp:LinkButton ID="lnkGotoContact" runat="server" Text="lnkGotoContact" />
   <asp:LinkButton ID="cmdSave" runat="server" Text="cmdSave" />
   <asp:UpdatePanel ID="UpdatePanelUserDetails" runat="server"><ContentTemplate></ContentTemplate></asp:UpdatePanel>
-  <asp:DropDownList ID="ddType" runat="server" />
+  <asp:DropDownList ID="ddType" runat="server" AutoPostBack="true" />
   <asp:Label ID="lblNameSecondary" runat="server" />
   <asp:TextBox ID="txt_salutation" runat="server" />
   <asp:TextBox ID="txt_firstname" runat="server" />

@@ -11,7 +11,7 @@
   <asp:Label ID="Label9" runat="server" />
   <asp:TextBox ID="txtTask" runat="server" />
   <asp:LinkButton ID="lnkToDo" runat="server" Text="lnkToDo" />
-  <asp:CheckBox ID="chkbox" runat="server" />
+  <asp:CheckBox ID="chkbox" runat="server" AutoPostBack="true" />
   <asp:Label ID="Label10" runat="server" />
   <asp:Label ID="Label11" runat="server" />
   <asp:TextBox ID="txtProject" runat="server" />

@@ -6,10 +6,10 @@
 <body>
 <form id="form1" runat="server">
   <asp:Label ID="lblPhase" runat="server" />
-  <asp:DropDownList ID="cmbType" runat="server" />
-  <asp:DropDownList ID="cmbResp" runat="server" />
+  <asp:DropDownList ID="cmbType" runat="server" AutoPostBack="true" />
+  <asp:DropDownList ID="cmbResp" runat="server" AutoPostBack="true" />
   <asp:Label ID="Label1" runat="server" />
-  <asp:DropDownList ID="cmbStatus" runat="server" />
+  <asp:DropDownList ID="cmbStatus" runat="server" AutoPostBack="true" />
   <asp:LinkButton ID="lnkSave" runat="server" Text="lnkSave" />
   <asp:LinkButton ID="lnkMain" runat="server" Text="lnkMain" />
   <asp:LinkButton ID="lnkSub" runat="server" Text="lnkSub" />

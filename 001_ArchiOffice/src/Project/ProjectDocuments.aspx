@@ -5,7 +5,7 @@
 <form id="form1" runat="server">
   <asp:ScriptManager runat="server" /><%-- without one, Mono drops what ScriptManager.RegisterStartupScript registers --%>
   <asp:Image ID="imgDocColorInfo" runat="server" />
-  <asp:DropDownList ID="ddrowsel" runat="server"><asp:ListItem>15</asp:ListItem><asp:ListItem>25</asp:ListItem><asp:ListItem>50</asp:ListItem></asp:DropDownList>
+  <asp:DropDownList ID="ddrowsel" runat="server" AutoPostBack="true"><asp:ListItem>15</asp:ListItem><asp:ListItem>25</asp:ListItem><asp:ListItem>50</asp:ListItem></asp:DropDownList>
   <asp:LinkButton ID="lnkSaveNode" runat="server" Text="lnkSaveNode" />
   <asp:LinkButton ID="lnkSaveAll" runat="server" Text="lnkSaveAll" />
   <asp:LinkButton ID="lnkbtnDeleteDocTemplate" runat="server" Text="lnkbtnDeleteDocTemplate" />
@@ -18,12 +18,12 @@
   <asp:Label ID="lblUnsavedNode" runat="server" />
   <asp:TreeView ID="tvDocuments" runat="server" />
   <asp:TextBox ID="txtTitle" runat="server" />
-  <asp:CheckBox ID="chkUseFilter" runat="server" />
+  <asp:CheckBox ID="chkUseFilter" runat="server" AutoPostBack="true" />
   <asp:Label ID="Label12" runat="server" />
   <asp:Label ID="Label8" runat="server" />
-  <asp:CheckBox ID="chkShowAll" runat="server" />
+  <asp:CheckBox ID="chkShowAll" runat="server" AutoPostBack="true" />
   <asp:Label ID="Label14" runat="server" />
-  <asp:DropDownList ID="ddlTypeFilter" runat="server" />
+  <asp:DropDownList ID="ddlTypeFilter" runat="server" AutoPostBack="true" />
   <asp:ImageButton ID="cmdFind" runat="server" AlternateText="cmdFind" />
   <asp:Label ID="Label15" runat="server" />
   <asp:TextBox ID="txtContains" runat="server" />

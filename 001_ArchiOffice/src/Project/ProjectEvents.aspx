@@ -5,15 +5,15 @@
 <form id="form1" runat="server">
   <asp:ScriptManager runat="server" /><%-- without one, Mono drops what ScriptManager.RegisterStartupScript registers --%>
   <asp:Label ID="Label4" runat="server" />
-  <asp:DropDownList ID="ddl_FilterAssignedUser" runat="server" />
+  <asp:DropDownList ID="ddl_FilterAssignedUser" runat="server" AutoPostBack="true" />
   <asp:Label ID="Label5" runat="server" />
-  <asp:DropDownList ID="dd_typefilter" runat="server" />
+  <asp:DropDownList ID="dd_typefilter" runat="server" AutoPostBack="true" />
   <asp:Label ID="Label14" runat="server" />
-  <asp:DropDownList ID="ddl_FilterAssignedContact" runat="server" />
+  <asp:DropDownList ID="ddl_FilterAssignedContact" runat="server" AutoPostBack="true" />
   <asp:Label ID="Label13" runat="server" />
-  <asp:DropDownList ID="dd_Statusfilter" runat="server" />
-  <asp:TextBox ID="EventFilter_FromDate" runat="server" />
-  <asp:TextBox ID="EventFilter_ToDate" runat="server" />
+  <asp:DropDownList ID="dd_Statusfilter" runat="server" AutoPostBack="true" />
+  <asp:TextBox ID="EventFilter_FromDate" runat="server" AutoPostBack="true" />
+  <asp:TextBox ID="EventFilter_ToDate" runat="server" AutoPostBack="true" />
   <asp:ImageButton ID="cmdclearDates" runat="server" AlternateText="cmdclearDates" />
   <asp:DropDownList ID="ddlrowsno" runat="server" AutoPostBack="true"><asp:ListItem>25</asp:ListItem><asp:ListItem>50</asp:ListItem><asp:ListItem>100</asp:ListItem></asp:DropDownList>
   <asp:LinkButton ID="lnknew" runat="server" Text="lnknew" />

@@ -27,8 +27,8 @@
   <asp:Label ID="lblNetBillPlusMarkup" runat="server" />
   <asp:TextBox ID="txtNetBillPlusMarkup" runat="server" />
   <asp:Label ID="viewType" runat="server" />
-  <asp:RadioButton ID="radioAccured" runat="server" GroupName="viewType" />
-  <asp:RadioButton ID="radioCash" runat="server" GroupName="viewType" />
+  <asp:RadioButton ID="radioAccured" runat="server" GroupName="viewType" AutoPostBack="true" />
+  <asp:RadioButton ID="radioCash" runat="server" GroupName="viewType" AutoPostBack="true" />
   <asp:Label ID="lblTotalAccuredProfit" runat="server" />
   <asp:TextBox ID="txtTotalAccuredProfit" runat="server" />
   <asp:Label ID="lblProfitability" runat="server" />

@@ -13,10 +13,10 @@
   <asp:Label ID="lblFrom" runat="server" />
   <asp:TextBox ID="txtLogFrom" runat="server" />
   <asp:Label ID="lblTo" runat="server" />
-  <asp:TextBox ID="txtLogTo" runat="server" />
+  <asp:TextBox ID="txtLogTo" runat="server" AutoPostBack="true" />
   <asp:ImageButton ID="cmdCleardates" runat="server" AlternateText="cmdCleardates" />
   <asp:DropDownList ID="ddlCreatedBy" runat="server" />
-  <asp:DropDownList ID="ddlLogType" runat="server" />
+  <asp:DropDownList ID="ddlLogType" runat="server" AutoPostBack="true" />
   <asp:Label ID="Label6" runat="server" />
   <asp:Label ID="Label7" runat="server" />
   <asp:Label ID="Label9" runat="server" />
@@ -48,10 +48,10 @@
   <asp:Label ID="Label1" runat="server" />
   <asp:TextBox ID="txtFilterSubmittalFrom" runat="server" />
   <asp:Label ID="Label2" runat="server" />
-  <asp:TextBox ID="txtFilterSubmittalTo" runat="server" />
+  <asp:TextBox ID="txtFilterSubmittalTo" runat="server" AutoPostBack="true" />
   <asp:ImageButton ID="imgFilterSubmittalDate" runat="server" AlternateText="imgFilterSubmittalDate" />
-  <asp:DropDownList ID="ddlFilterSubmittalType" runat="server" />
-  <asp:DropDownList ID="ddlFilterSubmittalStatus" runat="server" />
+  <asp:DropDownList ID="ddlFilterSubmittalType" runat="server" AutoPostBack="true" />
+  <asp:DropDownList ID="ddlFilterSubmittalStatus" runat="server" AutoPostBack="true" />
   <asp:DataGrid ID="gridsubmitals" runat="server" AutoGenerateColumns="false" AllowPaging="true" AllowSorting="true">
   <Columns>
   <asp:BoundColumn DataField="submittal_id" HeaderText="Submittal" />
@@ -75,10 +75,10 @@
   <asp:Label ID="Label3" runat="server" />
   <asp:TextBox ID="txtFilterDrawingFrom" runat="server" />
   <asp:Label ID="Label4" runat="server" />
-  <asp:TextBox ID="txtFilterDrawingTo" runat="server" />
+  <asp:TextBox ID="txtFilterDrawingTo" runat="server" AutoPostBack="true" />
   <asp:ImageButton ID="imgFilterDrawingDates" runat="server" AlternateText="imgFilterDrawingDates" />
-  <asp:DropDownList ID="ddlDrawingStatus" runat="server" />
-  <asp:DropDownList ID="ddlDrwingBy" runat="server" />
+  <asp:DropDownList ID="ddlDrawingStatus" runat="server" AutoPostBack="true" />
+  <asp:DropDownList ID="ddlDrwingBy" runat="server" AutoPostBack="true" />
   <asp:Label ID="lbldrawingno" runat="server" />
   <asp:Label ID="lbltitle" runat="server" />
   <asp:Label ID="lbllatestrev" runat="server" />
@@ -108,9 +108,9 @@
   <asp:Label ID="Label5" runat="server" />
   <asp:TextBox ID="txtFilterRFIFrom" runat="server" />
   <asp:Label ID="Label8" runat="server" />
-  <asp:TextBox ID="txtFilterRFITo" runat="server" />
+  <asp:TextBox ID="txtFilterRFITo" runat="server" AutoPostBack="true" />
   <asp:ImageButton ID="imgFilterRfiDate" runat="server" AlternateText="imgFilterRfiDate" />
-  <asp:DropDownList ID="ddlRfiStatus" runat="server" />
+  <asp:DropDownList ID="ddlRfiStatus" runat="server" AutoPostBack="true" />
   <asp:DataGrid ID="gridRFI" runat="server" AutoGenerateColumns="false" AllowPaging="true" AllowSorting="true">
   <Columns>
   <asp:BoundColumn DataField="rfi_id" HeaderText="RFI" />

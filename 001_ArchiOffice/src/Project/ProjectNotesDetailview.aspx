@@ -15,9 +15,9 @@
   <uc:DateTimeRangeSelector ID="drNotes" runat="server" />
   <asp:ImageButton ID="clr_filter" runat="server" AlternateText="clr_filter" />
   <asp:Label ID="Label10" runat="server" />
-  <asp:DropDownList ID="ddlfilterCreatedBy" runat="server" />
+  <asp:DropDownList ID="ddlfilterCreatedBy" runat="server" AutoPostBack="true" />
   <asp:Label ID="Label11" runat="server" />
-  <asp:DropDownList ID="ddlfilterType" runat="server" />
+  <asp:DropDownList ID="ddlfilterType" runat="server" AutoPostBack="true" />
   <asp:DataGrid ID="gridNotes" runat="server" AutoGenerateColumns="false">
   <Columns>
   <asp:BoundColumn DataField="note_id" HeaderText="Note" />

@@ -18,7 +18,7 @@
   <asp:Button ID="donBtn" runat="server" Text="donBtn" />
   <asp:Label ID="Label1" runat="server" />
   <asp:Label ID="Label8" runat="server" />
-  <asp:DropDownList ID="ddlRfiStatus" runat="server" />
+  <asp:DropDownList ID="ddlRfiStatus" runat="server" AutoPostBack="true" />
   <asp:DataGrid ID="gridContact" runat="server" AutoGenerateColumns="false">
   <Columns>
   <asp:BoundColumn DataField="rfi_contact_id" HeaderText="Link" />

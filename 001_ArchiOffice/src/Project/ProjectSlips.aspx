@@ -8,7 +8,7 @@
   <asp:Label ID="lblSlipType" runat="server" />
   <asp:RadioButton ID="radTime" runat="server" GroupName="slipType" />
   <asp:RadioButton ID="radExpense" runat="server" GroupName="slipType" />
-  <asp:CheckBox ID="chkSlipRequireApproval" runat="server" />
+  <asp:CheckBox ID="chkSlipRequireApproval" runat="server" AutoPostBack="true" />
   <asp:LinkButton ID="lnknew" runat="server" Text="lnknew" />
   <asp:GridView ID="gridEmployee" runat="server" AutoGenerateColumns="false">
     <Columns>

@@ -8,13 +8,13 @@
   <asp:Label ID="lbldisplayEmpName" runat="server" />
   <asp:Label ID="lbldisplayPhaseName" runat="server" />
   <div id="spanView" runat="server"></div>
-  <asp:RadioButton ID="radBasic" runat="server" GroupName="view" />
-  <asp:RadioButton ID="radAdditional" runat="server" GroupName="view" />
-  <asp:RadioButton ID="radBoth" runat="server" GroupName="view" />
+  <asp:RadioButton ID="radBasic" runat="server" GroupName="view" AutoPostBack="true" />
+  <asp:RadioButton ID="radAdditional" runat="server" GroupName="view" AutoPostBack="true" />
+  <asp:RadioButton ID="radBoth" runat="server" GroupName="view" AutoPostBack="true" />
   <asp:DropDownList ID="ddlrowsno" runat="server" AutoPostBack="true"><asp:ListItem>25</asp:ListItem><asp:ListItem>50</asp:ListItem><asp:ListItem>100</asp:ListItem></asp:DropDownList>
   <uc:DateTimeRangeSelector ID="drsslip_date" runat="server" />
-  <asp:DropDownList ID="ddInvStatus" runat="server" />
-  <asp:DropDownList ID="ddlStatus" runat="server" />
+  <asp:DropDownList ID="ddInvStatus" runat="server" AutoPostBack="true" />
+  <asp:DropDownList ID="ddlStatus" runat="server" AutoPostBack="true" />
   <asp:DataGrid ID="gridDetails" runat="server" AutoGenerateColumns="false" OnItemDataBound="SlipTimeFooterTotals">
     <Columns>
       <asp:BoundColumn DataField="time_expense_id" />

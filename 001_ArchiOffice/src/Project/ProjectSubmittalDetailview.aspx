@@ -57,7 +57,7 @@
   <asp:Label ID="Label8" runat="server" />
   <asp:DropDownList ID="ddlType" runat="server" />
   <asp:Label ID="Label9" runat="server" />
-  <asp:DropDownList ID="ddlStatus" runat="server" />
+  <asp:DropDownList ID="ddlStatus" runat="server" AutoPostBack="true" />
   <asp:Label ID="Label17" runat="server" />
   <asp:DropDownList ID="ddlSubmittedby" runat="server" />
   <asp:LinkButton ID="lnkreceived" runat="server" Text="lnkreceived" />
