@@ -15,7 +15,7 @@ Public Class AutoPostBackTests
         Dim tag = Net.WebUtility.HtmlDecode(Regex.Match(user.Html, "<select[^>]*name=""" & list & """[^>]*>").Value)
         Dim target = Regex.Match(tag, "__doPostBack\(\\'([^\\]*)\\'").Groups(1).Value
         If target = "" Then Return
-        user.Post(New Dictionary(Of String, String) From {{list, value}, {"__EVENTTARGET", target}, {"__EVENTARGUMENT", ""}})
+        user.Post(Fields(list, value, "__EVENTTARGET", target, "__EVENTARGUMENT", ""))
     End Sub
 
     Private Shared Function NewContact(name As String) As Guid
@@ -30,11 +30,14 @@ Public Class AutoPostBackTests
         Return id
     End Function
 
-    ''' <summary>A client and its project with a draft invoice dated today; returns the client's id.</summary>
+    ''' <summary>
+    ''' A client and its project with a draft invoice dated 20 years back (the list shows the newest
+    ''' drafts first, ten a page: other tests' drafts of today stay on its first page); returns the client's id.
+    ''' </summary>
     Private Shared Function ClientWithDraft(number As String) As Guid
         Dim client = NewContact("Client " & number)
         Exec("INSERT INTO invoice (invoice_id, project_id, contact_id, invoice_date, invoice_amount, invoice_method, flag_draft, ol_client_id) VALUES (@p0, @p1, @p2, @p3, 100, 'Hourly Rate', 1, 1)",
-             Guid.NewGuid(), NewProject(number, client), client, Date.Today)
+             Guid.NewGuid(), NewProject(number, client), client, Date.Today.AddYears(-20))
         Return client
     End Function
 
