@@ -56,11 +56,25 @@ INSERT INTO [pref_project_types] ([pref_project_types_id], [description], [ol_cl
 GO
 INSERT INTO [pref_project_types] ([pref_project_types_id], [description], [ol_client_id]) VALUES ('00000002-0000-0000-0000-000000000000', N'RFP', 1)
 GO
-INSERT INTO [pref_document_type] ([pref_document_type_id], [ext_type]) VALUES ('00000008-0000-0000-0000-000000000000', NULL)
+-- The document types: the folder type the code names by id and by the name Folder, EMail (mails and the documents
+-- tab's e-mail filter), Image (photos and thumbnails), and one for the other files the code tells apart (report
+-- exports, downloads). gf_GetDocType finds a file's type by its extension in ext_pc / ext_mac; the pages show
+-- clc_image_scaled as its icon (under AO_Images, as the code's own icon paths).
+INSERT INTO [pref_document_type] ([pref_document_type_id], [ext_type], [ext_pc], [ext_mac], [clc_image_scaled]) VALUES ('00000016-0000-0000-0000-000000000000', N'Folder', NULL, NULL, N'../AO_Images/Folder.gif')
 GO
-INSERT INTO [pref_document_type] ([pref_document_type_id], [ext_type]) VALUES ('00000016-0000-0000-0000-000000000000', N'folder')
+INSERT INTO [pref_document_type] ([pref_document_type_id], [ext_type], [ext_pc], [ext_mac], [clc_image_scaled]) VALUES ('D0C57E00-0000-4000-8000-000000000001', N'EMail', N'eml', N'eml', N'../AO_Images/EMail.jpg')
 GO
-INSERT INTO [pref_document_type] ([pref_document_type_id], [ext_type]) VALUES ('00000017-0000-0000-0000-000000000000', NULL)
+INSERT INTO [pref_document_type] ([pref_document_type_id], [ext_type], [ext_pc], [ext_mac], [clc_image_scaled]) VALUES ('D0C57E00-0000-4000-8000-000000000002', N'Image', N'png jpg jpeg bmp gif tif tiff psd', N'png jpg jpeg bmp gif tif tiff psd', N'../AO_Images/Image.gif')
+GO
+INSERT INTO [pref_document_type] ([pref_document_type_id], [ext_type], [ext_pc], [ext_mac], [clc_image_scaled]) VALUES ('D0C57E00-0000-4000-8000-000000000003', N'PDF', N'pdf', N'pdf', N'../AO_Images/PDF.gif')
+GO
+INSERT INTO [pref_document_type] ([pref_document_type_id], [ext_type], [ext_pc], [ext_mac], [clc_image_scaled]) VALUES ('D0C57E00-0000-4000-8000-000000000004', N'Word', N'doc rtf', N'doc rtf', N'../AO_Images/Word.gif')
+GO
+INSERT INTO [pref_document_type] ([pref_document_type_id], [ext_type], [ext_pc], [ext_mac], [clc_image_scaled]) VALUES ('D0C57E00-0000-4000-8000-000000000005', N'Excel', N'xls csv', N'xls csv', N'../AO_Images/Excel.gif')
+GO
+INSERT INTO [pref_document_type] ([pref_document_type_id], [ext_type], [ext_pc], [ext_mac], [clc_image_scaled]) VALUES ('D0C57E00-0000-4000-8000-000000000006', N'Text', N'txt', N'txt', N'../AO_Images/Text.gif')
+GO
+INSERT INTO [pref_document_type] ([pref_document_type_id], [ext_type], [ext_pc], [ext_mac], [clc_image_scaled]) VALUES ('D0C57E00-0000-4000-8000-000000000007', N'HTML', N'htm html', N'htm html', N'../AO_Images/HTML.gif')
 GO
 INSERT INTO [pref_communication_types] ([communication_type_id], [description], [system_type_id], [is_system_type], [addflag], [ol_client_id], [sort_order]) VALUES ('00000002-0000-0000-0000-000000000000', N'E-mail', 2, 1, 1, 1, 1)
 GO
