@@ -76,7 +76,18 @@ INSERT INTO [pref_document_type] ([pref_document_type_id], [ext_type], [ext_pc],
 GO
 INSERT INTO [pref_document_type] ([pref_document_type_id], [ext_type], [ext_pc], [ext_mac], [clc_image_scaled]) VALUES ('D0C57E00-0000-4000-8000-000000000007', N'HTML', N'htm html', N'htm html', N'../AO_Images/HTML.gif')
 GO
-INSERT INTO [pref_communication_types] ([communication_type_id], [description], [system_type_id], [is_system_type], [addflag], [ol_client_id], [sort_order]) VALUES ('00000002-0000-0000-0000-000000000000', N'E-mail', 2, 1, 1, 1, 1)
+-- The communication types: one for each system type the code reads by number (1 phone, 2 fax, 3 web page, 4 e-mail,
+-- 6 mobile: the contact exports, merge fields and address-book sync), with the icon item_image names in
+-- pref_communication_types.Image_Type_Vale (EmailBLL finds a user's e-mail address by item_image 2).
+INSERT INTO [pref_communication_types] ([communication_type_id], [description], [system_type_id], [item_image], [is_system_type], [addflag], [ol_client_id], [sort_order]) VALUES ('00000002-0000-0000-0000-000000000000', N'E-mail', 4, 2, 1, 1, 1, 1)
+GO
+INSERT INTO [pref_communication_types] ([communication_type_id], [description], [system_type_id], [item_image], [is_system_type], [addflag], [ol_client_id], [sort_order]) VALUES ('C0DE7E00-0000-4000-8000-000000000001', N'Phone', 1, 10, 1, 0, 1, 2)
+GO
+INSERT INTO [pref_communication_types] ([communication_type_id], [description], [system_type_id], [item_image], [is_system_type], [addflag], [ol_client_id], [sort_order]) VALUES ('C0DE7E00-0000-4000-8000-000000000002', N'Mobile', 6, 7, 1, 0, 1, 3)
+GO
+INSERT INTO [pref_communication_types] ([communication_type_id], [description], [system_type_id], [item_image], [is_system_type], [addflag], [ol_client_id], [sort_order]) VALUES ('C0DE7E00-0000-4000-8000-000000000003', N'Fax', 2, 4, 1, 0, 1, 4)
+GO
+INSERT INTO [pref_communication_types] ([communication_type_id], [description], [system_type_id], [item_image], [is_system_type], [addflag], [ol_client_id], [sort_order]) VALUES ('C0DE7E00-0000-4000-8000-000000000004', N'Web', 3, 12, 1, 0, 1, 5)
 GO
 INSERT INTO [value_lists] ([vl_id], [ol_client_id], [description]) VALUES (3, 1, NULL)
 GO
