@@ -1812,7 +1812,11 @@ CREATE TABLE [dbo].[report_category] (
 GO
 CREATE TABLE [dbo].[report_file] (
 	[report_file_id] uniqueidentifier NOT NULL,
+	[is_caller] int NULL,
+	[name] nvarchar(255) NULL,
+	[report_file] nvarchar(255) NULL,
 	[report_file_join_id] uniqueidentifier NULL,
+	[report_id] uniqueidentifier NULL,
 	CONSTRAINT [PK_report_file] PRIMARY KEY ([report_file_id])
 )
 GO
