@@ -34,6 +34,7 @@ class Rewriter
         if (w0.Is("UPDATE")) return Update(t);
         if (w0.Is("DELETE")) return Delete(t);
         if (w0.Is("INSERT") && t.Count > 1 && !t[1].Is("INTO")) { t = new List<Tok>(t); t.Insert(1, new Tok(TK.Word, "INTO")); }
+        if (w0.Is("INSERT") && Precedence && Insert(t) is string ins) return ins;
         if (w0.Is("WITH") && t.Count > 1 && !t[1].Is("RECURSIVE"))
         {
             // a CTE that names itself in its body needs RECURSIVE; an UPDATE, DELETE or INSERT after it is rewritten as one
@@ -499,7 +500,6 @@ class Rewriter
         if (ob >= 0) last.RemoveRange(ob, last.Count - ob);
         var sql = arms.Select(Emit).ToList();
         var cols = sql.Select(TypesOf).ToList();
-        static bool Chars(string ty) => ty is "text" or "unknown" || ty.EndsWith("citext") || ty.StartsWith("character");
         if (cols.All(c => c != null && c.Count == cols[0].Count))
         {
             for (int a = 0; a < sql.Count; a++)
@@ -519,6 +519,44 @@ class Rewriter
         var o = new StringBuilder(s > 0 ? Emit(t.GetRange(0, s)) + " " : "");
         for (int a = 0; a < sql.Count; a++) o.Append(a > 0 ? " " + seps[a - 1] + " " : "").Append(sql[a]);
         return o.Append(tail.Count > 0 ? " " + Emit(tail) : "").ToString();
+    }
+
+    static bool Chars(string ty) => ty is "text" or "unknown" || ty.EndsWith("citext") || ty.StartsWith("character");
+
+    /// <summary>INSERT INTO table [(columns)] VALUES (...) | SELECT ...: each '' put into a column of another type converted to
+    /// it (0 for a number) as SQL Server converts it; null when no value is such a ''.</summary>
+    string Insert(List<Tok> t)
+    {
+        int k = 2;
+        while (k < t.Count && t[k].K != TK.Group && !t[k].Is("VALUES") && !t[k].Is("SELECT")) k++;
+        if (k >= t.Count || TypesOf == null) return null;
+        var cols = t[k].K == TK.Group ? t[k++].Kids : null;
+        var types = TypesOf("select " + (cols == null ? "*" : Emit(cols)) + " from " + Emit(t.GetRange(2, cols == null ? k - 2 : k - 3)));
+        if (types == null || k >= t.Count) return null;
+        bool hit = false;
+        List<Tok> Values(List<Tok> v)
+        {
+            var r = new List<Tok>(v);
+            for (int j = 0, n = 0; j < r.Count; j++)
+            {
+                if (r[j].K == TK.Comma) { n++; continue; }
+                bool alone = (j == 0 || r[j - 1].K == TK.Comma) && (j + 1 == r.Count || r[j + 1].K == TK.Comma);
+                if (alone && r[j].K == TK.Str && r[j].T == "" && n < types.Count && !Chars(types[n].type))
+                { r[j] = Tok.Raw("tsql_c(''::citext, null::" + types[n].type + ")"); hit = true; }
+            }
+            return r;
+        }
+        var o = new List<Tok>(t.GetRange(0, k + 1));
+        if (t[k].Is("VALUES"))
+            o.AddRange(t.Skip(k + 1).Select(x => x.K == TK.Group ? Tok.Grp(Values(x.Kids)) : x));
+        else
+        {
+            int from = t.FindIndex(k, x => x.Is("FROM"));
+            if (from < 0) from = t.Count;
+            o.AddRange(Values(t.GetRange(k + 1, from - k - 1)));
+            o.AddRange(t.Skip(from));
+        }
+        return hit ? Emit(o) : null;
     }
 
     /// <summary>NULL or a variable alone: an argument whose type PostgreSQL takes from its surroundings.</summary>
