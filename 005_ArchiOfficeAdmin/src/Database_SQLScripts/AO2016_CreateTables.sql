@@ -1812,7 +1812,11 @@ CREATE TABLE [dbo].[report_category] (
 GO
 CREATE TABLE [dbo].[report_file] (
 	[report_file_id] uniqueidentifier NOT NULL,
+	[is_caller] int NULL,
+	[name] nvarchar(255) NULL,
+	[report_file] nvarchar(255) NULL,
 	[report_file_join_id] uniqueidentifier NULL,
+	[report_id] uniqueidentifier NULL,
 	CONSTRAINT [PK_report_file] PRIMARY KEY ([report_file_id])
 )
 GO
@@ -2520,7 +2524,7 @@ WHERE [project_id] = @in_proj
 GO
 -- The report centre's standard reports run their report row's sql_query as a procedure: each selects the columns its report shows.
 CREATE PROCEDURE [dbo].[rpt_NoteList] AS
-SELECT CONVERT(nvarchar(36), note.note_id) AS NOTEID, note.create_date AS NOTEDATE, value_lists_values.description AS NOTETYPE, project.project_number AS PROJNO, project.project_name AS PROJNAME, contact.last_name AS CONLAST, contact.first_name AS CONFIRST, user_table.clc_user_name AS CREATEDBY, CONVERT(nvarchar(MAX), note.note_comment) AS NOTE FROM note LEFT JOIN note_project ON note_project.note_id = note.note_id LEFT JOIN project ON project.project_id = note_project.project_id LEFT JOIN note_contact ON note_contact.note_id = note.note_id LEFT JOIN contact ON contact.contact_id = note_contact.contact_id LEFT JOIN user_table ON user_table.user_id = note.created_by_id LEFT JOIN value_lists_values ON value_lists_values.vl_values_id = note.pref_note_type_id
+SELECT CONVERT(nvarchar(36), note.note_id) AS NOTEID, note.create_date AS NOTEDATE, note.clc_note_type AS NOTETYPE, project.project_number AS PROJNO, project.project_name AS PROJNAME, contact.last_name AS CONLAST, contact.first_name AS CONFIRST, user_table.clc_user_name AS CREATEDBY, CONVERT(nvarchar(MAX), note.note_comment) AS NOTE FROM note LEFT JOIN note_project ON note_project.note_id = note.note_id LEFT JOIN project ON project.project_id = note_project.project_id LEFT JOIN note_contact ON note_contact.note_id = note.note_id LEFT JOIN contact ON contact.contact_id = note_contact.contact_id LEFT JOIN user_table ON user_table.user_id = note.created_by_id
 GO
 CREATE PROCEDURE [dbo].[rpt_TimeCard] AS
 SELECT CONVERT(nvarchar(36), te.time_expense_id) AS TEID, te.slip_date AS SLIPDATE, te.slip_type_id AS SLIPTYPE, ut.clc_user_name AS EMPLOYEE, p.project_number AS PROJNO, p.project_name AS PROJNAME, pp.phase_name AS PHASE, jc.job_code_name AS SERVICETYPE, te.hours AS HOURS, te.bill_rate AS RATE, te.total AS TOTAL, CONVERT(nvarchar(MAX), te.description) AS DESCRIPTION FROM time_expense te LEFT JOIN user_table ut ON ut.user_id = te.user_id LEFT JOIN project p ON p.project_id = te.project_id LEFT JOIN project_phase pp ON pp.project_phase_id = te.phase_id LEFT JOIN project_job_code jc ON jc.project_job_code_id = te.job_code_id WHERE te.slip_type_id = 1
