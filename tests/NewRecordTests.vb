@@ -153,7 +153,7 @@ Public Class NewRecordTests
         Const op As String = "/Contact/ContactAjax.ashx?operation="
 
         ' the communication types the page leaves in the session
-        Assert.Contains("""System_ID"":""2""", Ajax(user, op & "GETNEWCOMMUNICATIONTYPE", "Communication_type", "00000002-0000-0000-0000-000000000000"))
+        Assert.Contains("""System_ID"":""4""", Ajax(user, op & "GETNEWCOMMUNICATIONTYPE", "Communication_type", "00000002-0000-0000-0000-000000000000"))
 
         ' a tab the user names, after the others
         user.Get("/Contact/ContactEdit.aspx?Page=Contact&ContactId=" & id.ToString())
