@@ -18,12 +18,6 @@ Public Class AutoPostBackTests
         user.Post(Fields(list, value, "__EVENTTARGET", target, "__EVENTARGUMENT", ""))
     End Sub
 
-    Private Shared Function NewContact(name As String) As Guid
-        Dim id = Guid.NewGuid()
-        Exec("INSERT INTO contact (contact_id, contact_name, clc_contact_name_display, ol_client_id, clc_flag_active) VALUES (@p0, @p1, @p1, 1, 1)", id, name)
-        Return id
-    End Function
-
     Private Shared Function NewProject(number As String, client As Guid) As Guid
         Dim id = Guid.NewGuid()
         Exec("INSERT INTO project (project_id, project_number, project_name, contact_id, status, ol_client_id) VALUES (@p0, @p1, @p2, @p3, 'Active', 1)", id, number, "Name " & number, client)

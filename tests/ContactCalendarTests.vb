@@ -18,14 +18,6 @@ Public Class ContactCalendarTests
         Return CInt(Exec(sql, values))
     End Function
 
-    ''' <summary>A contact with a unique name, dated as the program dates the contacts it makes; returns its id.</summary>
-    Private Shared Function NewContact(name As String) As Guid
-        Dim id = Guid.NewGuid()
-        Exec("INSERT INTO contact (contact_id, contact_name, clc_contact_name_display, last_name, ol_client_id, clc_flag_active, create_date, modify_date) VALUES (@p0, @p1, @p1, @p1, 1, 1, @p2, @p2)",
-             id, name, Date.Now)
-        Return id
-    End Function
-
     ''' <summary>An active project with the contact as its client and Admin as a member; returns its id.</summary>
     Private Shared Function NewProject(number As String, client As Guid) As Guid
         Dim id = Guid.NewGuid()
@@ -53,14 +45,6 @@ Public Class ContactCalendarTests
     End Function
 
     ' ---- the browser's side ----
-
-    ''' <summary>Logs in and opens the contact's record, which hands the contact to its tabs.</summary>
-    Private Shared Function OpenContact(id As Guid) As WebUser
-        Dim user As New WebUser()
-        user.LogIn()
-        user.Get("/Contact/ContactEdit.aspx?Page=Contact&ContactId=" & id.ToString())
-        Return user
-    End Function
 
     ''' <summary>Logs in and opens an event (or a new one) the way the calendar's frame does.</summary>
     Private Shared Function OpenEvent(Optional eventId As String = "", Optional query As String = "") As WebUser

@@ -7,13 +7,6 @@ Public Class ContactTests
     ''' <summary>A 4 x 3 PNG.</summary>
     Private Shared ReadOnly Picture As Byte() = Convert.FromBase64String("iVBORw0KGgoAAAANSUhEUgAAAAQAAAADCAIAAAA7ljmRAAAAEElEQVR4nGP4z8AARww4OQD1MQv1NXv7ggAAAABJRU5ErkJggg==")
 
-    ''' <summary>A contact as the contact page saves one; returns its id.</summary>
-    Private Shared Function NewContact(name As String) As Guid
-        Dim id = Guid.NewGuid()
-        Stack.Exec("INSERT INTO contact (contact_id, contact_name, create_date, modify_date, ol_client_id) VALUES (@p0, @p1, @p2, @p2, 1)", id, name, DateTime.Now)
-        Return id
-    End Function
-
     ''' <summary>The bytes the site answers for the src of the page's image imageId, as a browser reads it (backslashes as slashes).</summary>
     Private Shared Function ImageOf(user As WebUser, imageId As String) As Byte()
         Dim src = Regex.Match(user.Html, "<img id=""" & imageId & """ src=""([^""]+)""").Groups(1).Value

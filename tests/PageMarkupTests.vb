@@ -17,20 +17,6 @@ Public Class PageMarkupTests
         Return projectId
     End Function
 
-    Private Shared Function NewContact(name As String) As Guid
-        Dim id = Guid.NewGuid()
-        Exec("INSERT INTO contact (contact_id, contact_name, clc_contact_name_display, last_name, ol_client_id, clc_flag_active) VALUES (@p0, @p1, @p1, @p1, 1, 1)", id, name)
-        Return id
-    End Function
-
-    ''' <summary>Logs in and opens the contact's record, which hands the contact to its tabs.</summary>
-    Private Shared Function OpenContact(id As Guid) As WebUser
-        Dim user As New WebUser()
-        user.LogIn()
-        user.Get("/Contact/ContactEdit.aspx?Page=Contact&ContactId=" & id.ToString())
-        Return user
-    End Function
-
     ''' <summary>Adds a user through the users frame (its contact comes with it); returns its user_id.</summary>
     Private Shared Function NewUser(name As String, logon As String) As Guid
         Dim user As New WebUser()
@@ -50,12 +36,6 @@ Public Class PageMarkupTests
         Dim row = Regex.Match(user.Html, "<tr((?!</tr>).)*" & Regex.Escape(name) & ".*?</tr>", RegexOptions.Singleline).Value
         user.Post(Fields("__EVENTTARGET", Find(row, "__doPostBack\(&#39;([^&]*)&#39;")))
         Return user
-    End Function
-
-    Private Shared Function Find(html As String, pattern As String) As String
-        Dim m = Regex.Match(html, pattern)
-        Assert.True(m.Success, "not found: " & pattern)
-        Return m.Groups(1).Value
     End Function
 
     ''' <summary>The name prefix (grid$ctlNN) of the grid row holding the control.</summary>

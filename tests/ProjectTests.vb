@@ -32,12 +32,6 @@ Public Class ProjectTests
         Return userId
     End Function
 
-    Private Shared Function Match(html As String, pattern As String) As String
-        Dim m = Regex.Match(html, pattern)
-        Assert.True(m.Success, "not found: " & pattern)
-        Return m.Groups(1).Value
-    End Function
-
     <Fact>
     Public Sub DetailsTabSavesNameStatusAndAddress()
         Dim number = Unique("PD")
@@ -101,8 +95,8 @@ Public Class ProjectTests
         user.Post(New Dictionary(Of String, String)(keep) From {{"hdn_EmpId", employee.ToString()}}, button:="btnOk")
         Assert.Equal(85D, CDec(Exec("SELECT bill_rate FROM project_member WHERE project_id=@p0 AND user_id=@p1", id, employee)))
 
-        Dim row = Match(user.Html, "name=""(grid\$ctl\d+)\$txtBillRate""")
-        Dim update = Match(user.Html, "__doPostBack\(&#39;(grid\$ctl\d+\$ctl\d+)&#39;,&#39;&#39;\)"">Update")
+        Dim row = Find(user.Html, "name=""(grid\$ctl\d+)\$txtBillRate""")
+        Dim update = Find(user.Html, "__doPostBack\(&#39;(grid\$ctl\d+\$ctl\d+)&#39;,&#39;&#39;\)"">Update")
         user.Post(New Dictionary(Of String, String)(keep) From {{"__EVENTTARGET", update}, {row & "$txtBillRate", "120"}, {row & "$txtRole", role}, {row & "$chkFlagActive", "on"}})
         Assert.Equal(120D, CDec(Exec("SELECT bill_rate FROM project_member WHERE project_id=@p0 AND user_id=@p1", id, employee)))
         Assert.Equal(role, Exec("SELECT member_role FROM project_member WHERE project_id=@p0 AND user_id=@p1", id, employee))
@@ -155,8 +149,8 @@ Public Class ProjectTests
         Dim user = OpenProject(id)
         user.Get("/Project/ProjectGeneral.aspx")
         Dim add = Sub(grid As String, code As Guid)
-                      Dim footer = Match(user.Html, "name=""(" & grid & "\$ctl\d+)\$HiddenFooterDescription""")
-                      Dim button = Match(user.Html, "__doPostBack\(&#39;(" & grid & "\$ctl\d+\$ctl\d+)&#39;,&#39;&#39;\)"">Add")
+                      Dim footer = Find(user.Html, "name=""(" & grid & "\$ctl\d+)\$HiddenFooterDescription""")
+                      Dim button = Find(user.Html, "__doPostBack\(&#39;(" & grid & "\$ctl\d+\$ctl\d+)&#39;,&#39;&#39;\)"">Add")
                       user.Post(Fields("__EVENTTARGET", button, footer & "$HiddenFooterDescription", code.ToString()))
                   End Sub
 
@@ -175,7 +169,7 @@ Public Class ProjectTests
         Dim user = OpenProject(id)
         user.Get("/Project/ProjectGeneral.aspx")
 
-        Dim row = Match(user.Html, "name=""(gridTeam\$ctl\d+)\$chkFlagUse""")
+        Dim row = Find(user.Html, "name=""(gridTeam\$ctl\d+)\$chkFlagUse""")
         user.Post(Fields("__EVENTTARGET", row & "$ctl00", row & "$chkFlagUse", "on"))
 
         Assert.Equal(1, CInt(Exec("SELECT flag_use_for_proposal FROM project_member WHERE project_member_id=@p0", member)))
@@ -185,7 +179,7 @@ Public Class ProjectTests
     Public Sub GeneralTabSetsThePhotoFolderChosenInTheFolderTree()
         Dim id = NewProject(Unique("GF"))
         Dim user = OpenProject(id)
-        Dim root = Match(user.Get("/Project/ProjectDocuments.aspx"), "id=""hdnDocPath""[^>]*value=""([^^""]*)\^")
+        Dim root = Find(user.Get("/Project/ProjectDocuments.aspx"), "id=""hdnDocPath""[^>]*value=""([^^""]*)\^")
         Directory.CreateDirectory(root & "Photos")
         Dim folder = Guid.NewGuid(), folderPath = (root & "Photos").Replace("/", "\")
         Exec("INSERT INTO document (document_id, title, file_unc_path, is_folder, clc_project_id, document_status, ol_client_id) VALUES (@p0, 'Photos', @p1, 1, @p2, 'Active', 1)", folder, folderPath, id)
@@ -204,7 +198,7 @@ Public Class ProjectTests
         Exec("INSERT INTO time_expense (time_expense_id, project_id, cost_rate, hours, completion_image, slip_type_id) VALUES (@p0, @p1, 50, 4, 'Complete', 1)", Guid.NewGuid(), id)
         Dim user = OpenProject(id)
         user.Get("/Project/ProjectGeneral.aspx")
-        Dim profit = Function() Match(user.Html, "value=""([^""]*)"" name=""txtTotalAccuredProfit""")
+        Dim profit = Function() Find(user.Html, "value=""([^""]*)"" name=""txtTotalAccuredProfit""")
 
         ' cash counts payments received (none), accrual the invoices
         user.Post(Fields("viewType", "radioCash"))
@@ -227,7 +221,7 @@ Public Class ProjectTests
         Assert.Contains("Called the client", user.Html)
         Assert.Equal("Called the client", Exec("SELECT N.note_comment FROM note N INNER JOIN note_project NP ON NP.note_id = N.note_id WHERE NP.project_id=@p0", id))
 
-        Dim delete = Match(user.Html, "name=""(grid\$ctl\d+\$cmd_deleteSlip)""")
+        Dim delete = Find(user.Html, "name=""(grid\$ctl\d+\$cmd_deleteSlip)""")
         user.Post(Fields(delete & ".x", "1", delete & ".y", "1"))
         Assert.Equal(0, notes())
         Assert.DoesNotContain("Called the client", user.Html)
@@ -289,9 +283,9 @@ Public Class ProjectTests
         ' The record view hands the project to its frame, whose first load makes the RFI and
         ' reopens the view on it.
         user.Get("/Project/ProjectRFIDetailView.aspx?Page=Project&LogPage=Project")
-        Assert.Equal(id.ToString(), Match(user.Html, "RefreshbottomGrid\('([^']*)',''\)"))
+        Assert.Equal(id.ToString(), Find(user.Html, "RefreshbottomGrid\('([^']*)',''\)"))
         user.Get("/Project/ProjectRFIDetail.aspx?Project_ID=" & id.ToString() & "&RFI_ID=&LogPage=Project")
-        Dim rfiId = Match(user.Html, "parent.window.location='[^']*RFI_ID=([0-9a-f-]{36})'")
+        Dim rfiId = Find(user.Html, "parent.window.location='[^']*RFI_ID=([0-9a-f-]{36})'")
         user.Get("/Project/ProjectRFIDetail.aspx?Project_ID=" & id.ToString() & "&RFI_ID=" & rfiId & "&LogPage=Project")
         user.Post(Fields("txtRfiNumber", "RFI-7", "txtDescription", "Which beam size?", "txtDueDate", "12/20/2026"), button:="donBtn")
 
@@ -309,9 +303,9 @@ Public Class ProjectTests
         user.Get("/Project/ProjectLogs.aspx")
 
         user.Get("/Project/ProjectDrawingDetailView.aspx?Page=Project&LogPage=Project")
-        Assert.Equal(id.ToString(), Match(user.Html, "RefreshbottomGrid\('([^']*)'\)"))
+        Assert.Equal(id.ToString(), Find(user.Html, "RefreshbottomGrid\('([^']*)'\)"))
         user.Get("/Project/ProjectDrawingDetail.aspx?Project_ID=" & id.ToString() & "&drawingID=&LogPage=Project&createUserID=")
-        Dim drawingId = Match(user.Html, "parent.window.location='[^']*drawingID=([0-9a-f-]{36})'")
+        Dim drawingId = Find(user.Html, "parent.window.location='[^']*drawingID=([0-9a-f-]{36})'")
         user.Get("/Project/ProjectDrawingDetail.aspx?Project_ID=" & id.ToString() & "&drawingID=" & drawingId & "&LogPage=Project&createUserID=")
         user.Post(Fields("txtDrawingNo", "A-201", "txtDrawingTitle", "Roof plan", "ddlStatus", status.ToString(), "txtDateIssued", "12/02/2026"), button:="donBtn")
 
@@ -338,7 +332,7 @@ Public Class ProjectTests
         Assert.Equal(1, links())
         Assert.Contains("Client " & number, user.Html)
 
-        Dim delete = Match(user.Html, "name=""(gridContact\$ctl\d+\$lnkDelete)""")
+        Dim delete = Find(user.Html, "name=""(gridContact\$ctl\d+\$lnkDelete)""")
         user.Post(Fields(delete & ".x", "1", delete & ".y", "1"))
         Assert.Equal(0, links())
     End Sub
@@ -355,7 +349,7 @@ Public Class ProjectTests
         Assert.Contains("Kickoff " & number, user.Html)
         Assert.Equal("Appointment", Exec("SELECT event_type FROM event WHERE project_id=@p0", id))
 
-        Dim delete = Match(user.Html, "name=""(grid_event\$ctl\d+\$cmd_deleteEvent)""")
+        Dim delete = Find(user.Html, "name=""(grid_event\$ctl\d+\$cmd_deleteEvent)""")
         user.Post(Fields(delete & ".x", "1", delete & ".y", "1"))
         Assert.Equal(0, events())
     End Sub
@@ -368,7 +362,7 @@ Public Class ProjectTests
         Exec("INSERT INTO project_task_type (project_task_type_id, description, project_phase_id, ol_client_id) VALUES (@p0, 'Drawings', @p1, 1)", taskType, phase)
         Dim user = OpenProject(id)
 
-        Dim link = System.Net.WebUtility.HtmlDecode(Match(user.Get("/Project/ProjectCheckLists.aspx"), "href='(ProjectCheckListsFilters\.aspx[^']*)'"))
+        Dim link = System.Net.WebUtility.HtmlDecode(Find(user.Get("/Project/ProjectCheckLists.aspx"), "href='(ProjectCheckListsFilters\.aspx[^']*)'"))
         user.Get("/Project/" & link)
         user.Post(Fields("__EVENTTARGET", "lnkMain", "cmbType", taskType.ToString()))
         Assert.Contains("Edit Description", user.Html)
@@ -397,7 +391,7 @@ Public Class ProjectTests
         ' the folder lists the file found on disk with a button that saves it
         selectNode("0")
         selectNode("0_0")
-        Dim save = Match(user.Html, "name=""(grid\$ctl\d+\$lnkEditDoc)""")
+        Dim save = Find(user.Html, "name=""(grid\$ctl\d+\$lnkEditDoc)""")
         user.Post(Fields(save & ".x", "1", save & ".y", "1"))
 
         Assert.Equal("plan", Exec("SELECT title FROM document WHERE parent_id=@p0", folder))
@@ -529,8 +523,8 @@ Public Class ProjectTests
         user.Post(Fields("__EVENTTARGET", "lnklist"))
         user.Get("/Project/ProjectDetailView.aspx?pid=" & second.ToString())
 
-        Assert.Equal(second.ToString(), Match(user.Html, "id=""hdncurrentID""[^>]*value=""([^""]*)"""))
-        Dim ids = Match(user.Html, "id=""hdnIDcollection""[^>]*value=""([^""]*)""").Split({"|."}, StringSplitOptions.None)
+        Assert.Equal(second.ToString(), Find(user.Html, "id=""hdncurrentID""[^>]*value=""([^""]*)"""))
+        Dim ids = Find(user.Html, "id=""hdnIDcollection""[^>]*value=""([^""]*)""").Split({"|."}, StringSplitOptions.None)
         Assert.Equal(first.ToString(), ids(Array.IndexOf(ids, second.ToString()) - 1))
     End Sub
 

@@ -54,6 +54,29 @@ Public Module Stack
         Return d
     End Function
 
+    ''' <summary>The first group of the pattern in the page; the test fails where the page has none.</summary>
+    Public Function Find(html As String, pattern As String) As String
+        Dim m = Regex.Match(html, pattern)
+        Assert.True(m.Success, "not found: " & pattern)
+        Return m.Groups(1).Value
+    End Function
+
+    ''' <summary>A contact as the contact page saves one (shown name, last name, active, dates); returns its id.</summary>
+    Public Function NewContact(name As String) As Guid
+        Dim id = Guid.NewGuid()
+        Exec("INSERT INTO contact (contact_id, contact_name, clc_contact_name_display, last_name, ol_client_id, clc_flag_active, create_date, modify_date) VALUES (@p0, @p1, @p1, @p1, 1, 1, @p2, @p2)",
+             id, name, Date.Now)
+        Return id
+    End Function
+
+    ''' <summary>Logs in and opens the contact's record, which hands the contact to its tabs.</summary>
+    Public Function OpenContact(id As Guid) As WebUser
+        Dim user As New WebUser()
+        user.LogIn()
+        user.Get("/Contact/ContactEdit.aspx?Page=Contact&ContactId=" & id.ToString())
+        Return user
+    End Function
+
     ''' <summary>A name no other test run has: the prefix, a hyphen and eight hex digits.</summary>
     Public Function Unique(prefix As String) As String
         Return prefix & "-" & Guid.NewGuid().ToString("N").Substring(0, 8)
