@@ -1,6 +1,6 @@
 <%@ Page AutoEventWireup="false" Inherits="ArchiOffice.Billing_Drafts" %>
 <html>
-<head><title>Billing_Drafts</title></head>
+<head><title>Billing_Drafts</title><script type="text/javascript" src="../Scripts/ArchiOffice.js"></script></head>
 <body>
 <form id="form1" runat="server">
   <asp:ScriptManager runat="server" />

@@ -1,6 +1,6 @@
 <%@ Page AutoEventWireup="false" Inherits="ArchiOffice.Billing_Projects" %>
 <html>
-<head id="Head1" runat="server"><title>Billing_Projects</title></head>
+<head id="Head1" runat="server"><title>Billing_Projects</title><script type="text/javascript" src="../Scripts/ArchiOffice.js"></script></head>
 <body>
 <form id="form1" runat="server">
   <asp:ScriptManager ID="ScriptManager1" runat="server" />

@@ -1,6 +1,6 @@
 <%@ Page AutoEventWireup="false" Inherits="ArchiOffice.ProjectBugdets" %>
 <html>
-<head id="Head1" runat="server"><title>ProjectBugdets</title></head>
+<head id="Head1" runat="server"><title>ProjectBugdets</title><script type="text/javascript" src="../Scripts/ArchiOffice.js"></script></head>
 <body>
 <form id="form1" runat="server">
   <asp:ScriptManager runat="server" />

@@ -1,6 +1,6 @@
 <%@ Page AutoEventWireup="false" Inherits="ArchiOffice.ProjectInvoiceBase" %>
 <html>
-<head id="Head1" runat="server"><title>ProjectInvoices</title></head>
+<head id="Head1" runat="server"><title>ProjectInvoices</title><script type="text/javascript" src="../Scripts/ArchiOffice.js"></script></head>
 <body>
 <form id="form1" runat="server">
   <asp:ScriptManager runat="server" />

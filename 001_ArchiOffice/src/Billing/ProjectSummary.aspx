@@ -1,6 +1,6 @@
 <%@ Page AutoEventWireup="false" Inherits="ArchiOffice.ProjectSummary" %>
 <html>
-<head id="Head1" runat="server"><title>ProjectSummary</title></head>
+<head id="Head1" runat="server"><title>ProjectSummary</title><script type="text/javascript" src="../Scripts/ArchiOffice.js"></script></head>
 <body>
 <form id="form1" runat="server">
   <asp:TextBox ID="billingclientTxt" runat="server" />

@@ -1,6 +1,6 @@
 <%@ Page AutoEventWireup="false" Inherits="ArchiOffice.ProjectCheckListTaskView" %>
 <html>
-<head id="Head1" runat="server"><title></title></head>
+<head id="Head1" runat="server"><title></title><script type="text/javascript" src="../Scripts/ArchiOffice.js"></script></head>
 <body>
 <form id="Checklisttaskview" runat="server">
   <asp:ScriptManager runat="server" /><%-- without one, Mono drops what ScriptManager.RegisterStartupScript registers --%>

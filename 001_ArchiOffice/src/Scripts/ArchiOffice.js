@@ -1,5 +1,12 @@
 // Client functions of the main web application's pages.
 
+// jQuery, jQuery UI and its stylesheet (copied beside this file by run/build.sh) for the dialogs
+// the pages' code opens; written here so they load before the page's own scripts run.
+(function () {
+    var dir = document.currentScript.src.replace(/[^\/]*$/, '');
+    document.write('<link rel="stylesheet" href="' + dir + 'jquery-ui.css"><script src="' + dir + 'jquery.js"></script><script src="' + dir + 'jquery-ui.js"></script>');
+})();
+
 // --- Projects ---------------------------------------------------------------------------------
 
 // Asks Project/ProjectAjax.ashx (CheckProjectDuplicate) whether a project number and name may be
