@@ -1,6 +1,7 @@
 <%@ Page AutoEventWireup="false" Inherits="ArchiOffice.Billing_Projects" %>
 <html>
-<head id="Head1" runat="server"><title>Billing_Projects</title></head>
+<head id="Head1" runat="server"><title>Billing_Projects</title>
+<script type="text/javascript" src="../Scripts/ArchiOffice.js"></script></head>
 <body>
 <form id="form1" runat="server">
   <asp:ScriptManager ID="ScriptManager1" runat="server" />
@@ -55,7 +56,7 @@
   <asp:Label ID="lblBalanceDue" runat="server" />
   <asp:TextBox ID="txtInvoiceDate" runat="server" />
   <asp:CheckBox ID="chkPreview" runat="server" />
-  <asp:Button ID="btnGenerateInvoice" runat="server" Text="btnGenerateInvoice" />
+  <asp:Button ID="btnGenerateInvoice" runat="server" Text="btnGenerateInvoice" OnClientClick="fp_SetSelectedRows();" />
   <asp:HiddenField ID="hdnConfirm" runat="server" />
   <asp:HiddenField ID="hdnCanCreateInv" runat="server" />
   <asp:HiddenField ID="hdninvoicedate" runat="server" />

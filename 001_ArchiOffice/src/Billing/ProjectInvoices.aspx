@@ -1,6 +1,7 @@
 <%@ Page AutoEventWireup="false" Inherits="ArchiOffice.ProjectInvoiceBase" %>
 <html>
-<head id="Head1" runat="server"><title>ProjectInvoices</title></head>
+<head id="Head1" runat="server"><title>ProjectInvoices</title>
+<script type="text/javascript" src="../Scripts/ArchiOffice.js"></script></head>
 <body>
 <form id="form1" runat="server">
   <asp:ScriptManager runat="server" />
@@ -40,7 +41,7 @@
   <asp:LinkButton ID="rptPrintClientStatement" runat="server" Text="rptPrintClientStatement" />
   <asp:TextBox ID="totalpaidTxt" runat="server" />
   <asp:TextBox ID="projectbalanceTxt" runat="server" />
-  <asp:Button ID="btnPreviewInvoice" runat="server" Text="btnPreviewInvoice" />
+  <asp:Button ID="btnPreviewInvoice" runat="server" Text="btnPreviewInvoice" OnClientClick="fp_SetSelectedInvoice();" />
   <asp:Label ID="Label39" runat="server" />
   <asp:Label ID="Label40" runat="server" />
   <asp:Label ID="Label38" runat="server" />
@@ -51,7 +52,7 @@
   <asp:Label ID="Label8" runat="server" />
   <asp:TextBox ID="txtInvNum" runat="server" />
   <asp:Button ID="invoicecancelBtn" runat="server" Text="invoicecancelBtn" />
-  <asp:Button ID="btnContinue" runat="server" Text="btnContinue" />
+  <asp:Button ID="btnContinue" runat="server" Text="btnContinue" OnClientClick="fp_ContinueInvoice();" />
   <asp:HiddenField ID="hdnInvoice" runat="server" />
   <asp:HiddenField ID="hdnInvoiceEdit" runat="server" />
   <asp:HiddenField ID="hdnCanEditinvoice" runat="server" />
@@ -60,7 +61,7 @@
   <asp:HiddenField ID="hdnCanCreateInv" runat="server" />
   <asp:HiddenField ID="hdninvoicedate" runat="server" />
   <asp:HiddenField ID="hdnHelper" runat="server" />
-  <asp:HiddenField ID="hdnPermitted" runat="server" />
+  <asp:HiddenField ID="hdnPermitted" runat="server" Value="False" />
   <asp:HiddenField ID="hdnChkPreview" runat="server" />
   <asp:HiddenField ID="hdnInvNo" runat="server" />
   <asp:HiddenField ID="hdnCustInvNo" runat="server" />

@@ -1,6 +1,7 @@
 <%@ Page AutoEventWireup="false" Inherits="ArchiOffice.projectInvoicesList" %>
 <html>
-<head id="Head1" runat="server"><title>projectInvoicesList</title></head>
+<head id="Head1" runat="server"><title>projectInvoicesList</title>
+<script type="text/javascript" src="../Scripts/ArchiOffice.js"></script></head>
 <body>
 <form id="form1" runat="server">
   <asp:GridView ID="projectinvoicesGrd" runat="server" AutoGenerateColumns="false" DataKeyNames="invoice_id" ShowFooter="true" AllowPaging="true">

@@ -180,7 +180,7 @@
   <asp:Label ID="Label3" runat="server" />
   <asp:TextBox ID="txtInvNum" runat="server" />
   <asp:Button ID="invoicecancelBtn" runat="server" Text="invoicecancelBtn" />
-  <asp:Button ID="btnContinue" runat="server" Text="btnContinue" />
+  <asp:Button ID="btnContinue" runat="server" Text="btnContinue" OnClientClick="fp_ContinueInvoice();" />
   <asp:HiddenField ID="hdnBudFeeType" runat="server" />
   <asp:HiddenField ID="hdnInvMethod" runat="server" />
   <asp:Panel ID="pnlMsgbox" runat="server"></asp:Panel>
@@ -201,7 +201,7 @@
   <asp:HiddenField ID="hdnProjType" runat="server" />
   <asp:HiddenField ID="hdnDraftInvNo" runat="server" />
   <asp:HiddenField ID="hdnMode" runat="server" />
-  <asp:HiddenField ID="hdnPermitted" runat="server" />
+  <asp:HiddenField ID="hdnPermitted" runat="server" Value="False" />
   <asp:HiddenField ID="hdnDraftExists" runat="server" />
   <asp:HiddenField ID="hdnHelper" runat="server" />
   <asp:HiddenField ID="hdnUCAmt" runat="server" />

@@ -1,6 +1,7 @@
 <%@ Page AutoEventWireup="false" Inherits="ArchiOffice.ProjectSummary" %>
 <html>
-<head id="Head1" runat="server"><title>ProjectSummary</title></head>
+<head id="Head1" runat="server"><title>ProjectSummary</title>
+<script type="text/javascript" src="../Scripts/ArchiOffice.js"></script></head>
 <body>
 <form id="form1" runat="server">
   <asp:TextBox ID="billingclientTxt" runat="server" />
@@ -72,7 +73,7 @@
   <asp:Label ID="Label8" runat="server" />
   <asp:TextBox ID="txtInvNum" runat="server" />
   <asp:Button ID="invoicecancelBtn" runat="server" Text="invoicecancelBtn" />
-  <asp:Button ID="btnContinue" runat="server" Text="btnContinue" />
+  <asp:Button ID="btnContinue" runat="server" Text="btnContinue" OnClientClick="fp_ContinueInvoice();" />
   <asp:Panel ID="sysInfocontainer" runat="server"></asp:Panel>
   <asp:HiddenField ID="sysDecimalSeperator" runat="server" />
   <asp:HiddenField ID="sysGroupSeperator" runat="server" />
@@ -89,7 +90,7 @@
   <asp:HiddenField ID="hdnCanCreateInv" runat="server" />
   <asp:HiddenField ID="hdninvoicedate" runat="server" />
   <asp:HiddenField ID="hdnHelper" runat="server" />
-  <asp:HiddenField ID="hdnPermitted" runat="server" />
+  <asp:HiddenField ID="hdnPermitted" runat="server" Value="False" />
   <asp:HiddenField ID="hdnChkPreview" runat="server" />
   <asp:HiddenField ID="hdnInvNo" runat="server" />
   <asp:HiddenField ID="hdnCustInvNo" runat="server" />

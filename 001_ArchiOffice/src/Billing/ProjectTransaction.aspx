@@ -1,6 +1,7 @@
 <%@ Page AutoEventWireup="false" Inherits="ArchiOffice.ProjectTransaction" %>
 <html>
-<head id="Head1" runat="server"><title>ProjectTransaction</title></head>
+<head id="Head1" runat="server"><title>ProjectTransaction</title>
+<script type="text/javascript" src="../Scripts/ArchiOffice.js"></script></head>
 <body>
 <form id="form1" runat="server">
   <asp:ScriptManager runat="server" />
@@ -45,7 +46,7 @@
   <asp:Label ID="Label8" runat="server" />
   <asp:TextBox ID="txtInvNum" runat="server" />
   <asp:Button ID="invoicecancelBtn" runat="server" Text="invoicecancelBtn" />
-  <asp:Button ID="btnContinue" runat="server" Text="btnContinue" />
+  <asp:Button ID="btnContinue" runat="server" Text="btnContinue" OnClientClick="fp_ContinueInvoice();" />
   <asp:HiddenField ID="hdntransactionsNew" runat="server" />
   <asp:HiddenField ID="hdntransactionEdit" runat="server" />
   <asp:HiddenField ID="hdnclientid" runat="server" />
@@ -53,7 +54,7 @@
   <asp:HiddenField ID="hdnCanCreateInv" runat="server" />
   <asp:HiddenField ID="hdninvoicedate" runat="server" />
   <asp:HiddenField ID="hdnHelper" runat="server" />
-  <asp:HiddenField ID="hdnPermitted" runat="server" />
+  <asp:HiddenField ID="hdnPermitted" runat="server" Value="False" />
   <asp:HiddenField ID="hdnChkPreview" runat="server" />
   <asp:HiddenField ID="hdnInvNo" runat="server" />
   <asp:HiddenField ID="hdnCustInvNo" runat="server" />

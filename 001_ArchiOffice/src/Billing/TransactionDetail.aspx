@@ -1,6 +1,7 @@
 <%@ Page AutoEventWireup="false" Inherits="ArchiOffice.TransactionDetail" %>
 <html>
-<head id="Head1" runat="server"><title>TransactionDetail</title></head>
+<head id="Head1" runat="server"><title>TransactionDetail</title>
+<script type="text/javascript" src="../Scripts/ArchiOffice.js"></script></head>
 <body>
 <form id="TransactionDetailFrm" runat="server">
   <asp:ScriptManager runat="server" />

@@ -1,8 +1,9 @@
 <%@ Page AutoEventWireup="false" Inherits="ArchiOffice.TransactionDetailInvoiceList" %>
 <html>
-<head id="Head1" runat="server"><title>TransactionDetailInvoiceList</title></head>
-<body>
-<form id="TransactionDetailInvoiceListFrm" runat="server">
+<head id="Head1" runat="server"><title>TransactionDetailInvoiceList</title>
+<script type="text/javascript" src="../Scripts/ArchiOffice.js"></script></head>
+<body onload="fp_ShowTransactionBalance();">
+<form id="TransactionDetailInvoiceListFrm" runat="server" onsubmit="fp_TakeTransaction();">
   <asp:GridView ID="projectinvoiceGrd" runat="server" AutoGenerateColumns="false" DataKeyNames="invoice_id">
     <Columns>
       <asp:CommandField ShowSelectButton="true" />

@@ -1,8 +1,9 @@
 <%@ Page AutoEventWireup="false" Inherits="ArchiOffice.TransactionDetailPojectList" %>
 <html>
-<head id="Head1" runat="server"><title>TransactionDetailPojectList</title></head>
-<body>
-<form id="TransactionDetailProjectListFrm" runat="server">
+<head id="Head1" runat="server"><title>TransactionDetailPojectList</title>
+<script type="text/javascript" src="../Scripts/ArchiOffice.js"></script></head>
+<body onload="fp_ShowTransactionBalance();">
+<form id="TransactionDetailProjectListFrm" runat="server" onsubmit="fp_TakeTransaction();">
   <asp:HiddenField ID="_maintransData" runat="server" />
   <asp:GridView ID="projectsGrd" runat="server" AutoGenerateColumns="false" DataKeyNames="project_id">
     <Columns>

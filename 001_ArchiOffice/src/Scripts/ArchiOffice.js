@@ -306,3 +306,87 @@ function OnChangeProjectID() {
 function _TreeCheckBoxPostBack() {
     if (window.event.target.type === 'checkbox') fp_PostBack('');
 }
+
+// Billing and payments
+
+// The invoice dialog's Continue (the project's billing tabs): the dates and the invoice number
+// typed go into the hidden fields the code reads.
+function fp_ContinueInvoice() {
+    [['invoicedateTxt', 'hdninvoicedate'], ['cutofstartdateTxt', 'hdncutofstartdate'], ['cutofenddateTxt', 'hdncutofenddate'], ['txtInvNum', 'hdnCustInvNo']].forEach(function (pair) {
+        var box = document.getElementById(pair[0]), hidden = document.getElementById(pair[1]);
+        if (box && hidden) hidden.value = box.value;
+    });
+}
+
+// The question a Continue leaves (sDialog, the code's return of the invoice check): slips that
+// are incomplete (4), unapproved (5) or on hold (6) are left off the invoice when the user agrees
+// (hdnPermitted), and Continue runs again; no invoice template (7) is only told.
+window.addEventListener('load', function () {
+    if (typeof sDialog === 'undefined' || !document.getElementById('btnContinue')) return;
+    if (sDialog === 7) { alert('No invoice template is chosen for this project: choose its invoice format on the Options tab first.'); return; }
+    var slips = { 4: 'incomplete', 5: 'not approved', 6: 'on hold' }[sDialog];
+    if (slips && confirm('Some time/expense slips of this period are ' + slips + '. Create the invoice without them?')) {
+        document.getElementById('hdnPermitted').value = 'True';
+        document.getElementById('btnContinue').click();
+    }
+});
+
+// The code's message (Alert.Show defines its own where it is called).
+function ShowMessage(message) {
+    gf_DisplayUpdateAddMessage(message);
+}
+
+// The billing Projects list's Generate: each row's hdnSltd tells whether its box is ticked.
+function fp_SetSelectedRows() {
+    document.querySelectorAll('input[id$="hdnSltd"]').forEach(function (hidden) {
+        var box = hidden.closest('tr').querySelector('input[type=checkbox][id*="chkSelect"]');
+        hidden.value = box && box.checked ? 'true' : 'false';
+    });
+}
+
+// The project's Invoices tab's preview: the invoice number of the row ticked (hdnSelInvId).
+function fp_SetSelectedInvoice() {
+    var box = document.querySelector('#projectinvoicesGrd input[type=checkbox]:checked');
+    document.getElementById('hdnSelInvId').value = box ? box.closest('tr').cells[2].textContent.trim() : '';
+}
+
+// The invoice list's select image: its row is shown as the one chosen.
+function SelectRow() {
+    var row = window.event.target.closest('tr');
+    row.closest('table').querySelectorAll('tr').forEach(function (other) { other.style.fontWeight = other === row ? 'bold' : ''; });
+}
+
+// The transaction window's frames (invoices, projects): before a frame posts its Select, it takes
+// the window's amount (less what is applied already), type, date and notes; a retainer received
+// goes to the retainer unless the window says otherwise.
+function fp_TakeTransaction() {
+    var main = window.parent.document, field = function (id) { return main.getElementById(id); };
+    if (!field('amountTxt')) return;
+    var set = function (id, value) { document.getElementById(id).value = value; };
+    var type = main.querySelector('input[name="transType"]:checked'), amount = fp_Amount(field('amountTxt').value);
+    set('_transAmount', amount);
+    set('_transAmountApply', amount - fp_Amount(fp_Value('_transAppliedAmount')));
+    set('_transType', type ? type.value : '');
+    set('_transDate', field('transDate').value);
+    set('_transNotes', field('notesTxt').value);
+    if (type && type.value === 'retainerRdo') set('_paymentToRetainer', field('_paymentToRetainer').value || '1');
+}
+
+// A frame shown: the window's amount remaining (hiddenamountremain, which Done saves) is the amount
+// not applied yet.
+function fp_ShowTransactionBalance() {
+    var main = window.parent.document;
+    if (!main.getElementById('amountTxt')) return;
+    var left = fp_Amount(main.getElementById('amountTxt').value) - fp_Amount(fp_Value('_transAppliedAmount'));
+    ['amountremaingTxt', 'amounttoapplyTxt', 'hiddenamountremain'].forEach(function (id) { main.getElementById(id).value = left; });
+}
+
+function fp_Amount(text) {
+    return parseFloat(String(text).replace(/[^0-9.\-]/g, '')) || 0;
+}
+
+// The transaction saved (or deleted): its window closes and the page that opened it shows anew.
+function closeMe() {
+    if (window.opener && !window.opener.closed) window.opener.location.replace(window.opener.location.href);
+    window.close();
+}
