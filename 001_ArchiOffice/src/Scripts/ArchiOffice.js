@@ -338,8 +338,8 @@ function ShowMessage(message) {
 
 // The billing Projects list's Generate: each row's hdnSltd tells whether its box is ticked.
 function fp_SetSelectedRows() {
-    document.querySelectorAll('input[id$="hdnSltd"]').forEach(function (hidden) {
-        var box = hidden.closest('tr').querySelector('input[type=checkbox][id*="chkSelect"]');
+    document.querySelectorAll('input[name$="$hdnSltd"]').forEach(function (hidden) {
+        var box = hidden.closest('tr').querySelector('input[name$="$chkSelect"]');
         hidden.value = box && box.checked ? 'true' : 'false';
     });
 }
