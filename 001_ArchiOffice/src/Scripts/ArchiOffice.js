@@ -357,8 +357,8 @@ function SelectRow() {
 }
 
 // The transaction window's frames (invoices, projects): before a frame posts its Select, it takes
-// the window's amount (less what is applied already), type, date and notes; a retainer received
-// goes to the retainer unless the window says otherwise.
+// the window's amount (less what is applied already), type, date, notes and credit account; a
+// retainer received goes to the retainer unless the window says otherwise.
 function fp_TakeTransaction() {
     var main = window.parent.document, field = function (id) { return main.getElementById(id); };
     if (!field('amountTxt')) return;
@@ -370,6 +370,8 @@ function fp_TakeTransaction() {
     set('_transDate', field('transDate').value);
     set('_transNotes', field('notesTxt').value);
     if (type && type.value === 'retainerRdo') set('_paymentToRetainer', field('_paymentToRetainer').value || '1');
+    var account = main.querySelector('input[name="creditaccountlst"]:checked');
+    if (account) { set('_transCreditCode', account.value); set('_transCreditName', main.querySelector('label[for="' + account.id + '"]').textContent); }
 }
 
 // A frame shown: the window's amount remaining (hiddenamountremain, which Done saves) is the amount
