@@ -55,7 +55,7 @@
   <asp:Label ID="lblBalanceDue" runat="server" />
   <asp:TextBox ID="txtInvoiceDate" runat="server" />
   <asp:CheckBox ID="chkPreview" runat="server" />
-  <asp:Button ID="btnGenerateInvoice" runat="server" Text="btnGenerateInvoice" />
+  <asp:Button ID="btnGenerateInvoice" runat="server" Text="btnGenerateInvoice" OnClientClick="fp_SetSelectedRows();" />
   <asp:HiddenField ID="hdnConfirm" runat="server" />
   <asp:HiddenField ID="hdnCanCreateInv" runat="server" />
   <asp:HiddenField ID="hdninvoicedate" runat="server" />

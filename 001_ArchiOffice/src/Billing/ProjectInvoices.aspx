@@ -40,7 +40,7 @@
   <asp:LinkButton ID="rptPrintClientStatement" runat="server" Text="rptPrintClientStatement" />
   <asp:TextBox ID="totalpaidTxt" runat="server" />
   <asp:TextBox ID="projectbalanceTxt" runat="server" />
-  <asp:Button ID="btnPreviewInvoice" runat="server" Text="btnPreviewInvoice" />
+  <asp:Button ID="btnPreviewInvoice" runat="server" Text="btnPreviewInvoice" OnClientClick="fp_SetSelectedInvoice();" />
   <asp:Label ID="Label39" runat="server" />
   <asp:Label ID="Label40" runat="server" />
   <asp:Label ID="Label38" runat="server" />
@@ -51,7 +51,7 @@
   <asp:Label ID="Label8" runat="server" />
   <asp:TextBox ID="txtInvNum" runat="server" />
   <asp:Button ID="invoicecancelBtn" runat="server" Text="invoicecancelBtn" />
-  <asp:Button ID="btnContinue" runat="server" Text="btnContinue" />
+  <asp:Button ID="btnContinue" runat="server" Text="btnContinue" OnClientClick="fp_ContinueInvoice();" />
   <asp:HiddenField ID="hdnInvoice" runat="server" />
   <asp:HiddenField ID="hdnInvoiceEdit" runat="server" />
   <asp:HiddenField ID="hdnCanEditinvoice" runat="server" />
@@ -60,7 +60,7 @@
   <asp:HiddenField ID="hdnCanCreateInv" runat="server" />
   <asp:HiddenField ID="hdninvoicedate" runat="server" />
   <asp:HiddenField ID="hdnHelper" runat="server" />
-  <asp:HiddenField ID="hdnPermitted" runat="server" />
+  <asp:HiddenField ID="hdnPermitted" runat="server" Value="False" />
   <asp:HiddenField ID="hdnChkPreview" runat="server" />
   <asp:HiddenField ID="hdnInvNo" runat="server" />
   <asp:HiddenField ID="hdnCustInvNo" runat="server" />

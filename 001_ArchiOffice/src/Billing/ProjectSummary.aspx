@@ -72,7 +72,7 @@
   <asp:Label ID="Label8" runat="server" />
   <asp:TextBox ID="txtInvNum" runat="server" />
   <asp:Button ID="invoicecancelBtn" runat="server" Text="invoicecancelBtn" />
-  <asp:Button ID="btnContinue" runat="server" Text="btnContinue" />
+  <asp:Button ID="btnContinue" runat="server" Text="btnContinue" OnClientClick="fp_ContinueInvoice();" />
   <asp:Panel ID="sysInfocontainer" runat="server"></asp:Panel>
   <asp:HiddenField ID="sysDecimalSeperator" runat="server" />
   <asp:HiddenField ID="sysGroupSeperator" runat="server" />
@@ -89,7 +89,7 @@
   <asp:HiddenField ID="hdnCanCreateInv" runat="server" />
   <asp:HiddenField ID="hdninvoicedate" runat="server" />
   <asp:HiddenField ID="hdnHelper" runat="server" />
-  <asp:HiddenField ID="hdnPermitted" runat="server" />
+  <asp:HiddenField ID="hdnPermitted" runat="server" Value="False" />
   <asp:HiddenField ID="hdnChkPreview" runat="server" />
   <asp:HiddenField ID="hdnInvNo" runat="server" />
   <asp:HiddenField ID="hdnCustInvNo" runat="server" />
