@@ -291,7 +291,7 @@ Public Class WorkGroupReports
                 lc_SecurityGroupObject.Update_security_group(Guid.Parse(gridGroup.Items(i).Cells(0).Text))
             End If
         Next
-
+        bindReportGrid(gridGroup.SelectedItem.Cells(0).Text)
     End Sub
 
     Private Sub cmdSave_Click(sender As Object, e As System.Web.UI.ImageClickEventArgs) Handles cmdSave.Click

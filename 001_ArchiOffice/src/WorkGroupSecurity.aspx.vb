@@ -264,6 +264,7 @@ Public Class WorkGroupSecurity
                 ldsGroup.Update_security_group(Guid.Parse(gridGroup.Items(liCount).Cells(0).Text))
             End If
         Next
+        bindPrivilegeGrid(gridGroup.SelectedItem.Cells(0).Text)
     End Sub
     'Click event of the save button
     Private Sub cmdSave_Click(ByVal sender As Object, ByVal e As System.Web.UI.ImageClickEventArgs) Handles cmdSave.Click

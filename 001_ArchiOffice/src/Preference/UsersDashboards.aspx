@@ -79,7 +79,7 @@
   <asp:Label ID="Label5" runat="server" />
   <asp:TextBox ID="txtPassword" runat="server" TextMode="Password" />
   <asp:Button ID="btnCancel" runat="server" Text="btnCancel" />
-  <asp:Button ID="btnDone" runat="server" Text="btnDone" />
+  <asp:Button ID="btnDone" runat="server" Text="btnDone" OnClientClick="fp_SetUserDetails();" />
   <asp:HiddenField ID="hdnSecChk" runat="server" />
   <asp:HiddenField ID="hdnUserDetails" runat="server" />
 </form>

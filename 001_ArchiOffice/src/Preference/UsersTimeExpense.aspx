@@ -121,7 +121,7 @@
   <asp:Label ID="Label5" runat="server" />
   <asp:TextBox ID="txtPassword" runat="server" TextMode="Password" />
   <asp:Button ID="btnCancel" runat="server" Text="btnCancel" />
-  <asp:Button ID="btnDone" runat="server" Text="btnDone" />
+  <asp:Button ID="btnDone" runat="server" Text="btnDone" OnClientClick="fp_SetUserDetails();" />
   <div id="divEmail" runat="server"></div>
   <asp:TextBox ID="txtFirstName" runat="server" />
   <asp:TextBox ID="txtLastName" runat="server" />
@@ -129,7 +129,7 @@
   <asp:RegularExpressionValidator ID="rexpvEmail" runat="server" ControlToValidate="txtEmail" ValidationExpression="\w+([-+.']\w+)*@\w+([-.]\w+)*\.\w+([-.]\w+)*" ErrorMessage="Invalid e-mail address" />
   <asp:DropDownList ID="ddUserType" runat="server" />
   <asp:Button ID="btnEmailCancel" runat="server" Text="btnEmailCancel" />
-  <asp:Button ID="btnEmailSave" runat="server" Text="btnEmailSave" />
+  <asp:Button ID="btnEmailSave" runat="server" Text="btnEmailSave" OnClientClick="return fp_MakeOnlineUser();" />
   <asp:HiddenField ID="hdnSecChk" runat="server" />
   <asp:HiddenField ID="hdnUserDetails" runat="server" />
   <asp:HiddenField ID="hdnSelRowId" runat="server" />

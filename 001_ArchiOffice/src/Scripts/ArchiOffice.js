@@ -57,8 +57,8 @@ function fp_ContactAjax(operation, fields) {
 function fp_Value(id) { return document.getElementById(id).value; }
 
 // The contact's name (Contact/ContactEdit.aspx), with its display form made by the firm's format
-// (hdnNameFormat); ContactAjax answers the name saved as first|middle|last. The page's save passes
-// onlyChanged: a name as it was is not written again.
+// (hdnNameFormat); ContactAjax answers the name saved as first|middle|last. Each postback of the
+// page (its form's submit) passes onlyChanged: a name as it was is not written again.
 function fp_SaveContactName(onlyChanged) {
     if (onlyChanged && ['txtFirstName', 'txtMiddleInitial', 'txtLastName'].every(function (id) {
         var box = document.getElementById(id); return box.value === box.defaultValue; })) return;
@@ -305,4 +305,78 @@ function OnChangeProjectID() {
 // The job-code tree's check box: the code stores the code ticked or cleared (TreeNodeCheckChanged).
 function _TreeCheckBoxPostBack() {
     if (window.event.target.type === 'checkbox') fp_PostBack('');
+}
+
+// Contacts, users, workgroups, lists
+
+// The Users pages' add-user dialog: its Done posts name^initials^login^password (hdnUserDetails).
+function fp_SetUserDetails() {
+    document.getElementById('hdnUserDetails').value = ['txtUserName', 'txtInital', 'txtLoginName', 'txtPassword'].map(fp_Value).join('^');
+    return true;
+}
+
+// The online-user dialog's Save: the code reads e-mail^first name^last name^user type (hdnUserDetailsOnline).
+function fp_MakeOnlineUser() {
+    document.getElementById('hdnUserDetailsOnline').value = ['txtEmail', 'txtFirstName', 'txtLastName', 'ddUserType'].map(fp_Value).join('^');
+    return fp_PostBack('MakeOnlineUser');
+}
+
+// A phone number typed in a communication box takes the firm's format (phone_format, one # a
+// digit) unless the firm uses none (phone_format_flag 1); other text stays as typed.
+function showformat(box, isFooter) {
+    var format = fp_Value('phone_format'), digits = box.value.replace(/\D/g, ''), i = 0;
+    if (fp_Value('phone_format_flag') === '1' || !format || /[^\d\s().+\-]/.test(box.value)
+        || digits.length !== (format.match(/#/g) || []).length) return;
+    box.value = format.replace(/#/g, function () { return digits.charAt(i++); });
+}
+
+// The event (Contact/Contact_Event.aspx) needs its date, start, hours and type: the empty boxes
+// are marked until clicked (changeColor) and named in the message.
+function validation() {
+    var names = { date_Entry: 'Date', txt_Start: 'Start', txt_hrs: 'Hours', txt_Type: 'Type' }, empty = [];
+    for (var id in names) {
+        var box = document.getElementById(id);
+        if (box.value.trim() === '') { box.style.backgroundColor = '#ffcccc'; empty.push(names[id]); }
+    }
+    if (empty.length) alert('Please enter: ' + empty.join(', ') + '.');
+}
+function changeColor(box) {
+    box.style.backgroundColor = '';
+}
+
+// The contact's pictures (Contact/Contact_Miscellaneous.aspx): a row's picture is changed to the
+// file chosen (the chooser opens when none is), or deleted.
+function ChangePhoto(row) {
+    var file = document.getElementById('fileUploaddocument');
+    if (file.value) return fp_PostBack('ChangePic', row);
+    file.onchange = function () { fp_PostBack('ChangePic', row); };
+    file.click();
+}
+function DeletePhoto(row) {
+    if (confirm('Are you sure you want to delete this picture?')) fp_PostBack('DeletePic', row);
+}
+
+// The contact list assigned its contact to a log or e-mail: that record opens again with it.
+function _openAssignedWindows(url, width, height) {
+    var win = window.open(url.trim(), '_blank', 'width=' + width + ',height=' + height + ',scrollbars=1,resizable=1');
+    if (win) win.focus(); else location.href = url.trim();
+}
+
+// A list's count under its grid: the total the code gives, or, given 0, the count or query that
+// the page left in hdnShowTotalRecordsSQL (counted by ContactAjax's SHOWTOTALRECORDS).
+function gf_SetGridTotalRecords(gridId, total, pageSize) {
+    var grid = document.getElementById(gridId), sql = document.getElementById('hdnShowTotalRecordsSQL');
+    if (!grid) return;
+    if (!total && sql && sql.value) {
+        total = decodeURIComponent(sql.value.replace(/\+/g, ' '));
+        if (isNaN(total)) {
+            var xhr = new XMLHttpRequest();
+            xhr.open('GET', gs_AppRoot + 'Contact/ContactAjax.ashx?operation=SHOWTOTALRECORDS&hdnShowTotalRecordsSQL=' + sql.value, false);
+            xhr.send();
+            total = xhr.responseText;
+        }
+    }
+    var label = document.getElementById(gridId + '_total') || grid.parentNode.insertBefore(document.createElement('div'), grid.nextSibling);
+    label.id = gridId + '_total';
+    label.textContent = 'Total records: ' + (Number(total) || 0);
 }
