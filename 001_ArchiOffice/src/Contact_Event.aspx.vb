@@ -357,8 +357,8 @@ Public Class Contact_Event
     End Sub
 
     Protected Sub grid_event_RowCommand(ByVal sender As Object, ByVal e As System.Web.UI.WebControls.GridViewCommandEventArgs) Handles grid_event.RowCommand
-        ' Command Name Delete
-        If e.CommandName = "Delete" Then
+        ' Command Name DeleteEvent (Mono's GridView takes a "Delete" command's argument for a row index)
+        If e.CommandName = "DeleteEvent" Then
             If Not (Session("SecContact")(31).ToString = "1" _
             And Session("SecContact")(32).ToString = "1") Then
                 Exit Sub

@@ -4,7 +4,7 @@
 <script type="text/javascript" src="../Scripts/ArchiOffice.js"></script>
 </head>
 <body>
-<form id="form1" runat="server">
+<form id="form1" runat="server" onsubmit="fp_SaveContactName(true);">
 <a href="ContactList.aspx">Contacts</a>
 <asp:HiddenField ID="hiddenContactId" runat="server" />
 <asp:HiddenField ID="hdnNameFormat" runat="server" />
@@ -43,7 +43,7 @@ Zip <asp:TextBox ID="txtZip" runat="server" /> Country <asp:TextBox ID="txtCount
 <p><asp:DropDownList ID="ddNewCommunication" runat="server" DataTextField="description" DataValueField="communication_type_id" />
 <asp:TextBox ID="txtNewDescription" runat="server" /> <asp:TextBox ID="txtNewExtension" runat="server" />
 <asp:Button ID="btnAddCommunication" runat="server" Text="Add" /></p>
-<asp:LinkButton ID="lnkSave" runat="server" Text="Save" OnClientClick="fp_SaveContactName(true); return true;" />
+<asp:LinkButton ID="lnkSave" runat="server" Text="Save" />
 </form>
 <a href="Contact_Log.aspx" target="frmTab">Logs</a> |
 <a href="contact_documents.aspx" target="frmTab">Documents</a> |

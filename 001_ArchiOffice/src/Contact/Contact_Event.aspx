@@ -40,7 +40,7 @@
 <asp:BoundField DataField="assigned_to" HeaderText="Assigned to" SortExpression="C.Contact_Name" />
 <asp:BoundField DataField="Type" HeaderText="Type" SortExpression="E.event_type" />
 <asp:BoundField DataField="status" HeaderText="Status" SortExpression="E.clc_eventstatus" />
-<asp:TemplateField><ItemTemplate><asp:ImageButton ID="cmd_delete" runat="server" AlternateText="Delete" CommandName="Delete" CommandArgument='<%# Eval("Event_id") %>' /></ItemTemplate></asp:TemplateField>
+<asp:TemplateField><ItemTemplate><asp:ImageButton ID="cmd_delete" runat="server" AlternateText="Delete" CommandName="DeleteEvent" CommandArgument='<%# Eval("Event_id") %>' /></ItemTemplate></asp:TemplateField>
 </Columns>
 </asp:GridView>
 <asp:Panel ID="AOPageControl" runat="server" />

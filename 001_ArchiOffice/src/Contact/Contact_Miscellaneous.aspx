@@ -24,14 +24,14 @@
 <asp:Label ID="lbl_Days" runat="server" />
 <asp:Panel ID="pnlLogo" runat="server" />
 <asp:Image ID="LogoPic" runat="server" />
-<asp:ImageButton ID="ImgAddMain" runat="server" AlternateText="ImgAddMain" />
+<asp:ImageButton ID="ImgAddMain" runat="server" AlternateText="ImgAddMain" OnClientClick="return fp_PostBack('UploadDoc');" />
 <asp:ImageButton ID="ImgDeleteMain" runat="server" AlternateText="ImgDeleteMain" />
 <asp:ImageButton ID="btnNew" runat="server" AlternateText="btnNew" />
 <asp:TextBox ID="txt_Title" runat="server" />
 <asp:TextBox ID="txt_Description" runat="server" />
 <asp:ImageButton ID="bnnSave" runat="server" AlternateText="bnnSave" />
 <asp:Image ID="ImgLineItemPic" runat="server" />
-<asp:ImageButton ID="ImgAddLineItem" runat="server" AlternateText="ImgAddLineItem" />
+<asp:ImageButton ID="ImgAddLineItem" runat="server" AlternateText="ImgAddLineItem" OnClientClick="return fp_PostBack('UploadLineItemPic');" />
 <asp:Label ID="Label1" runat="server" />
 <asp:TextBox ID="txt_SecurityNotes" runat="server" />
 <div id="DivTitle" runat="server"></div>

@@ -331,8 +331,9 @@ function showformat(box, isFooter) {
 }
 
 // The event (Contact/Contact_Event.aspx) needs its date, start, hours and type: the empty boxes
-// are marked until clicked (changeColor) and named in the message.
+// are marked until clicked (changeColor) and named in the message, once the page is there.
 function validation() {
+    if (document.readyState === 'loading') return document.addEventListener('DOMContentLoaded', validation);
     var names = { date_Entry: 'Date', txt_Start: 'Start', txt_hrs: 'Hours', txt_Type: 'Type' }, empty = [];
     for (var id in names) {
         var box = document.getElementById(id);
