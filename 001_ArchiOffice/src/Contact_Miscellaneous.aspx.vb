@@ -433,7 +433,7 @@ Public Class Contact_Miscellaneous : Inherits System.Web.UI.Page
             ' fp_GetContactMiscellaneousInfo. Reordering that list changes which value is read
             ' here.
             If DirectCast(gridContactMiscellaneous.DataSource, DataTable).Rows(e.Row.RowIndex).Item(5).ToString <> "" Then
-                DirectCast(e.Row.FindControl("LogoPicLineItem"), Image).ImageUrl = "~\AOPhotos\ContactMisc\" & DirectCast(gridContactMiscellaneous.DataSource, DataTable).Rows(e.Row.RowIndex).Item(5).ToString
+                DirectCast(e.Row.FindControl("LogoPicLineItem"), Image).ImageUrl = "~/AOPhotos/ContactMisc/" & DirectCast(gridContactMiscellaneous.DataSource, DataTable).Rows(e.Row.RowIndex).Item(5).ToString
             Else
                 DirectCast(e.Row.FindControl("LogoPicLineItem"), Image).ImageUrl = "~\images\LogoError.png"
             End If

@@ -349,12 +349,12 @@ function changeColor(box) {
 // file chosen (the chooser opens when none is), or deleted.
 function ChangePhoto(row) {
     var file = document.getElementById('fileUploaddocument');
-    if (file.value) return fp_PostBack('ChangePic', row);
-    file.onchange = function () { fp_PostBack('ChangePic', row); };
+    if (file.value) return fp_PostBack('ChangePic', String(row));
+    file.onchange = function () { fp_PostBack('ChangePic', String(row)); };
     file.click();
 }
 function DeletePhoto(row) {
-    if (confirm('Are you sure you want to delete this picture?')) fp_PostBack('DeletePic', row);
+    if (confirm('Are you sure you want to delete this picture?')) fp_PostBack('DeletePic', String(row));
 }
 
 // The contact list assigned its contact to a log or e-mail: that record opens again with it.
