@@ -94,7 +94,7 @@
   <asp:Label ID="lblTotalsToDo" runat="server" Text="Total:" />
   <asp:Label ID="lblTotalsToDoDisplay" runat="server" />
 
-  <h3 id="Label10" runat="server">Project Performance</h3>
+  <h3 id="Label10" runat="server" onclick="fp_ChartFilters('00000000-0000-0000-0000-000000000000', 'ProjPerformance')">Project Performance</h3>
   <asp:RadioButton ID="chkbxProjectPerformaceCash" runat="server" GroupName="ProjectPerformance" Text="Cash" Checked="true" />
   <asp:RadioButton ID="chkbxProjectPerformaceAccured" runat="server" GroupName="ProjectPerformance" Text="Accrued" />
   <div id="div5" runat="server">
@@ -116,19 +116,19 @@
   <h3>Connected Users</h3>
   <asp:GridView ID="grdConnectedUsers" runat="server" AllowSorting="true" />
 
-  <h3 id="Label3" runat="server">Invoicing</h3>
+  <h3 id="Label3" runat="server" onclick="fp_ChartFilters('DE8315BC-5331-4B88-BAF3-D5A51A4C8D3D', 'Invoicing')">Invoicing</h3>
   <iframe id="frameInv" runat="server" src="Invoicing.aspx"></iframe>
-  <h3 id="Label6" runat="server">Accounts Receivable</h3>
+  <h3 id="Label6" runat="server" onclick="fp_ChartFilters('3B3B98B5-875A-40C0-8699-CFB5E29BA0A7', 'AR')">Accounts Receivable</h3>
   <iframe id="frameAR" runat="server" src="AccountsReceivable.aspx"></iframe>
-  <h3 id="Label11" runat="server">Hours</h3>
+  <h3 id="Label11" runat="server" onclick="fp_ChartFilters('8F517A2F-664D-493F-8126-39B14DEEB9BE', 'Hrs')">Hours</h3>
   <iframe id="frameHR" runat="server" src="HumanResources.aspx"></iframe>
-  <h3 id="Label12" runat="server">Time and Expense Chart</h3>
+  <h3 id="Label12" runat="server" onclick="fp_ChartFilters('281CD783-2A42-4F31-ADAB-7F29CC6C61CA', 'TE')">Time and Expense Chart</h3>
   <iframe id="frameTE" runat="server" src="TimeExpense.aspx"></iframe>
-  <h3 id="Label4" runat="server">Profitability</h3>
+  <h3 id="Label4" runat="server" onclick="fp_ChartFilters('969EA518-5D3C-4FC1-AAF7-629D435A1206', 'Profitability')">Profitability</h3>
   <iframe id="frameProfitability" runat="server" src="Profitability.aspx"></iframe>
-  <h3 id="Label9" runat="server">Realization</h3>
+  <h3 id="Label9" runat="server" onclick="fp_ChartFilters('1987C174-A270-481B-851C-950A984BC779', 'Realization')">Realization</h3>
   <iframe id="frameRealization" runat="server" src="Realisation.aspx"></iframe>
-  <h3 id="Label15" runat="server">Payments</h3>
+  <h3 id="Label15" runat="server" onclick="fp_ChartFilters('C369D719-AC6D-4004-96A3-5DE1B76E67B6', 'Payments')">Payments</h3>
   <iframe id="frmPayments" runat="server" src="Payments.aspx"></iframe>
 
   <div id="Div13" runat="server">Time zone</div>

@@ -11,9 +11,9 @@
   <asp:TextBox ID="txtHiddenField" runat="server" />
   <asp:Label ID="Label1" runat="server" />
   <asp:LinkButton ID="lnkSaveAllTemplates" runat="server" Text="lnkSaveAllTemplates" />
-  <asp:ImageButton ID="cmdAddRoot" runat="server" AlternateText="cmdAddRoot" />
-  <asp:ImageButton ID="cmdAddChild" runat="server" AlternateText="cmdAddChild" />
-  <asp:TreeView ID="tvTemplate" runat="server" />
+  <asp:ImageButton ID="cmdAddRoot" runat="server" AlternateText="cmdAddRoot" OnClientClick="return fp_NewTemplateFolder();" />
+  <asp:ImageButton ID="cmdAddChild" runat="server" AlternateText="cmdAddChild" OnClientClick="return fp_NewTemplateFolder();" />
+  <asp:TreeView ID="tvTemplate" runat="server" onclick="fp_SelTemplateNode(event);" />
   <asp:Label ID="lblJobCode" runat="server" />
   <asp:ImageButton ID="cmdSaveAs" runat="server" AlternateText="cmdSaveAs" />
   <asp:LinkButton ID="lnkSave" runat="server" Text="lnkSave" />

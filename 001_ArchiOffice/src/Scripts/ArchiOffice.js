@@ -363,11 +363,10 @@ function _openAssignedWindows(url, width, height) {
     if (win) win.focus(); else location.href = url.trim();
 }
 
-// A list's count under its grid: the total the code gives, or, given 0, the count or query that
+// A list's count under its grid (an empty grid shows none: at the form's end): the total the code gives, or, given 0, the count or query that
 // the page left in hdnShowTotalRecordsSQL (counted by ContactAjax's SHOWTOTALRECORDS).
 function gf_SetGridTotalRecords(gridId, total, pageSize) {
     var grid = document.getElementById(gridId), sql = document.getElementById('hdnShowTotalRecordsSQL');
-    if (!grid) return;
     if (!total && sql && sql.value) {
         total = decodeURIComponent(sql.value.replace(/\+/g, ' '));
         if (isNaN(total)) {
@@ -377,7 +376,45 @@ function gf_SetGridTotalRecords(gridId, total, pageSize) {
             total = xhr.responseText;
         }
     }
-    var label = document.getElementById(gridId + '_total') || grid.parentNode.insertBefore(document.createElement('div'), grid.nextSibling);
+    var label = document.getElementById(gridId + '_total') || document.createElement('div');
     label.id = gridId + '_total';
+    if (grid) grid.parentNode.insertBefore(label, grid.nextSibling); else document.forms[0].appendChild(label);
     label.textContent = 'Total records: ' + (Number(total) || 0);
+}
+
+// A document to be made from a template the code could not find: on disk, or in the database.
+function fp_showAlertIfNodocExists(kind) {
+    alert(kind === 'NotPhysical' ? 'The template file does not exist on disk.' : 'The template is not in the database.');
+}
+
+// The new document's folder is chosen again in the project's structure (the root takes none).
+function reOpenDocStructureDialog() {
+    document.getElementById('tvProjectStructure').scrollIntoView();
+}
+
+// The templates page (Preference/DocumentsTemplate.aspx): the new folder's name (hdnNewFolder),
+// the node clicked (hdnSelnode), marked again after a save (ApplyCssSelectNode).
+function fp_NewTemplateFolder() {
+    var name = prompt('Name of the new folder', '');
+    if (!name) return false;
+    document.getElementById('hdnNewFolder').value = name;
+    return true;
+}
+function fp_SelTemplateNode(evt) {
+    var link = evt.target.closest('a[id]');
+    if (link) document.getElementById('hdnSelnode').value = link.id;
+}
+function ApplyCssSelectNode(id) {
+    var node = id && document.getElementById(id);
+    if (node) node.style.fontWeight = 'bold';
+}
+
+// The dashboard's chart heading clicked: its filters are the ones Save Filters stores (hdn_charId)
+// and the chart they are saved for (hdnFilters_<chart> True).
+function fp_ChartFilters(chartId, chart) {
+    document.getElementById('hdn_charId').value = chartId;
+    document.querySelectorAll('input[id^="hdnFilters_"]').forEach(function (field) {
+        field.value = field.id === 'hdnFilters_' + chart ? 'True' : '';
+    });
+    document.getElementById('crInfocontainer').scrollIntoView();
 }

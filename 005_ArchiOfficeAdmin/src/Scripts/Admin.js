@@ -10,3 +10,12 @@ function fp_Redirect(isNew, message) {
         window.close();
     }
 }
+
+// The data file page's OK: while the database is opened or made, the wait image and the code's
+// message (HTML) show; the post goes on.
+function ShowLoadingImage(message) {
+    var img = document.getElementById('ImageProgressBars'), note = document.createElement('div');
+    note.innerHTML = message;
+    img.style.display = '';
+    img.parentNode.insertBefore(note, img);
+}
