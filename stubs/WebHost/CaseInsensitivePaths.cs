@@ -84,7 +84,10 @@ namespace WebHost
         {
             string found = File.Exists(pathTranslated) ? null : CaseInsensitivePaths.Find(url);
             if (found != null) pathTranslated = context.Server.MapPath(found);
-            return PageParser.GetCompiledPageInstance(found ?? url, pathTranslated, context);
+            IHttpHandler handler = PageParser.GetCompiledPageInstance(found ?? url, pathTranslated, context);
+            // a page that Server.Transfer runs gets its scripts in blocks of their own too
+            if (handler is Page page) page.SaveStateComplete += (s, a) => StartupScripts.OwnBlocks(page);
+            return handler;
         }
 
         public void ReleaseHandler(IHttpHandler handler) { }
