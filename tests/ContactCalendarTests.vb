@@ -201,6 +201,7 @@ Public Class ContactCalendarTests
         user.Post(New Dictionary(Of String, String), imageButton:=assign)
 
         Assert.Equal(1, Count("SELECT COUNT(*) FROM note_contact WHERE note_id = @p0 AND contact_id = @p1", note, id))
+        Assert.Contains("_openAssignedWindows(' ../Project/ProjectNotesDetailView.aspx?noteID=" & note.ToString() & "',1120,702)", user.Html)
     End Sub
 
     <Fact>

@@ -1,6 +1,7 @@
 ''' <summary>
 ''' Issue 28: pictures uploaded on the contact, document and user pages are served by the site, and
-''' a contact's projects tab adds the project picked in both its lists.
+''' a contact's projects tab adds the project picked in both its lists. Issue 39: the contact's
+''' name, events and pictures, and the lists' counts, as the pages' script posts them.
 ''' </summary>
 Public Class ContactTests
 
@@ -82,6 +83,85 @@ Public Class ContactTests
         user.Get("/Contact/contact_projects.aspx")
         user.Post(New Dictionary(Of String, String) From {{"ddprjno", projects(0).ToString()}, {"__EVENTTARGET", "cmd_addProject"}, {"__EVENTARGUMENT", ""}})
         Assert.Equal(2, CInt(Stack.Exec("SELECT COUNT(*) FROM project_contact WHERE contact_id = @p0", contactId)))
+    End Sub
+
+    ''' <summary>A new contact of that name opened on its tab (Contact/name.aspx).</summary>
+    Private Shared Function OnContactTab(tab As String, name As String) As WebUser
+        Dim user = OpenContact(NewContact(name))
+        user.Get("/Contact/" & tab & ".aspx")
+        Return user
+    End Function
+
+    <Fact>
+    Public Sub ANameTypedBeforeAddOfAPhoneIsKept()
+        Dim last = Unique("Name")
+        Dim user As New WebUser()
+        user.LogIn()
+        user.Get("/Contact/ContactList.aspx?Page=Contact")
+        user.Post(Fields("__EVENTTARGET", "lnknew", "__EVENTARGUMENT", ""))
+        Dim id = Find(user.Html, "name=""hiddenContactId"" value=""([^""]+)""")
+        Dim phone = Find(user.Html, "<option value=""([^""]+)"">Phone</option>")
+        ' the form's submit saves the changed name first (fp_SaveContactName), then Add posts
+        Dim ajax = user.Client.PostAsync(Stack.WebBase & "/Contact/ContactAjax.ashx?operation=SAVENEWCONTACTNAME",
+            New Net.Http.FormUrlEncodedContent(Fields("hiddenContactId", id, "CFN", "Carla", "CMI", "", "CLN", last, "IsSave", "true", "Clc_Name", "Carla " & last))).Result
+        Assert.Equal(Net.HttpStatusCode.OK, ajax.StatusCode)
+        user.Post(Fields("txtFirstName", "Carla", "txtLastName", last, "ddNewCommunication", phone, "txtNewDescription", "555 0101"), button:="btnAddCommunication")
+        user.Post(Fields("txtFirstName", "Carla", "txtLastName", last, "__EVENTTARGET", "lnkSave", "__EVENTARGUMENT", ""))
+
+        Assert.Equal(last, Stack.Exec("SELECT last_name FROM contact WHERE contact_id = @p0", Guid.Parse(id)))
+        Assert.Equal("555 0101", Stack.Exec("SELECT description FROM communications WHERE contact_id = @p0 AND communication_type_id = @p1", Guid.Parse(id), Guid.Parse(phone)))
+    End Sub
+
+    <Fact>
+    Public Sub AnEventNeedsItsTypeAndDeletes()
+        Dim title = Unique("Visit")
+        Dim user = OnContactTab("Contact_Event", title)
+        Dim typeId = Stack.Exec("SELECT event_type_id FROM event_type WHERE name = 'Appointment'").ToString()
+        Dim boxes = Fields("date_Entry", "12/15/2026", "txt_Start", "09:00 AM", "txt_hrs", "2", "txt_title", title, "txt_Type", "")
+        user.Post(boxes, button:="bt_add")
+        Assert.Contains("validation();", user.Html)
+        Assert.Equal(0, CInt(Stack.Exec("SELECT COUNT(*) FROM event WHERE name = @p0", title)))
+
+        boxes("txt_Type") = "Appointment"
+        boxes("Hidden_Type") = typeId
+        user.Post(boxes, button:="bt_add")
+        Assert.Equal(1, CInt(Stack.Exec("SELECT COUNT(*) FROM event WHERE name = @p0", title)))
+        user.Post(Fields(), imageButton:=Find(user.Html, "name=""(grid_event\$ctl\d+\$cmd_delete)"""))
+        Assert.DoesNotContain("Server Error", user.Html)
+        Assert.Equal(0, CInt(Stack.Exec("SELECT COUNT(*) FROM event WHERE name = @p0", title)))
+    End Sub
+
+    <Fact>
+    Public Sub ALineItemsPictureIsChangedAndDeleted()
+        Dim tag = Unique("Badge")
+        Dim user = OnContactTab("Contact_Miscellaneous", tag)
+        user.PostFile(Fields("__EVENTTARGET", "UploadLineItemPic", "__EVENTARGUMENT", "", "txt_Title", tag, "txt_Description", "front"), "fileUploaddocument", "a.png", Picture)
+        Dim image = CStr(Stack.Exec("SELECT image FROM contact_misc WHERE field_name = @p0", tag))
+        Dim file = Path.Combine(Stack.Root, "001_ArchiOffice", "src", "AOPhotos", "ContactMisc", image)
+        ' ChangePhoto(0) and DeletePhoto(0) post the row's index
+        Dim other = Picture.Concat({CByte(0)}).ToArray()
+        user.PostFile(Fields("__EVENTTARGET", "ChangePic", "__EVENTARGUMENT", "0"), "fileUploaddocument", "b.png", other)
+        Assert.Equal(other, IO.File.ReadAllBytes(file))
+        user.Post(Fields("__EVENTTARGET", "DeletePic", "__EVENTARGUMENT", "0"))
+        Assert.False(IO.File.Exists(file))
+        Assert.Equal("", Stack.Exec("SELECT image FROM contact_misc WHERE field_name = @p0", tag).ToString())
+    End Sub
+
+    <Fact>
+    Public Sub ListsGiveTheirCounts()
+        Dim user As New WebUser()
+        user.LogIn()
+        ' the contact list hands its query to ContactAjax (gf_SetGridTotalRecords with 0)
+        user.Get("/Contact/ContactList.aspx?Page=Contact")
+        Assert.Contains("gf_SetGridTotalRecords('gridContacts', 0, 25)", user.Html)
+        Dim sql = Find(user.Html, "name=""hdnShowTotalRecordsSQL"" value=""([^""]+)""")
+        Dim count = user.Client.GetStringAsync(Stack.WebBase & "/Contact/ContactAjax.ashx?operation=SHOWTOTALRECORDS&hdnShowTotalRecordsSQL=" & sql).Result
+        Assert.Equal(Stack.Exec("SELECT COUNT(*) FROM (" & Net.WebUtility.UrlDecode(sql) & ") AO").ToString(), count)
+        Assert.NotEqual("0", count)
+        ' a search's list (Server.Transfer) writes its count in a block of its own
+        user.Get("/Search/NotesSearch.aspx")
+        user.Post(Fields(), button:="btnsearch")
+        Assert.Matches("CDATA\[\s*gf_SetGridTotalRecords\('GrdNotesList', \d+, 25\)\s*//\]\]>", user.Html)
     End Sub
 
 End Class

@@ -122,6 +122,26 @@ Public Class PreferencesTests
     End Sub
 
     <Fact>
+    Public Sub AWorkgroupRightChangedOnThePageASaveReturnedIsStored()
+        Dim name = "Group " & Unique()
+        Dim user = Admin()
+        Dim group = AddWorkgroup(user, name)
+        Dim report = NoteList()
+        Dim pages = {("/Preference/WorkGroupReports.aspx", report.Item2, "gridReport", "Note List"), ("/Preference/WorkGroupSecurity.aspx", SystemCategory, "gridPrivilege", ">Accounting<")}
+        For Each pg In pages
+            user.Get(pg.Item1)
+            user.Post(New Dictionary(Of String, String) From {{"__EVENTTARGET", RowTargets(user.Html, name)(0)}})
+            user.Post(New Dictionary(Of String, String) From {{"ddType", pg.Item2}, {"__EVENTTARGET", "ddType"}})
+            ' ticked and saved, then cleared and saved again on the page that save returned
+            user.Post(New Dictionary(Of String, String) From {{"ddType", pg.Item2}, {RowPrefix(user.Html, pg.Item3, pg.Item4) & "chkAllowed", "on"}, {"__EVENTTARGET", "lnkSave"}})
+            user.Post(New Dictionary(Of String, String) From {{"ddType", pg.Item2}, {"__EVENTTARGET", "lnkSave"}})
+            Assert.Contains("Information saved successfully.", user.Html)
+        Next
+        Assert.Equal(0, CInt(Exec("SELECT is_allowed FROM security_group_report WHERE security_group_id = @p0 AND report_id = @p1", Guid.Parse(group), report.Item1)))
+        Assert.Equal(0, CInt(Exec("SELECT gp.is_allowed FROM security_group_privilege gp JOIN security_privilege p ON p.security_privilege_id = gp.security_privilege_id WHERE gp.security_group_id = @p0 AND p.name = 'Accounting'", Guid.Parse(group))))
+    End Sub
+
+    <Fact>
     Public Sub NewUserLogsInAndIsRefusedWhatThePrivilegeDenies()
         Dim name = "User " & Unique()
         Dim logon = "u" & Unique()
