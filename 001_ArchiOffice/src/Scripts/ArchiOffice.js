@@ -398,6 +398,7 @@ function fp_Amount(text) {
 function closeMe() {
     if (window.opener && !window.opener.closed) window.opener.location.replace(window.opener.location.href);
     window.close();
+}
 
 // Contacts, users, workgroups, lists
 
