@@ -205,7 +205,7 @@ function GetItems(box, evt, key, showAll, unused, nextId) {
     var list = document.getElementById(box.id + '_items');
     var pick = function (moveOn) {
         var chosen = Array.prototype.filter.call(list.options, function (o) { return o.value === box.value; })[0];
-        var hidden = document.getElementById(box.id.replace(/txt(?!.*txt)/, 'Hidden'));
+        var hidden = document.getElementById(box.getAttribute('data-hidden') || box.id.replace(/txt(?!.*txt)/, 'Hidden'));
         if (hidden) hidden.value = chosen ? chosen.getAttribute('data-id') : '';
         if (chosen && moveOn && nextId && document.getElementById(nextId)) document.getElementById(nextId).focus();
     };
@@ -217,7 +217,7 @@ function GetItems(box, evt, key, showAll, unused, nextId) {
         box.addEventListener('input', function () { pick(true); });
     }
     var xhr = new XMLHttpRequest();
-    xhr.open('GET', gs_AppRoot + 'Ajax/AOAjax.ashx?action=LOOKUP&sn=' + encodeURIComponent(key) + '&q=' + encodeURIComponent(box.value));
+    xhr.open('GET', gs_AppRoot + 'Ajax/AOAjax.ashx?' + (box.getAttribute('data-lookup') || 'action=LOOKUP&sn=' + encodeURIComponent(key)) + '&q=' + encodeURIComponent(box.value));
     xhr.onload = function () {
         list.innerHTML = '';
         xhr.responseText.split('\n').forEach(function (entry) {
@@ -305,4 +305,54 @@ function OnChangeProjectID() {
 // The job-code tree's check box: the code stores the code ticked or cleared (TreeNodeCheckChanged).
 function _TreeCheckBoxPostBack() {
     if (window.event.target.type === 'checkbox') fp_PostBack('');
+}
+
+// Time and expense, calendar, project tabs
+
+// A box of the slip pages looks up, through GetItems, the employees, projects, or one project's
+// phases or codes (the project whose id the field projectId holds) whose name begins with the
+// text typed (AOAjax TABLELOOKUP); the one chosen puts its id in the field hiddenId the save reads.
+var gs_SlipLookups = { employee: ['user_table', 'clc_user_name', 'user_id'], project: ['project', 'project_name', 'project_id'],
+    phase: ['project_phase', 'phase_name', 'project_phase_id'], code: ['project_job_code', 'job_code_name', 'project_job_code_id'] };
+function fp_SlipLookup(box, evt, kind, hiddenId, projectId) {
+    var t = gs_SlipLookups[kind], table = t[0];
+    if (projectId) table = "(SELECT * FROM " + table + " WHERE project_id = '" + fp_Value(projectId).replace(/[^0-9a-f-]/gi, '') + "') t";
+    box.setAttribute('data-hidden', hiddenId);
+    box.setAttribute('data-lookup', 'action=TABLELOOKUP&tableName=' + encodeURIComponent(table) + '&textFld=' + t[1] + '&valueFld=' + t[2]);
+    GetItems(box, evt, '', false);
+}
+
+// Another project chosen: its phase and code boxes (and their ids) are cleared.
+function fp_SlipProjectChanged(ids) {
+    ids.forEach(function (id) { document.getElementById(id).value = ''; });
+}
+
+// The slip's tax (TEDetail): the project's tax method and rates for the code chosen (AOAjax
+// RATETAX SlipTaxDetail) go to the tax boxes shown and the hidden fields the save reads.
+function fp_SlipTax() {
+    var code = fp_Value('HiddenJobCodeName'), xhr = new XMLHttpRequest();
+    xhr.open('GET', gs_AppRoot + 'Ajax/AOAjax.ashx?action=RATETAX&RateType=SlipTaxDetail&userID=' + (fp_Value('HiddenEmpName') || '00000000-0000-0000-0000-000000000000')
+        + '&isTime=' + document.getElementById('optTime').checked + (code ? '&job_code_id=' + code : '&ProjetID=' + fp_Value('HiddenProjectName')), false);
+    xhr.send();
+    var te = JSON.parse(xhr.responseText || '{}');
+    document.getElementById('hdntax_method').value = te.tax_method || '';
+    [['hdntax_rate1', 'txtapplyPST', 'chkapplyPST', 'hdnchkPST', te.tax1, te.flag_tax1], ['hdntax_rate2', 'txtapplyGST', 'chkapplyGST', 'hdnchkGST', te.tax2, te.flag_tax2]].forEach(function (f) {
+        document.getElementById(f[0]).value = document.getElementById(f[1]).value = Math.round((f[4] || 0) * 10000) / 100;
+        document.getElementById(f[2]).checked = f[5] === 1;
+        fp_SlipTaxFlag(f[2], f[3]);
+    });
+}
+
+// A tax box ticked or cleared: its hidden field tells the save whether the tax applies.
+function fp_SlipTaxFlag(boxId, hiddenId) {
+    document.getElementById(hiddenId).value = document.getElementById(boxId).checked ? 'CHECKED' : '';
+}
+
+// The T&E list: the slips ticked (their ids, comma separated) for Delete, Duplicate and the updates.
+function fp_SelectSlips() {
+    var ids = [];
+    document.querySelectorAll('#gridTE input[id*="chkSelect"]').forEach(function (box) {
+        if (box.checked) ids.push(box.closest('tr').querySelector('input[id*="hiddenTEid"]').value);
+    });
+    document.getElementById('teselectedid').value = ids.join(',');
 }

@@ -10,17 +10,17 @@
   <div id="Div_EditableFields" runat="server"></div>
   <asp:Panel ID="pnlTextFields" runat="server"></asp:Panel>
   <asp:Label ID="Label1" runat="server" />
-  <asp:TextBox ID="txtEmpName" runat="server" />
-  <asp:TextBox ID="txtProjectName" runat="server" />
+  <asp:TextBox ID="txtEmpName" runat="server" onkeyup="fp_SlipLookup(this,event,'employee','HiddenEmpName')" onfocus="fp_SlipLookup(this,event,'employee','HiddenEmpName')" />
+  <asp:TextBox ID="txtProjectName" runat="server" onkeyup="fp_SlipLookup(this,event,'project','HiddenProjectName')" onfocus="fp_SlipLookup(this,event,'project','HiddenProjectName')" onchange="fp_SlipProjectChanged(['txtPhaseName','HiddenPhaseName','txtJobCodeName','HiddenJobCodeName']);fp_SlipTax()" />
   <asp:Label ID="Label3" runat="server" />
   <asp:Image ID="imgSlipstatus" runat="server" />
   <asp:Label ID="lblTEStatus" runat="server" />
   <asp:Panel ID="pnlApprovedcontrols" runat="server"></asp:Panel>
   <asp:CheckBox ID="chkrequireApproval" runat="server" AutoPostBack="true" Text="Approved" />
   <asp:Label ID="lblApprovedBy" runat="server" />
-  <asp:TextBox ID="txtPhaseName" runat="server" />
+  <asp:TextBox ID="txtPhaseName" runat="server" onkeyup="fp_SlipLookup(this,event,'phase','HiddenPhaseName','HiddenProjectName')" onfocus="fp_SlipLookup(this,event,'phase','HiddenPhaseName','HiddenProjectName')" />
   <asp:Label ID="Label4" runat="server" />
-  <asp:TextBox ID="txtJobCodeName" runat="server" />
+  <asp:TextBox ID="txtJobCodeName" runat="server" onkeyup="fp_SlipLookup(this,event,'code','HiddenJobCodeName','HiddenProjectName')" onfocus="fp_SlipLookup(this,event,'code','HiddenJobCodeName','HiddenProjectName')" onchange="fp_SlipTax()" />
   <asp:Label ID="Label13" runat="server" />
   <asp:TextBox ID="txttask" runat="server" />
   <asp:Label ID="Label5" runat="server" />
@@ -77,12 +77,12 @@
   <asp:Label ID="Label24" runat="server" />
   <asp:Label ID="Label30" runat="server" />
   <asp:Label ID="lblCstmTaxPST" runat="server" />
-  <asp:CheckBox ID="chkapplyPST" runat="server" />
+  <asp:CheckBox ID="chkapplyPST" runat="server" onclick="fp_SlipTaxFlag('chkapplyPST','hdnchkPST')" />
   <asp:Label ID="Label32" runat="server" />
   <asp:TextBox ID="txtapplyPST" runat="server" />
   <asp:Label ID="Label2" runat="server" />
   <asp:Label ID="lblCstmTaxGST" runat="server" />
-  <asp:CheckBox ID="chkapplyGST" runat="server" />
+  <asp:CheckBox ID="chkapplyGST" runat="server" onclick="fp_SlipTaxFlag('chkapplyGST','hdnchkGST')" />
   <asp:Label ID="Label33" runat="server" />
   <asp:TextBox ID="txtapplyGST" runat="server" />
   <asp:Label ID="Lbel" runat="server" />

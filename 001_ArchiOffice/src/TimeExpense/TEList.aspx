@@ -46,7 +46,7 @@
   <asp:GridView ID="gridTE" runat="server" AutoGenerateColumns="false" AllowPaging="true" AllowSorting="true">
     <Columns>
       <asp:TemplateField><ItemTemplate>
-        <asp:CheckBox ID="chkSelect" runat="server" />
+        <asp:CheckBox ID="chkSelect" runat="server" onclick="fp_SelectSlips()" />
         <asp:HiddenField ID="hiddenTEid" runat="server" Value='<%# Eval("time_expense_id") %>' />
         <asp:HiddenField ID="hdnInvoiceID" runat="server" Value='<%# Eval("invoice_id") %>' />
         <asp:HiddenField ID="hdnOldInvoiceAmount" runat="server" Value='<%# Eval("invoiced_amount") %>' />

@@ -136,9 +136,9 @@
   <asp:Label ID="Label27" runat="server" />
   <asp:Label ID="Label29" runat="server" />
   <asp:TextBox ID="txtSlipDateheader" runat="server" />
-  <asp:TextBox ID="txtProjectHeader" runat="server" />
-  <asp:TextBox ID="txtPhaseHeader" runat="server" />
-  <asp:TextBox ID="txtJobCodeHeader" runat="server" />
+  <asp:TextBox ID="txtProjectHeader" runat="server" onkeyup="fp_SlipLookup(this,event,'project','gridTE_HiddenProjectHeader')" onfocus="fp_SlipLookup(this,event,'project','gridTE_HiddenProjectHeader')" onchange="fp_SlipProjectChanged(['txtPhaseHeader','gridTE_HiddenPhaseHeader','txtJobCodeHeader','gridTE_HiddenJobCodeHeader'])" />
+  <asp:TextBox ID="txtPhaseHeader" runat="server" onkeyup="fp_SlipLookup(this,event,'phase','gridTE_HiddenPhaseHeader','gridTE_HiddenProjectHeader')" onfocus="fp_SlipLookup(this,event,'phase','gridTE_HiddenPhaseHeader','gridTE_HiddenProjectHeader')" />
+  <asp:TextBox ID="txtJobCodeHeader" runat="server" onkeyup="fp_SlipLookup(this,event,'code','gridTE_HiddenJobCodeHeader','gridTE_HiddenProjectHeader')" onfocus="fp_SlipLookup(this,event,'code','gridTE_HiddenJobCodeHeader','gridTE_HiddenProjectHeader')" />
   <asp:TextBox ID="txtDescriptionHeader" runat="server" />
   <asp:TextBox ID="txttask" runat="server" />
   <asp:CheckBox ID="chkChargeHeader" runat="server" />
