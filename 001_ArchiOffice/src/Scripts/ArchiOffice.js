@@ -356,3 +356,8 @@ function fp_SelectSlips() {
     });
     document.getElementById('teselectedid').value = ids.join(',');
 }
+
+// The event window shows an event as saved: nothing on it is changed yet (hdnBufferState 0).
+function Save() {
+    document.getElementById('hdnBufferState').value = '0';
+}
