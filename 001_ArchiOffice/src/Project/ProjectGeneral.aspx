@@ -95,7 +95,7 @@
   <asp:Label ID="Label13" runat="server" />
   <asp:TextBox ID="txtMilestones" runat="server" />
   <asp:Button ID="btnAddAllMilestone" runat="server" Text="btnAddAllMilestone" />
-  <asp:Button ID="btnAddMilestones" runat="server" Text="btnAddMilestones" />
+  <asp:Button ID="btnAddMilestones" runat="server" Text="btnAddMilestones" OnClientClick="return fp_AddMilestone();" />
   <asp:Button ID="btnCancelMilestone" runat="server" Text="btnCancelMilestone" />
   <asp:TreeView ID="tvProjectStructure" runat="server" />
   <asp:Button ID="btnOk" runat="server" Text="btnOk" />
@@ -118,7 +118,7 @@
       <asp:TemplateColumn><ItemTemplate><asp:CheckBox ID="chkFlagActive" runat="server" Checked='<%# Convert.ToString(Eval("is_active")) == "1" %>' /></ItemTemplate></asp:TemplateColumn>
       <asp:ButtonColumn CommandName="Update" Text="Update" />
       <asp:ButtonColumn CommandName="Delete" Text="Delete" />
-      <asp:ButtonColumn CommandName="Moveupdown" Text="Move" />
+      <asp:TemplateColumn><ItemTemplate><asp:LinkButton runat="server" CommandName="Moveupdown" Text="Move" OnClientClick="return fp_MoveContact(this);" /></ItemTemplate></asp:TemplateColumn>
     </Columns>
   </asp:DataGrid>
   <asp:Panel ID="pnlInfoprjmilestones" runat="server"></asp:Panel>
@@ -197,7 +197,7 @@
   <asp:TextBox ID="txtMisc" runat="server" />
   <asp:Panel ID="panelPublication" runat="server"></asp:Panel>
   <asp:Panel ID="Panel5" runat="server"></asp:Panel>
-  <asp:LinkButton ID="lnkbtnNewPublication" runat="server" Text="lnkbtnNewPublication" />
+  <asp:LinkButton ID="lnkbtnNewPublication" runat="server" Text="lnkbtnNewPublication" OnClientClick="return _Open_Popup_Window('ProjectPublicationDetailView.aspx', '', 1080, 600);" />
   <asp:DataGrid ID="gridPublications" runat="server" AutoGenerateColumns="false">
     <Columns>
       <asp:BoundColumn DataField="project_publication_id" />
@@ -208,7 +208,7 @@
     </Columns>
   </asp:DataGrid>
   <asp:Panel ID="pnlGridAwards" runat="server"></asp:Panel>
-  <asp:LinkButton ID="lnkbtnAwards" runat="server" Text="lnkbtnAwards" />
+  <asp:LinkButton ID="lnkbtnAwards" runat="server" Text="lnkbtnAwards" OnClientClick="return _Open_Popup_Window('ProjectAwardDetailView.aspx', '', 1080, 600);" />
   <asp:ImageButton ID="imgInfoActive" runat="server" AlternateText="imgInfoActive" />
   <asp:Button ID="btnActive" runat="server" Text="btnActive" />
   <asp:Button ID="btniInactive" runat="server" Text="btniInactive" />

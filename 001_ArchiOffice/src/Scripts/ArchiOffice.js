@@ -361,3 +361,43 @@ function fp_SelectSlips() {
 function Save() {
     document.getElementById('hdnBufferState').value = '0';
 }
+
+// The General tab's contacts: Move swaps two contacts' places. The first Move marks its row
+// (hdnContactSortOrderFirst: sort order^id) and posts nothing; the second posts the swap.
+function fp_MoveContact(link) {
+    var first = document.getElementById('hdnContactSortOrderFirst'), row = link.closest('tr');
+    if (first.value !== '') return true;
+    first.value = row.cells[2].textContent.trim() + '^' + row.cells[0].textContent.trim();
+    row.style.fontWeight = 'bold';
+    return false;
+}
+
+// The General tab's milestone Add: the milestone chosen in the list, or the name typed instead.
+function fp_AddMilestone() {
+    var list = document.getElementById('ddlMilestones'), chosen = list.options[list.selectedIndex];
+    document.getElementById('hdntxtMilestoneName').value = fp_Value('txtMilestones').trim();
+    document.getElementById('hdnddlMilestoneName').value = chosen ? chosen.text : '';
+    document.getElementById('hdnMilestoneId').value = chosen ? chosen.value : '';
+    return true;
+}
+
+// A milestone's status box: a click turns Pending into Achieved and back; the row's Update saves it.
+function Eventstatus(id) {
+    var box = document.getElementById(id);
+    box.value = box.value === 'Achieved' ? 'Pending' : 'Achieved';
+    return false;
+}
+
+// A record's window (an award, a publication) of the size given; no id opens a new one.
+function _Open_Popup_Window(url, id, width, height) {
+    OpenCustomizedPage(url + (id ? '?id=' + encodeURIComponent(id) : ''), '_blank', 'width=' + width + ',height=' + height + ',scrollbars=1,resizable=1');
+    return false;
+}
+
+// A window saved or deleted its record: the page that opened it (or holds its frame) posts back
+// as source, which shows its records anew, and the window closes.
+function _RefreshParent(source) {
+    var opener = window.opener && !window.opener.closed ? window.opener : window.parent;
+    if (opener.__doPostBack) opener.__doPostBack(source || '', ''); else opener.location.reload();
+    if (window.opener) window.close();
+}
