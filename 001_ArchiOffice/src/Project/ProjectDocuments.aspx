@@ -11,8 +11,9 @@
   <asp:LinkButton ID="lnkSaveNode" runat="server" Text="lnkSaveNode" />
   <asp:LinkButton ID="lnkSaveAll" runat="server" Text="lnkSaveAll" />
   <asp:LinkButton ID="lnkbtnDeleteDocTemplate" runat="server" Text="lnkbtnDeleteDocTemplate" />
-  <asp:LinkButton ID="cmdAddRoot" runat="server" Text="cmdAddRoot" />
-  <asp:LinkButton ID="cmdAddChild" runat="server" Text="cmdAddChild" />
+  <asp:LinkButton ID="cmdAddRoot" runat="server" Text="cmdAddRoot" OnClientClick="return fp_NewFolder();" />
+  <asp:LinkButton ID="cmdAddChild" runat="server" Text="cmdAddChild" OnClientClick="return fp_NewFolder();" />
+  <a id="lnkUpload" href="#" onclick="return fp_UploadDocument();">Upload</a><%-- the upload window, NewContactDocument, for the folders in hdnDocPath --%>
   <asp:LinkButton ID="lnkProjectFolder" runat="server" Text="lnkProjectFolder" />
   <asp:LinkButton ID="lnkOpenProjectFolder" runat="server" Text="lnkOpenProjectFolder" />
   <asp:LinkButton ID="lnkViewAll" runat="server" Text="lnkViewAll" />

@@ -401,3 +401,21 @@ function _RefreshParent(source) {
     if (opener.__doPostBack) opener.__doPostBack(source || '', ''); else opener.location.reload();
     if (window.opener) window.close();
 }
+
+// The Documents tab's new folder (cmdAddRoot, cmdAddChild): its name, asked here, in hdnNewFolder.
+function fp_NewFolder() {
+    var name = prompt('Name of the new folder', '');
+    if (!name || !name.trim()) return false;
+    document.getElementById('hdnNewFolder').value = name.trim();
+    return true;
+}
+
+// The Documents tab's upload window: NewContactDocument for the project's documents folder and its
+// templates folder (hdnDocPath, "folder^templates"); when it closes the tab shows its documents anew.
+function fp_UploadDocument() {
+    OpenCustomizedPage(gs_AppRoot + 'DocumentManagement/NewContactDocument.aspx?Page=Project&pass_id=' + encodeURIComponent(fp_Value('hdnDocPath')), 'NewDocument', 'width=920,height=640,scrollbars=1,resizable=1');
+    return false;
+}
+function refreshWindowFromChild() {
+    fp_PostBack('tvDocuments_SelectedNodeChanged');
+}
