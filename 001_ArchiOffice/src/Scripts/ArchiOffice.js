@@ -419,3 +419,8 @@ function fp_UploadDocument() {
 function refreshWindowFromChild() {
     fp_PostBack('tvDocuments_SelectedNodeChanged');
 }
+
+// The budgets' phase grid: a budget typed in a phase's box goes to the row's hidden field the save reads.
+function fp_SetBudget(box, name) {
+    box.parentNode.querySelector(':scope > input[name$="$' + name + '"]').value = box.value;
+}
