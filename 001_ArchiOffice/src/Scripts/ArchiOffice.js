@@ -424,3 +424,12 @@ function refreshWindowFromChild() {
 function fp_SetBudget(box, name) {
     box.parentNode.querySelector(':scope > input[name$="$' + name + '"]').value = box.value;
 }
+
+// A time box (the Logs tab's start time): empty or a time of day such as 9:30 AM or 14:05 may be
+// saved; another text is refused with a message.
+function IsValidTime(id) {
+    var value = fp_Value(id).trim();
+    if (value === '' || /^([01]?\d|2[0-3]):[0-5]\d(:[0-5]\d)?( ?[AaPp][Mm])?$/.test(value)) return true;
+    alert('Please enter a valid time, e.g. 09:30 AM.');
+    return false;
+}
