@@ -35,7 +35,7 @@
     <Columns>
       <asp:BoundColumn DataField="document_id" />
       <asp:BoundColumn DataField="file_unc_path" />
-      <asp:TemplateColumn><ItemTemplate><input type="checkbox" id="chkSelect" runat="server" /><asp:Label ID="lblFileTitle" runat="server" Text='<%# Eval("Title") %>' /><asp:HiddenField ID="hdnfileTitle" runat="server" Value='<%# Eval("Title") %>' /></ItemTemplate></asp:TemplateColumn>
+      <asp:TemplateColumn><ItemTemplate><input type="checkbox" id="chkSelect" runat="server" /><asp:Label ID="lblFileTitle" runat="server" Text='<%# Eval("Title") %>' onclick="fp_OpenDocument(this)" /><asp:HiddenField ID="hdnfileTitle" runat="server" Value='<%# Eval("Title") %>' /></ItemTemplate></asp:TemplateColumn>
       <asp:TemplateColumn><ItemTemplate><asp:Label ID="lblType" runat="server" Text='<%# Eval("clc_file_type") %>' /></ItemTemplate></asp:TemplateColumn>
       <asp:TemplateColumn><ItemTemplate><asp:Label ID="lbldocdate" runat="server" Text='<%# Eval("document_date") %>' /></ItemTemplate></asp:TemplateColumn>
       <asp:TemplateColumn><ItemTemplate><asp:ImageButton ID="lnkEditDoc" runat="server" AlternateText="Edit" /><asp:ImageButton ID="cmd_deleteDoc" runat="server" CommandName="Delete" AlternateText="Delete" /></ItemTemplate></asp:TemplateColumn>

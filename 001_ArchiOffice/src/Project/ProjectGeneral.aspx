@@ -233,7 +233,7 @@
   <asp:HiddenField ID="hdnContactSortOrderFirst" runat="server" />
   <asp:HiddenField ID="hdnContactSortOrderSecond" runat="server" />
   <asp:HiddenField ID="hdnAOMode" runat="server" />
-  <asp:FileUpload ID="uploadPhoto" runat="server" />
+  <asp:FileUpload ID="uploadPhoto" runat="server" onchange="fp_PostBack('ProjectPhoto')" />
 </form>
 </body>
 </html>

@@ -433,3 +433,38 @@ function IsValidTime(id) {
     alert('Please enter a valid time, e.g. 09:30 AM.');
     return false;
 }
+
+// The Phases tab's sub-phase: a phase with slips (or tasks and budget) asks first; yes adds the
+// sub-phase (cmdAddChild, which moves them to it). An invoiced phase only tells why it cannot.
+function checkAddSub(message) {
+    if (confirm(message)) document.getElementById('cmdAddChild').click();
+}
+function checkIfNodehasInvoice(message) {
+    gf_DisplayUpdateAddMessage(message);
+}
+
+// The General tab's photo: one of that name was there already, so it was saved under another name.
+function PhotoExists(message) {
+    gf_DisplayUpdateAddMessage(message);
+}
+
+// The Tasks tab's new task (0) or sub-task (1): tasks go only on a phase without sub-phases, of a
+// type chosen; a sub-task under the task selected.
+function fp_ValidateNewTask(sub) {
+    var msg = fp_Value('hdnPhaseHasChild') === 'True' ? 'Tasks can be added only to a phase without sub-phases.'
+        : fp_Value('cmbType') === '' ? 'Please select a task type.'
+        : sub === '1' && fp_Value('hdnSelectedTaskId') === '' ? 'Please select the task to add a sub-task to.' : '';
+    if (msg) gf_DisplayUpdateAddMessage(msg);
+    return msg === '';
+}
+
+// A submittal's status changed by a user without the right: the change is refused.
+function SecurityStatus() {
+    return ShowSecurityMessage('Change Submittal Status');
+}
+
+// The Documents tab: a document's title opens (downloads) its file, the path in hdnStoreDocPath.
+function fp_OpenDocument(title) {
+    document.getElementById('hdnStoreDocPath').value = title.closest('tr').cells[1].textContent.trim();
+    fp_PostBack('OpenDoc');
+}
