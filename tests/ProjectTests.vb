@@ -538,4 +538,67 @@ Public Class ProjectTests
         Assert.Equal(0, CInt(Exec("SELECT COUNT(*) FROM project WHERE project_id=@p0", id)))
     End Sub
 
+    <Fact>
+    Public Sub GeneralTabMovesAContactAddsAListedMilestoneAndSetsItsStatus()
+        Dim id = NewProject(Unique("GC"))
+        Dim first = Guid.NewGuid(), second = Guid.NewGuid()
+        For Each c In {first, second}
+            Exec("INSERT INTO project_contact (project_contact_id, project_id, contact_id, sort_order, is_active, ol_client_id) VALUES (@p0, @p1, @p2, @p3, 1, 1)", c, id, NewContact(Unique("PC")), If(c = first, 1, 2))
+        Next
+        Dim user = OpenProject(id)
+        user.Get("/Project/ProjectGeneral.aspx")
+
+        ' Move on the first contact marks it (fp_MoveContact: sort order^id); Move on the second posts the swap
+        Dim moves = Regex.Matches(user.Html, "__doPostBack\(&#39;(gridInfoprjcontacts\$ctl\d+\$ctl\d+)&#39;,&#39;&#39;\)"">Move<")
+        user.Post(Fields("hdnContactSortOrderFirst", "1^" & first.ToString(), "__EVENTTARGET", moves(1).Groups(1).Value))
+        Assert.Equal(2, CInt(Exec("SELECT sort_order FROM project_contact WHERE project_contact_id=@p0", first)))
+        Assert.Equal(1, CInt(Exec("SELECT sort_order FROM project_contact WHERE project_contact_id=@p0", second)))
+
+        ' Add with a milestone chosen in the list (fp_AddMilestone fills its name and id)
+        Dim listed = Regex.Match(user.Html, "<option value=""([0-9a-f-]{36})"">([^<]+)</option>")
+        user.Post(Fields("hdnddlMilestoneName", listed.Groups(2).Value, "hdnMilestoneId", listed.Groups(1).Value), button:="btnAddMilestones")
+        Assert.Equal(listed.Groups(2).Value, Exec("SELECT name FROM event WHERE project_id=@p0 AND pref_milestone_id=@p1", id, New Guid(listed.Groups(1).Value)))
+
+        ' a click on its status box (Eventstatus) shows Achieved; the row's Update saves it
+        Dim row = Find(user.Html, "name=""(gridInfoprjMilestone\$ctl\d+)\$txtEventStatus""")
+        Dim update = Find(user.Html, "__doPostBack\(&#39;(" & Regex.Escape(row) & "\$ctl\d+)&#39;,&#39;&#39;\)"">Update<")
+        user.Post(Fields(row & "$txtEventStatus", "Achieved", "__EVENTTARGET", update))
+        Assert.Equal(1, CInt(Exec("SELECT flag_progress_done FROM event WHERE project_id=@p0 AND name=@p1", id, listed.Groups(2).Value)))
+    End Sub
+
+    <Fact>
+    Public Sub AwardAndPublicationWindowsAddAndEditTheProjectsRecords()
+        Dim id = NewProject(Unique("AW"))
+        Dim user = OpenProject(id)
+        For Each w In {New With {.Page = "ProjectAwardDetailView", .Table = "project_award", .Name = "txtName", .Column = "name", .Year = "txtAwardYear", .Post = "Award"},
+                       New With {.Page = "ProjectPublicationDetailView", .Table = "project_publication", .Name = "txtPublicationName", .Column = "publication_name", .Year = "txtPublicationYear", .Post = "Publication"}}
+            user.Get("/Project/" & w.Page & ".aspx")
+            user.Post(Fields(w.Name, "Civic prize", w.Year, "2025", "chkFlagUse", "on"), button:="btnSave")
+            Assert.Contains("_RefreshParent('" & w.Post & "')", user.Html)
+            Dim recordId = Exec("SELECT " & w.Table & "_id FROM " & w.Table & " WHERE project_id=@p0 AND " & w.Column & "='Civic prize' AND flag_use=1", id)
+
+            ' lnkEdit opens the window with the record's id; its save changes that record
+            user.Get("/Project/" & w.Page & ".aspx?id=" & recordId.ToString())
+            Assert.Contains("value=""Civic prize""", user.Html)
+            user.Post(Fields(w.Name, "Civic gold prize", w.Year, "2026", "chkFlagUse", "on"), button:="btnSave")
+            Assert.Equal("Civic gold prize", Exec("SELECT " & w.Column & " FROM " & w.Table & " WHERE " & w.Table & "_id=@p0", recordId))
+
+            ' the tab, posted back as the window's script posts it, lists it
+            user.Get("/Project/ProjectGeneral.aspx")
+            Assert.Contains("Civic gold prize", user.Post(Fields("__EVENTTARGET", w.Post)))
+        Next
+    End Sub
+
+    <Fact>
+    Public Sub DocumentsTabTitleOpensTheDocumentsFile()
+        Dim id = NewProject(Unique("DO"))
+        Dim user = OpenProject(id)
+        user.Get("/Project/ProjectDocuments.aspx")
+        Dim folder = CStr(Exec("SELECT doc_link_path_win FROM preferences")).Replace("\", "/")
+        Dim docPath = Path.Combine(folder, Unique("minutes") & ".txt")
+        File.WriteAllText(docPath, "site meeting minutes")
+
+        Assert.Equal("site meeting minutes", user.Post(Fields("__EVENTTARGET", "OpenDoc", "hdnStoreDocPath", docPath)))
+    End Sub
+
 End Class

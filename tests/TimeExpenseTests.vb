@@ -585,4 +585,72 @@ Public Class TimeExpenseTests
         Assert.Equal(1, CInt(Exec("SELECT COUNT(*) FROM time_expense WHERE time_expense_id = @p0", New Guid(id))))
     End Sub
 
+    ''' <summary>What a slip box's lookup answers as the page's script asks it (AOAjax TABLELOOKUP: the
+    ''' rows of table, or of one project's rows where projectId is given, whose text begins with q).</summary>
+    Private Shared Function Lookup(user As WebUser, table As String, textFld As String, valueFld As String, q As String, Optional projectId As Object = Nothing) As String
+        If projectId IsNot Nothing Then table = "(SELECT * FROM " & table & " WHERE project_id = '" & projectId.ToString() & "') t"
+        Return user.Client.GetStringAsync(Stack.WebBase & "/Ajax/AOAjax.ashx?action=TABLELOOKUP&tableName=" & Uri.EscapeDataString(table) &
+                                          "&textFld=" & textFld & "&valueFld=" & valueFld & "&q=" & Uri.EscapeDataString(q)).Result
+    End Function
+
+    ''' <summary>The id of the lookup's entry whose text is text.</summary>
+    Private Shared Function IdOf(answer As String, entry As String) As String
+        Return Find(answer, "(?m)^" & Text.RegularExpressions.Regex.Escape(entry) & " \|\. ([0-9a-fA-F-]{36})")
+    End Function
+
+    <Fact>
+    Public Sub ASlipTakesTheIdsItsBoxesLookUpAndTheTaxOfItsCode()
+        Dim t = MakeTeam()
+        Exec("UPDATE project_job_code SET tax_tworates_userate1 = 1 WHERE project_job_code_id = @p0", t.JobCode)
+        Dim user = NewUser()
+        user.Get("/TimeExpense/TEDetail.aspx")
+        Dim f = SlipFields(t, "2", "100", t.Tag & " looked up")
+        f("HiddenEmpName") = IdOf(Lookup(user, "user_table", "clc_user_name", "user_id", t.Tag), t.Tag & " member")
+        f("HiddenProjectName") = IdOf(Lookup(user, "project", "project_name", "project_id", t.Tag), t.Tag & " project")
+        f("HiddenPhaseName") = IdOf(Lookup(user, "project_phase", "phase_name", "project_phase_id", "De", t.Project), "Design")
+        f("HiddenJobCodeName") = IdOf(Lookup(user, "project_job_code", "job_code_name", "project_job_code_id", "Dr", t.Project), "Drafting")
+        ' the code's tax as fp_SlipTax asks for it and puts it in the hidden fields (rates in percent)
+        Dim tax = user.Client.GetStringAsync(Stack.WebBase & "/Ajax/AOAjax.ashx?action=RATETAX&RateType=SlipTaxDetail&isTime=true&userID=" & f("HiddenEmpName") & "&job_code_id=" & f("HiddenJobCodeName")).Result
+        f("hdntax_method") = Find(tax, """tax_method"":""(\w+)""")
+        f("hdntax_rate1") = (CDbl(Find(tax, """tax1"":([\d.]+)")) * 100).ToString()
+        f("hdntax_rate2") = (CDbl(Find(tax, """tax2"":([\d.]+)")) * 100).ToString()
+        f("hdnchkPST") = If(Find(tax, """flag_tax1"":(\d)") = "1", "CHECKED", "")
+        user.Post(f, "saveBtn")
+
+        Assert.Equal(t.Member, CType(Slip(t.Tag & " looked up", "user_id"), Guid))
+        Assert.Equal(t.Project, CType(Slip(t.Tag & " looked up", "project_id"), Guid))
+        Assert.Equal(t.Phase, CType(Slip(t.Tag & " looked up", "phase_id"), Guid))
+        Assert.Equal(t.JobCode, CType(Slip(t.Tag & " looked up", "job_code_id"), Guid))
+        Assert.Equal(210.0, CDbl(Slip(t.Tag & " looked up", "total_with_tax")))
+        Assert.Contains("slip_complete", Slip(t.Tag & " looked up", "completion_image").ToString())
+    End Sub
+
+    <Fact>
+    Public Sub APhaseOrCodeLookupListsOnlyTheChosenProjectsOwn()
+        Dim t = MakeTeam(), other = MakeTeam()
+        Dim user = NewUser()
+        Dim phases = Lookup(user, "project_phase", "phase_name", "project_phase_id", "Design", other.Project)
+        Assert.Contains(other.Phase.ToString(), phases)
+        Assert.DoesNotContain(t.Phase.ToString(), phases)
+        Assert.DoesNotContain(t.JobCode.ToString(), Lookup(user, "project_job_code", "job_code_name", "project_job_code_id", "", other.Project))
+    End Sub
+
+    <Fact>
+    Public Sub ATimeCardRowIsSavedWithTheProjectPhaseAndCodeLookedUp()
+        Dim t = MakeTeam()
+        Dim user = NewUser()
+        user.Get("/TimeExpense/Time.aspx")
+        user.Post(New Dictionary(Of String, String) From {{"ddEmployee", t.Member.ToString()}, {"__EVENTTARGET", "ddEmployee"}})
+        user.Post(New Dictionary(Of String, String) From {
+            {"txtProjectHeader", t.Tag & " project"}, {"gridTE_HiddenProjectHeader", IdOf(Lookup(user, "project", "project_name", "project_id", t.Tag), t.Tag & " project")},
+            {"txtPhaseHeader", "Design"}, {"gridTE_HiddenPhaseHeader", IdOf(Lookup(user, "project_phase", "phase_name", "project_phase_id", "", t.Project), "Design")},
+            {"txtJobCodeHeader", "Drafting"}, {"gridTE_HiddenJobCodeHeader", IdOf(Lookup(user, "project_job_code", "job_code_name", "project_job_code_id", "", t.Project), "Drafting")},
+            {"txtDescriptionHeader", t.Tag & " card"}, {"txtHoursHeader", "2"}, {"chkChargeHeader", "on"}}, imageButton:="btnNew")
+
+        Assert.Equal(t.Project, CType(Slip(t.Tag & " card", "project_id"), Guid))
+        Assert.Equal(t.JobCode, CType(Slip(t.Tag & " card", "job_code_id"), Guid))
+        Assert.Equal(200.0, CDbl(Slip(t.Tag & " card", "total")))
+        Assert.Contains("slip_complete", Slip(t.Tag & " card", "completion_image").ToString())
+    End Sub
+
 End Class
