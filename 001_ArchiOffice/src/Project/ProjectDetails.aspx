@@ -155,10 +155,10 @@
   <asp:Label ID="Label21" runat="server" />
   <asp:Label ID="Label22" runat="server" />
   <asp:DropDownList ID="ddlEmployees" runat="server" />
-  <asp:Button ID="btnOk" runat="server" Text="btnOk" />
+  <asp:Button ID="btnOk" runat="server" Text="btnOk" OnClientClick="return fp_CopyChoice('ddlEmployees', 'hdn_EmpId');" />
   <asp:Button ID="btnCancel" runat="server" Text="btnCancel" />
   <asp:DropDownList ID="ddlTeam" runat="server" />
-  <asp:Button ID="btnTeamOk" runat="server" Text="btnTeamOk" />
+  <asp:Button ID="btnTeamOk" runat="server" Text="btnTeamOk" OnClientClick="return fp_CopyChoice('ddlTeam', 'hdn_TeamId');" />
   <asp:Button ID="btnTeamCancel" runat="server" Text="btnTeamCancel" />
   <asp:DataGrid ID="grid_active" runat="server" />
   <asp:ImageButton ID="imgInfoActive" runat="server" AlternateText="imgInfoActive" />

@@ -60,7 +60,7 @@
   <asp:ImageButton ID="btnSetProjectFolder" runat="server" AlternateText="btnSetProjectFolder" />
   <asp:Label ID="lblPathTip" runat="server" />
   <asp:Button ID="btnProjectFolderCancel" runat="server" Text="btnProjectFolderCancel" />
-  <asp:Button ID="btnProjectFolderOk" runat="server" Text="btnProjectFolderOk" />
+  <asp:Button ID="btnProjectFolderOk" runat="server" Text="btnProjectFolderOk" OnClientClick="return fp_CopyChoice('txtProjectFolder', 'hdnProjectFolderPath');" />
   <asp:Button ID="btnMove" runat="server" Text="btnMove" />
   <asp:Button ID="btnCancel" runat="server" Text="btnCancel" />
   <textarea id="taSelecedRowsinfo" runat="server"></textarea>

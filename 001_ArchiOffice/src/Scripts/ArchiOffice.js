@@ -475,3 +475,10 @@ function fp_OpenDocument(title) {
     document.getElementById('hdnStoreDocPath').value = title.closest('tr').cells[1].textContent.trim();
     fp_PostBack('OpenDoc');
 }
+
+// A dialog's OK: what is chosen or typed in it goes to the hidden field the code reads (the employee
+// or team the Details tab adds, the project folder the Documents tab sets).
+function fp_CopyChoice(fromId, toId) {
+    document.getElementById(toId).value = fp_Value(fromId);
+    return true;
+}
