@@ -402,10 +402,10 @@ function _Open_Popup_Window(url, id, width, height) {
 }
 
 // A window saved or deleted its record: the page that opened it (or holds its frame) posts back
-// as source, which shows its records anew, and the window closes.
+// as source, which shows its records anew (or, no source given, opens again), and the window closes.
 function _RefreshParent(source) {
     var opener = window.opener && !window.opener.closed ? window.opener : window.parent;
-    if (opener.__doPostBack) opener.__doPostBack(source || '', ''); else opener.location.reload();
+    if (source) opener.__doPostBack(source, ''); else opener.location.href = opener.location.href;
     if (window.opener) window.close();
 }
 
