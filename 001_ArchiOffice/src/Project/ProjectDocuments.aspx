@@ -11,8 +11,9 @@
   <asp:LinkButton ID="lnkSaveNode" runat="server" Text="lnkSaveNode" />
   <asp:LinkButton ID="lnkSaveAll" runat="server" Text="lnkSaveAll" />
   <asp:LinkButton ID="lnkbtnDeleteDocTemplate" runat="server" Text="lnkbtnDeleteDocTemplate" />
-  <asp:LinkButton ID="cmdAddRoot" runat="server" Text="cmdAddRoot" />
-  <asp:LinkButton ID="cmdAddChild" runat="server" Text="cmdAddChild" />
+  <asp:LinkButton ID="cmdAddRoot" runat="server" Text="cmdAddRoot" OnClientClick="return fp_NewFolder();" />
+  <asp:LinkButton ID="cmdAddChild" runat="server" Text="cmdAddChild" OnClientClick="return fp_NewFolder();" />
+  <a id="lnkUpload" href="#" onclick="return fp_UploadDocument();">Upload</a><%-- the upload window, NewContactDocument, for the folders in hdnDocPath --%>
   <asp:LinkButton ID="lnkProjectFolder" runat="server" Text="lnkProjectFolder" />
   <asp:LinkButton ID="lnkOpenProjectFolder" runat="server" Text="lnkOpenProjectFolder" />
   <asp:LinkButton ID="lnkViewAll" runat="server" Text="lnkViewAll" />
@@ -34,7 +35,7 @@
     <Columns>
       <asp:BoundColumn DataField="document_id" />
       <asp:BoundColumn DataField="file_unc_path" />
-      <asp:TemplateColumn><ItemTemplate><input type="checkbox" id="chkSelect" runat="server" /><asp:Label ID="lblFileTitle" runat="server" Text='<%# Eval("Title") %>' /><asp:HiddenField ID="hdnfileTitle" runat="server" Value='<%# Eval("Title") %>' /></ItemTemplate></asp:TemplateColumn>
+      <asp:TemplateColumn><ItemTemplate><input type="checkbox" id="chkSelect" runat="server" /><asp:Label ID="lblFileTitle" runat="server" Text='<%# Eval("Title") %>' onclick="fp_OpenDocument(this)" /><asp:HiddenField ID="hdnfileTitle" runat="server" Value='<%# Eval("Title") %>' /></ItemTemplate></asp:TemplateColumn>
       <asp:TemplateColumn><ItemTemplate><asp:Label ID="lblType" runat="server" Text='<%# Eval("clc_file_type") %>' /></ItemTemplate></asp:TemplateColumn>
       <asp:TemplateColumn><ItemTemplate><asp:Label ID="lbldocdate" runat="server" Text='<%# Eval("document_date") %>' /></ItemTemplate></asp:TemplateColumn>
       <asp:TemplateColumn><ItemTemplate><asp:ImageButton ID="lnkEditDoc" runat="server" AlternateText="Edit" /><asp:ImageButton ID="cmd_deleteDoc" runat="server" CommandName="Delete" AlternateText="Delete" /></ItemTemplate></asp:TemplateColumn>
@@ -59,7 +60,7 @@
   <asp:ImageButton ID="btnSetProjectFolder" runat="server" AlternateText="btnSetProjectFolder" />
   <asp:Label ID="lblPathTip" runat="server" />
   <asp:Button ID="btnProjectFolderCancel" runat="server" Text="btnProjectFolderCancel" />
-  <asp:Button ID="btnProjectFolderOk" runat="server" Text="btnProjectFolderOk" />
+  <asp:Button ID="btnProjectFolderOk" runat="server" Text="btnProjectFolderOk" OnClientClick="return fp_CopyChoice('txtProjectFolder', 'hdnProjectFolderPath');" />
   <asp:Button ID="btnMove" runat="server" Text="btnMove" />
   <asp:Button ID="btnCancel" runat="server" Text="btnCancel" />
   <textarea id="taSelecedRowsinfo" runat="server"></textarea>

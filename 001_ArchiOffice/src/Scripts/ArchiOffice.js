@@ -212,7 +212,7 @@ function GetItems(box, evt, key, showAll, unused, nextId) {
     var list = document.getElementById(box.id + '_items');
     var pick = function (moveOn) {
         var chosen = Array.prototype.filter.call(list.options, function (o) { return o.value === box.value; })[0];
-        var hidden = document.getElementById(box.id.replace(/txt(?!.*txt)/, 'Hidden'));
+        var hidden = document.getElementById(box.getAttribute('data-hidden') || box.id.replace(/txt(?!.*txt)/, 'Hidden'));
         if (hidden) hidden.value = chosen ? chosen.getAttribute('data-id') : '';
         if (chosen && moveOn && nextId && document.getElementById(nextId)) document.getElementById(nextId).focus();
     };
@@ -224,7 +224,7 @@ function GetItems(box, evt, key, showAll, unused, nextId) {
         box.addEventListener('input', function () { pick(true); });
     }
     var xhr = new XMLHttpRequest();
-    xhr.open('GET', gs_AppRoot + 'Ajax/AOAjax.ashx?action=LOOKUP&sn=' + encodeURIComponent(key) + '&q=' + encodeURIComponent(box.value));
+    xhr.open('GET', gs_AppRoot + 'Ajax/AOAjax.ashx?' + (box.getAttribute('data-lookup') || 'action=LOOKUP&sn=' + encodeURIComponent(key)) + '&q=' + encodeURIComponent(box.value));
     xhr.onload = function () {
         list.innerHTML = '';
         xhr.responseText.split('\n').forEach(function (entry) {
@@ -510,4 +510,173 @@ function fp_ChartFilters(chartId, chart) {
         field.value = field.id === 'hdnFilters_' + chart ? 'True' : '';
     });
     document.getElementById('crInfocontainer').scrollIntoView();
+}
+
+// Time and expense, calendar, project tabs
+
+// A box of the slip pages looks up, through GetItems, the employees, projects, or one project's
+// phases or codes (the project whose id the field projectId holds) whose name begins with the
+// text typed (AOAjax TABLELOOKUP); the one chosen puts its id in the field hiddenId the save reads.
+var gs_SlipLookups = { employee: ['user_table', 'clc_user_name', 'user_id'], project: ['project', 'project_name', 'project_id'],
+    phase: ['project_phase', 'phase_name', 'project_phase_id'], code: ['project_job_code', 'job_code_name', 'project_job_code_id'] };
+function fp_SlipLookup(box, evt, kind, hiddenId, projectId) {
+    var t = gs_SlipLookups[kind], table = t[0];
+    if (projectId) table = "(SELECT * FROM " + table + " WHERE project_id = '" + fp_Value(projectId).replace(/[^0-9a-f-]/gi, '') + "') t";
+    box.setAttribute('data-hidden', hiddenId);
+    box.setAttribute('data-lookup', 'action=TABLELOOKUP&tableName=' + encodeURIComponent(table) + '&textFld=' + t[1] + '&valueFld=' + t[2]);
+    GetItems(box, evt, '', false);
+}
+
+// Another project chosen: its phase and code boxes (and their ids) are cleared.
+function fp_SlipProjectChanged(ids) {
+    ids.forEach(function (id) { document.getElementById(id).value = ''; });
+}
+
+// The slip's tax (TEDetail): the project's tax method and rates for the code chosen (AOAjax
+// RATETAX SlipTaxDetail) go to the tax boxes shown and the hidden fields the save reads.
+function fp_SlipTax() {
+    var code = fp_Value('HiddenJobCodeName'), xhr = new XMLHttpRequest();
+    xhr.open('GET', gs_AppRoot + 'Ajax/AOAjax.ashx?action=RATETAX&RateType=SlipTaxDetail&userID=' + (fp_Value('HiddenEmpName') || '00000000-0000-0000-0000-000000000000')
+        + '&isTime=' + document.getElementById('optTime').checked + (code ? '&job_code_id=' + code : '&ProjetID=' + fp_Value('HiddenProjectName')), false);
+    xhr.send();
+    var te = JSON.parse(xhr.responseText || '{}');
+    document.getElementById('hdntax_method').value = te.tax_method || '';
+    [['hdntax_rate1', 'txtapplyPST', 'chkapplyPST', 'hdnchkPST', te.tax1, te.flag_tax1], ['hdntax_rate2', 'txtapplyGST', 'chkapplyGST', 'hdnchkGST', te.tax2, te.flag_tax2]].forEach(function (f) {
+        document.getElementById(f[0]).value = document.getElementById(f[1]).value = Math.round((f[4] || 0) * 10000) / 100;
+        document.getElementById(f[2]).checked = f[5] === 1;
+        fp_SlipTaxFlag(f[2], f[3]);
+    });
+}
+
+// A tax box ticked or cleared: its hidden field tells the save whether the tax applies.
+function fp_SlipTaxFlag(boxId, hiddenId) {
+    document.getElementById(hiddenId).value = document.getElementById(boxId).checked ? 'CHECKED' : '';
+}
+
+// The T&E list: the slips ticked (their ids, comma separated) for Delete, Duplicate and the updates.
+function fp_SelectSlips() {
+    var ids = [];
+    document.querySelectorAll('#gridTE input[id*="chkSelect"]').forEach(function (box) {
+        if (box.checked) ids.push(box.closest('tr').querySelector('input[id*="hiddenTEid"]').value);
+    });
+    document.getElementById('teselectedid').value = ids.join(',');
+}
+
+// The event window shows an event as saved: nothing on it is changed yet (hdnBufferState 0).
+function Save() {
+    document.getElementById('hdnBufferState').value = '0';
+}
+
+// The General tab's contacts: Move swaps two contacts' places. The first Move marks its row
+// (hdnContactSortOrderFirst: sort order^id) and posts nothing; the second posts the swap.
+function fp_MoveContact(link) {
+    var first = document.getElementById('hdnContactSortOrderFirst'), row = link.closest('tr');
+    if (first.value !== '') return true;
+    first.value = row.cells[2].textContent.trim() + '^' + row.cells[0].textContent.trim();
+    row.style.fontWeight = 'bold';
+    return false;
+}
+
+// The General tab's milestone Add: the milestone chosen in the list, or the name typed instead.
+function fp_AddMilestone() {
+    var list = document.getElementById('ddlMilestones'), chosen = list.options[list.selectedIndex];
+    document.getElementById('hdntxtMilestoneName').value = fp_Value('txtMilestones').trim();
+    document.getElementById('hdnddlMilestoneName').value = chosen ? chosen.text : '';
+    document.getElementById('hdnMilestoneId').value = chosen ? chosen.value : '';
+    return true;
+}
+
+// A milestone's status box: a click turns Pending into Achieved and back; the row's Update saves it.
+function Eventstatus(id) {
+    var box = document.getElementById(id);
+    box.value = box.value === 'Achieved' ? 'Pending' : 'Achieved';
+    return false;
+}
+
+// A record's window (an award, a publication) of the size given; no id opens a new one.
+function _Open_Popup_Window(url, id, width, height) {
+    OpenCustomizedPage(url + (id ? '?id=' + encodeURIComponent(id) : ''), '_blank', 'width=' + width + ',height=' + height + ',scrollbars=1,resizable=1');
+    return false;
+}
+
+// A window saved or deleted its record: the page that opened it (or holds its frame) posts back
+// as source, which shows its records anew (or, no source given, opens again), and the window closes.
+function _RefreshParent(source) {
+    var opener = window.opener && !window.opener.closed ? window.opener : window.parent;
+    if (source) opener.__doPostBack(source, ''); else opener.location.href = opener.location.href;
+    if (window.opener) window.close();
+}
+
+// The Documents tab's new folder (cmdAddRoot, cmdAddChild): its name, asked here, in hdnNewFolder.
+function fp_NewFolder() {
+    var name = prompt('Name of the new folder', '');
+    if (!name || !name.trim()) return false;
+    document.getElementById('hdnNewFolder').value = name.trim();
+    return true;
+}
+
+// The Documents tab's upload window: NewContactDocument for the project's documents folder and its
+// templates folder (hdnDocPath, "folder^templates"); when it closes the tab shows its documents anew.
+function fp_UploadDocument() {
+    OpenCustomizedPage(gs_AppRoot + 'DocumentManagement/NewContactDocument.aspx?Page=Project&pass_id=' + encodeURIComponent(fp_Value('hdnDocPath')), 'NewDocument', 'width=920,height=640,scrollbars=1,resizable=1');
+    return false;
+}
+function refreshWindowFromChild() {
+    fp_PostBack('tvDocuments_SelectedNodeChanged');
+}
+
+// The budgets' phase grid: a budget typed in a phase's box goes to the row's hidden field the save reads.
+function fp_SetBudget(box, name) {
+    box.parentNode.querySelector(':scope > input[name$="$' + name + '"]').value = box.value;
+}
+
+// A time box (the Logs tab's start time): empty or a time of day such as 9:30 AM or 14:05 may be
+// saved; another text is refused with a message.
+function IsValidTime(id) {
+    var value = fp_Value(id).trim();
+    if (value === '' || /^([01]?\d|2[0-3]):[0-5]\d(:[0-5]\d)?( ?[AaPp][Mm])?$/.test(value)) return true;
+    alert('Please enter a valid time, e.g. 09:30 AM.');
+    return false;
+}
+
+// The Phases tab's sub-phase: a phase with slips (or tasks and budget) asks first; yes adds the
+// sub-phase (cmdAddChild, which moves them to it). An invoiced phase only tells why it cannot.
+function checkAddSub(message) {
+    if (confirm(message)) document.getElementById('cmdAddChild').click();
+}
+function checkIfNodehasInvoice(message) {
+    gf_DisplayUpdateAddMessage(message);
+}
+
+// The General tab's photo: one of that name was there already, so it was saved under another name.
+function PhotoExists(message) {
+    gf_DisplayUpdateAddMessage(message);
+}
+
+// The Tasks tab's new task (0) or sub-task (1): tasks go only on a phase without sub-phases, of a
+// type chosen; a sub-task under the task selected.
+function fp_ValidateNewTask(sub) {
+    var msg = fp_Value('hdnPhaseHasChild') === 'True' ? 'Tasks can be added only to a phase without sub-phases.'
+        : fp_Value('cmbType') === '' ? 'Please select a task type.'
+        : sub === '1' && fp_Value('hdnSelectedTaskId') === '' ? 'Please select the task to add a sub-task to.' : '';
+    if (msg) gf_DisplayUpdateAddMessage(msg);
+    return msg === '';
+}
+
+// A submittal's status changed by a user without the right: the change is refused.
+function SecurityStatus() {
+    return ShowSecurityMessage('Change Submittal Status');
+}
+
+// The Documents tab: a document's title opens (downloads) its file, the path in hdnStoreDocPath.
+function fp_OpenDocument(title) {
+    document.getElementById('hdnStoreDocPath').value = title.closest('tr').cells[1].textContent.trim();
+    fp_PostBack('OpenDoc');
+}
+
+// A dialog's OK: what is chosen or typed in it goes to the hidden field the code reads (the employee
+// or team the Details tab adds, the project folder the Documents tab sets).
+function fp_CopyChoice(fromId, toId) {
+    document.getElementById(toId).value = fp_Value(fromId);
+    return true;
 }
