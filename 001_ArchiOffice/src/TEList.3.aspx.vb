@@ -164,6 +164,7 @@ Partial Public Class TEList
                 hdnShowTotalRecordsSQL.Value = sSQL.Substring(0, sSQL.ToUpper().IndexOf(" ORDER "))
                 hdnShowTotalRecordsSQL.Value = HttpUtility.UrlEncode(hdnShowTotalRecordsSQL.Value)
             End If
+            hndslipCount.Value = If(Me.ViewState.Item("TotalRecordsFromDataTable") = True, CType(gridTE.DataSource(), DataTable).Rows.Count, 0)
 
 
             Me.TEDataSource = CType(gridTE.DataSource(), DataTable)

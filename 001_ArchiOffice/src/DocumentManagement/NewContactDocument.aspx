@@ -8,19 +8,19 @@
   <asp:ScriptManager runat="server" /><%-- without one, Mono drops what ScriptManager.RegisterStartupScript registers --%>
   <asp:Label ID="lblDocIsUnsaved" runat="server" />
   <div id="panelquickdocs" runat="server"></div>
-  <asp:TreeView ID="tv_quickdocs" runat="server" />
+  <asp:TreeView ID="tv_quickdocs" runat="server" onclick="fp_SetDocType('QuickDocks')" />
   <div id="panelalldocs" runat="server"></div>
-  <asp:TreeView ID="tv" runat="server" />
+  <asp:TreeView ID="tv" runat="server" onclick="fp_SetDocType('AllDocks')" />
   <asp:Panel ID="panelattach" runat="server" />
   <asp:Panel ID="pnl_selectfolder" runat="server" />
-  <asp:RadioButtonList ID="rb_attachfolders" runat="server"><asp:ListItem>Move File</asp:ListItem><asp:ListItem>Move Folder</asp:ListItem><asp:ListItem>Duplicate File</asp:ListItem><asp:ListItem>Duplicate Folder</asp:ListItem><asp:ListItem>Link File</asp:ListItem><asp:ListItem>Link Folder</asp:ListItem></asp:RadioButtonList>
+  <asp:RadioButtonList ID="rb_attachfolders" runat="server" onclick="fp_SetDocType('AttachTab')"><asp:ListItem>Move File</asp:ListItem><asp:ListItem>Move Folder</asp:ListItem><asp:ListItem>Duplicate File</asp:ListItem><asp:ListItem>Duplicate Folder</asp:ListItem><asp:ListItem>Link File</asp:ListItem><asp:ListItem>Link Folder</asp:ListItem></asp:RadioButtonList>
   <asp:Image ID="imgAttachmentInfo" runat="server" />
   <asp:Panel ID="Pnl_selectsource" runat="server" />
   <asp:Button ID="btn_view" runat="server" Text="btn_view" />
   <asp:Button ID="btnLanchDoc" runat="server" Text="btnLanchDoc" />
   <asp:TextBox ID="txt_pathdesc" runat="server" />
   <asp:Panel ID="pnl_document_date_time" runat="server" />
-  <asp:RadioButtonList ID="rd_Dateoption" runat="server"><asp:ListItem Value="0">Today</asp:ListItem><asp:ListItem Value="1">Date</asp:ListItem></asp:RadioButtonList>
+  <asp:RadioButtonList ID="rd_Dateoption" runat="server" onclick="fp_RadioChoice(event, 'hdnDateoption')"><asp:ListItem Value="0">Today</asp:ListItem><asp:ListItem Value="1">Date</asp:ListItem></asp:RadioButtonList>
   <div id="projectdet" runat="server"></div>
   <asp:Panel ID="pnl_Assigned_Project" runat="server" />
   <asp:TextBox ID="txt_Project_Number" runat="server" AutoPostBack="true" />
@@ -46,9 +46,9 @@
   <asp:DropDownList ID="ddlTypeFilter" runat="server" />
   <asp:ImageButton ID="cmdFind" runat="server" AlternateText="cmdFind" />
   <asp:TextBox ID="txt_filter" runat="server" />
-  <asp:Button ID="btn_create" runat="server" Text="btn_create" />
+  <asp:Button ID="btn_create" runat="server" Text="btn_create" OnClientClick="return fp_SaveDocument();" />
   <asp:Button ID="btn_cancel" runat="server" Text="btn_cancel" />
-  <asp:TreeView ID="tvProjectStructure" runat="server" />
+  <asp:TreeView ID="tvProjectStructure" runat="server" onclick="fp_DocNodePath(event)" />
   <asp:Button ID="btnOk" runat="server" Text="btnOk" />
   <asp:Button ID="btnCancel" runat="server" Text="btnCancel" />
   <asp:DropDownList ID="ddlprojectContact" runat="server" />
@@ -57,7 +57,7 @@
   <asp:Button ID="btnAddContact" runat="server" Text="btnAddContact" />
   <asp:Image ID="Image2" runat="server" />
   <asp:Button ID="btnOkInfo" runat="server" Text="btnOkInfo" />
-  <asp:FileUpload ID="fileUploaddocument" runat="server" />
+  <asp:FileUpload ID="fileUploaddocument" runat="server" onchange="fp_AttachDocument()" />
   <asp:Button ID="Button1" runat="server" Text="Button1" />
   <asp:Button ID="btnNoDocExists" runat="server" Text="btnNoDocExists" />
   <asp:HiddenField ID="gettabname" runat="server" />

@@ -680,3 +680,52 @@ function fp_CopyChoice(fromId, toId) {
     document.getElementById(toId).value = fp_Value(fromId);
     return true;
 }
+
+// Document upload
+
+// The new-document window (DocumentManagement/NewContactDocument.aspx): the part the user works
+// in (hdnDocType: a quick document, one of all documents, or an attachment, AttachTab).
+function fp_SetDocType(kind) {
+    document.getElementById('hdnDocType').value = kind;
+}
+// A file chosen goes to the project's (or contact's) _Temp folder as the attach type ticked
+// (the post Attach_Document), which then shows its name and title.
+function fp_AttachDocument() {
+    fp_SetDocType('AttachTab');
+    fp_PostBack('Attach_Document');
+}
+// A radio list's choice goes to the hidden field the code reads (Today 0 or the file's date 1: hdnDateoption).
+function fp_RadioChoice(evt, hiddenId) {
+    if (evt.target.type === 'radio') document.getElementById(hiddenId).value = evt.target.value;
+}
+// A folder clicked in the project's structure: its path (the project's documents folder, hdnDocPath,
+// and the folders' names below it), each "\" written "*|*" and the rest URL-encoded, in hdnNodePath.
+function fp_DocNodePath(evt) {
+    var tree = evt.currentTarget, link = evt.target.closest('a[id$="_txt"]'), names = [];
+    if (!link) return;
+    var path = link.id.slice(tree.id.length + 1, -4).split('_');
+    for (var i = 2; i <= path.length; i++) names.push(document.getElementById(tree.id + '_' + path.slice(0, i).join('_') + '_txt').textContent);
+    var folder = names.length ? fp_Value('hdnDocPath').replace(/[\\\/]+$/, '') + '\\' + names.join('\\') : '';
+    document.getElementById('hdnNodePath').value = folder ? folder.split('\\').map(encodeURIComponent).join('*|*') : '';
+}
+// Save: the path typed in the path box is the file or folder a link or a folder attach type takes
+// (hdnAttachmentDocPath). A project's document goes to the folder chosen in its structure (btn_create);
+// without a project, to the contact's folder (Save_Attach_Document, or CreateContactDoc for a template).
+function fp_SaveDocument() {
+    document.getElementById('hdnAttachmentDocPath').value = fp_Value('txt_pathdesc');
+    if (fp_Value('Hidden_Project_Name').replace('|.', '') === '') {
+        document.getElementById('hdnCallFrom').value = 'Contact Document';
+        return fp_PostBack(fp_Value('hdnDocType') === 'AttachTab' ? 'Save_Attach_Document' : 'CreateContactDoc');
+    }
+    if (fp_Value('hdnNodePath') === '') {
+        reOpenDocStructureDialog();
+        return false;
+    }
+    return true;
+}
+// The document saved: as the code ends a contact's new document, the window closes and the page
+// that opened it shows its documents anew, where the saved one's title opens it.
+function gf_LaunchDoc(path) {
+    window.close();
+    try { window.opener.refreshWindowFromChild(); } catch (e) { }
+}
