@@ -399,6 +399,31 @@ Public Class ProjectTests
     End Sub
 
     <Fact>
+    Public Sub DocumentsTabUploadSavesTheFileInTheFolderChosenAndListsIt()
+        Dim id = NewProject(Unique("DU"))
+        Dim user = OpenProject(id)
+        Dim docPath = Find(user.Get("/Project/ProjectDocuments.aspx"), "id=""hdnDocPath""[^>]*value=""([^""]*)""")
+        user.Post(Fields("__EVENTTARGET", "tvDocuments", "__EVENTARGUMENT", "sel|0"))
+        user.Post(Fields("__EVENTTARGET", "cmdAddRoot", "hdnNewFolder", "Plans"))
+        Dim folder = Exec("SELECT document_id FROM document WHERE clc_project_id=@p0 AND is_folder=1 AND title='Plans'", id)
+
+        ' the Upload window: Move File, a file chosen (Attach_Document), the folder clicked in the project's structure, Save
+        user.Get("/DocumentManagement/NewContactDocument.aspx?Page=Project&pass_id=" & Uri.EscapeDataString(docPath))
+        user.PostFile(Fields("__EVENTTARGET", "Attach_Document", "hdnDocType", "AttachTab", "rb_attachfolders", "Move File"), "fileUploaddocument", "ground plan.txt", Text.Encoding.UTF8.GetBytes("ground floor"))
+        Dim nodePath = Uri.EscapeDataString(docPath.Split("^"c)(0).TrimEnd("/"c)) & "*|*Plans"
+        user.Post(Fields("__EVENTTARGET", "tvProjectStructure", "__EVENTARGUMENT", "sel|0_0", "rb_attachfolders", "Move File", "hdnNodePath", nodePath))
+        Assert.Contains("gf_LaunchDoc(", user.Post(Fields("rb_attachfolders", "Move File"), button:="btn_create"))
+
+        Dim saved = CStr(Exec("SELECT file_unc_path FROM document WHERE parent_id=@p0 AND title='ground plan.txt'", folder))
+        Assert.Equal("ground floor", File.ReadAllText(saved.Replace("\", "/")))
+        ' the tab shown anew lists it, with its count
+        user.Get("/Project/ProjectDocuments.aspx")
+        user.Post(Fields("__EVENTTARGET", "tvDocuments", "__EVENTARGUMENT", "sel|0_0"))
+        Assert.Contains("ground plan.txt", user.Html)
+        Assert.Contains("gf_SetGridTotalRecords('grid', 1, 15)", user.Html)
+    End Sub
+
+    <Fact>
     Public Sub DocumentsTabRemovesTheRecordAndOnlyWithBothTheFile()
         Dim id = NewProject(Unique("DR"))
         Dim files = {Path.GetTempFileName(), Path.GetTempFileName()}

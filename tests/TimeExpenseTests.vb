@@ -191,6 +191,18 @@ Public Class TimeExpenseTests
     End Sub
 
     <Fact>
+    Public Sub TheListOfTheSlipsFoundRegistersTheirCount()
+        Dim t = MakeTeam()
+        Dim user = NewUser()
+        EnterSlip(user, SlipFields(t, "2", "100", t.Tag & " time"))
+        EnterSlip(user, SlipFields(t, "3", "100", t.Tag & " check"))
+
+        FindSlips(user, t.Tag)
+
+        Assert.Contains("gf_SetGridTotalRecords('gridTE', 2, 25)", user.Html)
+    End Sub
+
+    <Fact>
     Public Sub TheListApprovesTheTickedSlip()
         Dim t = MakeTeam()
         Dim user = NewUser()
