@@ -723,9 +723,10 @@ function fp_SaveDocument() {
     }
     return true;
 }
-// The document saved: as the code ends a contact's new document, the window closes and the page
-// that opened it shows its documents anew, where the saved one's title opens it.
+// The document saved (none: no path): as the code ends a contact's new document, the window closes
+// and the page that opened it shows its documents anew, where the saved one's title opens it.
 function gf_LaunchDoc(path) {
+    if (!path) return;
     window.close();
     try { window.opener.refreshWindowFromChild(); } catch (e) { }
 }
