@@ -164,7 +164,7 @@ Public Module mdlReports
                     If (String.IsNullOrWhiteSpace(appPath)) Then
                         appPath &= "/"
                     End If
-                    ReportCenterAppURL = String.Format("{0}://{1}{2}", objRequest.Url.Scheme, objRequest.Url.Authority, appPath) & "/ReportCenter/Default.aspx"
+                    ReportCenterAppURL = String.Format("{0}://{1}{2}", objRequest.Url.Scheme, objRequest.Url.Authority, appPath.TrimEnd("/")) & "/ReportCenter/Default.aspx"
                 End If
             Else
                 ReportCenterAppURL = System.Web.HttpContext.Current.Session("ReportCenterURL")
@@ -176,7 +176,7 @@ Public Module mdlReports
                 If (String.IsNullOrWhiteSpace(appPath)) Then
                     appPath &= "/"
                 End If
-                ReportCenterAppURL = String.Format("{0}://{1}{2}", objRequest.Url.Scheme, objRequest.Url.Authority, appPath) & "/ReportCenter/Default.aspx"
+                ReportCenterAppURL = String.Format("{0}://{1}{2}", objRequest.Url.Scheme, objRequest.Url.Authority, appPath.TrimEnd("/")) & "/ReportCenter/Default.aspx"
             Catch ex As Exception
             End Try
             System.Web.HttpContext.Current.Session("ReportCenterURL") = gf_GetSettings("", "REPORTCENTER_URL", ReportCenterAppURL, "String")
@@ -191,7 +191,7 @@ Public Module mdlReports
                     If (String.IsNullOrWhiteSpace(appPath)) Then
                         appPath &= "/"
                     End If
-                    ReportCenterAppURL = String.Format("{0}://{1}{2}", objRequest.Url.Scheme, objRequest.Url.Authority, appPath) & "/ReportCenter/Default.aspx"
+                    ReportCenterAppURL = String.Format("{0}://{1}{2}", objRequest.Url.Scheme, objRequest.Url.Authority, appPath.TrimEnd("/")) & "/ReportCenter/Default.aspx"
                 End If
             Else
                 ReportCenterAppURL = System.Web.HttpContext.Current.Session("ReportCenterURL")

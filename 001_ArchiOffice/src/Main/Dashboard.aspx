@@ -12,6 +12,7 @@
   <asp:HiddenField ID="CrSymbol" runat="server" />
   <asp:HiddenField ID="AODateFormat" runat="server" />
   <div id="info" runat="server" visible="false"><asp:Label ID="lblMainMessage" runat="server" /></div>
+  <a href="ReportCenter.aspx?LoadApp=ReportCenter" target="_blank">Report Center</a>
   <asp:Panel ID="pnlBottom" runat="server">
     <span id="Label5" runat="server">Show</span>
     <asp:CheckBox ID="chkTE" runat="server" Text="Time and Expense" Checked="true" />
