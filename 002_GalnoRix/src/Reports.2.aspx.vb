@@ -57,6 +57,9 @@ Partial Public Class Reports
                     lblRecordCount.Text = CStr(dt_CurrentSearchtable.Rows.Count) & " Records found"
 
                 End If
+            ElseIf Me.Page.IsPostBack AndAlso Session("Reports_report_id") IsNot Nothing Then
+                ' a search of 001, an application of its own, leaves its count in the found set of the report
+                lblRecordCount.Text = fp_FoundSet("foundset_size") & " Records found"
             End If
         Catch exp As Exception
         End Try

@@ -199,7 +199,8 @@ Partial Public Class Reports
                 Case "invoice".ToUpper
                     rep_filter.foundset_pks = Session("PreviousSearchQueryBill") & ""
                 Case "note".ToUpper
-                    rep_filter.foundset_pks = Session("PreviousSearchQueryNotes") & ""
+                    ' the notes search is 001's, an application of its own: its query reaches the report centre as the found set of the report
+                    rep_filter.foundset_pks = fp_FoundSet("foundset_pks")
                 Case "submittal".ToUpper
                     rep_filter.foundset_pks = Session("PreviousSearchQuerySubmittal") & ""
                 Case "time_expense".ToUpper

@@ -64,6 +64,16 @@ Partial Public Class Reports
         Page.ClientScript.RegisterClientScriptBlock(GetType(Reports), "MyWin", "<script language=Javascript> window.open('" + strSearchPage + "','Search','status=0,top=20,left=70,toolbar=0,height=850,scrollbars=1,resizable=1, width=1050');</script>")
     End Sub
     ''' <summary>
+    ''' The user's found set of the selected report (report_filters), where 001's search pages, an
+    ''' application of their own, leave it: its size or its query.
+    ''' </summary>
+    Private Function fp_FoundSet(ByVal pColumn As String) As String
+        Dim lcSQL As New SQLNative
+        lcSQL.AddParameter("@report", SqlDbType.UniqueIdentifier, Guid.Parse(Session("Reports_report_id").ToString))
+        lcSQL.AddParameter("@user", SqlDbType.UniqueIdentifier, Guid.Parse(Session("sUserID").ToString))
+        Return lcSQL.ExecuteScalar("SELECT " & pColumn & " FROM report_filters WHERE report_id = @report AND user_id = @user") & ""
+    End Function
+    ''' <summary>
     ''' Loads the saved filters of one report for the user and sets up the filter and output
     ''' controls. Found-set state is cleared first so nothing carries over from the previous report.
     ''' </summary>
