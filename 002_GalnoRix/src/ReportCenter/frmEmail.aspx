@@ -1,6 +1,6 @@
 <%@ Page AutoEventWireup="false" Inherits="GalnoRix.frmEmail" %>
 <html>
-<head id="Head1" runat="server"><title>Email</title></head>
+<head id="Head1" runat="server"><title>Email</title><script type="text/javascript" src="../Scripts/ReportCenter.js"></script></head>
 <body>
 <form id="form1" runat="server">
   <asp:LinkButton ID="lnkSend" runat="server" Text="Send" />
