@@ -69,7 +69,7 @@
   </asp:DataGrid>
   <asp:Button ID="donBtn" runat="server" Text="donBtn" />
   <asp:DropDownList ID="ddlprojectContact" runat="server" />
-  <asp:Button ID="btnContactSearch" runat="server" Text="btnContactSearch" />
+  <asp:Button ID="btnContactSearch" runat="server" Text="btnContactSearch" OnClientClick="return fp_PostBack('fp_AssignContacts()');" />
   <asp:Button ID="btnAddAllContact" runat="server" Text="btnAddAllContact" />
   <asp:Button ID="btnAddContact" runat="server" Text="btnAddContact" />
   <asp:FileUpload ID="fileUploaddocument" runat="server" />

@@ -99,7 +99,7 @@
   <asp:Button ID="btnBindData" runat="server" Text="btnBindData" />
   <asp:Button ID="donBtn" runat="server" Text="donBtn" />
   <asp:DropDownList ID="ddlprojectContact" runat="server" />
-  <asp:Button ID="btnContactSearch" runat="server" Text="btnContactSearch" />
+  <asp:Button ID="btnContactSearch" runat="server" Text="btnContactSearch" OnClientClick="return fp_PostBack('fp_AssignContacts()');" />
   <asp:Button ID="btnAddAllContact" runat="server" Text="btnAddAllContact" />
   <asp:Button ID="btnAddContact" runat="server" Text="btnAddContact" />
   <asp:FileUpload ID="fileUploaddocument" runat="server" />

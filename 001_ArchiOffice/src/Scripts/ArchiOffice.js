@@ -680,3 +680,17 @@ function fp_CopyChoice(fromId, toId) {
     document.getElementById(toId).value = fp_Value(fromId);
     return true;
 }
+
+// Assigning contacts from a log
+// A log window's btnContactSearch saves the log (fp_AssignContacts() posted), whose page then calls
+// fp_AssignContacts(): the contact list opens in assign mode for the note, submittal, drawing or RFI
+// of the address; the contact assigned there opens it again (_openAssignedWindows).
+function fp_AssignContacts() {
+    var right = document.querySelector('input[id^="hdnAssign"][id$="Contact"]');
+    if (right && right.value === 'false') return ShowSecurityMessage('Assign Contacts');
+    var pages = { noteid: 'ProjectNotesDetailView.aspx', submittalid: 'ProjectSubmittalDetailView.aspx', drawingid: 'ProjectDrawingDetailView.aspx', rfi_id: 'ProjectRFIDetailView.aspx' };
+    location.search.slice(1).split('&').forEach(function (pair) {
+        var kv = pair.split('='), page = pages[kv[0].toLowerCase()];
+        if (page && kv[1]) top.location.href = '../Contact/ContactList.aspx?AssignContact=y&LogID=' + kv[1] + '&PName=' + page;
+    });
+}
