@@ -4,7 +4,7 @@
 -- patch the create-tables script already holds, so DeployDatabaseChanges runs none of them.
 INSERT INTO [ol_client] ([id], [ol_client_id], [company_name], [eo_version], [major_version], [minor_version], [flag_secure_login]) VALUES ('5A0C3B1E-7D2F-4C61-9E48-2B7F0D6A1C93', 1, N'', 0, 2016, 56, 0)
 GO
-INSERT INTO [user_table] ([user_id], [user_logon], [user_password], [clc_user_name], [security_group_id], [is_active], [status], [is_licensed], [ol_client_id]) VALUES ('C1A5E2D4-3B6F-4A87-8D19-6E0F2B4C7A15', 'Admin', 'Admin', N'Admin', '00000001-0000-0000-0000-000000000000', 1, 'Active', 1, 1)
+INSERT INTO [user_table] ([user_id], [user_logon], [user_password], [clc_user_name], [security_group_id], [is_active], [status], [is_licensed], [ol_client_id], [contact_id], [user_hr_id], [user_sync_options_id], [calendar_view], [todo_look_ahead], [time_project_vl_format], [skype_default_option], [flag_maintain_state], [modify_date]) VALUES ('C1A5E2D4-3B6F-4A87-8D19-6E0F2B4C7A15', 'Admin', 'Admin', N'Admin', '00000001-0000-0000-0000-000000000000', 1, 'Active', 1, 1, 'C1A5E2D4-3B6F-4A87-8D19-6E0F2B4C7A16', 'C1A5E2D4-3B6F-4A87-8D19-6E0F2B4C7A17', 'C1A5E2D4-3B6F-4A87-8D19-6E0F2B4C7A18', 'Weekly', 7, 1, 0, 1, GETDATE())
 GO
 INSERT INTO [security_group] ([security_group_id], [name], [is_default], [ol_client_id], [sort_order]) VALUES ('00000001-0000-0000-0000-000000000000', N'Administrators', 0, 1, 1)
 GO
@@ -152,6 +152,13 @@ INSERT INTO [value_lists_values] ([vl_values_id], [sort_order], [description], [
 GO
 INSERT INTO [value_lists_values] ([vl_values_id], [sort_order], [description], [ol_client_id], [vl_id]) VALUES ('0003D61B-0000-0000-0000-000000000000', 1, 'Pending', 1, 17)
 GO
+-- the drawing statuses (list 14) a project's drawings take on its Logs tab and drawing window
+INSERT INTO [value_lists_values] ([vl_values_id], [sort_order], [description], [ol_client_id], [vl_id]) VALUES ('D7A1B2C3-0000-4000-8000-000000000001', 1, 'Preliminary', 1, 14)
+GO
+INSERT INTO [value_lists_values] ([vl_values_id], [sort_order], [description], [ol_client_id], [vl_id]) VALUES ('D7A1B2C3-0000-4000-8000-000000000002', 2, 'Issued', 1, 14)
+GO
+INSERT INTO [value_lists_values] ([vl_values_id], [sort_order], [description], [ol_client_id], [vl_id]) VALUES ('D7A1B2C3-0000-4000-8000-000000000003', 3, 'Superseded', 1, 14)
+GO
 INSERT INTO [chart] ([chart_id], [chart_name]) VALUES ('1987C174-A270-481B-851C-950A984BC779', N'Realisation')
 GO
 INSERT INTO [chart] ([chart_id], [chart_name]) VALUES ('281CD783-2A42-4F31-ADAB-7F29CC6C61CA', N'Time & Expense')
@@ -232,9 +239,30 @@ INSERT INTO [home_master] ([home_master_id], [form_name], [description]) VALUES 
 GO
 INSERT INTO [preferences_locale] ([preferences_locale_id], [ol_client_id], [currency_locale], [date_format], [time_format], [contact_name_display_format], [user_name_display_format], [flag_use_no_phone_format], [flag_show_currency_to_right]) VALUES ('2D8F6A31-5C47-4E29-B0D3-8A1F7C6E5B24', 1, 'en-US', 'MM/dd/yyyy', 'hh:mm tt', N'{firstname} {lastname}', N'{firstname} {lastname}', 1, 0)
 GO
-INSERT INTO [preferences] ([pref_id], [ol_client_id], [preferences_locale_id]) VALUES ('6F1C9E47-2A83-4D5B-9E06-C4B7A2D81F35', 1, '2D8F6A31-5C47-4E29-B0D3-8A1F7C6E5B24')
+-- the next project and RFP numbers the dashboard's New gives, and the next invoice number (with the default invoice template)
+INSERT INTO [preferences] ([pref_id], [ol_client_id], [preferences_locale_id], [project_number], [rfp_number]) VALUES ('6F1C9E47-2A83-4D5B-9E06-C4B7A2D81F35', 1, '2D8F6A31-5C47-4E29-B0D3-8A1F7C6E5B24', '1000', 'RFP-1000')
 GO
-INSERT INTO [invoice_defaults] ([invoice_defaults_id], [ol_client_id], [flag_show_header_footer], [invoice_balance_due]) VALUES ('9A4D2C68-E1B5-4F73-8A20-5D6C3B9E0F47', 1, 0, 0)
+INSERT INTO [invoice_defaults] ([invoice_defaults_id], [ol_client_id], [flag_show_header_footer], [invoice_balance_due], [invoice_number], [invoice_report]) VALUES ('9A4D2C68-E1B5-4F73-8A20-5D6C3B9E0F47', 1, 0, 0, '1000', '1E7A0C00-0000-4000-8000-00000000000A')
+GO
+-- The invoice templates: one for each invoice layout of the report centre (Reports/<file_name>.rpc; a detailed draft
+-- takes the layout's Detailed one), listed by the billing options' template list.
+INSERT INTO [pref_document_template] ([pref_document_template_id], [file_title], [file_name], [is_invoice], [sort_order], [ol_client_id]) VALUES ('1E7A0C00-0000-4000-8000-00000000000A', N'Invoice Type A', N'Invoice Type A', 1, 1, 1)
+GO
+INSERT INTO [pref_document_template] ([pref_document_template_id], [file_title], [file_name], [is_invoice], [sort_order], [ol_client_id]) VALUES ('1E7A0C00-0000-4000-8000-00000000000B', N'Invoice Type B', N'Invoice Type B', 1, 2, 1)
+GO
+-- Admin as the users page makes a user (pref_User_functions.InsertUser): his HR row with the new user's defaults,
+-- sync options, his contact with an address on each tab and an e-mail on each address, and his home items.
+INSERT INTO [user_hr] ([user_hr_id], [user_id], [ol_client_id], [bill_rate], [cost_rate], [dpe_salary], [dse_salary], [is_te_prefilled], [req_hours1], [req_hours2], [req_hours3], [req_hours4], [req_hours5], [req_hours6], [req_hours7], [time_expense_slip_date_option], [time_expense_slip_emp_option], [time_expense_slip_proj_option], [time_expense_slip_type_option]) VALUES ('C1A5E2D4-3B6F-4A87-8D19-6E0F2B4C7A17', 'C1A5E2D4-3B6F-4A87-8D19-6E0F2B4C7A15', 1, 0, 0, 0, 0, 1, 0, 8, 8, 8, 8, 8, 0, 'Current Date', 'Current User', 'Blank', 'Time')
+GO
+INSERT INTO [user_sync_options] ([user_sync_options_id], [user_id], [ol_client_id], [email_signature_type], [flag_attachments_encoded], [mac_contacts_client], [mac_email_client], [mac_events_client], [pc_client], [sync_emails_flag], [use_sync_flag]) VALUES ('C1A5E2D4-3B6F-4A87-8D19-6E0F2B4C7A18', 'C1A5E2D4-3B6F-4A87-8D19-6E0F2B4C7A15', 1, 'Text', 1, 'AddrBook', 'AppleMail', 'iCal', 'Outlook', 1, 1)
+GO
+INSERT INTO [contact] ([contact_id], [user_id], [contact_name], [first_name], [last_name], [clc_contact_name_display], [company_name], [category], [account_number], [name_suffix], [clc_sync_method], [misc_comments], [misc_keywords], [misc_referred], [misc_assignedto], [create_date], [modify_date], [created_by_id], [modified_by_id], [clc_account_balance], [old_fmp_id], [clc_primary_communication], [clc_retainer_balance], [ol_client_id]) VALUES ('C1A5E2D4-3B6F-4A87-8D19-6E0F2B4C7A16', 'C1A5E2D4-3B6F-4A87-8D19-6E0F2B4C7A15', N'Admin', N'Admin', N'', N'Admin', N'', N'', N'', N'', N'Outlook', N'', N'', N'', '00000000-0000-0000-0000-000000000000', GETDATE(), GETDATE(), 'C1A5E2D4-3B6F-4A87-8D19-6E0F2B4C7A15', 'C1A5E2D4-3B6F-4A87-8D19-6E0F2B4C7A15', 0, NEWID(), N'', 0, 1)
+GO
+INSERT INTO [address] ([address_id], [contact_id], [tab_number], [tab_name], [salutation], [first_name], [middle_initial], [last_name], [company_name], [address1], [address2], [city], [state], [zip], [country], [billing_flag], [directory_flag], [mailing_flag], [sync_flag], [modify_date], [ol_client_id]) SELECT NEWID(), 'C1A5E2D4-3B6F-4A87-8D19-6E0F2B4C7A16', [sort_order], [description], N'', N'Admin', N'', N'', N'', N'', N'', N'', N'', N'', N'', 0, 0, 0, 0, GETDATE(), 1 FROM [value_lists_values] WHERE [vl_id] = 19
+GO
+INSERT INTO [communications] ([communication_id], [contact_id], [address_id], [communication_type_id], [system_type_id], [description], [extension], [sort_order], [shuffle], [qblinkid], [ol_client_id]) SELECT NEWID(), [address].[contact_id], [address].[address_id], [communication_type_id], [system_type_id], N'', N'', [sort_order], 0, N'', 1 FROM [address] CROSS JOIN [pref_communication_types] WHERE [address].[contact_id] = 'C1A5E2D4-3B6F-4A87-8D19-6E0F2B4C7A16' AND [addflag] <> 0
+GO
+INSERT INTO [home] ([home_id], [user_id], [home_master_id], [home_name], [flag_system], [ol_client_id]) SELECT NEWID(), 'C1A5E2D4-3B6F-4A87-8D19-6E0F2B4C7A15', [home_master_id], [form_name], CASE WHEN [form_name] IN ('News', 'TimeExpense', 'Appointments', 'ToDo', 'Invoicing', 'Profitability') THEN 1 ELSE 0 END, 1 FROM [home_master]
 GO
 -- Security privileges: one row for each privilege code the Security enums name, in its category;
 -- every security group and every user is allowed each, as DeployDatabaseChanges adds a new privilege.
