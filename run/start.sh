@@ -35,6 +35,11 @@ wait_port "$AO_SMTP_PORT"
 # the settings it starts with reach the programs: the stand-in's port, the database, the mail port
 sed -i -e "s/^ServerName=.*/ServerName=127.0.0.1,$AO_TDS_PORT/" -e "s/^InitialCatalog=.*/InitialCatalog=$AO_DATABASE/" {001_ArchiOffice,002_GalnoRix,005_ArchiOfficeAdmin}/src/Setting/AO2016Setting.ini
 sed -i "s/key=\"SMTPPort\" value=\"[0-9]*\"/key=\"SMTPPort\" value=\"$AO_SMTP_PORT\"/" 001_ArchiOffice/src/web.config
+# and the mail settings the mail code reads from the settings table: the mail sink
+PGPASSWORD=postgres psql -h 127.0.0.1 -p "$AO_PG_PORT" -U postgres -d "${AO_DATABASE,,}" -q -v port="$AO_SMTP_PORT" -v from="$AO_SMTP_FROM" <<'SQL'
+DELETE FROM aostable WHERE paramname IN ('SMTPOUTGOINGMAILSERVER', 'SMTPPORTNO', 'SMTP_EMAIL_FROM', 'SMTPUSESSL');
+INSERT INTO aostable (paramname, paramvalue) VALUES ('SMTPOUTGOINGMAILSERVER', '127.0.0.1'), ('SMTPPORTNO', :'port'), ('SMTP_EMAIL_FROM', :'from'), ('SMTPUSESSL', 'False');
+SQL
 
 # the web host stand-in (stubs/WebHost) goes into each web application's bin
 [ -f stubs/WebHost/bin/Release/net48/WebHost.dll ] || dotnet build -c Release stubs/WebHost -v q -nologo

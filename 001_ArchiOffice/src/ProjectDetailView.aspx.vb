@@ -89,8 +89,8 @@ Partial Public Class ProjectDetails
                     Dim dtNameProj As New DataTable
                     dtNameProj = gf_GetDataTable2(CType(HttpContext.Current.Session("cnGlobal"), SqlConnection), strSql)
                     If Not dtNameProj Is Nothing AndAlso Not dtNameProj.Rows.Count = 0 Then
-                        Session("pnum") = dtNameProj.Rows(0).Item("project_number")
-                        Session("pname") = dtNameProj.Rows(0).Item("project_name")
+                        Session("pnum") = dtNameProj.Rows(0).Item("project_number") & ""
+                        Session("pname") = dtNameProj.Rows(0).Item("project_name") & ""
                         txtprojectname.Text = Session("pnum") & ":" & Session("pname")
                         Session("clientname") = dtNameProj.Rows(0).Item("contact_name")
                         Session("clientid") = dtNameProj.Rows(0).Item("contact_id")

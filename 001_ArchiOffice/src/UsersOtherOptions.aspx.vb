@@ -105,6 +105,7 @@ Public Class UsersOtherOptions
             For Each objTimeZone In objTimeZones
                 objDataTable.Rows.Add(Convert.ToString(objTimeZone), Convert.ToString(objTimeZone.Id))
             Next
+            If Not objTimeZones.Contains(TimeZoneInfo.Local) Then objDataTable.Rows.Add(Convert.ToString(TimeZoneInfo.Local), TimeZoneInfo.Local.Id)
             ddlTimeZones.DataSource = objDataTable
             ddlTimeZones.DataTextField = "text"
             ddlTimeZones.DataValueField = "value"
@@ -113,7 +114,7 @@ Public Class UsersOtherOptions
             If Not String.IsNullOrEmpty(sSetDefaultTimeZone) Then
                 ddlTimeZones.SelectedValue = gf_GetSettings("", "TimeZone_" & HttpContext.Current.Session("gs_user_id"), "", "String")
             Else
-                ddlTimeZones.SelectedValue = CurrentTimeZone.StandardName
+                ddlTimeZones.SelectedValue = TimeZoneInfo.Local.Id
             End If
         End If
 
