@@ -15,7 +15,7 @@ Public Class ProjectTests
         Return projectId
     End Function
 
-    ''' <summary>A row of value list vlId (7 note types, 12 submittal types, 14 drawing statuses, 4 roles).</summary>
+    ''' <summary>A row of value list vlId (7 note types, 12 submittal types, 4 roles).</summary>
     Private Shared Function NewListValue(vlId As Integer, description As String) As Guid
         Dim id = Guid.NewGuid()
         Exec("INSERT INTO value_lists_values (vl_values_id, vl_id, description, ol_client_id, is_active) VALUES (@p0, @p1, @p2, 1, 1)", id, vlId, description)
@@ -231,14 +231,15 @@ Public Class ProjectTests
     Public Sub LogsTabAddsADrawing()
         Dim number = Unique("PW")
         Dim id = NewProject(number)
-        Dim status = NewListValue(14, "Issued " & number)
+        Dim status = Exec("SELECT vl_values_id FROM value_lists_values WHERE vl_id = 14 AND description = 'Issued'")
         Dim user = OpenProject(id)
         user.Get("/Project/ProjectLogs.aspx")
 
-        user.Post(Fields("txtdrawing_no", "A-101", "txtdate_issued", "12/01/2026", "txtlatestrev", "B", "txttitle", "Ground floor plan", "Hiddenstatus", status.ToString(), "txtstatus", "Issued " & number), button:="btnAddDrawing")
+        user.Post(Fields("txtdrawing_no", "A-101", "txtdate_issued", "12/01/2026", "txtlatestrev", "B", "txttitle", "Ground floor plan", "Hiddenstatus", status.ToString(), "txtstatus", "Issued"), button:="btnAddDrawing")
 
         Assert.Contains("Ground floor plan", user.Html)
         Assert.Equal("A-101", Exec("SELECT D.drawing_nr FROM drawing D INNER JOIN drawing_project DP ON DP.drawing_id = D.drawing_id WHERE DP.project_id=@p0", id))
+        Assert.Equal(status, Exec("SELECT D.status_id FROM drawing D INNER JOIN drawing_project DP ON DP.drawing_id = D.drawing_id WHERE DP.project_id=@p0", id))
     End Sub
 
     <Fact>
@@ -298,7 +299,7 @@ Public Class ProjectTests
     Public Sub DrawingWindowSavesADrawingThatTheLogsTabLists()
         Dim number = Unique("DW")
         Dim id = NewProject(number)
-        Dim status = NewListValue(14, "Approved " & number)
+        Dim status = Exec("SELECT vl_values_id FROM value_lists_values WHERE vl_id = 14 AND description = 'Superseded'")
         Dim user = OpenProject(id)
         user.Get("/Project/ProjectLogs.aspx")
 
