@@ -155,7 +155,7 @@
   <asp:Label ID="Label21" runat="server" />
   <asp:Label ID="Label22" runat="server" />
   <asp:DropDownList ID="ddlEmployees" runat="server" />
-  <asp:Button ID="btnOk" runat="server" Text="btnOk" />
+  <asp:Button ID="btnOk" runat="server" Text="btnOk" OnClientClick="fp_TakeEmployee();" />
   <asp:Button ID="btnCancel" runat="server" Text="btnCancel" />
   <asp:DropDownList ID="ddlTeam" runat="server" />
   <asp:Button ID="btnTeamOk" runat="server" Text="btnTeamOk" />

@@ -306,3 +306,9 @@ function OnChangeProjectID() {
 function _TreeCheckBoxPostBack() {
     if (window.event.target.type === 'checkbox') fp_PostBack('');
 }
+
+// Project team
+// The Details tab's employee dialog: OK adds the employee chosen in ddlEmployees (the code reads hdn_EmpId).
+function fp_TakeEmployee() {
+    document.getElementById('hdn_EmpId').value = document.getElementById('ddlEmployees').value;
+}
