@@ -8,8 +8,8 @@
   <asp:Label ID="Label6" runat="server" />
   <asp:DropDownList ID="ddlNoOfRows" runat="server" />
   <a id="lnkCreateInv" runat="server">lnkCreateInv</a>
-  <a id="lnkDeleteDraft" runat="server">lnkDeleteDraft</a>
-  <a id="lnkFinDraft" runat="server">lnkFinDraft</a>
+  <a id="lnkDeleteDraft" runat="server" href="#" onclick="return fp_deleteDraft();">lnkDeleteDraft</a>
+  <a id="lnkFinDraft" runat="server" href="#" onclick="return fp_FinalizeDraft();">lnkFinDraft</a>
   <asp:LinkButton ID="lnksavephase" runat="server" Text="lnksavephase" />
   <asp:LinkButton ID="lnksavejobcode" runat="server" Text="lnksavejobcode" />
   <asp:Label ID="phasenamelbl" runat="server" />

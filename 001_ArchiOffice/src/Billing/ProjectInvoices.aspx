@@ -14,10 +14,10 @@
   <asp:Label ID="Label3" runat="server" />
   <asp:DropDownList ID="ddlNoOfRows" runat="server"><asp:ListItem Value="25">25</asp:ListItem><asp:ListItem Value="50">50</asp:ListItem><asp:ListItem Value="100">100</asp:ListItem></asp:DropDownList>
   <a id="lnkCreateInv" runat="server">lnkCreateInv</a>
-  <a id="lnkDeleteDraft" runat="server">lnkDeleteDraft</a>
-  <a id="lnkFinDraft" runat="server">lnkFinDraft</a>
+  <a id="lnkDeleteDraft" runat="server" href="#" onclick="return fp_deleteDraft();">lnkDeleteDraft</a>
+  <a id="lnkFinDraft" runat="server" href="#" onclick="return fp_FinalizeDraft();">lnkFinDraft</a>
   <asp:LinkButton ID="lnkList" runat="server" Text="lnkList" />
-  <a id="lnkEmail" runat="server">lnkEmail</a>
+  <a id="lnkEmail" runat="server" href="#" onclick="return sendEmails();">lnkEmail</a>
   <asp:GridView ID="projectinvoicesGrd" runat="server" AutoGenerateColumns="false" DataKeyNames="invoice_id" ShowFooter="true" AllowPaging="true" AllowSorting="true">
     <Columns>
       <asp:TemplateField><ItemTemplate><input type="checkbox" id="chkSelect" runat="server" /><asp:HiddenField ID="invoiceid" runat="server" Value='<%# Eval("invoice_id") %>' /></ItemTemplate></asp:TemplateField>

@@ -6,8 +6,8 @@
   <asp:TextBox ID="billingclientTxt" runat="server" />
   <asp:Label ID="lblperhourtext" runat="server" />
   <a id="lnkCreateInv" runat="server">lnkCreateInv</a>
-  <a id="lnkDeleteDraft" runat="server">lnkDeleteDraft</a>
-  <a id="lnkFinDraft" runat="server">lnkFinDraft</a>
+  <a id="lnkDeleteDraft" runat="server" href="#" onclick="return fp_deleteDraft();">lnkDeleteDraft</a>
+  <a id="lnkFinDraft" runat="server" href="#" onclick="return fp_FinalizeDraft();">lnkFinDraft</a>
   <asp:LinkButton ID="rptProjectSummary" runat="server" Text="rptProjectSummary" />
   <asp:Label ID="dollardhrdbudget" runat="server" />
   <asp:Label ID="dollarhours" runat="server" />

@@ -12,8 +12,8 @@
   <asp:TextBox ID="transactiontodateTxt" runat="server" AutoPostBack="true" />
   <asp:ImageButton ID="cmdcleartodate" runat="server" AlternateText="cmdcleartodate" />
   <a id="lnkCreateInv" runat="server">lnkCreateInv</a>
-  <a id="lnkDeleteDraft" runat="server">lnkDeleteDraft</a>
-  <a id="lnkFinDraft" runat="server">lnkFinDraft</a>
+  <a id="lnkDeleteDraft" runat="server" href="#" onclick="return fp_deleteDraft();">lnkDeleteDraft</a>
+  <a id="lnkFinDraft" runat="server" href="#" onclick="return fp_FinalizeDraft();">lnkFinDraft</a>
   <asp:LinkButton ID="lnkcmd_mylist" runat="server" Text="lnkcmd_mylist" />
   <asp:GridView ID="projecttransactionGrd" runat="server" AutoGenerateColumns="false" ShowFooter="true" AllowPaging="true" AllowSorting="true">
     <Columns>
@@ -25,7 +25,7 @@
       <asp:BoundField DataField="CREDIT" HeaderText="CREDIT" SortExpression="CREDIT" />
       <asp:BoundField DataField="RETAINER" HeaderText="RETAINER" SortExpression="RETAINER" />
       <asp:BoundField DataField="REFUND" HeaderText="REFUND" SortExpression="REFUND" />
-      <asp:TemplateField><ItemTemplate><asp:HiddenField ID="hndlock" runat="server" Value='<%# Eval("Lock Icon") %>' /><asp:Image ID="imglock" runat="server" /></ItemTemplate><FooterTemplate><asp:Label ID="lblTotalPayment" runat="server" /><asp:Label ID="lblTotalCredit" runat="server" /><asp:Label ID="lblTotalRetainer" runat="server" /><asp:Label ID="lblTotalRefund" runat="server" /><asp:LinkButton ID="lnkrefund" runat="server" Text="lnkrefund" /><asp:Label ID="lnkrefundAmount" runat="server" /></FooterTemplate></asp:TemplateField>
+      <asp:TemplateField><ItemTemplate><asp:HiddenField ID="hndlock" runat="server" Value='<%# Eval("Lock Icon") %>' /><asp:Image ID="imglock" runat="server" /></ItemTemplate><FooterTemplate><asp:Label ID="lblTotalPayment" runat="server" /><asp:Label ID="lblTotalCredit" runat="server" /><asp:Label ID="lblTotalRetainer" runat="server" /><asp:Label ID="lblTotalRefund" runat="server" /><asp:LinkButton ID="lnkrefund" runat="server" Text="lnkrefund" OnClientClick="return fp_refund();" /><asp:Label ID="lnkrefundAmount" runat="server" /></FooterTemplate></asp:TemplateField>
     </Columns>
   </asp:GridView>
   <asp:TextBox ID="totalpaidTxt" runat="server" />

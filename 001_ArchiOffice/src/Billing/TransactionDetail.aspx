@@ -27,6 +27,7 @@
   <iframe id="frmInvoiceList" name="frmInvoiceList" src="TransactionDetailInvoiceList.aspx"></iframe>
   <iframe id="frmProjectList" name="frmProjectList" src="TransactionDetailPojectList.aspx"></iframe>
   <asp:Button ID="donBtn" runat="server" Text="donBtn" />
+  <a href="#" onclick="return fp_DeleteTransaction();">Delete</a>
   <asp:RadioButtonList ID="creditaccountlst" runat="server" />
   <asp:Label ID="Label1" runat="server" />
   <asp:DropDownList ID="ddlproject" runat="server" />

@@ -400,6 +400,41 @@ function closeMe() {
     window.close();
 }
 
+// The project's billing tabs (Invoices, Summary, Budgets, Transactions): the project's draft invoice
+// is finalized, or deleted when the user agrees.
+function fp_FinalizeDraft() {
+    return fp_PostBack('fp_FinalizeDraft');
+}
+function fp_deleteDraft() {
+    if (confirm('Are you sure you want to delete the draft invoice?')) fp_PostBack('fp_deleteDraft');
+    return false;
+}
+
+// The transaction window's Delete: asked first; a user without the right (hdnDelTran 0) is told so.
+function fp_DeleteTransaction() {
+    if (fp_Value('hdnDelTran') === '0') return ShowSecurityMessage('Delete Transaction');
+    if (confirm('Are you sure you want to delete this transaction?')) fp_PostBack('Delete');
+    return false;
+}
+
+// A dialog the code opens: its message by the field given, or the page's element of that id.
+function lf_showDialog(target, message) {
+    if (message) return gf_DisplayUpdateAddMessage(message);
+    $('#' + target).dialog({ modal: true });
+}
+
+// The Transactions tab's refund: the amount typed in txtRefundApply (the whole credit at first) is
+// refunded to the client (hdnAmountToApply).
+function fp_refund() {
+    document.getElementById('hdnAmountToApply').value = fp_Value('txtRefundApply');
+    return fp_PostBack('fp_refund');
+}
+
+// The Invoices tab's E-mail: the invoices ticked are sent to their clients' billing e-mail.
+function sendEmails() {
+    return fp_PostBack('sendEmails');
+}
+
 // Contacts, users, workgroups, lists
 
 // The Users pages' add-user dialog: its Done posts name^initials^login^password (hdnUserDetails).
