@@ -136,6 +136,17 @@ partial class Session
             sql = Rewrite(t, out ps, rw);
             r = Query(fmt ? "SELECT * FROM (" + sql + ") tds_fmt LIMIT 0" : sql, ps);
         }
+        catch (PostgresException e) when (e.SqlState == "42702" && w0 == "UPDATE")
+        {
+            // an unqualified column of an UPDATE ... FROM's target (the target and its FROM copy both have it): again, qualified
+            for (var err = e; ; )
+            {
+                if (!rw.Ambiguous.Add(err.MessageText.Split('"')[1])) throw err;
+                sql = Rewrite(t, out ps, rw);
+                try { r = Query(sql, ps); break; }
+                catch (PostgresException again) when (again.SqlState == "42702") { err = again; }
+            }
+        }
         foreach (var extra in rw.After) Query(extra, new List<PVal>());
         if (w0 is "CREATE" or "ALTER" or "DROP" || t.Any(x => x.Is("INTO")) || w0 == "EXEC") Meta.Clear();
         Send(r, curCmd, rw.Aliases);

@@ -10,6 +10,7 @@ class Rewriter
     public Dictionary<string, string> Aliases = new();      // lower -> alias as written
     public bool Precedence;                                 // CASE and UNION results take T-SQL's data-type precedence
     public Func<string, List<(string name, string type)>> TypesOf;   // a query's columns as PostgreSQL types them (null: it fails)
+    public HashSet<string> Ambiguous = new(StringComparer.OrdinalIgnoreCase);   // UPDATE ... FROM: names PostgreSQL found in the target and its FROM copy
 
     static readonly HashSet<string> Hints = new(StringComparer.OrdinalIgnoreCase)
     { "NOLOCK", "HOLDLOCK", "TABLOCKX", "TABLOCK", "ROWLOCK", "UPDLOCK", "READPAST", "PAGLOCK", "XLOCK", "READUNCOMMITTED", "READCOMMITTED", "SERIALIZABLE", "REPEATABLEREAD", "NOWAIT", "INDEX" };
@@ -258,6 +259,17 @@ class Rewriter
         int f = IndexAt(t, "FROM", s), w = IndexAt(t, "WHERE", s);
         if (f >= 0 && w >= 0 && w < f) f = -1;
         string target = t[1].T;
+        if (Ambiguous.Count > 0 && f >= 0 && FindTarget(t.GetRange(f + 1, (w >= 0 ? w : t.Count) - f - 1), target).refName is string rn)
+        {
+            // T-SQL takes an unqualified name of the target's table as that table's column: it is qualified with its FROM name
+            var nt = t.GetRange(0, s + 1);
+            nt.AddRange(Qualify(t.GetRange(s + 1, f - s - 1), rn));
+            nt.AddRange(t.GetRange(f, (w >= 0 ? w + 1 : t.Count) - f));
+            if (w >= 0) nt.AddRange(Qualify(t.GetRange(w + 1, t.Count - w - 1), rn));
+            var names = Ambiguous;
+            Ambiguous = new(StringComparer.OrdinalIgnoreCase);
+            try { return Update(nt); } finally { Ambiguous = names; }
+        }
         var setToks = t.GetRange(s + 1, (f >= 0 ? f : w >= 0 ? w : t.Count) - s - 1);
         var sets = Split(setToks).Select(a =>
         {
@@ -283,6 +295,20 @@ class Rewriter
             return "UPDATE " + head + " SET " + setSql + (rest.Length > 0 ? " FROM " + rest : "") + (conds.Count > 0 ? " WHERE " + string.Join(" AND ", conds) : "");
         }
         return "UPDATE " + Ident(real) + " AS tds_u SET " + setSql + " FROM " + Emit(from) + " WHERE " + (where != null ? "(" + where + ") AND " : "") + "tds_u.ctid = " + Ident(refName) + ".ctid";
+    }
+
+    List<Tok> Qualify(List<Tok> t, string refName)
+    {
+        var r = new List<Tok>();
+        for (int i = 0; i < t.Count; i++)
+        {
+            var x = t[i];
+            if (x.K == TK.Group && !(x.Kids.Count > 0 && x.Kids[0].Is("SELECT"))) { r.Add(Tok.Grp(Qualify(x.Kids, refName))); continue; }
+            if (x.IsIdent && Ambiguous.Contains(x.T) && (i == 0 || t[i - 1].K != TK.Dot) && (i + 1 >= t.Count || t[i + 1].K != TK.Dot && t[i + 1].K != TK.Group))
+                r.AddRange(new[] { new Tok(TK.Word, refName), new Tok(TK.Dot, ".") });
+            r.Add(x);
+        }
+        return r;
     }
 
     string Delete(List<Tok> t)
