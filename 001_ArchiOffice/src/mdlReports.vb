@@ -221,6 +221,7 @@ Public Module mdlReports
             message.To.Add(pTo.Replace(";", ","))
             If Trim(pCC) <> "" Then message.CC.Add(pCC.Replace(";", ","))
             message.Subject = If(lc_Elements(0), "")
+            message.Body = If(lc_Elements(2), "") ' Mono's SmtpClient sends no attachment without a body
             message.Attachments.Add(New System.Net.Mail.Attachment(lc_File))
             smtp.Send(message)
         End Using

@@ -31,7 +31,8 @@ Public Class ContextReportLanding
                 End If
                 Response.Write(HttpUtility.HtmlEncode("The report " & lsSessionName & " could not be found."))
             Case "INVOICE"
-                If Invoice.gf_PreviewInvoice(lcInfo("InvoiceNo") & "", lcInfo("IsEmail") = "True", lcInfo("EmailString") & "") Then
+                ' an invoice e-mailed from a list comes as "number," with "address|. subject.|": the invoice and its address
+                If Invoice.gf_PreviewInvoice(Split(lcInfo("InvoiceNo") & "", ",")(0), lcInfo("IsEmail") = "True", Split(lcInfo("EmailString") & "", "|.")(0)) Then
                     Response.Redirect("ReportCenter/ReportView.aspx")
                 End If
                 Response.Write(HttpUtility.HtmlEncode("The invoice " & lcInfo("InvoiceNo") & " could not be made."))
