@@ -175,7 +175,7 @@ Public Class SystemDefaults
                 If String.IsNullOrWhiteSpace(appUrl) Then
                     appUrl += "/"
                 End If
-                lsReportURL = String.Format("{0}://{1}{2}", request.Url.Scheme, request.Url.Authority, appUrl) & "/ReportCenter/Default.aspx"
+                lsReportURL = String.Format("{0}://{1}{2}", request.Url.Scheme, request.Url.Authority, appUrl.TrimEnd("/")) & "/ReportCenter/Default.aspx"
             Catch ex As Exception
 
             End Try
