@@ -97,7 +97,7 @@ Public Class ContactTests
         Dim last = Unique("Name")
         Dim user As New WebUser()
         user.LogIn()
-        user.Get("/Contact/ContactList.aspx?Page=Contact")
+        user.Get("/Contact/ContactList.aspx?Page=Contact&List=FindAll")
         user.Post(Fields("__EVENTTARGET", "lnknew", "__EVENTARGUMENT", ""))
         Dim id = Find(user.Html, "name=""hiddenContactId"" value=""([^""]+)""")
         Dim phone = Find(user.Html, "<option value=""([^""]+)"">Phone</option>")
@@ -152,7 +152,7 @@ Public Class ContactTests
         Dim user As New WebUser()
         user.LogIn()
         ' the contact list hands its query to ContactAjax (gf_SetGridTotalRecords with 0)
-        user.Get("/Contact/ContactList.aspx?Page=Contact")
+        user.Get("/Contact/ContactList.aspx?Page=Contact&List=FindAll")
         Assert.Contains("gf_SetGridTotalRecords('gridContacts', 0, 25)", user.Html)
         Dim sql = Find(user.Html, "name=""hdnShowTotalRecordsSQL"" value=""([^""]+)""")
         Dim count = user.Client.GetStringAsync(Stack.WebBase & "/Contact/ContactAjax.ashx?operation=SHOWTOTALRECORDS&hdnShowTotalRecordsSQL=" & sql).Result
