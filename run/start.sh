@@ -21,7 +21,7 @@ fi
 psql_ "-qc \"ALTER USER postgres PASSWORD 'postgres'\"" >/dev/null
 
 nohup dotnet stubs/TdsServer/bin/Release/net10.0/TdsServer.dll --port "$AO_TDS_PORT" \
-    --pg "Host=127.0.0.1;Port=$AO_PG_PORT;Username=postgres;Password=postgres" > "$AO_RUN/tds.log" 2>&1 &
+    --pg "Host=127.0.0.1;Port=$AO_PG_PORT;Username=postgres;Password=postgres" --user "$AO_DB_USER" --password "$AO_DB_PASSWORD" > "$AO_RUN/tds.log" 2>&1 &
 echo $! > "$AO_RUN/tds.pid"
 wait_port "$AO_TDS_PORT"
 

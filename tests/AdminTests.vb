@@ -10,12 +10,12 @@ Public Class AdminTests
     Private Shared ReadOnly SettingFile As String = Path.Combine(Stack.Root, "005_ArchiOfficeAdmin", "src", "Setting", "AO2016Setting.ini")
 
     ''' <summary>Opens the page in the mode and posts its form with the database and company name filled.</summary>
-    Private Shared Function Submit(mode As String, database As String, Optional company As String = "") As WebUser
+    Private Shared Function Submit(mode As String, database As String, Optional company As String = "", Optional password As String = "sa") As WebUser
         Dim user As New WebUser()
         user.Get("/Admin/frmNewdatabase.aspx?Mode=" & mode & "&DataProviderType=SQL")
         Dim fields As New Dictionary(Of String, String) From {
             {"txtDatabaseName", database}, {"txtSQLServerName", Stack.TdsServer},
-            {"txtSQLUserID", "sa"}, {"txtSQLPassword", "sa"}, {"chkAuthenticationMode", "0"}}
+            {"txtSQLUserID", "sa"}, {"txtSQLPassword", password}, {"chkAuthenticationMode", "0"}}
         If mode = "NEW" Then fields.Add("txtCompanyName", company)
         user.Post(fields, "cmdOK")
         Return user
@@ -30,6 +30,20 @@ Public Class AdminTests
             Assert.EndsWith("frmOtherSettings.aspx?requestfrom=frmnewdatabase&mode=open", user.Url.PathAndQuery)
             Assert.Matches("value=""[^""]*Templates2016[^""]*"" name=""txtTemplateLocation""", user.Html)
             Assert.Contains("AO2016", ArchiOfficeAdmin.TimeLockRegLic.ff_GetSettings("APPSETTINGS", "InitialCatalog", SettingFile))
+        Finally
+            File.WriteAllText(SettingFile, kept)
+        End Try
+    End Sub
+
+    <Fact>
+    Public Sub OpenWithAWrongPasswordIsRefused()
+        Dim kept = File.ReadAllText(SettingFile)
+        Try
+            Dim user = Submit("OPEN", "AO2016", password:="WRONG")
+
+            Assert.Contains("frmNewdatabase.aspx", user.Url.PathAndQuery)
+            Assert.Contains("Login failed for user 'sa'.", user.Html)
+            Assert.Equal(kept, File.ReadAllText(SettingFile))
         Finally
             File.WriteAllText(SettingFile, kept)
         End Try

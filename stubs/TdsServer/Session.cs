@@ -100,15 +100,20 @@ partial class Session
     {
         int pkt = BitConverter.ToInt32(p, 8);
         string Str(int pos) { int o = BitConverter.ToUInt16(p, pos), l = BitConverter.ToUInt16(p, pos + 2); return Encoding.Unicode.GetString(p, o, l * 2); }
-        string db = Str(68);
+        string db = Str(68), user = Str(40);
         if (string.IsNullOrEmpty(db)) db = "master";
+        // LOGIN7's password: each byte was nibble-swapped, then XORed with 0xA5
+        var pw = Encoding.Unicode.GetString(p.Skip(BitConverter.ToUInt16(p, 44)).Take(BitConverter.ToUInt16(p, 46) * 2).Select(b => (byte)((b ^ 0xA5) >> 4 | (b ^ 0xA5) << 4)).ToArray());
         try
         {
+            if (!user.Equals(Program.User, StringComparison.OrdinalIgnoreCase) || pw != Program.Password)
+                throw new TdsError("Login failed for user '" + user + "'.", 18456);
             UseDatabase(db, false);
         }
         catch (Exception e)
         {
-            _out.Message(true, 4060, 11, "Cannot open database \"" + db + "\" requested by the login. The login failed. " + e.Message);
+            if (e is TdsError { Number: 18456 }) _out.Message(true, 18456, 14, e.Message);
+            else _out.Message(true, 4060, 11, "Cannot open database \"" + db + "\" requested by the login. The login failed. " + e.Message);
             _out.Done(0xFD, TdsWriter.DoneError, 0, 0);
             Flush();
             return;
