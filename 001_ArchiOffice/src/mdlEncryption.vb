@@ -87,16 +87,16 @@ Public Module mdlEncryption
 
         For TryCount As Integer = 0 To 100
             'First, try to decrypt it.
-            GfCryptString = gf_crypt("D", "KEY_HERE", StringPassed)
+            GfCryptString = gf_crypt("D", "BRINOMEX", StringPassed)
             'Remove any null characters.
             GfCryptString = GfCryptString.Replace(ControlChars.NullChar, "")
             'Encrypt the resulting decrypted value.
-            DecryptedString = gf_crypt("E", "KEY_HERE", GfCryptString)
+            DecryptedString = gf_crypt("E", "BRINOMEX", GfCryptString)
             DecryptedString = DecryptedString.Replace(ControlChars.NullChar, "")
             'If the re-encrypted value is equal to original passed value,
             'then exit, otherwise, loop back and try again.
             'This only seems to be an issue with Data_Blk_08, 09, and 10
-            If GfCryptString = gf_crypt("D", "KEY_HERE", DecryptedString) Then
+            If GfCryptString = gf_crypt("D", "BRINOMEX", DecryptedString) Then
                 Exit For
             End If
         Next
@@ -125,12 +125,12 @@ Public Module mdlEncryption
 
         For TryCount As Integer = 0 To 100
             'First, try to encrypt it.
-            EncryptedString = (gf_crypt("E", "KEY_HERE", StringPassed))
+            EncryptedString = (gf_crypt("E", "BRINOMEX", StringPassed))
             'Remove any null characters.
             EncryptedString = EncryptedString.Replace(ControlChars.NullChar, "")
             'And, verify that we can decrypt it back to original value.
 
-            If gf_crypt("D", "KEY_HERE", EncryptedString).Replace(ControlChars.NullChar, "") = StringPassed Then
+            If gf_crypt("D", "BRINOMEX", EncryptedString).Replace(ControlChars.NullChar, "") = StringPassed Then
                 Exit For
             End If
         Next
