@@ -14,14 +14,16 @@ Public Class LoginTests
         Assert.Equal("/Main/Dashboard.aspx", user.Url.AbsolutePath)
     End Sub
 
+    ''' <summary>The refusal keeps the licence notice the page opened with (the licence stand-in finds no key).</summary>
     <Fact>
-    Public Sub WrongPasswordStaysOnTheLoginPage()
+    Public Sub WrongPasswordStaysOnTheLoginPageWithTheEvaluationNotice()
         Dim user As New WebUser()
 
         user.LogIn("Admin", "not the password")
 
         Assert.Equal("/Default.aspx", user.Url.AbsolutePath)
         Assert.Contains("Invalid user name or password.", user.Html)
+        Assert.Contains("is running in evaluation mode: no valid license key was found.", user.Html)
     End Sub
 
 End Class

@@ -75,13 +75,16 @@ Public Module mdlGlobalFunctions
     ''' Checks a logon and password against user_table (plain text, as users.vb stores them) for
     ''' an active, licensed user that is not deleted. On success it sets the user's Session values
     ''' (gs_user_id, gs_UserID, gs_UserPassword, UserName) and returns True; otherwise pMessage
-    ''' says why. Callers may pass values quoted for SQL (gf_CleanString): doubled quotes are
-    ''' undone, as the values go in as parameters.
+    ''' says why and pSubscriptionMsg the evaluation notice (gf_IsInEvalMode), if any. Callers
+    ''' may pass values quoted for SQL (gf_CleanString): doubled quotes are undone, as the values
+    ''' go in as parameters.
     ''' </summary>
     Public Function gf_LoginValidateCode(ByVal pUserLogon As String, ByVal pPassword As String, ByRef pSubscriptionMsg As String, ByRef pMessage As String) As Boolean
         Dim ls_Logon As String = (pUserLogon & "").Replace("''", "'").Trim
         Dim ls_Password As String = (pPassword & "").Replace("''", "'")
         pMessage = ""
+        Dim ls_Status As String = ""
+        gf_IsInEvalMode(pSubscriptionMsg, ls_Status)
         If ls_Logon = "" Then
             pMessage = "Please enter your user name."
             Return False
@@ -113,6 +116,7 @@ Public Module mdlGlobalFunctions
         Current.Session("gs_UserID") = ldr("user_logon").ToString
         Current.Session("gs_UserPassword") = ls_Password
         Current.Session("UserName") = ldr("clc_user_name") & ""
+        pSubscriptionMsg = ""
         Return True
     End Function
 
