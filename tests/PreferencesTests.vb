@@ -175,6 +175,16 @@ Public Class PreferencesTests
         Assert.DoesNotContain("id=""btnNew""", newUser.Html)
     End Sub
 
+    ''' <summary>The online-user dialog, whose Save needs HOST mode's account database, is offered in HOST mode only: not on the users frames here.</summary>
+    <Fact>
+    Public Sub TheUsersFramesOfferNoOnlineUserDialogOutsideHostMode()
+        Dim user = Admin()
+        For Each page In {"UsersDetails", "UsersHR", "UsersSecurity", "UsersReports", "UsersOtherOptions", "UsersTimeExpense"}
+            Assert.Contains("id=""gridUser""", user.Get("/Preference/" & page & ".aspx"))
+            Assert.DoesNotContain("btnEmailSave", user.Html)
+        Next
+    End Sub
+
     <Fact>
     Public Sub AUserLogonInUseIsRefusedWithTheCodesMessage()
         Dim name = "Dup " & Unique()

@@ -107,6 +107,7 @@ Public Class UsersDetails
         End If
         If HttpContext.Current.Session("Mode") = "HOST" Then
             JS.RegisterHiddenField("IsOwner", HttpContext.Current.Session("IsOwner"))
+            btnAddOnlineUser.Visible = True : divEmail.Visible = True
         End If
         If ScriptManager.GetCurrent(Me).IsInAsyncPostBack = True Then
             ScriptManager.RegisterStartupScript(Me.Page, Me.GetType, "", "javascript: RebindOnHover();", True)

@@ -223,6 +223,7 @@ Public Class UsersHR
 
         If System.Web.HttpContext.Current.Session("Mode") = "HOST" Then
             JS.RegisterHiddenField("IsOwner", System.Web.HttpContext.Current.Session("IsOwner"))
+            btnAddOnlineUser.Visible = True : divEmail.Visible = True
         End If
 
         'V.3.0.55.1

@@ -88,6 +88,7 @@ Public Class UsersOtherOptions
 
         If HttpContext.Current.Session("Mode") = "HOST" Then
             JS.RegisterHiddenField("IsOwner", CStr(HttpContext.Current.Session("IsOwner")))
+            btnAddOnlineUser.Visible = True : divEmail.Visible = True
         End If
 
         If Not IsPostBack Then

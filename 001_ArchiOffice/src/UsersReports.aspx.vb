@@ -111,6 +111,7 @@ Public Class UsersReports
 
         If HttpContext.Current.Session("Mode") = "HOST" Then
             JS.RegisterHiddenField("IsOwner", HttpContext.Current.Session("IsOwner"))
+            btnAddOnlineUser.Visible = True : divEmail.Visible = True
         End If
 
         'page-view log

@@ -84,6 +84,7 @@ Partial Public Class UsersSecurity
 
         If (Web.HttpContext.Current.Session("Mode")) = "HOST" Then
             JS.RegisterHiddenField("IsOwner", Web.HttpContext.Current.Session("IsOwner"))
+            btnAddOnlineUser.Visible = True : divEmail.Visible = True
         End If
 
         If Not IsPostBack Then

@@ -82,6 +82,7 @@ Public Class UsersTimeExpense
         End If
         If HttpContext.Current.Session("Mode") = "HOST" Then
             JS.RegisterHiddenField("IsOwner", HttpContext.Current.Session("IsOwner"))
+            btnAddOnlineUser.Visible = True : divEmail.Visible = True
         End If
 
         If Not IsPostBack Then

@@ -7,7 +7,7 @@
 <form id="form1" runat="server">
   <asp:ScriptManager runat="server" /><%-- without one, Mono drops what ScriptManager.RegisterStartupScript registers --%>
   <asp:Label ID="Label1" runat="server" />
-  <a id="btnAddOnlineUser" runat="server">btnAddOnlineUser</a>
+  <a id="btnAddOnlineUser" runat="server" visible="false">btnAddOnlineUser</a>
   <asp:ImageButton ID="btnGoToContact" runat="server" AlternateText="btnGoToContact" />
   <asp:Image ID="btnNew" runat="server" />
   <asp:DataGrid ID="gridUser" runat="server" AutoGenerateColumns="false" AllowSorting="true">
@@ -73,14 +73,15 @@
   <asp:TextBox ID="txtPassword" runat="server" TextMode="Password" />
   <asp:Button ID="btnCancel" runat="server" Text="btnCancel" />
   <asp:Button ID="btnDone" runat="server" Text="btnDone" OnClientClick="fp_SetUserDetails();" />
-  <div id="divEmail" runat="server"></div>
-  <asp:TextBox ID="txtFirstName" runat="server" />
-  <asp:TextBox ID="txtLastName" runat="server" />
-  <asp:TextBox ID="txtEmail" runat="server" />
-  <asp:RegularExpressionValidator ID="rexpvEmail" runat="server" ControlToValidate="txtEmail" ValidationExpression="\w+([-+.']\w+)*@\w+([-.]\w+)*\.\w+([-.]\w+)*" ErrorMessage="Invalid e-mail address" />
-  <asp:DropDownList ID="ddUserType" runat="server" />
-  <asp:Button ID="btnEmailCancel" runat="server" Text="btnEmailCancel" />
-  <asp:Button ID="btnEmailSave" runat="server" Text="btnEmailSave" OnClientClick="return fp_MakeOnlineUser();" />
+  <div id="divEmail" runat="server" visible="false"><%-- the online-user dialog: the code fills it in HOST mode only --%>
+    <asp:TextBox ID="txtFirstName" runat="server" />
+    <asp:TextBox ID="txtLastName" runat="server" />
+    <asp:TextBox ID="txtEmail" runat="server" />
+    <asp:RegularExpressionValidator ID="rexpvEmail" runat="server" ControlToValidate="txtEmail" ValidationExpression="\w+([-+.']\w+)*@\w+([-.]\w+)*\.\w+([-.]\w+)*" ErrorMessage="Invalid e-mail address" />
+    <asp:DropDownList ID="ddUserType" runat="server" />
+    <asp:Button ID="btnEmailCancel" runat="server" Text="btnEmailCancel" />
+    <asp:Button ID="btnEmailSave" runat="server" Text="btnEmailSave" OnClientClick="return fp_MakeOnlineUser();" />
+  </div>
   <asp:Panel ID="pnlResetPassword" runat="server" />
   <asp:Label ID="Label2" runat="server" />
   <asp:TextBox ID="txtRPassword" runat="server" TextMode="Password" />
