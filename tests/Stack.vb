@@ -54,6 +54,20 @@ Public Module Stack
         Return d
     End Function
 
+    ''' <summary>The attachments of the mail the mail sink received for the recipient with the subject: file name and text.</summary>
+    Public Function MailAttachments(subject As String, Optional recipient As String = "boss@example.test") As Dictionary(Of String, String)
+        Dim mailDir = Path.Combine(If(Environment.GetEnvironmentVariable("AO_RUN"), Path.Combine(Stack.Root, ".run")), "mail")
+        Dim mail As String = Nothing
+        For i = 1 To 50
+            mail = Directory.GetFiles(mailDir, "*.eml").Select(Function(f) File.ReadAllText(f)).FirstOrDefault(Function(m) Regex.IsMatch(m, "^Subject: " & Regex.Escape(subject) & "\r?$", RegexOptions.Multiline) AndAlso m.Contains(recipient))
+            If mail IsNot Nothing Then Exit For
+            Threading.Thread.Sleep(200)
+        Next
+        Assert.NotNull(mail)
+        Return Regex.Matches(mail, "Content-Disposition: attachment; filename=""?([^""\r\n]+)""?\r?\n(?:[^\r\n]+\r?\n)*\r?\n([A-Za-z0-9+/=\r\n]+)", RegexOptions.IgnoreCase).Cast(Of Match)().ToDictionary(
+            Function(m) m.Groups(1).Value, Function(m) Text.Encoding.UTF8.GetString(Convert.FromBase64String(m.Groups(2).Value.Replace(vbCr, "").Replace(vbLf, ""))))
+    End Function
+
     ''' <summary>The first group of the pattern in the page; the test fails where the page has none.</summary>
     Public Function Find(html As String, pattern As String) As String
         Dim m = Regex.Match(html, pattern)

@@ -13,7 +13,15 @@ Imports CrystalDecisions.Web
 Partial Public Class frmEmail
     Inherits System.Web.UI.Page
     Dim f_EmailFormat As String
-    Shared f_ReportObj As ReportDocument
+    ' The report the form mails, kept in the user's session so that it reaches the Send postback
+    Private Property f_ReportObj As ReportDocument
+        Get
+            Return CType(Session("frmEmail_ReportObj"), ReportDocument)
+        End Get
+        Set(value As ReportDocument)
+            Session("frmEmail_ReportObj") = value
+        End Set
+    End Property
     Public f_AttachmentName As New System.Collections.ArrayList
 
     Protected Sub Page_Load(ByVal sender As Object, ByVal e As System.EventArgs) Handles Me.Load
