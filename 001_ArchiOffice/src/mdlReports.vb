@@ -199,9 +199,14 @@ Public Module mdlReports
         End If
         Return ReportCenterAppURL
     End Function
-    'Subject (0), attachment name (1) and message (2) of a report mail; Nothing where the defaults stand
+    'Subject (0), attachment name (1) and message (2) of a report mail; Nothing where the defaults stand.
+    'Without pInvoiceNumber an invoice's number is the value of its selection formula's first term.
     Public Function gf_BuildEmailElements(ByVal pReportType As String, ByVal pInvoiceNumber As String, ByVal pSelectionFormula As String) As String()
         Dim lc_Elements(3) As String
+        If Trim(pInvoiceNumber) = "" AndAlso pSelectionFormula & "" <> "" Then
+            Dim lc_Term() As String = pSelectionFormula.Split({"AND"}, StringSplitOptions.RemoveEmptyEntries)(0).Split("="c)
+            If lc_Term.Length > 1 Then pInvoiceNumber = lc_Term(1)
+        End If
         If UCase(pReportType) = "INVOICE" AndAlso Trim(pInvoiceNumber) <> "" Then
             Dim lc_Number As String = Trim(pInvoiceNumber).Replace("'", "").Replace("""", "")
             lc_Elements(0) = "Invoice " & lc_Number & " from " & Trim(gf_ExecuteQueryScalar("SELECT company_name FROM ol_client;", System.Web.HttpContext.Current.Session("cnGlobal")) & "")
@@ -212,7 +217,7 @@ Public Module mdlReports
 
     'Sends the report as an attachment through the mail server of Preferences > System > Email Settings
     Public Sub gp_SendReportMail(ByVal pReport As CrystalDecisions.CrystalReports.Engine.ReportDocument, ByVal pFormat As String, ByVal pTo As String, ByVal pCC As String, ByVal pNumber As String, ByVal pReportType As String)
-        Dim lc_Elements() As String = gf_BuildEmailElements(pReportType, pNumber, "")
+        Dim lc_Elements() As String = gf_BuildEmailElements(pReportType, pNumber, pReport.RecordSelectionFormula)
         Dim lc_File As String = System.IO.Path.Combine(System.IO.Path.GetTempPath(), If(lc_Elements(1), "Report") & "." & LCase(pFormat))
         pReport.ExportToDisk(CrystalDecisions.Shared.ExportFormatType.PortableDocFormat, lc_File)
         Using message As New System.Net.Mail.MailMessage, smtp As New System.Net.Mail.SmtpClient(gf_GetSettings("", "SMTPOUTGOINGMAILSERVER", "", "String"))
