@@ -251,6 +251,8 @@ Partial Public Class TEDetail
         Me.ddChargeStatus.SelectedIndex = -1
         Me.ddChargeStatus.Items.FindByValue(_timeexpenseObj.charge_status_id).Selected = True
         _istime = _timeexpenseObj.slip_type_id = "1"
+        Me.optTime.Checked = _istime
+        Me.optExpense.Checked = Not _istime
         Me.imgSlipstatus.ImageUrl = If(_timeexpenseObj.completion_image.Trim() = "", "../AO_Images/slip_incomplete.png", _timeexpenseObj.completion_image)
         If Not _timeexpenseObj.rate_type_id = 0 Then
 

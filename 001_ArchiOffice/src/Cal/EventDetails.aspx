@@ -24,6 +24,7 @@
 <asp:Label ID="lblDate" runat="server" />
 <asp:TextBox ID="txtDate" runat="server" />
 <asp:CheckBox ID="chkstatus" runat="server" Text="chkstatus" />
+<a id="lnkStatus" style="display:none"></a>
 <asp:LinkButton ID="lnkViewSubmittal" runat="server" Text="lnkViewSubmittal" />
 <asp:LinkButton ID="LnkRepeatEvent" runat="server" Text="LnkRepeatEvent" />
 <asp:CheckBox ID="chkOutlook" runat="server" Text="chkOutlook" />

@@ -779,3 +779,32 @@ function gf_LaunchDoc(path) {
     window.close();
     try { window.opener.refreshWindowFromChild(); } catch (e) { }
 }
+
+// Time and expense slip rates
+// The time slip's rates (TEDetail), from AOAjax RATETAX, when its employee, project or code is
+// chosen: the rate is the code's bill rate (JobCode; none: 0 or -1), else the employee's member rate
+// on the project (Project, with his role), else his cost rate (UserCost), in the time card's order;
+// a new employee (employeeChanged) also brings his cost rate. An expense slip keeps its rates.
+function fp_SlipRate(employeeChanged) {
+    var user = fp_Value('HiddenEmpName'), project = fp_Value('HiddenProjectName'), code = fp_Value('HiddenJobCodeName');
+    if (!user || !document.getElementById('optTime').checked) return;
+    var ask = function (rateType) {
+        var xhr = new XMLHttpRequest();
+        xhr.open('GET', gs_AppRoot + 'Ajax/AOAjax.ashx?action=RATETAX&userID=' + user + '&RateType=' + rateType, false);
+        xhr.send();
+        return xhr.status === 200 ? JSON.parse(xhr.responseText) : {};
+    };
+    var cost = Number(ask('UserCost').costrate) || 0, member = project ? ask('Project&ProjetID=' + project) : {};
+    var rate = code ? Number(ask('JobCode&job_code_id=' + code).billRate) : 0;
+    if (member.ratetype) {
+        var role = Array.prototype.filter.call(document.getElementById('ddRole').options, function (o) { return member.role ? o.text === member.role : o.value === member.roleid; })[0];
+        if (role) role.selected = true;
+        document.getElementById('hdnempRate').value = member.billRate;
+    }
+    rate = rate > 0 ? rate : Number(member.billRate) || cost;
+    if (rate) document.getElementById('txtRate').value = rate.toFixed(3);
+    if (employeeChanged) {
+        document.getElementById('hiddeniscostrate').value = cost;
+        document.getElementById('txtusercostrate').value = cost.toFixed(3);
+    }
+}

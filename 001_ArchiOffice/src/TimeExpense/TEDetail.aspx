@@ -10,8 +10,8 @@
   <div id="Div_EditableFields" runat="server"></div>
   <asp:Panel ID="pnlTextFields" runat="server"></asp:Panel>
   <asp:Label ID="Label1" runat="server" />
-  <asp:TextBox ID="txtEmpName" runat="server" onkeyup="fp_SlipLookup(this,event,'employee','HiddenEmpName')" onfocus="fp_SlipLookup(this,event,'employee','HiddenEmpName')" />
-  <asp:TextBox ID="txtProjectName" runat="server" onkeyup="fp_SlipLookup(this,event,'project','HiddenProjectName')" onfocus="fp_SlipLookup(this,event,'project','HiddenProjectName')" onchange="fp_SlipProjectChanged(['txtPhaseName','HiddenPhaseName','txtJobCodeName','HiddenJobCodeName']);fp_SlipTax()" />
+  <asp:TextBox ID="txtEmpName" runat="server" onkeyup="fp_SlipLookup(this,event,'employee','HiddenEmpName')" onfocus="fp_SlipLookup(this,event,'employee','HiddenEmpName')" onchange="fp_SlipRate(true)" />
+  <asp:TextBox ID="txtProjectName" runat="server" onkeyup="fp_SlipLookup(this,event,'project','HiddenProjectName')" onfocus="fp_SlipLookup(this,event,'project','HiddenProjectName')" onchange="fp_SlipProjectChanged(['txtPhaseName','HiddenPhaseName','txtJobCodeName','HiddenJobCodeName']);fp_SlipTax();fp_SlipRate()" />
   <asp:Label ID="Label3" runat="server" />
   <asp:Image ID="imgSlipstatus" runat="server" />
   <asp:Label ID="lblTEStatus" runat="server" />
@@ -20,7 +20,7 @@
   <asp:Label ID="lblApprovedBy" runat="server" />
   <asp:TextBox ID="txtPhaseName" runat="server" onkeyup="fp_SlipLookup(this,event,'phase','HiddenPhaseName','HiddenProjectName')" onfocus="fp_SlipLookup(this,event,'phase','HiddenPhaseName','HiddenProjectName')" />
   <asp:Label ID="Label4" runat="server" />
-  <asp:TextBox ID="txtJobCodeName" runat="server" onkeyup="fp_SlipLookup(this,event,'code','HiddenJobCodeName','HiddenProjectName')" onfocus="fp_SlipLookup(this,event,'code','HiddenJobCodeName','HiddenProjectName')" onchange="fp_SlipTax()" />
+  <asp:TextBox ID="txtJobCodeName" runat="server" onkeyup="fp_SlipLookup(this,event,'code','HiddenJobCodeName','HiddenProjectName')" onfocus="fp_SlipLookup(this,event,'code','HiddenJobCodeName','HiddenProjectName')" onchange="fp_SlipTax();fp_SlipRate()" />
   <asp:Label ID="Label13" runat="server" />
   <asp:TextBox ID="txttask" runat="server" />
   <asp:Label ID="Label5" runat="server" />

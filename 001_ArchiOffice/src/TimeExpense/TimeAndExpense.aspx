@@ -32,10 +32,10 @@
   <asp:HiddenField ID="hdnAOMode" runat="server" />
 </form>
 <script type="text/javascript">
-  // loads the page named by pagename (TEDetail, Time, TEList, TEFilter) into the frame
+  // loads the slip of TEID, else the page named by pagename (TEDetail, Time, TEList, TEFilter), into the frame
   var p = document.getElementById('pagename').value, id = document.getElementById('TEID').value;
   var pages = { Time: 'Time.aspx', TEList: 'TEList.aspx', TEFilter: 'TEFilter.aspx' };
-  document.getElementById('iframeTE').src = pages[p] || ('TEDetail.aspx' + (id ? '?SlipID=' + id : ''));
+  document.getElementById('iframeTE').src = (!id && pages[p]) || ('TEDetail.aspx' + (id ? '?SlipID=' + id : ''));
 </script>
 </body>
 </html>
