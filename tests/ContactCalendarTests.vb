@@ -264,6 +264,9 @@ Public Class ContactCalendarTests
 
         user = OpenEvent(id.ToString())
         Assert.Contains("value=""" & title & """", user.Html)
+        ' its status shown where the page's script writes it
+        Assert.Contains("document.getElementById('lnkStatus').innerHTML='Pending'", user.Html)
+        Assert.Contains("id=""lnkStatus""", user.Html)
         user.Post(New Dictionary(Of String, String) From {{"txtEventID", title & " done"}, {"chkstatus", "on"}, {"__EVENTTARGET", "lnkSave"}, {"__EVENTARGUMENT", ""}})
 
         Assert.Equal(1, Count("SELECT COUNT(*) FROM event WHERE event_id = @p0 AND name = @p1 AND clc_eventstatus = 'Done' AND flag_progress_done = 1", id, title & " done"))

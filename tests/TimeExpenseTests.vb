@@ -597,6 +597,51 @@ Public Class TimeExpenseTests
         Assert.Equal(1, CInt(Exec("SELECT COUNT(*) FROM time_expense WHERE time_expense_id = @p0", New Guid(id))))
     End Sub
 
+    <Fact>
+    Public Sub AnExpenseSlipOpenedFromTheListIsShownAndSavedAsAnExpense()
+        Dim t = MakeTeam()
+        Dim user = NewUser()
+        EnterSlip(user, SlipFields(t, "1", "50", t.Tag & " expense", expense:=True))
+        EnterSlip(user, SlipFields(t, "2", "100", t.Tag & " time"))
+        Dim id = Slip(t.Tag & " expense", "time_expense_id").ToString()
+
+        ' the list's link opens the frame page on the slip, and its frame the slip
+        FindSlips(user, t.Tag)
+        user.Get(Find(user.Html, "(?i)href=""\.\.(/TimeExpense/TimeAndExpense\.aspx\?id=" & id & ")"""))
+        user.Get("/TimeExpense/TEDetail.aspx?SlipID=" & Find(user.Html, "id=""TEID"" name=""TEID"" value=""([^""]+)"""))
+        Dim edit = SlipFields(t, "1", "60", t.Tag & " expense", expense:=True)
+        edit("slipType") = Find(user.Html, "name=""slipType"" value=""(\w+)"" checked")
+        user.Post(edit, "saveBtn")
+
+        Assert.Equal(2, CInt(Slip(t.Tag & " expense", "slip_type_id")))
+        Assert.Equal(60.0, CDbl(Slip(t.Tag & " expense", "total")))
+    End Sub
+
+    ''' <summary>What the slip's script asks AOAjax RATETAX for the member when a box picks a value (a field of its answer).</summary>
+    Private Shared Function Rate(user As WebUser, t As Team, rateType As String, field As String) As String
+        Return Find(user.Client.GetStringAsync(Stack.WebBase & "/Ajax/AOAjax.ashx?action=RATETAX&userID=" & t.Member.ToString() & "&RateType=" & rateType).Result, """" & field & """:""([-\d.]+)""")
+    End Function
+
+    <Fact>
+    Public Sub ATimeSlipTakesItsCodesBillRateElseTheMemberRate()
+        Dim t = MakeTeam()
+        Dim survey = Guid.NewGuid()
+        Exec("INSERT INTO project_job_code (project_job_code_id, project_id, parent_id, job_code_name, bill_rate, flag_active, ol_client_id) VALUES (@p0, @p1, @p2, 'Survey', 110, 1, 1)", survey, t.Project, t.Phase)
+        Dim user = NewUser()
+
+        ' the team's code has no rate of its own (-1): the member rate; Survey has its own
+        Assert.Equal("-1", Rate(user, t, "JobCode&job_code_id=" & t.JobCode.ToString(), "billRate"))
+        Assert.Equal("100", Rate(user, t, "Project&ProjetID=" & t.Project.ToString(), "billRate"))
+        Assert.Equal("40", Rate(user, t, "UserCost", "costrate"))
+        Dim f = SlipFields(t, "2", Rate(user, t, "JobCode&job_code_id=" & survey.ToString(), "billRate"), t.Tag & " survey")
+        f("HiddenJobCodeName") = survey.ToString() : f("txtJobCodeName") = "Survey"
+        EnterSlip(user, f)
+
+        Assert.Equal(110.0, CDbl(Slip(t.Tag & " survey", "bill_rate")))
+        Assert.Equal(220.0, CDbl(Slip(t.Tag & " survey", "total")))
+        Assert.Equal(40.0, CDbl(Slip(t.Tag & " survey", "cost_rate")))
+    End Sub
+
     ''' <summary>What a slip box's lookup answers as the page's script asks it (AOAjax TABLELOOKUP: the
     ''' rows of table, or of one project's rows where projectId is given, whose text begins with q).</summary>
     Private Shared Function Lookup(user As WebUser, table As String, textFld As String, valueFld As String, q As String, Optional projectId As Object = Nothing) As String
