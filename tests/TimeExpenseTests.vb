@@ -55,6 +55,13 @@ Public Class TimeExpenseTests
         Return f
     End Function
 
+    ''' <summary>Another job code of the team's project, with its own bill rate; returns its id.</summary>
+    Private Shared Function NewCode(t As Team, name As String, billRate As Decimal) As Guid
+        Dim code = Guid.NewGuid()
+        Exec("INSERT INTO project_job_code (project_job_code_id, project_id, parent_id, job_code_name, bill_rate, flag_active, ol_client_id) VALUES (@p0, @p1, @p2, @p3, @p4, 1, 1)", code, t.Project, t.Phase, name, billRate)
+        Return code
+    End Function
+
     Private Shared Function Slip(description As String, column As String) As Object
         Return Exec("SELECT " & column & " FROM time_expense WHERE description = @p0", description)
     End Function
@@ -320,8 +327,7 @@ Public Class TimeExpenseTests
     <Fact>
     Public Sub TheListPutsTheTickedSlipOnAnotherJobCode()
         Dim t = MakeTeam()
-        Dim code = Guid.NewGuid()
-        Exec("INSERT INTO project_job_code (project_job_code_id, project_id, parent_id, job_code_name, bill_rate, flag_active, ol_client_id) VALUES (@p0, @p1, @p2, 'Detailing', 120, 1, 1)", code, t.Project, t.Phase)
+        Dim code = NewCode(t, "Detailing", 120)
         Dim user = NewUser()
         EnterSlip(user, SlipFields(t, "2", "100", t.Tag & " time"))
         Dim id = Slip(t.Tag & " time", "time_expense_id")
@@ -625,8 +631,7 @@ Public Class TimeExpenseTests
     <Fact>
     Public Sub ATimeSlipTakesItsCodesBillRateElseTheMemberRate()
         Dim t = MakeTeam()
-        Dim survey = Guid.NewGuid()
-        Exec("INSERT INTO project_job_code (project_job_code_id, project_id, parent_id, job_code_name, bill_rate, flag_active, ol_client_id) VALUES (@p0, @p1, @p2, 'Survey', 110, 1, 1)", survey, t.Project, t.Phase)
+        Dim survey = NewCode(t, "Survey", 110)
         Dim user = NewUser()
 
         ' the team's code has no rate of its own (-1): the member rate; Survey has its own
