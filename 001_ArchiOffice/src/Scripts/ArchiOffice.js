@@ -783,8 +783,9 @@ function gf_LaunchDoc(path) {
 // Time and expense slip rates
 // The time slip's rates (TEDetail), from AOAjax RATETAX, when its employee, project or code is
 // chosen: the rate is the code's bill rate (JobCode; none: 0 or -1), else the employee's member rate
-// on the project (Project, with his role), else his cost rate (UserCost), in the time card's order;
-// a new employee (employeeChanged) also brings his cost rate. An expense slip keeps its rates.
+// on the project (Project, with his role), else, once a code is chosen, his cost rate (UserCost), as
+// the time card rates a slip; a new employee (employeeChanged) also brings his cost rate. An expense
+// slip keeps its rates.
 function fp_SlipRate(employeeChanged) {
     var user = fp_Value('HiddenEmpName'), project = fp_Value('HiddenProjectName'), code = fp_Value('HiddenJobCodeName');
     if (!user || !document.getElementById('optTime').checked) return;
@@ -801,7 +802,7 @@ function fp_SlipRate(employeeChanged) {
         if (role) role.selected = true;
         document.getElementById('hdnempRate').value = member.billRate;
     }
-    rate = rate > 0 ? rate : Number(member.billRate) || cost;
+    rate = rate > 0 ? rate : Number(member.billRate) || (code ? cost : 0);
     if (rate) document.getElementById('txtRate').value = rate.toFixed(3);
     if (employeeChanged) {
         document.getElementById('hiddeniscostrate').value = cost;
