@@ -479,7 +479,7 @@ Public Class ProjectNotesDetailview_aspx
             Session("_currwindowLog") = "pnlNotes"
 
             If procName <> "" Then
-                ScriptManager.RegisterStartupScript(Me, Me.GetType(), "callProcedures", procName, True)
+                ScriptManager.RegisterStartupScript(Me, Me.GetType(), "callProcedures", procName.Replace("()", "('" & _note.note_id.ToString & "')"), True)
             End If
 
         Catch ex As Exception

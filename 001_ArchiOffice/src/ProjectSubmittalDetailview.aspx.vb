@@ -916,7 +916,7 @@ Partial Public Class ProjectSubmittalDetailview
                 .Update_submittal(Guid.Parse(Me.ViewState("SubmittalID").ToString))
             End With
             If Not procName = "" Then
-                ScriptManager.RegisterStartupScript(Me, Me.GetType(), "callProcedures", procName & "", True)
+                ScriptManager.RegisterStartupScript(Me, Me.GetType(), "callProcedures", procName.Replace("()", "('" & Me.ViewState("SubmittalID").ToString & "')"), True)
             End If
             gf_RemoveFormat(Format.AODate, txtCreatedDate, txtReceived)
         Catch ex As Exception

@@ -15,7 +15,7 @@
   <asp:Label ID="Label10" runat="server" />
   <asp:Label ID="Label11" runat="server" />
   <asp:TextBox ID="txtProject" runat="server" />
-  <asp:Label ID="lblStatus" runat="server" />
+  <asp:Label ID="lblStatus" runat="server" onclick="fp_ChangeTaskStatus(this)" />
   <asp:LinkButton ID="lnkViewToDo" runat="server" Text="lnkViewToDo" />
   <asp:TextBox ID="txttype" runat="server" />
   <asp:Panel ID="pnlbudget" runat="server"></asp:Panel>
@@ -71,7 +71,7 @@
   </Columns>
   </asp:GridView>
   <asp:HiddenField ID="hdnStatus" runat="server" />
-  <asp:HiddenField ID="hdnlabelChgd" runat="server" />
+  <asp:HiddenField ID="hdnlabelChgd" runat="server" Value="false" />
   <asp:HiddenField ID="hdnNewDate" runat="server" />
   <asp:HiddenField ID="hdnPhaseId" runat="server" />
   <asp:HiddenField ID="hdnEventTODOID" runat="server" />

@@ -719,12 +719,15 @@ function fp_CopyChoice(fromId, toId) {
 // Assigning contacts from a log
 // A log window's btnContactSearch saves the log (fp_AssignContacts() posted), whose page then calls
 // fp_AssignContacts(): the contact list opens in assign mode for the note, submittal, drawing or RFI
-// of the address; the contact assigned there opens it again (_openAssignedWindows).
-function fp_AssignContacts() {
+// of the address, or the one whose id the page passes (a new one's, which the address lacks); the
+// contact assigned there opens it again (_openAssignedWindows).
+function fp_AssignContacts(id) {
     var right = document.querySelector('input[id^="hdnAssign"][id$="Contact"]');
     if (right && right.value === 'false') return ShowSecurityMessage('Assign Contacts');
     var pages = { noteid: 'ProjectNotesDetailView.aspx', submittalid: 'ProjectSubmittalDetailView.aspx', drawingid: 'ProjectDrawingDetailView.aspx', rfi_id: 'ProjectRFIDetailView.aspx' };
-    location.search.slice(1).split('&').forEach(function (pair) {
+    var pairs = location.search.slice(1).split('&'), here = location.pathname.split('/').pop().toLowerCase();
+    for (var key in pages) if (id && pages[key].toLowerCase() === here) pairs = [key + '=' + id];
+    pairs.forEach(function (pair) {
         var kv = pair.split('='), page = pages[kv[0].toLowerCase()];
         if (page && kv[1]) top.location.href = '../Contact/ContactList.aspx?AssignContact=y&LogID=' + kv[1] + '&PName=' + page;
     });
@@ -778,4 +781,15 @@ function gf_LaunchDoc(path) {
     if (!path) return;
     window.close();
     try { window.opener.refreshWindowFromChild(); } catch (e) { }
+}
+
+// --- Project tasks ---------------------------------------------------------------------------
+
+// The task window (Project/ProjectCheckListTaskview.aspx): a click on the status moves it on to the
+// next one; Done stores it (hdnStatus, hdnlabelChgd telling that it changed).
+function fp_ChangeTaskStatus(label) {
+    var statuses = ['Pending', 'Completed', 'Not Applicable'];
+    label.textContent = statuses[(statuses.indexOf(label.textContent) + 1) % statuses.length];
+    document.getElementById('hdnStatus').value = label.textContent;
+    document.getElementById('hdnlabelChgd').value = 'true';
 }
