@@ -18,6 +18,7 @@ Partial Public Class ProjectGeneral
         hdnAOMode.Value = Session("Mode")
         JS.RegisterHiddenField("hdnFlavor", TimeLockRegLic.gs_ProdFlavorFullName)
         JS.RegisterHiddenField("hdnMode", gs_ProductMode)
+        JS.RegisterHiddenField("hdnDocPath", Document.get_DocumentPath(CStr(Session("pid")), 0).Replace("/", "\"))
         Try
             If Not Page.IsPostBack Then
                 If Session("radioAccured") Is Nothing Then

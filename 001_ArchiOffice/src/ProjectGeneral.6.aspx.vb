@@ -232,7 +232,7 @@ Partial Public Class ProjectGeneral
                                 "d.clc_file_type ,isNull(d.flag_use,0) as flag_use "
             stSQL = stSQL & "FROM document d,document_project b " &
                                "WHERE d.document_id = b.document_id  and b.project_id = '" & stProjectId & "' " &
-                               "and d.document_status = 'active' and d.is_folder is null AND d.clc_file_type='Image' "
+                               "and d.document_status = 'active' and (d.is_folder is null or d.is_folder=0) AND d.clc_file_type='Image' "
 
             If Session("Mode") <> "HOST" Then
                 stSQL = stSQL & "AND d.parent_id is not null AND d.parent_id='" & documentId & "' ;"
