@@ -16,24 +16,24 @@
   <asp:LinkButton ID="lnkMoveUp" runat="server" Text="lnkMoveUp" />
   <asp:LinkButton ID="lnkMoveDown" runat="server" Text="lnkMoveDown" />
   <a id="taskLst" runat="server"></a>
-  <asp:GridView ID="gridCheckListBottom" runat="server" AutoGenerateColumns="false" AllowSorting="true">
+  <asp:GridView ID="gridCheckListBottom" runat="server" AutoGenerateColumns="false" AllowSorting="true" onclick="fp_SelectTask(event)">
   <Columns>
   <asp:BoundField DataField="task" HeaderText="Task" SortExpression="task" />
-  <asp:TemplateField HeaderText="Start"><ItemTemplate><asp:HiddenField ID="hdntaskid" runat="server" Value='<%# Eval("project_task_id") %>' /><asp:HiddenField ID="hdnStatus" runat="server" /><asp:HiddenField ID="hdnExpanded" runat="server" Value='<%# Eval("node_expanded") %>' /><asp:TextBox ID="txtStartDate" runat="server" Text='<%# Eval("budget_start_date") %>' /></ItemTemplate></asp:TemplateField>
+  <asp:TemplateField HeaderText="Start"><ItemTemplate><asp:HiddenField ID="hdntaskid" runat="server" Value='<%# Eval("project_task_id") %>' /><asp:HiddenField ID="hdnStatus" runat="server" /><asp:HiddenField ID="hdnExpanded" runat="server" Value='<%# Eval("node_expanded") %>' /><asp:TextBox ID="txtStartDate" runat="server" Text='<%# Eval("budget_start_date") %>' data-sort='<%# Eval("sort_order") %>' /></ItemTemplate></asp:TemplateField>
   <asp:TemplateField HeaderText="End"><ItemTemplate><asp:TextBox ID="txtEndDate" runat="server" Text='<%# Eval("budget_end_date") %>' /></ItemTemplate></asp:TemplateField>
   <asp:TemplateField HeaderText="Budget hours"><ItemTemplate><asp:TextBox ID="txtBudHours" runat="server" Text='<%# Eval("budget_hours") %>' /></ItemTemplate></asp:TemplateField>
   <asp:BoundField DataField="clc_actual_hours" HeaderText="Actual hours" />
   <asp:TemplateField HeaderText="Status" SortExpression="status"><ItemTemplate><asp:Label ID="txtStatus" runat="server" Text='<%# Eval("status") %>' /></ItemTemplate></asp:TemplateField>
   <asp:TemplateField><ItemTemplate><asp:ImageButton ID="cmd_copyitem" runat="server" AlternateText="Open" /><asp:ImageButton ID="cmd_delete" runat="server" AlternateText="Delete" CommandName="deleterow" CommandArgument='<%# Eval("project_task_id") %>' /><asp:GridView ID="gridCheckListBottom1" runat="server" AutoGenerateColumns="false" OnRowDataBound="gridCheckListBottomN_RowBound"><Columns>
   <asp:BoundField DataField="task" HeaderText="Task" SortExpression="task" />
-  <asp:TemplateField HeaderText="Start"><ItemTemplate><asp:HiddenField ID="hdntaskid" runat="server" Value='<%# Eval("project_task_id") %>' /><asp:HiddenField ID="hdnStatus" runat="server" /><asp:HiddenField ID="hdnExpanded" runat="server" Value='<%# Eval("node_expanded") %>' /><asp:TextBox ID="txtStartDate" runat="server" Text='<%# Eval("budget_start_date") %>' /></ItemTemplate></asp:TemplateField>
+  <asp:TemplateField HeaderText="Start"><ItemTemplate><asp:HiddenField ID="hdntaskid" runat="server" Value='<%# Eval("project_task_id") %>' /><asp:HiddenField ID="hdnStatus" runat="server" /><asp:HiddenField ID="hdnExpanded" runat="server" Value='<%# Eval("node_expanded") %>' /><asp:TextBox ID="txtStartDate" runat="server" Text='<%# Eval("budget_start_date") %>' data-sort='<%# Eval("sort_order") %>' /></ItemTemplate></asp:TemplateField>
   <asp:TemplateField HeaderText="End"><ItemTemplate><asp:TextBox ID="txtEndDate" runat="server" Text='<%# Eval("budget_end_date") %>' /></ItemTemplate></asp:TemplateField>
   <asp:TemplateField HeaderText="Budget hours"><ItemTemplate><asp:TextBox ID="txtBudHours" runat="server" Text='<%# Eval("budget_hours") %>' /></ItemTemplate></asp:TemplateField>
   <asp:BoundField DataField="clc_actual_hours" HeaderText="Actual hours" />
   <asp:TemplateField HeaderText="Status" SortExpression="status"><ItemTemplate><asp:Label ID="txtStatus" runat="server" Text='<%# Eval("status") %>' /></ItemTemplate></asp:TemplateField>
   <asp:TemplateField><ItemTemplate><asp:ImageButton ID="cmd_copyitem" runat="server" AlternateText="Open" /><asp:ImageButton ID="cmd_delete" runat="server" AlternateText="Delete" CommandName="deleterow" CommandArgument='<%# Eval("project_task_id") %>' /><asp:GridView ID="gridCheckListBottom2" runat="server" AutoGenerateColumns="false" OnRowDataBound="gridCheckListBottomN_RowBound"><Columns>
   <asp:BoundField DataField="task" HeaderText="Task" SortExpression="task" />
-  <asp:TemplateField HeaderText="Start"><ItemTemplate><asp:HiddenField ID="hdntaskid" runat="server" Value='<%# Eval("project_task_id") %>' /><asp:HiddenField ID="hdnStatus" runat="server" /><asp:HiddenField ID="hdnExpanded" runat="server" Value='<%# Eval("node_expanded") %>' /><asp:TextBox ID="txtStartDate" runat="server" Text='<%# Eval("budget_start_date") %>' /></ItemTemplate></asp:TemplateField>
+  <asp:TemplateField HeaderText="Start"><ItemTemplate><asp:HiddenField ID="hdntaskid" runat="server" Value='<%# Eval("project_task_id") %>' /><asp:HiddenField ID="hdnStatus" runat="server" /><asp:HiddenField ID="hdnExpanded" runat="server" Value='<%# Eval("node_expanded") %>' /><asp:TextBox ID="txtStartDate" runat="server" Text='<%# Eval("budget_start_date") %>' data-sort='<%# Eval("sort_order") %>' /></ItemTemplate></asp:TemplateField>
   <asp:TemplateField HeaderText="End"><ItemTemplate><asp:TextBox ID="txtEndDate" runat="server" Text='<%# Eval("budget_end_date") %>' /></ItemTemplate></asp:TemplateField>
   <asp:TemplateField HeaderText="Budget hours"><ItemTemplate><asp:TextBox ID="txtBudHours" runat="server" Text='<%# Eval("budget_hours") %>' /></ItemTemplate></asp:TemplateField>
   <asp:BoundField DataField="clc_actual_hours" HeaderText="Actual hours" />

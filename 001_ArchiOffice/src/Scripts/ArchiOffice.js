@@ -793,3 +793,14 @@ function fp_ChangeTaskStatus(label) {
     document.getElementById('hdnStatus').value = label.textContent;
     document.getElementById('hdnlabelChgd').value = 'true';
 }
+// The Tasks tab's list (Project/ProjectCheckListsFilters.aspx): a click on a task's row selects it for
+// a new sub-task and Move up / down: hdnSelectedTaskId, hdnParentId (the task it stands under) and
+// hdnSortOrder (its place, which its start box carries).
+function fp_SelectTask(evt) {
+    var row = evt.target.closest('tr'), id = row && row.querySelector('input[id*="hdntaskid"]');
+    if (!id) return;
+    var parent = row.parentNode.closest('tr');
+    document.getElementById('hdnSelectedTaskId').value = id.value;
+    document.getElementById('hdnParentId').value = parent ? parent.querySelector('input[id*="hdntaskid"]').value : '';
+    document.getElementById('hdnSortOrder').value = row.querySelector('input[data-sort]').getAttribute('data-sort');
+}
