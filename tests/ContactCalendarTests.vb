@@ -193,10 +193,10 @@ Public Class ContactCalendarTests
         Exec("INSERT INTO note (note_id, note_comment, ol_client_id, create_date) VALUES (@p0, @p1, 1, @p2)", note, "note for " & name, Date.Now)
         Dim user As New WebUser()
         user.LogIn()
-        ' the note window's btnContactSearch posts fp_AssignContacts(): the note is saved, the call comes back
+        ' the note window's btnContactSearch posts fp_AssignContacts(): the note is saved, the call comes back with the note's id
         user.Get("/Project/ProjectNotesDetailview.aspx?LogPage=Contact&noteID=" & note.ToString())
         user.Post(Fields("__EVENTTARGET", "fp_AssignContacts()", "txtComments", "note for " & name))
-        Assert.Matches("CDATA\[\s*fp_AssignContacts\(\)", user.Html)
+        Assert.Matches("CDATA\[\s*fp_AssignContacts\('" & note.ToString() & "'\)", user.Html)
         user.Get("/Contact/ContactList.aspx?AssignContact=y&LogID=" & note.ToString() & "&PName=ProjectNotesDetailView.aspx")
 
         user.Post(New Dictionary(Of String, String) From {{"txtFinder", name}}, imageButton:="cmdFind")

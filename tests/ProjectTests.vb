@@ -369,11 +369,84 @@ Public Class ProjectTests
         Assert.Contains("Edit Description", user.Html)
         Dim task = Exec("SELECT project_task_id FROM project_task WHERE phase_id=@p0", phase)
 
-        user.Get("/Project/ProjectCheckListTaskview.aspx?Task_Id=" & task.ToString() & "&PhaseId=" & phase.ToString())
-        user.Post(Fields("txtTask", "Check door schedule", "hdnStatus", "Completed", "hdnlabelChgd", "true"), button:="btdone")
+        Dim window = "/Project/ProjectCheckListTaskview.aspx?Task_Id=" & task.ToString() & "&PhaseId=" & phase.ToString()
+        ' Done with the name and comment edited, the status left as it was (hdnlabelChgd false)
+        user.Get(window)
+        user.Post(Fields("txtTask", "Check door schedule", "txtdescription", "Doors of level 2"), button:="btdone")
+        Assert.Equal("Doors of level 2", Exec("SELECT task_comment FROM project_task WHERE project_task_id=@p0", task))
+        Assert.Equal("Pending", Exec("SELECT status FROM project_task WHERE project_task_id=@p0", task))
+
+        ' a click on the status (fp_ChangeTaskStatus) gives hdnStatus the next one and hdnlabelChgd true
+        user.Get(window)
+        user.Post(Fields("hdnStatus", "Completed", "hdnlabelChgd", "true"), button:="btdone")
 
         Assert.Equal("Completed", Exec("SELECT status FROM project_task WHERE project_task_id=@p0", task))
         Assert.Equal("Check door schedule", Exec("SELECT task FROM project_task WHERE project_task_id=@p0", task))
+    End Sub
+
+    <Fact>
+    Public Sub BudgetsTabStoresTheBudgetsOfSubPhasesAndTheirChildren()
+        Dim id = NewProject(Unique("BS"))
+        Dim phases = {Guid.NewGuid(), Guid.NewGuid(), Guid.NewGuid()}
+        For i = 0 To 2
+            Exec("INSERT INTO project_phase (project_phase_id, project_id, phase_name, parent_id, node_has_children, ol_client_id, sort_order, flag_active) VALUES (@p0, @p1, @p2, @p3, @p4, 1, 1, 1)",
+                 phases(i), id, "Phase " & i, If(i = 0, CObj(DBNull.Value), phases(i - 1)), If(i < 2, 1, 0))
+        Next
+        Dim user = OpenProject(id)
+        user.Get("/Billing/ProjectBugdets.aspx")
+
+        ' the hours typed in the sub-phase's and its child's boxes (fp_SetBudget), then Save
+        Dim hours = Regex.Matches(user.Html, "name=""([^""]*\$hiddenbugdethours)""").Cast(Of Match)().Select(Function(m) m.Groups(1).Value).ToList()
+        Assert.Equal(3, hours.Count)
+        user.Post(Fields(hours(1), "20", hours(2), "30", "__EVENTTARGET", "lnksavephase"))
+
+        Assert.Equal(20D, CDec(Exec("SELECT budget_hours FROM project_phase WHERE project_phase_id=@p0", phases(1))))
+        Assert.Equal(30D, CDec(Exec("SELECT budget_hours FROM project_phase WHERE project_phase_id=@p0", phases(2))))
+        Assert.Equal({"0", "20", "30"}, Regex.Matches(user.Html, "title=""Budget hours"" value='([^']*)'").Cast(Of Match)().Select(Function(m) m.Groups(1).Value))
+    End Sub
+
+    <Fact>
+    Public Sub GeneralTabListsThePhotosOfTheFolderChosen()
+        Dim id = NewProject(Unique("GP"))
+        Dim user = OpenProject(id)
+        user.Get("/Project/ProjectDocuments.aspx")
+        user.Post(Fields("__EVENTTARGET", "tvDocuments", "__EVENTARGUMENT", "sel|0"))
+        user.Post(Fields("__EVENTTARGET", "cmdAddRoot", "hdnNewFolder", "Photos"))
+        Dim folder = Exec("SELECT document_id FROM document WHERE clc_project_id=@p0 AND is_folder=1 AND title='Photos'", id)
+        ' a picture in it as the upload window saves one
+        Dim photo = Guid.NewGuid()
+        Exec("INSERT INTO document (document_id, title, file_unc_path, parent_id, is_folder, clc_file_type, document_status, ol_client_id) VALUES (@p0, 'site.jpg', 'site.jpg', @p1, 0, 'Image', 'Active', 1)", photo, folder)
+        Exec("INSERT INTO document_project (document_project_id, document_id, project_id, ol_client_id) VALUES (@p0, @p1, @p2, 1)", Guid.NewGuid(), photo, id)
+
+        ' Change folder, the folder clicked in the tree (fp_DocNodePath: hdnDocPath and the folder's name, each \ as *|*), OK
+        user.Get("/Project/ProjectGeneral.aspx")
+        Dim folderPath = Find(user.Html, "name=""hdnDocPath""[^>]*value=""([^""]*)""").TrimEnd("\"c) & "\Photos"
+        user.Post(Fields("__EVENTTARGET", "tvProjectStructure", "__EVENTARGUMENT", "sel|0_0", "hdnNodePath", String.Join("*|*", folderPath.Split("\"c).Select(AddressOf Uri.EscapeDataString))))
+
+        Assert.Contains("site.jpg", user.Post(Fields(), button:="btnOk"))
+        Assert.Equal(folder, Exec("SELECT photo_folder_id FROM project_misc WHERE project_id=@p0", id))
+    End Sub
+
+    <Fact>
+    Public Sub ANewNoteOrSubmittalOpensTheContactListForItself()
+        Dim id = NewProject(Unique("NA"))
+        NewListValue(7, "Call")
+        NewListValue(12, "Shop drawing")
+        Dim name = Unique("Assigned"), contact = NewContact(name)
+        Exec("INSERT INTO project_contact (project_contact_id, project_id, contact_id, sort_order, is_active, ol_client_id) VALUES (@p0, @p1, @p2, 1, 1, 1)", Guid.NewGuid(), id, contact)
+        Dim user = OpenProject(id)
+        For Each log In {New With {.Page = "ProjectNotesDetailView.aspx", .Key = "noteID", .Table = "note"}, New With {.Page = "ProjectSubmittalDetailView.aspx", .Key = "submittalID", .Table = "submittal"}}
+            ' a new record's Assign contacts saves it; the page calls fp_AssignContacts with its id
+            user.Get("/Project/" & log.Page & "?Page=Project&LogPage=Project")
+            user.Post(Fields("__EVENTTARGET", "fp_AssignContacts()"))
+            Dim logId = Find(user.Html, "fp_AssignContacts\('([0-9a-f-]{36})'\)")
+            Assert.Equal(1, CInt(Exec("SELECT COUNT(*) FROM " & log.Table & " WHERE " & log.Table & "_id=@p0", Guid.Parse(logId))))
+
+            user.Get("/Contact/ContactList.aspx?AssignContact=y&LogID=" & logId & "&PName=" & log.Page)
+            user.Post(Fields("txtFinder", name), imageButton:="cmdFind")
+            user.Post(Fields(), imageButton:=Find(user.Html, "name=""(gridContacts\$[^""]*\$cmdAssign)"""))
+            Assert.Contains(name, user.Get("/Project/" & log.Page & "?" & log.Key & "=" & logId))
+        Next
     End Sub
 
     <Fact>
