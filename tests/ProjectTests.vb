@@ -700,4 +700,32 @@ Public Class ProjectTests
         Assert.Equal("site meeting minutes", user.Post(Fields("__EVENTTARGET", "OpenDoc", "hdnStoreDocPath", docPath)))
     End Sub
 
+    <Fact>
+    Public Sub AFileChosenInALogWindowIsAttachedToItsRecordAndListed()
+        Dim id = NewProject(Unique("LA"))
+        Dim user = OpenProject(id)
+        user.Get("/Project/ProjectLogs.aspx")
+        ' a new note or submittal window makes its record; a new drawing's or RFI's frame makes it and names it
+        user.Get("/Project/ProjectNotesDetailview.aspx?Page=Project&LogPage=Project")
+        user.Get("/Project/ProjectSubmittalDetailview.aspx?Page=Project&LogPage=Project&Project_ID=" & id.ToString())
+        user.Get("/Project/ProjectDrawingDetailView.aspx?Page=Project&LogPage=Project")
+        Dim drawing = Find(user.Get("/Project/ProjectDrawingDetail.aspx?Project_ID=" & id.ToString() & "&drawingID=&LogPage=Project&createUserID="), "drawingID=([0-9a-f-]{36})'")
+        user.Get("/Project/ProjectRFIDetailView.aspx?Page=Project&LogPage=Project")
+        Dim rfi = Find(user.Get("/Project/ProjectRFIDetail.aspx?Project_ID=" & id.ToString() & "&RFI_ID=&LogPage=Project"), "RFI_ID=([0-9a-f-]{36})'")
+        Dim note = Exec("SELECT note_id FROM note_project WHERE project_id=@p0", id).ToString()
+        Dim submittal = Exec("SELECT submittal_id FROM submittal_project WHERE project_id=@p0", id).ToString()
+
+        For Each window In {"ProjectNotesDetailview.aspx?Page=Project&LogPage=Project&noteID=" & note,
+                            "ProjectSubmittalDetailview.aspx?Page=Project&LogPage=Project&submittalID=" & submittal,
+                            "ProjectDrawingDetail.aspx?Project_ID=" & id.ToString() & "&drawingID=" & drawing & "&LogPage=Project&createUserID=",
+                            "ProjectRFIDetail.aspx?Project_ID=" & id.ToString() & "&RFI_ID=" & rfi & "&LogPage=Project"}
+            ' the file box's change posts Attach_Document with the file
+            user.Get("/Project/" & window)
+            Dim name = Unique("memo") & ".txt"
+            Assert.Contains(name, user.PostFile(Fields("__EVENTTARGET", "Attach_Document", "__EVENTARGUMENT", ""), "fileUploaddocument", name, Text.Encoding.UTF8.GetBytes("minutes")))
+            Assert.Equal("minutes", File.ReadAllText(CStr(Exec("SELECT D.file_unc_path FROM document D INNER JOIN document_project DP ON DP.document_id = D.document_id WHERE DP.project_id=@p0 AND D.title=@p1", id, name)).Replace("\", "/")))
+            Assert.Contains(name, user.Get("/Project/" & window))
+        Next
+    End Sub
+
 End Class

@@ -102,7 +102,7 @@
   <asp:Button ID="btnContactSearch" runat="server" Text="btnContactSearch" OnClientClick="return fp_PostBack('fp_AssignContacts()');" />
   <asp:Button ID="btnAddAllContact" runat="server" Text="btnAddAllContact" />
   <asp:Button ID="btnAddContact" runat="server" Text="btnAddContact" />
-  <asp:FileUpload ID="fileUploaddocument" runat="server" />
+  <asp:FileUpload ID="fileUploaddocument" runat="server" onchange="fp_PostBack('Attach_Document')" />
   <asp:Button ID="btnSearch" runat="server" Text="btnSearch" />
   <asp:HiddenField ID="HiddenCSICode" runat="server" />
   <asp:HiddenField ID="HiddenCSIName" runat="server" />
