@@ -3,8 +3,9 @@
 // step (MasterDB.cdb through OLE DB) fails on Mono and is reported; the master rows script
 // that ships beside the create-tables script then runs through the same AONewDB.gf_CreateTables.
 // The folders that 005's folder settings would save (templates, project and contact documents,
-// legacy invoices) are set to folders of this machine under documentsFolder.
-// Usage: mono MakeDatabase.exe server database user password scriptsFolder documentsFolder
+// legacy invoices) are set to folders of this machine under documentsFolder, and the company name
+// (which 005's New asks for) to companyName.
+// Usage: mono MakeDatabase.exe server database user password scriptsFolder documentsFolder companyName
 using System;
 using System.Data.SqlClient;
 using System.IO;
@@ -44,10 +45,11 @@ static class MakeDatabase
         using (var cn = new SqlConnection(conn))
         {
             cn.Open();
-            var cmd = new SqlCommand("UPDATE preferences SET doc_storage_path_win = @templates, doc_link_path_win = @documents; UPDATE invoice_defaults SET invoices_path_pc = @invoices", cn);
+            var cmd = new SqlCommand("UPDATE preferences SET doc_storage_path_win = @templates, doc_link_path_win = @documents; UPDATE invoice_defaults SET invoices_path_pc = @invoices; UPDATE ol_client SET company_name = @company", cn);
             cmd.Parameters.AddWithValue("@templates", Path.Combine(args[5], "Templates2016"));
             cmd.Parameters.AddWithValue("@documents", args[5]);
             cmd.Parameters.AddWithValue("@invoices", Path.Combine(args[5], "Invoices"));
+            cmd.Parameters.AddWithValue("@company", args[6]);
             cmd.ExecuteNonQuery();
         }
         foreach (var folder in new[] { "Templates2016", "Invoices", Path.Combine("Storage", "Templates") })

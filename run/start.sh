@@ -26,7 +26,7 @@ echo $! > "$AO_RUN/tds.pid"
 wait_port "$AO_TDS_PORT"
 
 (cd run && mono MakeDatabase.exe "127.0.0.1,$AO_TDS_PORT" "$AO_DATABASE" "$AO_DB_USER" "$AO_DB_PASSWORD" \
-    "$ROOT/005_ArchiOfficeAdmin/src/Database_SQLScripts" "$AO_DOCUMENTS") | tee "$AO_RUN/makedb.log"
+    "$ROOT/005_ArchiOfficeAdmin/src/Database_SQLScripts" "$AO_DOCUMENTS" "$AO_COMPANY_NAME") | tee "$AO_RUN/makedb.log"
 
 nohup dotnet stubs/SmtpSink/bin/Release/net10.0/SmtpSink.dll --port "$AO_SMTP_PORT" --dir "$AO_RUN/mail" > "$AO_RUN/smtp.log" 2>&1 &
 echo $! > "$AO_RUN/smtp.pid"

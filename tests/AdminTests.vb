@@ -10,12 +10,12 @@ Public Class AdminTests
     Private Shared ReadOnly SettingFile As String = Path.Combine(Stack.Root, "005_ArchiOfficeAdmin", "src", "Setting", "AO2016Setting.ini")
 
     ''' <summary>Opens the page in the mode and posts its form with the database and company name filled.</summary>
-    Private Shared Function Submit(mode As String, database As String, Optional company As String = "", Optional password As String = "sa") As WebUser
+    Private Shared Function Submit(mode As String, database As String, Optional company As String = "", Optional password As String = "sa", Optional login As String = "sa") As WebUser
         Dim user As New WebUser()
         user.Get("/Admin/frmNewdatabase.aspx?Mode=" & mode & "&DataProviderType=SQL")
         Dim fields As New Dictionary(Of String, String) From {
             {"txtDatabaseName", database}, {"txtSQLServerName", Stack.TdsServer},
-            {"txtSQLUserID", "sa"}, {"txtSQLPassword", password}, {"chkAuthenticationMode", "0"}}
+            {"txtSQLUserID", login}, {"txtSQLPassword", password}, {"chkAuthenticationMode", "0"}}
         If mode = "NEW" Then fields.Add("txtCompanyName", company)
         user.Post(fields, "cmdOK")
         Return user
@@ -44,6 +44,18 @@ Public Class AdminTests
             Assert.Contains("frmNewdatabase.aspx", user.Url.PathAndQuery)
             Assert.Contains("Login failed for user 'sa'.", user.Html)
             Assert.Equal(kept, File.ReadAllText(SettingFile))
+        Finally
+            File.WriteAllText(SettingFile, kept)
+        End Try
+    End Sub
+
+    ''' <summary>The login AONewDB makes with each new database (CREATE LOGIN [AOEOSQL], the default the Open page names) opens it; a wrong password is refused.</summary>
+    <Fact>
+    Public Sub OpenWithTheLoginANewDatabaseMadeGoesOnUnlessThePasswordIsWrong()
+        Dim kept = File.ReadAllText(SettingFile)
+        Try
+            Assert.Contains("Login failed for user 'AOEOSQL'.", Submit("OPEN", "AO2016", "", "wrong", "AOEOSQL").Html)
+            Assert.EndsWith("frmOtherSettings.aspx?requestfrom=frmnewdatabase&mode=open", Submit("OPEN", "AO2016", "", "admin", "AOEOSQL").Url.PathAndQuery)
         Finally
             File.WriteAllText(SettingFile, kept)
         End Try

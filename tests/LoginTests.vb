@@ -14,6 +14,14 @@ Public Class LoginTests
         Assert.Equal("/Main/Dashboard.aspx", user.Url.AbsolutePath)
     End Sub
 
+    ''' <summary>The company name run/env.sh gives the database run/start.sh makes (AO_COMPANY_NAME).</summary>
+    Public Shared ReadOnly CompanyName As String = If(Environment.GetEnvironmentVariable("AO_COMPANY_NAME"), "Example Design Office")
+
+    <Fact>
+    Public Sub TheLoginPageShowsTheCompanyName()
+        Assert.Contains(">" & CompanyName & "</span>", New WebUser().Get("/Default.aspx"))
+    End Sub
+
     ''' <summary>The refusal keeps the licence notice the page opened with (the licence stand-in finds no key).</summary>
     <Fact>
     Public Sub WrongPasswordStaysOnTheLoginPageWithTheEvaluationNotice()

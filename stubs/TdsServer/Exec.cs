@@ -109,6 +109,8 @@ partial class Session
         }
         // a batch that is only a procedure's name runs the procedure, as EXEC does
         if (t.Count == 1 && w.K is TK.Word or TK.QIdent) { ExecStmt(new List<Tok> { new Tok(TK.Word, "EXEC"), w }); return; }
+        int pw = t.FindIndex(x => x.Is("PASSWORD")) + 2;
+        if (w0 == "CREATE" && w1 == "LOGIN" && pw > 1 && pw < t.Count && t[pw].K == TK.Str) { CreateLogin(t[2].T, t[pw].T); return; }
         if ((w0 == "CREATE" || w0 == "ALTER" || w0 == "DROP") && (w1 is "LOGIN" or "USER" or "ROLE" or "SCHEMA")) { DoneOnly(); return; }
         if (w0 == "CREATE" && w1 == "DATABASE") { CreateDatabase(t); return; }
         if (w0 == "DROP" && w1 == "DATABASE")
@@ -294,6 +296,17 @@ partial class Session
         EnsureDatabase(pgDb, true);
         using var c = Open(pgDb);
         PrepareDatabase(c, pgDb);
+        DoneOnly();
+    }
+
+    // a SQL login, kept as SQL Server keeps it in master: in tds_logins of the postgres database (Session.IsLogin)
+    void CreateLogin(string name, string password)
+    {
+        using var c = Open("postgres");
+        using var cmd = new NpgsqlCommand("INSERT INTO tds_logins VALUES (lower($1), $2) ON CONFLICT DO NOTHING", c);
+        cmd.Parameters.Add(new NpgsqlParameter { Value = name });
+        cmd.Parameters.Add(new NpgsqlParameter { Value = password });
+        if (cmd.ExecuteNonQuery() == 0) throw new TdsError("The server principal '" + name + "' already exists.", 15025);
         DoneOnly();
     }
 

@@ -2,7 +2,8 @@
 // T-SQL on PostgreSQL (one PostgreSQL database per SQL Server database).
 // Settings: --port N (or TDS_PORT, default 14330); --pg "<Npgsql connection string>" (or TDS_PG,
 // default Host=127.0.0.1;Port=5432;Username=postgres;Password=postgres); --log (or TDS_LOG=1) prints each statement;
-// --user / --password (or TDS_USER / TDS_PASSWORD, default sa / sa): the one SQL login it accepts.
+// --user / --password (or TDS_USER / TDS_PASSWORD, default sa / sa): the SQL login it accepts besides
+// those CREATE LOGIN ... WITH PASSWORD makes (kept in the table tds_logins of the postgres database).
 using System.Net;
 using System.Net.Sockets;
 
@@ -29,6 +30,8 @@ static class Program
             else if (args[i] == "--user" && i + 1 < args.Length) User = args[++i];
             else if (args[i] == "--password" && i + 1 < args.Length) Password = args[++i];
         }
+        using (var c = Session.Open("postgres"))
+            new Npgsql.NpgsqlCommand("CREATE TABLE IF NOT EXISTS tds_logins (name text PRIMARY KEY, password text NOT NULL)", c).ExecuteNonQuery();
         var listener = new TcpListener(IPAddress.Loopback, port);
         listener.Start();
         Console.WriteLine("TdsServer listening on 127.0.0.1:" + port);

@@ -106,7 +106,7 @@ partial class Session
         var pw = Encoding.Unicode.GetString(p.Skip(BitConverter.ToUInt16(p, 44)).Take(BitConverter.ToUInt16(p, 46) * 2).Select(b => (byte)((b ^ 0xA5) >> 4 | (b ^ 0xA5) << 4)).ToArray());
         try
         {
-            if (!user.Equals(Program.User, StringComparison.OrdinalIgnoreCase) || pw != Program.Password)
+            if (!(user.Equals(Program.User, StringComparison.OrdinalIgnoreCase) && pw == Program.Password) && !IsLogin(user, pw))
                 throw new TdsError("Login failed for user '" + user + "'.", 18456);
             UseDatabase(db, false);
         }
@@ -128,6 +128,17 @@ partial class Session
         Flush();
     }
 
+    // the logins CREATE LOGIN ... WITH PASSWORD made (Program.Main: tds_logins in the postgres database):
+    // the name compared ignoring case, the password as given
+    static bool IsLogin(string user, string pw)
+    {
+        using var c = Open("postgres");
+        using var cmd = new NpgsqlCommand("SELECT 1 FROM tds_logins WHERE name = lower($1) AND password = $2", c);
+        cmd.Parameters.Add(new NpgsqlParameter { Value = user });
+        cmd.Parameters.Add(new NpgsqlParameter { Value = pw });
+        return cmd.ExecuteScalar() != null;
+    }
+
     // ---------------- PostgreSQL side ----------------
     public static string PgName(string db)
     {
@@ -135,7 +146,7 @@ partial class Session
         return db.Length > 63 ? db.Substring(0, 63) : db;
     }
 
-    static NpgsqlConnection Open(string pgDb)
+    public static NpgsqlConnection Open(string pgDb)
     {
         var cs = new NpgsqlConnectionStringBuilder(Program.PgBase) { Database = pgDb, Options = "-c DateStyle=ISO,MDY -c client_min_messages=warning" };
         var c = new NpgsqlConnection(cs.ConnectionString);
