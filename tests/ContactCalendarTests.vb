@@ -272,6 +272,27 @@ Public Class ContactCalendarTests
         Assert.Equal(1, Count("SELECT COUNT(*) FROM event WHERE event_id = @p0 AND name = @p1 AND clc_eventstatus = 'Done' AND flag_progress_done = 1", id, title & " done"))
     End Sub
 
+    <Fact>
+    Public Sub EventIsStoredWithTheHoursBetweenItsTimesAndAnAllDayOneWith24()
+        Dim title = Tag("Hours")
+        ' the hours fp_EventHours puts in txtHrs when the times are typed, or All day is ticked
+        Dim save = Sub(name As String, day As String, start As String, finish As String, hours As String)
+                       Dim user = OpenEvent()
+                       Assert.Contains("onchange=""fp_EventHours();""", user.Html)
+                       Dim form As New Dictionary(Of String, String) From {
+                           {"txtEventID", name}, {"DDType", AppointmentType}, {"txtDate", day}, {"txtStartTime", start}, {"txtEndTime", finish},
+                           {"txtHrs", hours}, {"__EVENTTARGET", "lnkSave"}, {"__EVENTARGUMENT", ""}}
+                       If hours = "24" Then form.Add("ChkAllDay", "on")
+                       user.Post(form)
+                   End Sub
+        save(title, "03/16/2026", "9:00 AM", "11:30 AM", "2.5")
+        save(title & " all day", "03/17/2026", "12:00 AM", "12:00 AM", "24")
+
+        Assert.Equal(1, Count("SELECT COUNT(*) FROM event WHERE name = @p0 AND duration = 2.5 AND flag_all_day_event = 0 AND start_datetime = @p1 AND end_datetime = @p2",
+                              title, New Date(2026, 3, 16, 9, 0, 0), New Date(2026, 3, 16, 11, 30, 0)))
+        Assert.Equal(1, Count("SELECT COUNT(*) FROM event WHERE name = @p0 AND duration = 24 AND flag_all_day_event = 1", title & " all day"))
+    End Sub
+
     ''' <summary>Opens the event's repeat window as its repeat link does, with the values the link hands it.</summary>
     Private Shared Sub OpenRepeatWindow(user As WebUser)
         Dim args = Regex.Match(Net.WebUtility.HtmlDecode(user.Html), "OpenRepeatEventPopUpWindow\('([^']*)','([^']*)','([^']*)','([^']*)','([^']*)'").Groups

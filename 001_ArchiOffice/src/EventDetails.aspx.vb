@@ -470,6 +470,9 @@ Partial Public Class EventDetails
     Private Sub fp_AttachJavascriptAttributes()
 
         DDProjectID.Attributes.Add("onchange", "javascript:OnChangeProjectID('1');")
+        txtStartTime.Attributes.Add("onchange", "fp_EventHours();")
+        txtEndTime.Attributes.Add("onchange", "fp_EventHours();")
+        ChkAllDay.Attributes.Add("onclick", "fp_EventHours();")
     End Sub
     Private Sub fp_FillDetails(ByVal pEventID As Object)
 

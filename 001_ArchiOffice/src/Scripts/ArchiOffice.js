@@ -833,3 +833,20 @@ function fp_SelectTask(evt) {
     document.getElementById('hdnParentId').value = parent ? parent.querySelector('input[id*="hdntaskid"]').value : '';
     document.getElementById('hdnSortOrder').value = row.querySelector('input[data-sort]').getAttribute('data-sort');
 }
+
+// Event hours
+// The event window (Cal/EventDetails.aspx): a start or end time changed gives txtHrs the hours
+// between them (an end before the start falls on the next day, as the save stores it); All day
+// gives 12:00 AM to 12:00 AM, 24 hours, with the times read-only, as the page shows such an event.
+function fp_EventHours() {
+    var start = document.getElementById('txtStartTime'), end = document.getElementById('txtEndTime');
+    var allDay = document.getElementById('ChkAllDay').checked;
+    var minutes = function (text) {
+        var m = /^(\d{1,2}):([0-5]\d)(:[0-5]\d)? ?([AaPp])?[Mm]?$/.exec(text.trim());
+        return m ? (m[4] ? m[1] % 12 + (/p/i.test(m[4]) ? 12 : 0) : +m[1]) * 60 + +m[2] : NaN;
+    };
+    if (allDay) start.value = end.value = '12:00 AM';
+    start.readOnly = end.readOnly = allDay;
+    var diff = allDay ? 1440 : (minutes(end.value) - minutes(start.value) + 1440) % 1440;
+    if (!isNaN(diff)) document.getElementById('txtHrs').value = Math.round(diff / 0.6) / 100;
+}
