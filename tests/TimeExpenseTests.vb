@@ -623,9 +623,14 @@ Public Class TimeExpenseTests
         Assert.Equal(60.0, CDbl(Slip(t.Tag & " expense", "total")))
     End Sub
 
+    ''' <summary>What the slip's script asks AOAjax RATETAX for (the rate type with its query) as the member.</summary>
+    Private Shared Function RateTax(user As WebUser, t As Team, rateType As String) As String
+        Return user.Client.GetStringAsync(Stack.WebBase & "/Ajax/AOAjax.ashx?action=RATETAX&userID=" & t.Member.ToString() & "&RateType=" & rateType).Result
+    End Function
+
     ''' <summary>What the slip's script asks AOAjax RATETAX for the member when a box picks a value (a field of its answer).</summary>
     Private Shared Function Rate(user As WebUser, t As Team, rateType As String, field As String) As String
-        Return Find(user.Client.GetStringAsync(Stack.WebBase & "/Ajax/AOAjax.ashx?action=RATETAX&userID=" & t.Member.ToString() & "&RateType=" & rateType).Result, """" & field & """:""([-\d.]+)""")
+        Return Find(RateTax(user, t, rateType), """" & field & """:""([-\d.]+)""")
     End Function
 
     <Fact>
@@ -713,6 +718,67 @@ Public Class TimeExpenseTests
         Assert.Equal(t.JobCode, CType(Slip(t.Tag & " card", "job_code_id"), Guid))
         Assert.Equal(200.0, CDbl(Slip(t.Tag & " card", "total")))
         Assert.Contains("slip_complete", Slip(t.Tag & " card", "completion_image").ToString())
+    End Sub
+
+    <Fact>
+    Public Sub AnExpenseCodeChosenFillsTheSlipsRateUnitsAndCostRate()
+        Dim t = MakeTeam()
+        Exec("UPDATE account_code SET default_amount = 12.5, default_quantity = 2, cost_rate = 10, emp_reimbursable = 1 WHERE account_code_id = @p0", t.Account)
+        Dim user = NewUser()
+        user.Get("/TimeExpense/TEDetail.aspx")
+        ' the code's defaults as fp_SlipExpenseCode puts them in the units, rate and reimbursable boxes
+        Dim code = RateTax(user, t, "Accountcode&account_id=" & t.Account.ToString())
+        Assert.Contains("""emp_reinb"":true", code)
+        Dim f = SlipFields(t, Find(code, """quantity"":""([\d.]+)"""), Find(code, """billRate"":""([\d.]+)"""), t.Tag & " parking", expense:=True)
+        f("ddRateType") = "1" : f("chkER") = "on"
+        user.Post(f, "saveBtn")
+
+        Assert.Equal(25.0, CDbl(Slip(t.Tag & " parking", "total")))
+        Assert.Equal(10.0, CDbl(Slip(t.Tag & " parking", "cost_rate")))
+        Assert.Equal(1, CInt(Slip(t.Tag & " parking", "flag_employee_reimbursable")))
+    End Sub
+
+    <Fact>
+    Public Sub APhasePickedShowsItsHoursUsedAndRemainingAsTheSavedSlipDoes()
+        Dim t = MakeTeam()
+        Exec("UPDATE project_phase SET budget_hours = 40 WHERE project_phase_id = @p0", t.Phase)
+        Exec("UPDATE project_job_code SET flag_cap = 1 WHERE project_job_code_id = @p0", t.JobCode)
+        Exec("INSERT INTO project_phase_job_code (project_phase_job_code_id, project_phase_id, project_job_code_id, ol_client_id) VALUES (@p0, @p1, @p2, 1)", Guid.NewGuid(), t.Phase, t.JobCode)
+        Dim user = NewUser()
+        EnterSlip(user, SlipFields(t, "3", "100", t.Tag & " design"))
+
+        ' what fp_SlipPhaseHours gets for the phase picked on a new slip, and what the saved slip shows
+        Dim hours = RateTax(user, t, "ProjectPhase&sliptypeid=1&phaseid=" & t.Phase.ToString())
+        Assert.Equal(3D, CDec(Find(hours, """tHours"":([\d.]+)")))
+        Assert.Equal(40D, CDec(Find(hours, """budget_hours"":([\d.]+)")))
+        user.Get("/TimeExpense/TEDetail.aspx?SlipID=" & Slip(t.Tag & " design", "time_expense_id").ToString())
+        Assert.Equal(3D, CDec(Shown(user.Html, "lblHrsUsed")))
+        Assert.Equal(37D, CDec(Shown(user.Html, "lblHrsRemaining")))
+    End Sub
+
+    <Fact>
+    Public Sub TheSlipsTimerStartedAndSavedRunsWhenReopenedAndStopsWithTheHoursBetween()
+        Dim t = MakeTeam()
+        Dim user = NewUser()
+        Dim timer = t.Tag & " timer"
+        user.Get("/TimeExpense/TEDetail.aspx")
+        Dim f = SlipFields(t, "", "100", timer)
+        user.Post(f, imageButton:="cmd_Timer")
+        f("txtStartTime") = Shown(user.Html, "txtStartTime")
+        user.Post(f, "saveBtn")
+        Assert.True(Slip(timer, "end_time") Is DBNull.Value)
+
+        ' an hour and a half later (its start moved back by that much): the slip reopened runs, and is stopped
+        Exec("UPDATE time_expense SET start_time = @p0 WHERE description = @p1", CDate(Slip(timer, "start_time")).AddMinutes(-90), timer)
+        user.Get("/TimeExpense/TEDetail.aspx?SlipID=" & Slip(timer, "time_expense_id").ToString())
+        Assert.Contains("AO_Images/on.png", user.Html)
+        f("txtStartTime") = Shown(user.Html, "txtStartTime")
+        user.Post(f, imageButton:="cmd_Timer")
+        f("txtEndTime") = Shown(user.Html, "txtEndTime") : f("txtHours") = Shown(user.Html, "txtHours")
+        user.Post(f, "saveBtn")
+
+        Assert.Equal(1.5, CDbl(Slip(timer, "hours")))
+        Assert.Equal(1.5, (CDate(Slip(timer, "end_time")) - CDate(Slip(timer, "start_time"))).TotalHours, 2)
     End Sub
 
 End Class

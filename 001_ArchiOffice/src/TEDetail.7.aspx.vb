@@ -128,6 +128,35 @@ Partial Public Class TEDetail
         Catch ex As Exception
         End Try
     End Sub
+
+    ''' <summary>
+    ''' The slip's timer. Running (a start time and no end time, as fp_InitilizeControl shows its
+    ''' icon) a click stops it: the end time, and the hours since the start, rounded up to the
+    ''' firm's timer minutes where it keeps some. Otherwise a click starts it anew at this moment.
+    ''' </summary>
+    Protected Sub cmd_Timer_Click(sender As Object, e As ImageClickEventArgs) Handles cmd_Timer.Click
+        Dim stamp As DateTime = DateTime.Now, started As DateTime, roundTo As Integer
+        If txtStartTime.Text <> "" AndAlso txtEndTime.Text = "" AndAlso DateTime.TryParse(HiddenStartTime.Value, started) Then
+            Dim minutes As Double = (stamp - started).TotalMinutes
+            If Integer.TryParse(HiddenTimerRoundToMinutes.Value, roundTo) AndAlso roundTo > 0 Then minutes = Ceiling(minutes / roundTo) * roundTo
+            HiddenEndTime.Value = CStr(stamp)
+            txtEndTime.Text = String.Format("{0:t}", stamp)
+            txtHours.Text = String.Format("{0:f}", minutes / 60)
+            cmd_Timer.ImageUrl = "../AO_Images/off.png"
+        Else
+            cmd_Clear_Click(sender, e)
+            HiddenStartTime.Value = CStr(stamp)
+            txtStartTime.Text = String.Format("{0:t}", stamp)
+            cmd_Timer.ImageUrl = "../AO_Images/on.png"
+        End If
+    End Sub
+
+    ''' <summary>The timer's start and end are emptied; the timer is off.</summary>
+    Protected Sub cmd_Clear_Click(sender As Object, e As ImageClickEventArgs) Handles cmd_Clear.Click
+        txtStartTime.Text = "" : txtEndTime.Text = ""
+        HiddenStartTime.Value = "" : HiddenEndTime.Value = ""
+        cmd_Timer.ImageUrl = "../AO_Images/off.png"
+    End Sub
     Protected Sub txtGridDate_TextChanged(sender As Object, e As EventArgs) Handles txtGridDate.TextChanged
         Try
             Session("gridDate") = AOCulture.gf_ConvertToSystemDate(txtGridDate.Text)

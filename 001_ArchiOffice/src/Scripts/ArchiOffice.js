@@ -833,3 +833,32 @@ function fp_SelectTask(evt) {
     document.getElementById('hdnParentId').value = parent ? parent.querySelector('input[id*="hdntaskid"]').value : '';
     document.getElementById('hdnSortOrder').value = row.querySelector('input[data-sort]').getAttribute('data-sort');
 }
+
+// Time and expense slip: the expense code's defaults and the phase's hours
+// AOAjax RATETAX's answer of the rate type given (with its query) for the slip's employee.
+function fp_SlipRateTax(rateType) {
+    var xhr = new XMLHttpRequest();
+    xhr.open('GET', gs_AppRoot + 'Ajax/AOAjax.ashx?action=RATETAX&userID=' + (fp_Value('HiddenEmpName') || '00000000-0000-0000-0000-000000000000') + '&RateType=' + rateType, false);
+    xhr.send();
+    return xhr.status === 200 && xhr.responseText ? JSON.parse(xhr.responseText) : {};
+}
+// The expense code chosen (ddExpenseType): its default amount, quantity and cost rate go to the
+// rate, units and cost rate boxes, its Employee reimbursable and Apply markup to the slip's boxes.
+function fp_SlipExpenseCode() {
+    var code = fp_Value('ddExpenseType') ? fp_SlipRateTax('Accountcode&account_id=' + fp_Value('ddExpenseType')) : {};
+    if (!code.ratetype) return;
+    document.getElementById('txtRate').value = Number(code.billRate).toFixed(3);
+    document.getElementById('txtHours').value = Number(code.quantity).toFixed(2);
+    document.getElementById('hiddeniscostrate').value = code.costrate;
+    document.getElementById('txtusercostrate').value = Number(code.costrate).toFixed(3);
+    document.getElementById('chkER').checked = code.emp_reinb;
+    document.getElementById('chkApplymarkup').checked = code.mark_up;
+}
+// The phase chosen: its hours used and remaining (its budget hours less those used), as the slip
+// shows them for a saved slip (ProjectPhase); a phase without them shows 0.
+function fp_SlipPhaseHours() {
+    var phase = fp_Value('HiddenPhaseName'), hours = phase ? fp_SlipRateTax('ProjectPhase&phaseid=' + phase + '&sliptypeid=' + (document.getElementById('optTime').checked ? 1 : 2)).Value : 0;
+    var row = Array.isArray(hours) && hours[0] ? hours[0] : { tHours: 0, budget_hours: 0 };
+    document.getElementById('lblHrsUsed').textContent = Number(row.tHours);
+    document.getElementById('lblHrsRemaining').textContent = Math.round((row.budget_hours - row.tHours) * 100) / 100;
+}

@@ -18,7 +18,7 @@
   <asp:Panel ID="pnlApprovedcontrols" runat="server"></asp:Panel>
   <asp:CheckBox ID="chkrequireApproval" runat="server" AutoPostBack="true" Text="Approved" />
   <asp:Label ID="lblApprovedBy" runat="server" />
-  <asp:TextBox ID="txtPhaseName" runat="server" onkeyup="fp_SlipLookup(this,event,'phase','HiddenPhaseName','HiddenProjectName')" onfocus="fp_SlipLookup(this,event,'phase','HiddenPhaseName','HiddenProjectName')" />
+  <asp:TextBox ID="txtPhaseName" runat="server" onkeyup="fp_SlipLookup(this,event,'phase','HiddenPhaseName','HiddenProjectName')" onfocus="fp_SlipLookup(this,event,'phase','HiddenPhaseName','HiddenProjectName')" onchange="fp_SlipPhaseHours()" />
   <asp:Label ID="Label4" runat="server" />
   <asp:TextBox ID="txtJobCodeName" runat="server" onkeyup="fp_SlipLookup(this,event,'code','HiddenJobCodeName','HiddenProjectName')" onfocus="fp_SlipLookup(this,event,'code','HiddenJobCodeName','HiddenProjectName')" onchange="fp_SlipTax();fp_SlipRate()" />
   <asp:Label ID="Label13" runat="server" />
@@ -34,7 +34,7 @@
   <asp:CheckBox ID="chkApplymarkup" runat="server" Text="Apply markup" />
   <asp:Label ID="lblRole_Exp_Type" runat="server" />
   <asp:DropDownList ID="ddRole" runat="server" />
-  <asp:DropDownList ID="ddExpenseType" runat="server" />
+  <asp:DropDownList ID="ddExpenseType" runat="server" onchange="fp_SlipExpenseCode()" />
   <asp:Label ID="Label8" runat="server" />
   <asp:Label ID="Label9" runat="server" />
   <asp:Label ID="lblHrsUsed" runat="server" />
