@@ -792,12 +792,7 @@ function gf_LaunchDoc(path) {
 function fp_SlipRate(employeeChanged) {
     var user = fp_Value('HiddenEmpName'), project = fp_Value('HiddenProjectName'), code = fp_Value('HiddenJobCodeName');
     if (!user || !document.getElementById('optTime').checked) return;
-    var ask = function (rateType) {
-        var xhr = new XMLHttpRequest();
-        xhr.open('GET', gs_AppRoot + 'Ajax/AOAjax.ashx?action=RATETAX&userID=' + user + '&RateType=' + rateType, false);
-        xhr.send();
-        return xhr.status === 200 ? JSON.parse(xhr.responseText) : {};
-    };
+    var ask = fp_SlipRateTax;
     var cost = Number(ask('UserCost').costrate) || 0, member = project ? ask('Project&ProjetID=' + project) : {};
     var rate = code ? Number(ask('JobCode&job_code_id=' + code).billRate) : 0;
     if (member.ratetype) {
