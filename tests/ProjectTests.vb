@@ -720,7 +720,7 @@ Public Class ProjectTests
                             "ProjectDrawingDetail.aspx?Project_ID=" & id.ToString() & "&drawingID=" & drawing & "&LogPage=Project&createUserID=",
                             "ProjectRFIDetail.aspx?Project_ID=" & id.ToString() & "&RFI_ID=" & rfi & "&LogPage=Project"}
             ' the file box's change posts Attach_Document with the file
-            user.Get("/Project/" & window)
+            Assert.Contains("onchange=""fp_PostBack(&#39;Attach_Document&#39;)""", user.Get("/Project/" & window))
             Dim name = Unique("memo") & ".txt"
             Assert.Contains(name, user.PostFile(Fields("__EVENTTARGET", "Attach_Document", "__EVENTARGUMENT", ""), "fileUploaddocument", name, Text.Encoding.UTF8.GetBytes("minutes")))
             Assert.Equal("minutes", File.ReadAllText(CStr(Exec("SELECT D.file_unc_path FROM document D INNER JOIN document_project DP ON DP.document_id = D.document_id WHERE DP.project_id=@p0 AND D.title=@p1", id, name)).Replace("\", "/")))
