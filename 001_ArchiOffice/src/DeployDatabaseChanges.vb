@@ -98,7 +98,7 @@ Public Class DeployDatabaseChanges
                 If li_Count = 0 Then
                     Dim idt_sg As System.Data.DataRowCollection = mdlData.gf_GetDataRows("SELECT * FROM security_group;")
                     For i As Integer = 0 To idt_sg.Count - 1
-                        For j As Integer = 0 To idt_report.Count - 1
+                        For j As Integer = 0 To If(idt_report Is Nothing, 0, idt_report.Count) - 1
                             If Not idt_report Is Nothing AndAlso idt_report.Count > 0 Then
                                 If Not idt_report(j)("report_id") Is DBNull.Value AndAlso idt_report(j)("report_id").ToString() <> "" Then
                                     ls_RptID = idt_report(j)("report_id").ToString()
@@ -136,7 +136,7 @@ Public Class DeployDatabaseChanges
                             ls_UserGuid = HttpContext.Current.Session("gs_user_id").ToString()
                         End If
 
-                        For j As Integer = 0 To idt_report.Count - 1
+                        For j As Integer = 0 To If(idt_report Is Nothing, 0, idt_report.Count) - 1
                             If Not idt_report Is Nothing AndAlso idt_report.Count > 0 Then
                                 If Not idt_report(j)("report_id") Is DBNull.Value AndAlso idt_report(j)("report_id").ToString() <> "" Then
                                     ls_RptID = idt_report(j)("report_id").ToString()

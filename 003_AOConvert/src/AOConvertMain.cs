@@ -81,7 +81,7 @@ namespace AOConvert
                     if (!gs_NetisWinAuth)
                         strConnSource = "Provider=SQLOLEDB;Persist Security Info=True;Connect Timeout=500;Data Source=" + gs_NetServerName + ";Initial Catalog=" + gs_NetSQLDB + ";User ID=" + gs_NetLoginName + ";Password=" + gs_NetPassword + ";";
                     else
-                        strConnSource = "Provider=SQLOLEDB;;Integrated Security=SSPI;Connect Timeout=500;Persist Security Info=False;Data Source=" + gs_ServerName + ";Initial Catalog=" + gs_SQLDB + ";";
+                        strConnSource = "Provider=SQLOLEDB;;Integrated Security=SSPI;Connect Timeout=500;Persist Security Info=False;Data Source=" + gs_NetServerName + ";Initial Catalog=" + gs_NetSQLDB + ";";
                 }
                 if (!gs_isWinAuth)
                     strConnDest = "Provider=SQLOLEDB;Persist Security Info=True;Connect Timeout=500;Data Source=" + gs_ServerName + ";Initial Catalog=" + gs_SQLDB + ";User ID=" + gs_LoginName + ";Password=" + gs_Password + ";";
@@ -901,7 +901,7 @@ namespace AOConvert
                                 {
                                     if (dc.DataType.FullName == "System.Byte[]")
                                     {
-                                        if (ls_TableName == "ol_Client")
+                                        if (ls_TableName == "ol_client")
                                             drNew[dc.ColumnName] = dr[dc];
                                         else
                                             continue;
@@ -1495,26 +1495,27 @@ namespace AOConvert
             try
             {
                 string _MinorVer = new OleDbCommand { Connection = cnDestination, CommandText = "SELECT major_version FROM ol_client" }.ExecuteScalar().ToString();
+                bool _updatesOk = true;
                 if (int.Parse(_MinorVer) < 2014)
                 {
-                    ff_ApplyUpdates2013();
-                    ff_ApplyUpdates2014();
-                    ff_ApplyUpdates2015();
-                    ff_ApplyUpdates2016();
+                    _updatesOk &= ff_ApplyUpdates2013();
+                    _updatesOk &= ff_ApplyUpdates2014();
+                    _updatesOk &= ff_ApplyUpdates2015();
+                    _updatesOk &= ff_ApplyUpdates2016();
 
                 }
                 else if (int.Parse(_MinorVer) < 2015)
                 {
-                    ff_ApplyUpdates2014();
-                    ff_ApplyUpdates2015();
-                    ff_ApplyUpdates2016();
+                    _updatesOk &= ff_ApplyUpdates2014();
+                    _updatesOk &= ff_ApplyUpdates2015();
+                    _updatesOk &= ff_ApplyUpdates2016();
 
                 }
                 else
                 {
-                    ff_ApplyUpdates2016();
+                    _updatesOk &= ff_ApplyUpdates2016();
                 }
-                return true;
+                return _updatesOk;
             }
             catch (Exception ex)
             {
@@ -1757,7 +1758,7 @@ namespace AOConvert
                         DataRowCollection _src_rows = gf_GetDataRows("SELECT * FROM security_group;");
                         for (int i = 0; i < _src_rows.Count; i++)
                         {
-                            for (int j = 0; j < _dr_rows.Count; j++)
+                            for (int j = 0; _dr_rows != null && j < _dr_rows.Count; j++)
                             {
                                 if (_dr_rows != null && _dr_rows.Count > 0)
                                 {
@@ -1794,7 +1795,7 @@ namespace AOConvert
                             else
                                 _securityGroupId = g_AdminUser;
 
-                            for (int i = 0; i < _dr_rows.Count; i++)
+                            for (int i = 0; _dr_rows != null && i < _dr_rows.Count; i++)
                             {
                                 if (_dr_rows != null && _dr_rows.Count > 0)
                                 {
@@ -1943,7 +1944,7 @@ namespace AOConvert
                     DataRowCollection _src_rows = gf_GetDataRows("SELECT * FROM security_group;");
                     for (int i = 0; i < _src_rows.Count; i++)
                     {
-                        for (int j = 0; j < _dr_rows.Count; j++)
+                        for (int j = 0; _dr_rows != null && j < _dr_rows.Count; j++)
                         {
                             if (_dr_rows != null && _dr_rows.Count > 0)
                             {
@@ -1980,7 +1981,7 @@ namespace AOConvert
                         else
                             _securityGroupId = g_AdminUser;
 
-                        for (int i = 0; i < _dr_rows.Count; i++)
+                        for (int i = 0; _dr_rows != null && i < _dr_rows.Count; i++)
                         {
                             if (_dr_rows != null && _dr_rows.Count > 0)
                             {
@@ -3084,7 +3085,7 @@ namespace AOConvert
                     DataRowCollection _src_rows = gf_GetDataRows("SELECT * FROM security_group;");
                     for (int i = 0; i < _src_rows.Count; i++)
                     {
-                        for (int j = 0; j < _dr_rows.Count; j++)
+                        for (int j = 0; _dr_rows != null && j < _dr_rows.Count; j++)
                         {
                             if (_dr_rows != null && _dr_rows.Count > 0)
                             {
@@ -3121,7 +3122,7 @@ namespace AOConvert
                         else
                             _securityGroupId = g_AdminUser;
 
-                        for (int i = 0; i < _dr_rows.Count; i++)
+                        for (int i = 0; _dr_rows != null && i < _dr_rows.Count; i++)
                         {
                             if (_dr_rows != null && _dr_rows.Count > 0)
                             {
@@ -3310,7 +3311,14 @@ namespace AOConvert
                 {
                     _triggerorprocedure = dr[0].ToString();
                     _cmd.CommandText = _triggerorprocedure;
-                    _cmd.ExecuteNonQuery();
+                    try
+                    {
+                        _cmd.ExecuteNonQuery();
+                    }
+                    catch (Exception exItem)
+                    {
+                        Errfile.WriteLine("Error in fp_CopyTriggerAndProcedure: Cause: " + exItem.Message);
+                    }
                 }
                 dt = null;
             }
