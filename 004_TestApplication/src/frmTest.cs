@@ -227,6 +227,7 @@ namespace Test_Application
         #region "Convert From Sybase"
         private void fp_ConvertFromSybase()
         {
+            StreamWriter Errfile = null;
             try
             {
                 // All five fields must be non-empty before any connection is tried.
@@ -293,7 +294,7 @@ namespace Test_Application
 
                     //Creating Log file
 
-                    StreamWriter Errfile = new StreamWriter(this.gs_LogFile, true);
+                    Errfile = new StreamWriter(this.gs_LogFile, true);
                     // The writer above is opened with append set to true, so every run on the same
                     // day adds to one log file.
                     Errfile.WriteLine("Conversion started on " + DateTime.Now.ToString());
@@ -397,6 +398,10 @@ namespace Test_Application
             }
             catch (Exception ex)
             {
+                if (Errfile != null)
+                {
+                    Errfile.Close();
+                }
                 MessageBox.Show(ex.StackTrace);
                 Cursor.Current = Cursors.Default;
             }
@@ -405,6 +410,7 @@ namespace Test_Application
 
         private void fp_ConvertFromNet()
         {
+            StreamWriter Errfile = null;
             try
             {
                 String Connectionstring;
@@ -463,7 +469,7 @@ namespace Test_Application
 
                     //Creating Log file
 
-                    StreamWriter Errfile = new StreamWriter(this.gs_LogFile, true);
+                    Errfile = new StreamWriter(this.gs_LogFile, true);
                     Errfile.WriteLine("Conversion started on " + DateTime.Now.ToString());
 
                     AONewDB objAONew;
@@ -588,6 +594,10 @@ namespace Test_Application
             }
             catch (Exception ex)
             {
+                if (Errfile != null)
+                {
+                    Errfile.Close();
+                }
                 MessageBox.Show(ex.StackTrace);
                 Cursor.Current = Cursors.Default;
             }
