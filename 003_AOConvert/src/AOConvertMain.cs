@@ -1185,7 +1185,7 @@ namespace AOConvert
         public DataTable gf_GetDataTable(OleDbConnection pcnGlobal, string SQL, short pCurrentPage, int pPageSize, int maxRecords, bool GetAllRows)
         {
             OleDbDataAdapter objAdapter = new OleDbDataAdapter(SQL, pcnGlobal);
-            DataSet dsCommission = new DataSet();
+            DataSet dsResult = new DataSet();
             DataTable dtbl = new DataTable();
             int intEndRecord = 0;
             intEndRecord = pCurrentPage * pPageSize;
@@ -1193,14 +1193,14 @@ namespace AOConvert
             {
                 if (GetAllRows)
                 {
-                    objAdapter.Fill(dsCommission, 0, maxRecords, "TC");
-                    dtbl = dsCommission.Tables["TC"];
+                    objAdapter.Fill(dsResult, 0, maxRecords, "TC");
+                    dtbl = dsResult.Tables["TC"];
                     return dtbl;
                 }
                 else
                 {
-                    objAdapter.Fill(dsCommission, intEndRecord, pPageSize, "TC");
-                    dtbl = dsCommission.Tables["TC"];
+                    objAdapter.Fill(dsResult, intEndRecord, pPageSize, "TC");
+                    dtbl = dsResult.Tables["TC"];
                     return dtbl;
                 }
             }
@@ -1211,7 +1211,7 @@ namespace AOConvert
             finally
             {
                 dtbl.Dispose();
-                dsCommission.Dispose();
+                dsResult.Dispose();
                 objAdapter.Dispose();
             }
         }
@@ -1494,9 +1494,9 @@ namespace AOConvert
         {
             try
             {
-                string _MinorVer = new OleDbCommand { Connection = cnDestination, CommandText = "SELECT major_version FROM ol_client" }.ExecuteScalar().ToString();
+                string _MajorVer = new OleDbCommand { Connection = cnDestination, CommandText = "SELECT major_version FROM ol_client" }.ExecuteScalar().ToString();
                 bool _updatesOk = true;
-                if (int.Parse(_MinorVer) < 2014)
+                if (int.Parse(_MajorVer) < 2014)
                 {
                     _updatesOk &= ff_ApplyUpdates2013();
                     _updatesOk &= ff_ApplyUpdates2014();
@@ -1504,7 +1504,7 @@ namespace AOConvert
                     _updatesOk &= ff_ApplyUpdates2016();
 
                 }
-                else if (int.Parse(_MinorVer) < 2015)
+                else if (int.Parse(_MajorVer) < 2015)
                 {
                     _updatesOk &= ff_ApplyUpdates2014();
                     _updatesOk &= ff_ApplyUpdates2015();
