@@ -113,8 +113,7 @@ namespace AOConvert
         {
             try
             {
-                bool isSuccess = true;
-                isSuccess = fp_ConnectToDBs();
+                bool isSuccess = fp_ConnectToDBs();
                 if (!(isSuccess))
                 {
                     if (g_ConvertFrom == 1)
@@ -282,8 +281,7 @@ namespace AOConvert
                     objTableNames.Add("user_registry");
                 objTableNames.Add("value_lists");
                 objTableNames.Add("value_lists_values");
-                global::AOConvert.frmProgress obeg = new global::AOConvert.frmProgress();
-                objProgress = obeg;
+                objProgress = new frmProgress();
                 objProgress.progTables.Maximum = objTableNames.Count;
                 objProgress.Text = gs_ProductName + " " + Resources.Year + " Conversion Tool";
                 if (!isArchiveDB)
@@ -1265,7 +1263,7 @@ namespace AOConvert
                 inputArgs["Description"] = pDescription;
                 inputArgs["Name"] = pShareName;
                 inputArgs["Path"] = pFolderPath;
-                inputArgs["Type"] = (int)0;
+                inputArgs["Type"] = 0;
                 inputArgs["MaximumAllowed"] = null;
                 inputArgs["Password"] = null;
                 inputArgs["Access"] = null;
@@ -1455,7 +1453,6 @@ namespace AOConvert
             {
                 FileSecurity fSecurity = null;
                 fSecurity = File.GetAccessControl(pstrFilePathAndName);
-                Environment.MachineName.ToString();
                 FileSystemAccessRule fsrfUser = new FileSystemAccessRule(Environment.MachineName.ToString() + "\\ASPNET", FileSystemRights.FullControl, AccessControlType.Allow);
                 fSecurity.AddAccessRule(fsrfUser);
                 File.SetAccessControl(pstrFilePathAndName, fSecurity);
@@ -1468,7 +1465,6 @@ namespace AOConvert
             {
                 FileSecurity fSecurity = null;
                 fSecurity = File.GetAccessControl(pstrFilePathAndName);
-                Environment.MachineName.ToString();
                 FileSystemAccessRule fsrfUser = new FileSystemAccessRule(Environment.MachineName.ToString() + "\\IUSR", FileSystemRights.FullControl, AccessControlType.Allow);
                 fSecurity.AddAccessRule(fsrfUser);
                 File.SetAccessControl(pstrFilePathAndName, fSecurity);
@@ -1480,7 +1476,6 @@ namespace AOConvert
             {
                 FileSecurity fSecurity = null;
                 fSecurity = File.GetAccessControl(pstrFilePathAndName);
-                Environment.MachineName.ToString();
                 FileSystemAccessRule fsrfUser = new FileSystemAccessRule(Environment.MachineName.ToString() + "\\IIS_IUSRS", FileSystemRights.FullControl, AccessControlType.Allow);
                 fSecurity.AddAccessRule(fsrfUser);
                 File.SetAccessControl(pstrFilePathAndName, fSecurity);
@@ -2653,7 +2648,7 @@ namespace AOConvert
                 int nRecords = 0;
                 while (nRecords < nTotalRowCount)
                 {
-                    dtSource = gf_GetDataTable(cnSource, sSQL, (short)nPage, nBatchSize, 500000, false);
+                    dtSource = gf_GetDataTable(cnSource, sSQL, nPage, nBatchSize, 500000, false);
                     if (ls_TableName.ToUpper() == "USER_SYNC_OPTIONS" && !dtSource.Columns.Contains("flag_auto_sync_emails"))
                     {
                         dtSource.Columns.Add("flag_auto_sync_emails", Type.GetType("System.Int32"));
@@ -3226,7 +3221,7 @@ namespace AOConvert
                 strNames = "report_filters_id, user_id, report_id, mreports_param01, mreports_param02, mreports_param03, mreports_param04, mreports_param05, "+
                 " mreports_param06, mreports_param07, mreports_param08, mreports_param09, mreports_param10, mreports_param11, mreports_param12, embedded_eval,"+
                 " foundset_size, foundset_pks, foundset_use, report_output";
-                ReportId = gf_GetDataTable(cnSource, sSQL, (short)0, 2000, 500000, false);
+                ReportId = gf_GetDataTable(cnSource, sSQL, 0, 2000, 500000, false);
 
             }
             else if (g_ConvertFrom < 5)
@@ -3234,10 +3229,10 @@ namespace AOConvert
                 sSQL += "embedded_eval, foundset_size, foundset_pks, foundset_use FROM report;";
                 strNames = "report_filters_id, user_id, report_id, mreports_param01, mreports_param02, mreports_param03, mreports_param04, mreports_param05, "+
                 " mreports_param06, mreports_param07, mreports_param08, mreports_param09, embedded_eval, foundset_size, foundset_pks, foundset_use, report_output";
-                ReportId = gf_GetDataTable(cnSource, sSQL, (short)0, 2000, 500000, false);
+                ReportId = gf_GetDataTable(cnSource, sSQL, 0, 2000, 500000, false);
             }
             sSQL = "SELECT user_id FROM user_table WHERE ISNULL(is_deleted,0) <> 1;";
-            DataTable UserId = gf_GetDataTable(cnDestination, sSQL, (short)0, 2000, 500000, false);
+            DataTable UserId = gf_GetDataTable(cnDestination, sSQL, 0, 2000, 500000, false);
             foreach (DataRow rowReportID in ReportId.Rows)
             {
                 foreach (DataRow rowUserId in UserId.Rows)
@@ -3266,8 +3261,8 @@ namespace AOConvert
             }
             //To insert New reports
             sSQL = "SELECT report_id from report";
-            DataTable ReportId1 = gf_GetDataTable(cnSource, sSQL, (short)0, 2000, 500000, false);
-            DataTable ReportId2 = gf_GetDataTable(cnDestination, sSQL, (short)0, 2000, 500000, false);
+            DataTable ReportId1 = gf_GetDataTable(cnSource, sSQL, 0, 2000, 500000, false);
+            DataTable ReportId2 = gf_GetDataTable(cnDestination, sSQL, 0, 2000, 500000, false);
             EnumerableRowCollection<Guid> newReports = 
                 from c in ReportId1.AsEnumerable() 
                 select c.Field<Guid>("report_id"); 
@@ -3306,7 +3301,7 @@ namespace AOConvert
                 sSQL = "SELECT  definition FROM sys.sql_modules M INNER JOIN sys.objects O ON M.object_id=O.object_id WHERE (type_desc LIKE '%Trigger%' OR type_desc LIKE '%function%' OR  type_desc ";
                 sSQL += "LIKE '%procedure%' OR type_desc LIKE '%view%') AND (name NOT IN ('sp_ContactCommunicationDetailsRevised_UPDATE_byPK','sp_ContactCommunicationDetailsRevised_INS_byPK', ";
                 sSQL += "'sp_ContactCheckBox_UPDATE_byPK','sp_ContactCheckBox_INS_byPK','SETINVSORTJOBCODE','SETINVSORT_TASK','Recal_Inv_Previous_Balance','EventList')) AND name NOT LIKE 'BRINOMEX%' ORDER BY name DESC";
-                DataTable dt = gf_GetDataTable(cnSource, sSQL, (short)0, 2000, 500000, false);
+                DataTable dt = gf_GetDataTable(cnSource, sSQL, 0, 2000, 500000, false);
                 foreach (DataRow dr in dt.Rows)
                 {
                     _triggerorprocedure = dr[0].ToString();
