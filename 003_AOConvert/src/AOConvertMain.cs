@@ -2999,7 +2999,7 @@ namespace AOConvert
                     fp_ByPassError(cnDestination, "IF EXISTS (SELECT name from sys.indexes WHERE name = N'EV_ProjID') DROP INDEX EV_ProjID ON Event.project_id; CREATE NONCLUSTERED INDEX EV_ProjID ON Event(project_id);");
                     fp_UpdateAppVersion(86);
                 }
-                if (_MinorVer < 89) // SC-253
+                if (_MinorVer < 89)
                 {
                     _dcmd.CommandText = "UPDATE security_privilege SET name = 'Access Billing Tab / Quick View' WHERE name = 'Access General Tab / Quick View';";
                     _dcmd.ExecuteNonQuery();
@@ -3142,7 +3142,7 @@ namespace AOConvert
 
                 ff_FillReportFilter();
 
-                //Issue with ARchioffice 12 for publishing projects - If the Phase Budget % was not propagating over Sub Phases - CQ - 1114
+                //Issue with ARchioffice 12 for publishing projects - If the Phase Budget % was not propagating over Sub Phases
                 string _sSQL = "UPDATE project_phase SET budget_percent = 0, clc_budget_percent = 0 WHERE flag_hourly_fee = 1;";
                 fp_ByPassError(cnDestination, _sSQL);
                 _sSQL = "UPDATE project_phase SET budget_percent = (budget_fees_fixed / NULLIF((SELECT SUM(budget_fees_fixed)FROM project_phase WHERE project_id = PH.project_id AND parent_id IS NULL ),0)) FROM project_phase PH WHERE ph.project_id = project_id;";
