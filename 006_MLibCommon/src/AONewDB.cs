@@ -154,10 +154,10 @@ namespace _MLibCommon
                 // throws into the catch.
                 DataTable loDataTable = gf_GetDataTable(ls_sql, cOleDbConnection);
 
-                for (int liHnx = 0; liHnx < loDataTable.Rows.Count; liHnx++)
+                for (int liTable = 0; liTable < loDataTable.Rows.Count; liTable++)
                 {
                     string sTableName = "";
-                    sTableName = loDataTable.Rows[liHnx]["MasterTables"].ToString();
+                    sTableName = loDataTable.Rows[liTable]["MasterTables"].ToString();
                     // In conversion mode only the six listed tables are copied; every other name
                     // in cdbTables is skipped. The comparison is case-sensitive.
                     if (gb_FromConversion == true)
@@ -192,10 +192,10 @@ namespace _MLibCommon
                         SqlCommandBuilder cb = new SqlCommandBuilder(da);
                         da.Fill(ds, sTableName);
                         
-                        for (int lihnx = 0;lihnx <= dt.Rows.Count-1; lihnx++)
+                        for (int liRow = 0;liRow <= dt.Rows.Count-1; liRow++)
                         {
                              object[] liarrayfield;
-                             liarrayfield = dt.Rows[lihnx].ItemArray;
+                             liarrayfield = dt.Rows[liRow].ItemArray;
                              // Rows are added by position from ItemArray, so the Access table and
                              // the SQL table must have the same columns in the same order; a count
                              // or type mismatch throws and aborts the whole import.
@@ -222,17 +222,17 @@ namespace _MLibCommon
         /// </summary>
         private DataTable gf_GetDataTable(string pSQL, OleDbConnection pConn)
         {
-            DataTable mtRow = null;
+            DataTable ldtResult = null;
             OleDbDataAdapter lDataAdapter = null;
             try
             {
-                mtRow = new DataTable();
+                ldtResult = new DataTable();
                 lDataAdapter = new OleDbDataAdapter(pSQL, pConn);
-                mtRow.BeginLoadData();
-                lDataAdapter.Fill(mtRow);
-                mtRow.EndLoadData();
+                ldtResult.BeginLoadData();
+                lDataAdapter.Fill(ldtResult);
+                ldtResult.EndLoadData();
 
-                return mtRow;
+                return ldtResult;
             }
             catch
             {
@@ -248,17 +248,17 @@ namespace _MLibCommon
         /// </summary>
         private System.Data.DataTable gf_GetDataTableNative(string pSQL, SqlConnection pConn)
         {
-            DataTable mtRow = null;
+            DataTable ldtResult = null;
             SqlDataAdapter lDataAdapter = null;
             try
             {
-                mtRow = new DataTable();
+                ldtResult = new DataTable();
                 lDataAdapter = new SqlDataAdapter(pSQL, pConn);
-                mtRow.BeginLoadData();
-                lDataAdapter.Fill(mtRow);
-                mtRow.EndLoadData();
+                ldtResult.BeginLoadData();
+                lDataAdapter.Fill(ldtResult);
+                ldtResult.EndLoadData();
 
-                return mtRow;
+                return ldtResult;
             }
             catch
             {
@@ -297,9 +297,9 @@ namespace _MLibCommon
                 SqlCommand lcmSqlCMD = new SqlCommand();
                 lcmSqlCMD.Connection = lcnSqlConnection;
                 lcnSqlConnection.Open();
-                for (int Hnx = 0; Hnx <= sqls.Length - 1; Hnx++)
+                for (int liBatch = 0; liBatch <= sqls.Length - 1; liBatch++)
                 {
-                    if (sqls[Hnx].Length > 0)
+                    if (sqls[liBatch].Length > 0)
                     {
                         try
                         {
@@ -307,25 +307,25 @@ namespace _MLibCommon
                             // so imported rows can carry their own id values.
                             if (gb_FromConversion)
                             {
-                                if (sqls[Hnx].Contains("[dbo].[event]"))
+                                if (sqls[liBatch].Contains("[dbo].[event]"))
                                 {
-                                    lcmSqlCMD.CommandText = sqls[Hnx].ToString().Replace("IDENTITY(1,1)", ""); ;
+                                    lcmSqlCMD.CommandText = sqls[liBatch].ToString().Replace("IDENTITY(1,1)", ""); ;
                                 }
                                 else
                                 {
-                                    lcmSqlCMD.CommandText = sqls[Hnx].ToString();
+                                    lcmSqlCMD.CommandText = sqls[liBatch].ToString();
                                 }
                             }
                             else
                             {
-                                lcmSqlCMD.CommandText = sqls[Hnx].ToString();
+                                lcmSqlCMD.CommandText = sqls[liBatch].ToString();
                             }
 
                             // Outside conversion mode, any batch that mentions event_temp is
                             // skipped; in conversion mode every batch runs.
                             if (!gb_FromConversion)
                             {
-                                if (!sqls[Hnx].Contains("event_temp"))
+                                if (!sqls[liBatch].Contains("event_temp"))
                                     lcmSqlCMD.ExecuteNonQuery();
                             }
                             else
