@@ -28,7 +28,6 @@ namespace _MLibCommon
         public bool gf_CreateDatabase(ref string ErrMessage)
         {
             string lsB_Connstring = "";
-            lsB_Connstring = "";
             if (CreateInstanceDb(ref ErrMessage))
             {
                 if (!gb_WindowsAuthentication)
@@ -76,28 +75,22 @@ namespace _MLibCommon
               
                 ls_Sql = "CREATE LOGIN [AOEOSQL] WITH PASSWORD=N'admin', ";
                 ls_Sql += "DEFAULT_DATABASE=[master], CHECK_EXPIRATION=OFF, CHECK_POLICY=OFF ";
-                SqlCommand command = new SqlCommand(ls_Sql, clCon);
                 fp_ByPassError(clCon, ls_Sql);
                
                 ls_Sql = "CREATE USER [AOEOSQL] FOR LOGIN [AOEOSQL] ";
-                command = new SqlCommand(ls_Sql, clCon);
                 fp_ByPassError(clCon, ls_Sql);
               
                 ls_Sql = "EXEC sp_addrolemember N'db_owner', N'AOEOSQL'";
-                command = new SqlCommand(ls_Sql, clCon);
                 fp_ByPassError(clCon, ls_Sql);
               
                 ls_Sql = "CREATE LOGIN [AOEOGuest] WITH PASSWORD=N'Guest', ";
                 ls_Sql += "DEFAULT_DATABASE=[master], CHECK_EXPIRATION=OFF, CHECK_POLICY=OFF ";
-                command = new SqlCommand(ls_Sql, clCon);
                 fp_ByPassError(clCon, ls_Sql);
               
                 ls_Sql = "CREATE USER [AOEOGuest] FOR LOGIN [AOEOGuest] ";
-                command = new SqlCommand(ls_Sql, clCon);
                 fp_ByPassError(clCon, ls_Sql);
               
                 ls_Sql = "EXEC sp_addrolemember N'db_owner', N'AOEOGuest'";
-                command = new SqlCommand(ls_Sql, clCon);
                 fp_ByPassError(clCon, ls_Sql);
                 clCon.Close();
             }
@@ -138,8 +131,6 @@ namespace _MLibCommon
 
                 //Open SQL database
                 SqlConnection lcnSqlConnection = new SqlConnection(pConnStrAO);
-                SqlCommand lcmSqlCMD = new SqlCommand();
-                lcmSqlCMD.Connection = lcnSqlConnection;
                 lcnSqlConnection.Open();
 
 
@@ -156,8 +147,7 @@ namespace _MLibCommon
 
                 for (int liTable = 0; liTable < loDataTable.Rows.Count; liTable++)
                 {
-                    string sTableName = "";
-                    sTableName = loDataTable.Rows[liTable]["MasterTables"].ToString();
+                    string sTableName = loDataTable.Rows[liTable]["MasterTables"].ToString();
                     // In conversion mode only the six listed tables are copied; every other name
                     // in cdbTables is skipped. The comparison is case-sensitive.
                     if (gb_FromConversion == true)
@@ -179,7 +169,6 @@ namespace _MLibCommon
                     {
                         ls_sql = "SELECT * FROM " + sTableName + ";";
 
-                        dt = new DataTable();
                         dt = gf_GetDataTable(ls_sql, cOleDbConnection);
                         
                         // Loads an empty copy of the target table's schema (1=2 matches no row) so
@@ -194,13 +183,10 @@ namespace _MLibCommon
                         
                         for (int liRow = 0;liRow <= dt.Rows.Count-1; liRow++)
                         {
-                             object[] liarrayfield;
-                             liarrayfield = dt.Rows[liRow].ItemArray;
                              // Rows are added by position from ItemArray, so the Access table and
                              // the SQL table must have the same columns in the same order; a count
                              // or type mismatch throws and aborts the whole import.
-                             ds.Tables[sTableName].Rows.Add(liarrayfield);
-                             liarrayfield = null;
+                             ds.Tables[sTableName].Rows.Add(dt.Rows[liRow].ItemArray);
                          }
                          // Newly added rows are in the Added state, so Update sends them all as
                          // INSERTs.
@@ -309,16 +295,16 @@ namespace _MLibCommon
                             {
                                 if (sqls[liBatch].Contains("[dbo].[event]"))
                                 {
-                                    lcmSqlCMD.CommandText = sqls[liBatch].ToString().Replace("IDENTITY(1,1)", ""); ;
+                                    lcmSqlCMD.CommandText = sqls[liBatch].Replace("IDENTITY(1,1)", "");
                                 }
                                 else
                                 {
-                                    lcmSqlCMD.CommandText = sqls[liBatch].ToString();
+                                    lcmSqlCMD.CommandText = sqls[liBatch];
                                 }
                             }
                             else
                             {
-                                lcmSqlCMD.CommandText = sqls[liBatch].ToString();
+                                lcmSqlCMD.CommandText = sqls[liBatch];
                             }
 
                             // Outside conversion mode, any batch that mentions event_temp is
@@ -391,8 +377,7 @@ namespace _MLibCommon
         }
         public int gf_ExecuteQuery(SqlConnection pcnGlobal, string pString)
         {
-            int ExecQuery = 0;
-            ExecQuery = -1;
+            int ExecQuery = -1;
             // A blank statement is not sent and returns -1. A null string throws at Trim before
             // this check.
             if (string.IsNullOrWhiteSpace(pString.Trim()))
@@ -403,7 +388,6 @@ namespace _MLibCommon
             //Send the string
             SqlCommand cmd = new SqlCommand(pString, pcnGlobal);
             ExecQuery = cmd.ExecuteNonQuery();
-            cmd = null;
             return ExecQuery;
         }
         public bool fp_Import_ol_client(string pConnStrAO, ref string ErrMessage)
@@ -417,8 +401,6 @@ namespace _MLibCommon
             try
             {
                 SqlConnection lcnSqlConnection = new SqlConnection(pConnStrAO);
-                SqlCommand lcmSqlCMD = new SqlCommand();
-                lcmSqlCMD.Connection = lcnSqlConnection;
                 lcnSqlConnection.Open();
 
                 olcnConnection = new OleDbConnection(lsConnString);
@@ -465,7 +447,7 @@ namespace _MLibCommon
                     }
                     else
                     {
-                        ldrNewRow["report_header"] = olcmdReader["report_header_eo"]; ;
+                        ldrNewRow["report_header"] = olcmdReader["report_header_eo"];
                         ldrNewRow["invoice_header"] = olcmdReader["invoice_header_eo"];
                         ldrNewRow["eo_version"] = 1;
                     }
