@@ -75,7 +75,6 @@ Partial Class TEDetail
 
         ParamFieldList.Add("modified_by_id")
 
-        ' ------------------ Ticket 0003285 start ---------------------
 
         If HiddenPhaseName.Value.Trim <> "" AndAlso HiddenPhaseName.Value <> Guid.Empty.ToString AndAlso Not String.IsNullOrEmpty(txtPhaseName.Text) Then
 
@@ -114,7 +113,6 @@ Partial Class TEDetail
             ParamFieldList.Add("clc_display_jobcodename")
           End If
         End If
-        ' ------------------ Ticket 0003285 end ---------------------
         If Not String.IsNullOrEmpty(txtHours.Text) AndAlso IsNumeric(txtHours.Text) Then
           Decimal.TryParse(txtHours.Text, ParamDB_Obj.hours)
           ParamFieldList.Add("hours")
@@ -138,7 +136,6 @@ Partial Class TEDetail
 
         If ParamDB_Obj.job_code_id <> Guid.Empty Then
           If Not String.IsNullOrEmpty(hdntax_method.Value) AndAlso hdntax_method.Value.ToUpper <> "no_tax".ToUpper Then
-            ' ---------------------   Ticket 0003285 start  -----------------------------
 
             Try
               If Not String.IsNullOrEmpty(hdntax_rate1.Value) Then
@@ -168,7 +165,7 @@ Partial Class TEDetail
             txtapplyGST.Text = 0
             ParamDB_Obj.tax_method = "no_tax"
             hdntax_method.Value = "no_tax"
-            txtapplyPST.Text = 0 ' ticket 0003656
+            txtapplyPST.Text = 0
             txtapplyGST.Text = 0
           End If
         Else
@@ -187,12 +184,9 @@ Partial Class TEDetail
         ParamDB_Obj.flag_tax2 = If(hdnchkGST.Value.ToUpper() <> "CHECKED", 0, 1)
         ParamFieldList.Add("flag_tax2")
 
-        ' ---------------------   Ticket 003657 start  -----------------------------
         ParamDB_Obj.tax_method = hdntax_method.Value
         ParamFieldList.Add("tax_method")
-        ' ---------------------   Ticket 003657 end  -----------------------------
 
-        ' ------------------- ticket  0002434  start-----------------------
 
         If Bolistime AndAlso Not (TimeLockRegLic.gs_ProdFlavorFullName.ToUpper = "BASIC") Then
 
@@ -220,7 +214,6 @@ Partial Class TEDetail
 
         End If
 
-        ' ------------------- ticket  0002434  end-----------------------
 
         If txtRate.Text <> "" Then
           ParamDB_Obj.bill_rate = gf_ConvertAOCurrencyFormatedValueToSystemDecimalValue(txtRate.Text)
@@ -350,7 +343,6 @@ Partial Class TEDetail
 
         If ParamDB_Obj.total = 0 Then _missfield = True
 
-        '-------------------- ticket 0003045 start -----------------
 
         If Hiddenusertaskfortask.Value.Trim = "1" AndAlso Not String.IsNullOrEmpty(Hiddentask.Value.Trim) AndAlso Not String.IsNullOrEmpty(txttask.Text) Then
 
@@ -371,7 +363,6 @@ Partial Class TEDetail
 
         txttask.Text = _timeexpenseObj.clc_display_taskname
 
-        '---------------- ticket 0003045 end -------------------
 
         If _IsUpdate Then
           ParamDB_Obj.modify_date = Date.Now
@@ -544,11 +535,9 @@ Partial Class TEDetail
     Try
       '------------------ To delete old image if update receipt image
 
-      ' ticket 0002435 Allow an update to Expense but without sending a considered ‘new’ Receipt. start--- 
+      ' Allow an update to Expense but without sending a considered ‘new’ Receipt.
       lf_DeleteRecipt(obj.project_id.ToString, lnkrcpt.Text, _IsUpdate)
-      ' ticket 0002435 Allow an update to Expense but without sending a considered ‘new’ Receipt. end----
 
-      ' Ticket # 0001436 moved the document path with nessesary changes--end--
       Dim receiptpath As String = Document.get_DocumentPath(obj.project_id.ToString(), 0)
       ' if  project does not contains "Expense_Receipts"  folder create new.
 
@@ -567,9 +556,8 @@ Partial Class TEDetail
         receiptpath = receiptpath.Replace("/", "\")
         Dim n As Integer = 1
         Do While File.Exists(receiptpath & "/Expense_Receipts" & "/" & filename)
-          ' Ticket - 0002243
           Dim postedName As String = Path.GetFileName(floadreceipt.PostedFile.FileName)
-          filename = Left(postedName, postedName.Length - 5) & n.ToString & "." & extention ' modify Ticket 0002243
+          filename = Left(postedName, postedName.Length - 5) & n.ToString & "." & extention
           filenamechanged.Value = "An Expense Receipt file with the same name already exists for this Project at:" & receiptpath & "\Expense_Receipts" & ".  The new Expense Receipt file  has been renamed to:[" & filename & "]"
           n += 1
         Loop

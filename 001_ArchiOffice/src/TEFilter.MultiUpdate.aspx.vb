@@ -22,7 +22,6 @@ Partial Public Class TEFilter
         Dim iJobCodeCapFlag, iPhaseFlatFlag As Integer
         Dim iNewJobCodeCapFlag As Integer
         Dim bDescChanged As Boolean
-        'Code added for issue 2431
         Dim strDraftInvoiceAmt As String
         Dim strInvoicedAmount As String
         Dim dbInvoicedAmount, dbTE_InvoicedAmount, dbExpMarkup As Double
@@ -80,7 +79,6 @@ Partial Public Class TEFilter
                     iPhaseFlatFlag = 0
                     iSlipTypeID = 0
                     bDescChanged = False
-                    'Code added for issue 2431
                     dbInvoicedAmount = 0
                     dbOldInvoiceAmount = 0
                     strDraftInvoiceAmt = ""
@@ -194,7 +192,7 @@ Partial Public Class TEFilter
                         strJobCodeID = CType(gridTimeExpense.Rows(iCount).FindControl("HiddenJobCodeName"), HiddenField).Value.Replace("'", "''")
                         strSQLString = "job_code_id = '" & strJobCodeID & "' , "
                         strSQLString = strSQLString & "clc_display_jobcodename = (select job_code_name from project_job_code where project_job_code_id = '" & strJobCodeID & "') , "
-                        'Added for issue no. 2431 to update cap flag
+                        'To update cap flag
                         strSQL = "select isnull(flag_cap,-1) from project_job_code where project_job_code_id = '" & strJobCodeID & "'"
                         iNewJobCodeCapFlag = gf_ExecuteQueryScalar(strSQL, Session("cnGlobal"))
                         strSQL = "select isnull(flag_cap,-1) from time_expense inner join project_job_code on time_expense.job_code_id = project_job_code.project_job_code_id " & _
@@ -270,7 +268,6 @@ Partial Public Class TEFilter
                     If iSlipTypeID = 2 Then
                         'update expense markup only for Disbursement,flag_markup is not null
 
-                        'Code added for issue 2806
 
                         strSQL = "select isnull(flag_markup,0) from time_expense  where time_expense_id = '" & strSlipID & "'"
                         iExpMarkupFlag = gf_ExecuteQueryScalar(strSQL, Session("cnGlobal"))
@@ -327,7 +324,6 @@ Partial Public Class TEFilter
                     End If '--End --Added on 26Apr2017
 
                     '------------------------Update Invoice Total Charges------------------------------------------
-                    'Code added for issue 2066
                     strSQL = "select isnull(adjustment_type,0) as adjustment_type , isnull(adjustment_amount,0) as adjustment_amount , isnull(adjustment_by,-1) as adjustment_by from invoice_options " & _
                              " where invoice_id = '" & strInvoiceID & "'"
 
@@ -347,7 +343,6 @@ Partial Public Class TEFilter
 
                     If iAdjustmentType <> 0 Then 'get adjustment by %/fixed
                         If iAdjustmentType = 1 AndAlso dbAdjustAmt <> 0 AndAlso iSlipTypeID = 1 Then 'For Fees
-                            'Code added for issue 2066
                             If iAdjustmentBy = 0 Then 'by %
                                 dbAdjustHours = dbInvoicedAmount * dbAdjustAmt / 100
                             ElseIf iAdjustmentBy = 1 Then 'fixed
@@ -373,7 +368,6 @@ Partial Public Class TEFilter
                             End If
                             dbDraftInvoiceAmt = gf_ExecuteQueryScalar(strSQL, Session("cnGlobal"))
 
-                            'Code added for issue 2066
                             If iAdjustmentBy = 0 Then 'by %
                                 dbAdjustHours = dbDraftInvoiceAmt * dbAdjustAmt / 100
                             ElseIf iAdjustmentBy = 1 Then 'fixed
@@ -381,7 +375,6 @@ Partial Public Class TEFilter
                             End If
                         End If
 
-                        'Code added for issue 2066
                         If iAdjustmentType = 1 AndAlso dbAdjustAmt <> 0 AndAlso iSlipTypeID = 1 Then 'For Fees
                             '--------Update Invoice Amount for Previous Invoice-----------------------------
                             dbOldInvoiceAmount = dbInvoicedAmount
@@ -398,7 +391,6 @@ Partial Public Class TEFilter
                             gf_ExecuteQuery(System.Web.HttpContext.Current.Session("cnGlobal"), strSQL)
 
                             dbOldInvoiceAmount = CType(gridTimeExpense.Rows(iCount).FindControl("hdnOldInvoiceAmount"), HiddenField).Value
-                            'End of code added for issue 2066
 
                         ElseIf iAdjustmentType = 2 AndAlso dbAdjustAmt <> 0 Then
                             strSQL = "update invoice set invoice_amount = (select SUM(invoiced_amount) from time_expense  where invoice_id = '" & strInvoiceID & "' and charge_status_id = '1' and completion_image like '%slip_draft%') + '" & dbAdjustHours & "' where invoice_id = '" & strInvoiceID & "'"
@@ -446,7 +438,7 @@ Partial Public Class TEFilter
                     iJobCodeCapFlag = gf_ExecuteQueryScalar(strSQL, Session("cnGlobal"))
 
 
-                    'Added for issue no. 2806,updating cap and no cap amt
+                    'Updating cap and no cap amt
                     If iSlipTypeID = 1 Then
                         If iJobCodeCapFlag = 0 OrElse iJobCodeCapFlag = 1 Then
                             strSQL = "update invoice set cap_amount = (select isnull(sum(total),0) from time_expense TE inner join project_job_code PJC on TE.job_code_id = pjc.project_job_code_id " & _
@@ -554,7 +546,6 @@ Partial Public Class TEFilter
                 If bDraft = True Then
                     strInvoiceID = CType(gridTimeExpense.Rows(iCount).FindControl("hdnInvoiceID"), HiddenField).Value
                     If Not String.IsNullOrEmpty(strInvoiceID) AndAlso Not Guid.Parse(strInvoiceID) = Guid.Empty Then
-                        'Code added for issue 2811
 
                         strSQL = "select isnull(charge_status_id,-1) as charge_status_id , isnull(slip_type_id,-1) as slip_type_id , isnull(total,0) as total " & _
                                     " from time_expense " & _
@@ -586,7 +577,6 @@ Partial Public Class TEFilter
 
                             If iAdjustmentType <> 0 Then 'get adjustment by %/fixed
                                 If iAdjustmentType = 1 AndAlso dbAdjustAmt <> 0 AndAlso iSlipTypeID = 1 Then 'For Fees
-                                    'Code added for issue 2066
                                     If iAdjustmentBy = 0 Then 'by %
                                         dbAdjustHours = dbInvoicedAmount * dbAdjustAmt / 100
                                     ElseIf iAdjustmentBy = 1 Then 'fixed
@@ -609,7 +599,6 @@ Partial Public Class TEFilter
                                     strSQL = gf_ExecuteQueryScalar(strSQL, Session("cnGlobal"))
                                     dbDraftInvoiceAmt = If(strSQL = "", 0, strSQL)
 
-                                    'Code added for issue 2066
                                     If iAdjustmentBy = 0 Then 'by %
                                         dbAdjustHours = dbDraftInvoiceAmt * dbAdjustAmt / 100
                                     ElseIf iAdjustmentBy = 1 Then 'fixed
@@ -621,9 +610,7 @@ Partial Public Class TEFilter
 
                                 End If
                             End If
-                            'Code added for issue 2066
                             dbAdjTotalChrg = dbAdjTotalChrg + dbAdjustHours
-                            'End of code added for issue 2066
                         End If
                     End If
                 End If
