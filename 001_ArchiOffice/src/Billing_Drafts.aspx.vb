@@ -136,7 +136,7 @@ Public Class Billing_Drafts
             Else
                 invoice_method = String.Empty
             End If
-            ' Issue #344: Adding Project Leader, Department , Client Company Filters
+            ' Adding Project Leader, Department , Client Company Filters
             If Not String.IsNullOrEmpty(ddProjectLeader.SelectedValue) AndAlso Guid.Parse(ddProjectLeader.SelectedValue) <> Guid.Empty Then
                 sProjectLeaderId = New Guid(ddProjectLeader.SelectedValue)
             End If
@@ -176,7 +176,6 @@ Public Class Billing_Drafts
                 Invoice.deleteAnyInvoice(draftsGrd.Rows.Item(rowIndex).Cells(9).Text.ToString, draftsGrd.Rows.Item(rowIndex).Cells(10).Text.ToString, True, True)
             End If
             strSQL = "DELETE FROM AOSTABLE WHERE ParamName = '" & draftsGrd.Rows.Item(rowIndex).Cells(9).Text.ToString & "_CustomInvNo'"
-            ' Issue #689
             gf_ExecuteQuery(CType(System.Web.HttpContext.Current.Session("cnGlobal"), SqlClient.SqlConnection), strSQL)
         Next
         fillGrid()
@@ -195,13 +194,11 @@ Public Class Billing_Drafts
             For i1 As Integer = 0 To draftsGrd.Columns.Count - 1
                 e.Row.Cells(i1).ToolTip = e.Row.Cells(i1).Text
             Next
-            ' Issue #344
             If e.Row.Cells(3).Text.ToUpper = "MULTIPLE OF DSE/DPE" Then
                 e.Row.Cells(3).Text = "DSE/DPE"
             ElseIf e.Row.Cells(3).Text.ToUpper = "PERCENT OF CONSTRUCTION" Then
                 e.Row.Cells(3).Text = "POC"
             End If
-            ' Issue #344
             If e.Row.Cells(3).Text.Length > 15 Then
                 e.Row.Cells(3).Text = e.Row.Cells(3).Text.Substring(0, 15) & "..."
             End If
@@ -211,7 +208,6 @@ Public Class Billing_Drafts
             If e.Row.Cells(5).Text.Length > 18 Then
                 e.Row.Cells(5).Text = e.Row.Cells(5).Text.Substring(0, 18) & "..."
             End If
-            ' Issue #344
             If e.Row.Cells(6).Text.Length > 18 Then
                 e.Row.Cells(6).Text = e.Row.Cells(6).Text.Substring(0, 18) & "..."
             End If
@@ -344,7 +340,6 @@ Public Class Billing_Drafts
         dt.Dispose()
 
         'Code for filling up the Project_Leader Dropdown List'
-        ' Issue #344
         strSQL = "SELECT DISTINCT U.clc_user_name,U.user_id AS leader_id " & _
                  "FROM project P INNER JOIN user_table U " & _
                  "ON P.project_leader_id = U.user_id INNER JOIN " & _
@@ -364,7 +359,6 @@ Public Class Billing_Drafts
         dt.Dispose()
 
         'Code for filling up the Client Company Dropdown List'
-        ' Issue #344
         strSQL = "select distinct contact.company_name as Text,contact.company_name as Value from contact " & _
                       " inner join address on contact.contact_id = address.contact_id " & _
                       "inner join project on project.contact_id = contact.contact_id  " & _
@@ -382,7 +376,6 @@ Public Class Billing_Drafts
         dt.Dispose()
 
         'Code for filling up the Department Dropdown List'
-        ' Issue #344
         strSQL = "select Distinct  department ,department  from project where  IsNull(department,'') <> ''"
         dt = gf_GetDataTable2(CType(System.Web.HttpContext.Current.Session("cnGlobal"), SqlClient.SqlConnection), strSQL)
         dr = dt.NewRow()
@@ -399,7 +392,7 @@ Public Class Billing_Drafts
     End Sub
 
     Protected Sub toTxt_TextChanged(sender As Object, e As EventArgs) Handles toTxt.TextChanged, startTxt.TextChanged, ddlprojects.SelectedIndexChanged, ddlprincipal.SelectedIndexChanged, ddlinvmethod.SelectedIndexChanged, ddlclients.SelectedIndexChanged, _
-                                                                          ddProjectLeader.SelectedIndexChanged, ddlDepartment.SelectedIndexChanged, ddlClientCompany.SelectedIndexChanged ' Issue #344 adding filters
+                                                                          ddProjectLeader.SelectedIndexChanged, ddlDepartment.SelectedIndexChanged, ddlClientCompany.SelectedIndexChanged
         fillGrid()
     End Sub
 
@@ -408,7 +401,6 @@ Public Class Billing_Drafts
 
         Invoice.deleteAnyInvoice(draftsGrd.Rows.Item(e.RowIndex).Cells(9).Text.ToString, draftsGrd.Rows.Item(e.RowIndex).Cells(10).Text.ToString, Session("gs_ol_client").ToString, True)
         strSQL = "DELETE FROM AOSTABLE WHERE ParamName = '" & draftsGrd.Rows.Item(e.RowIndex).Cells(9).Text.ToString & "_CustomInvNo'"
-        ' Issue #689
         gf_ExecuteQuery(CType(System.Web.HttpContext.Current.Session("cnGlobal"), SqlClient.SqlConnection), strSQL)
         fillGrid()
     End Sub

@@ -47,7 +47,7 @@ Public Class DeployDatabaseChanges
             ' not recorded, and the next run starts that block again from its first statement,
             ' which may then fail on a change already made.
             If ll_CurrentMinorVer < 11 Then
-                ' Bug 2152 - Cleanup report.notes which should have never been added to the drawing table.
+                ' Cleanup report.notes which should have never been added to the drawing table.
                 ls_sql = "ALTER TABLE drawing DROP COLUMN notes;"
                 mdlData.gf_ExecuteQuery(HttpContext.Current.Session("cnGlobal"), ls_sql)
 
@@ -56,7 +56,7 @@ Public Class DeployDatabaseChanges
             End If
 
             If ll_CurrentMinorVer < 13 Then
-                ' Bug 3853 - add two new columns to project_bill
+                ' add two new columns to project_bill
                 ls_sql = "ALTER TABLE project_bill ADD flag_show_additional INT"
                 mdlData.gf_ExecuteQuery(HttpContext.Current.Session("cnGlobal"), ls_sql)
                 ls_sql = "ALTER TABLE project_bill ADD flag_show_basic INT;"
@@ -67,7 +67,6 @@ Public Class DeployDatabaseChanges
 
             If ll_CurrentMinorVer < 14 Then
 
-                ' Bug 3719 - Remove reports
                 ' Delete faulty Reports
                 ls_sql = "DELETE FROM report where flag_system=1 AND ISNULL(IsCustom,0) NOT IN (1, 3);"
                 ' A NULL IsCustom counts as 0, so only system reports with IsCustom 1 or 3
@@ -78,9 +77,9 @@ Public Class DeployDatabaseChanges
                 ' Update base tables
                 LoadMasterDBSettings("report")
 
-                ' Bug-2823 Create Firm Monthly Invoice & WIP reports
+                ' Create Firm Monthly Invoice & WIP reports
                 ExecuteReportSQLAfterUpdate()
-                'BUG-3488 Remove report
+                'Remove report
                 ls_sql = "DELETE FROM user_security_report WHERE report_id NOT IN (SELECT report_id from report) OR report_id = '00000124-0000-0000-0000-000000000000'; "
                 mdlData.gf_ExecuteQuery(HttpContext.Current.Session("cnGlobal"), ls_sql)
                 ls_sql = "DELETE FROM user_security_report WHERE ol_client_id IS NULL; "
@@ -169,7 +168,7 @@ Public Class DeployDatabaseChanges
                 fp_UpdateAppVersion(14)
             End If
 
-            ' Start Bug 2384 - Add New columns for invoicing. Task, Phase nodes.
+            ' Add New columns for invoicing. Task, Phase nodes.
             If ll_CurrentMinorVer < 15 Then
                 ' Both columns are added in one statement, so they are added together or not at
                 ' all.
@@ -179,7 +178,6 @@ Public Class DeployDatabaseChanges
                 mdlData.gf_ExecuteQuery(HttpContext.Current.Session("cnGlobal"), ls_sql)
                 fp_UpdateAppVersion(15)
             End If
-            ' End
 
             If ll_CurrentMinorVer < 18 Then
                 'zmodify_records_in_draft_mode security privilege add.
@@ -193,7 +191,7 @@ Public Class DeployDatabaseChanges
                 fp_UpdateAppVersion(18)
             End If
 
-            ' Version 1.3.0.24 - Bug 2734 - Slip => Time/Expense makeover
+            ' Version 1.3.0.24 - Slip => Time/Expense makeover
             If ll_CurrentMinorVer < 24 Then
                 ls_sql = "UPDATE security_privilege SET name = REPLACE(name, 'Slip', 'Time/Expense') WHERE security_privilege_id IN "
                 ls_sql = ls_sql & "('0000003D-0000-0000-0000-000000000000','0000003E-0000-0000-0000-000000000000','0000009E-0000-0000-0000-000000000000','0000009F-0000-0000-0000-000000000000',"
@@ -216,7 +214,7 @@ Public Class DeployDatabaseChanges
                 fp_UpdateAppVersion(24)
             End If
 
-            ' Version 1.3.0.25 - Bug 2002 - When changing to 0 or null tax method make tax amount=0 and tax2 = 0.
+            ' Version 1.3.0.25 - When changing to 0 or null tax method make tax amount=0 and tax2 = 0.
             If ll_CurrentMinorVer < 25 Then
                 ' A NULL tax_method counts as 'no_tax', so its tax2 is zeroed too. Running the
                 ' statement again gives the same result.
@@ -231,20 +229,20 @@ Public Class DeployDatabaseChanges
                 fp_UpdateAppVersion(26)
             End If
 
-            ' Version 1.3.0.35 - Bug 1639 - report base table name fix
+            ' Version 1.3.0.35 - report base table name fix
             If ll_CurrentMinorVer < 35 Then
                 ls_sql = "UPDATE report SET base_table_name = 'time_expense' WHERE report_id = '00000024-0000-0000-0000-000000000000';"
                 mdlData.gf_ExecuteQuery(HttpContext.Current.Session("cnGlobal"), ls_sql)
                 fp_UpdateAppVersion(35)
             End If
 
-            ' Version 1.3.0.36 - Bug 2427   -EIP - New concrete inspection report
+            ' Version 1.3.0.36 - EIP - New concrete inspection report
             If ll_CurrentMinorVer < 36 Then
                 ls_sql = "ALTER TABLE report_filters ADD mreports_param13 nvarchar(100) NULL;"
                 mdlData.gf_ExecuteQuery(HttpContext.Current.Session("cnGlobal"), ls_sql)
                 fp_UpdateAppVersion(36)
             End If
-            'Version 1.3.0.48 - Bug 3823 Users, Security & Monitoring - Logins error (13403):Unable to complete logins successfully in your firm.
+            'Version 1.3.0.48 - Users, Security & Monitoring - Logins error (13403):Unable to complete logins successfully in your firm.
             If ll_CurrentMinorVer < 48 Then
                 ' For every user and report pair without a report_filters row, inserts one with a
                 ' new id. TEMPUSER and TEMPREPORT are ordinary tables, so any left by an
@@ -282,7 +280,7 @@ Public Class DeployDatabaseChanges
                 fp_UpdateAppVersion(49)
             End If
 
-            'REQ-90  Refactor "Edit Draft" mode to use Kendo Grid
+            'Refactor "Edit Draft" mode to use Kendo Grid
             If ll_CurrentMinorVer < 55 Then
                 ' CREATE PROCEDURE throws if the procedure already exists, which stops all later
                 ' blocks. The procedure numbers @Query's rows by @sortBy and returns rowNumber >=
@@ -297,9 +295,8 @@ Public Class DeployDatabaseChanges
                 fp_UpdateAppVersion(55)
             End If
 
-            ' Version 1.3.0.56 - Bug 2770 - UI - DataGrid (Not Kendo) needed for Reports
+            ' Version 1.3.0.56 - UI - DataGrid (Not Kendo) needed for Reports
             If ll_CurrentMinorVer < 56 Then
-                ' Bug 3719 - Remove reports
                 ' Delete faulty Reports
                 ls_sql = "DELETE FROM report where flag_system=1 AND ISNULL(IsCustom,0) NOT IN (1, 3);"
                 mdlData.gf_ExecuteQuery(HttpContext.Current.Session("cnGlobal"), ls_sql)
@@ -307,7 +304,7 @@ Public Class DeployDatabaseChanges
                 ' Update base tables
                 LoadMasterDBSettings("report")
 
-                ' Bug-2823 Create Firm Monthly Invoice & WIP reports
+                ' Create Firm Monthly Invoice & WIP reports
                 ExecuteReportSQLAfterUpdate()
 
                 fp_UpdateAppVersion(56)

@@ -15,7 +15,6 @@ Public Class DrawingSearch
 	Dim bRequestFromReport As Boolean
     Protected Sub Page_Load(ByVal sender As Object, ByVal e As System.EventArgs) Handles Me.Load
 
-        '' Zendesk Ticket#455
         If Session("ID") <> Session.SessionID Then
             Me.MaintainScrollPositionOnPostBack = False
             gp_DisplaySessionTimeOutMessage()

@@ -507,7 +507,6 @@ Partial Public Class EventDetails
 
         DDProjectID.SelectedValue = tbldetails.Rows(0)("project_id").ToString
         ddProjectName.SelectedValue = tbldetails.Rows(0)("project_id").ToString
-        'Jira 2392
         tblEventDetails = tbldetails
 
         Dim dr() As DataRow = CType(DDType.DataSource, DataTable).Select("event_type_id = '" & tbldetails.Rows(0)("event_type_id").ToString & "'")
@@ -522,7 +521,6 @@ Partial Public Class EventDetails
             End If
         End If
 
-        'jira 2420
         If tbldetails.Rows(0)("rfi_id") IsNot DBNull.Value AndAlso CType(tbldetails.Rows(0)("rfi_id"), Guid) <> Guid.Empty Then
             lnkViewSubmittal.Style.Add("display", "block")
             lnkViewSubmittal.Text = "View RFI"
@@ -764,7 +762,6 @@ Partial Public Class EventDetails
                 End If
 
                 Dim lds_Event_Id As Int16
-                'JIRA 2559
                 lds_Event_Id = CInt(strCount) + 1
 
 
@@ -783,7 +780,7 @@ Partial Public Class EventDetails
 
                 .EventDescription = If((If(Me.txtDescription.Text, "")).Length > 1000, Me.txtDescription.Text.Substring(0, 1000), Me.txtDescription.Text)
 
-                'JIRA #1332 - New Event window - Type is not updated
+                'New Event window - Type is not updated
                 .EventType = Me.DDType.SelectedItem.Text
 
                 '2665
@@ -829,11 +826,10 @@ Partial Public Class EventDetails
                 .ProjectNumber = DDProjectID.SelectedItem.Text
                 .IsEventRepeating = False
                 If DDType.SelectedValue & "" <> "" Then .Event_Type_ID = Guid.Parse(DDType.SelectedValue)
-                'Rev 7-10-2013 AOI-533, AOI-546 Setting to the get the current time for create date and modify date
+                'Rev 7-10-2013 Setting to the get the current time for create date and modify date
                 .create_date = DateTime.Now
                 .modify_date = DateTime.Now
 
-                'Rev 10-24-2013 AOI-1242
                 .clc_flag_outlook = If(chkOutlook.Checked = True, 1, 0)
 
                 'Rev 10-1-2013
@@ -869,7 +865,7 @@ Partial Public Class EventDetails
                 lobj_EventAttendee1.clc_user_name_Attendee = gf_ExecuteQueryScalar("SELECT Contact_Name FROM Contact WHERE Contact_ID='" & Request.QueryString("ContactAttendee").Replace("'", "''") & "'", Session("cnGlobal")) & ""
                 lobj_EventAttendee1.Insert_AssignProjectContactstoAsAttendee("")
             End If
-            'Add the Event_id to the event list - JIRA 2116
+            'Add the Event_id to the event list
             If Session("EventListIDs") & "" <> "" Then
                 Session("EventListIDs") += "|." & ViewState("sEventID").ToString()
             Else
@@ -927,7 +923,7 @@ Partial Public Class EventDetails
 
                 .ProjectName = ddProjectName.SelectedItem.Text
                 .ProjectNumber = DDProjectID.SelectedItem.Text
-                'Rev 7-10-2013 AOI-533, AOI-546 Setting the modify date to the current time
+                'Rev 7-10-2013 Setting the modify date to the current time
                 .modify_date = DateTime.Now
 
 
@@ -946,17 +942,15 @@ Partial Public Class EventDetails
                     .IsUpdateWholeEventSeries = False
                 End If
 
-                'Rev 10-24-2013 AOI-1242
                 .clc_flag_outlook = If(chkOutlook.Checked = True, 1, 0)
 
                 .SaveRecord(ViewState("sEventID").ToString(), Request.Params("pSelectedDate"))
 
                 hdnSavedEvent_id.Value = ViewState("sEventID").ToString()
 
-                'Rev 10-24-2013 AOI-1242
                 Call chkOutlook_CheckedChanged(Nothing, Nothing)
 
-                'Rev 1-29-14 AOI-3053 force update
+                'Rev 1-29-14 force update
                 Call gf_ExecuteQuery(clsEvents.Connection(), "UPDATE event SET clc_flag_outlook = " & .clc_flag_outlook & " WHERE event_recurrence_id in (select event_recurrence_id from event where event_id=" & ViewState("sEventID").ToString() & ")")
 
                 Call fp_SetSlipAttribute()
@@ -1072,7 +1066,7 @@ Partial Public Class EventDetails
             End While
 
             rspTemp.Close()
-            'Revision 7-11-07 TimeLok 8.9.1.9.0.0 Bug #1885 Read not thrown properly
+            'Revision 7-11-07 TimeLok 8.9.1.9.0.0 Read not thrown properly
             If llong Then
                 'Add events' data to the table
                 strSQL = "Select Events.*," & _
@@ -1110,7 +1104,7 @@ Partial Public Class EventDetails
 
             End If
 
-            'Rev 7-10-07 TimeLok 8.9.1.9.0.2 Bug #1885 Read was not thrown correctly
+            'Rev 7-10-07 TimeLok 8.9.1.9.0.2 Read was not thrown correctly
             rspEvents = New DataSet()
             rspEvents.Tables.Add(tblEvents)
 
@@ -1534,7 +1528,7 @@ Partial Public Class EventDetails
             lnkAssignDoc.Enabled = True
 
             If (lnkAssignDoc.Attributes.Count = 0) OrElse (lnkAssignDoc.Attributes("OnClick") Is Nothing) Then
-                'Rev 11-19-2013 Dot_Match_All - RAD_TEAM_LOGO - JIRA AOI-95
+                'Rev 11-19-2013 Dot_Match_All - RAD_TEAM_LOGO
                 If TimeLockRegLic.gs_ProdFlavorFullName.ToUpper() <> "BASIC" Then
                     'Logic will open the Document window based on value of the  click event 
                     lnkAssignDoc.Attributes.Add("onclick", "fpRedirect('../Search/DocumentsSearch.aspx?Page=Calendar&LogPage=Events&AssignDocument=y&LogID=" & ff_ScriptUrlParam(Request.Params("pEventID")) & "&PName=EventDetails.aspx&requestFrom=../cal/CalendarDetailView.aspx&headerPage=SelectedTab=EventDetails&pEventID=" & ff_ScriptUrlParam(Request.Params("pEventID")) & "~Page=Calendar'); return false;")
@@ -1543,7 +1537,7 @@ Partial Public Class EventDetails
 
         End If
         'AOCulture date handling
-        If pFinalCall Then AOCulture.gf_ApplyFormat(AOCulture.Format.AODate, txtDate) 'Jira tasks #352 Applying the current culture to the date fields
+        If pFinalCall Then AOCulture.gf_ApplyFormat(AOCulture.Format.AODate, txtDate) 'Applying the current culture to the date fields
 
         LnkAssignTeam.Enabled = lb_assigncontactenable
         LnkAssignProjectContact.Enabled = lb_assigncontactenable
@@ -1637,7 +1631,7 @@ Partial Public Class EventDetails
                 Status = "Achieved"
             End If
         Else
-            Status = "Pending"              'jira 2690
+            Status = "Pending"
         End If
 
         If DDType.SelectedItem.Text <> "Appointment" Then
@@ -1752,7 +1746,7 @@ Partial Public Class EventDetails
     End Sub
 
 
-    'Revision 10-15-2013 AOI-1242 Exchange Sync
+    'Revision 10-15-2013 Exchange Sync
     Private Sub btnDeleteTeam_Click(sender As Object, e As ImageClickEventArgs) Handles btnDeleteAttendeeTeam.Click
         Dim ls_SQL As String
         If ViewState("sEventID").ToString() = "" Then Exit Sub
@@ -1797,7 +1791,7 @@ Partial Public Class EventDetails
             If (e.Item.Cells(7).Text & "").ToUpper() = "EMAIL" Then
                 'Redirect to the  Email_info page
                 'Added Cal/CalendarDetailView.aspx to fix blank windows pops up after navigating 
-                '-JIRA2148 Added proper header to get added to the repeating events.
+                'Added proper header to get added to the repeating events.
                 CType(e.Item.FindControl("lnkEditDoc"), Image).Attributes.Add("onclick", "window.open('../DocumentManagement/EmailInfo.aspx?Id=" & fs_id & "&Page=Calendar&requestFrom=../cal/CalendarDetailView.aspx&headerPage=SelectedTab=EventDetails&pEventID=" & ff_ScriptUrlParam(Request.Params("pEventID")) & "~Page=Calendar&EventID=" & ff_ScriptUrlParam(Request.Params("pEventID")) & "&cancel=EventDetails','EmailInfo','toolbar=no,menubar=no,scrollbars=no,statusbar=no,resizable:no,height=640,width=920,left=80,top=109.5');")
             Else
                 'Redirect to the folder manager
@@ -1806,7 +1800,6 @@ Partial Public Class EventDetails
         End If
     End Sub
 
-    'Rev 10-24-2013 AOI-1242
     Protected Sub chkOutlook_CheckedChanged(sender As Object, e As EventArgs) Handles chkOutlook.CheckedChanged
         Try
             pref_User_functions.gf_AddUpdateUserSyncOptions(New Guid(Session("gs_user_id").ToString()), Me.ViewState("sEventID").ToString(), UserSync.[event], CByte(If(Me.chkOutlook.Checked = True, 1, 0)))

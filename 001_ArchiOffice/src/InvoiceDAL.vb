@@ -805,7 +805,7 @@ Public Class InvoiceDAL
     ''' returns False. After the delete it returns True.
     ''' </summary>
     Public Shared Function gf_DeleteInvoice(ByVal pInvID As String, ByVal pProjID As String)
-        'BUG #1420 - Check to see whether any payments have been applied against this invoice.
+        'Check to see whether any payments have been applied against this invoice.
         '            If so, return and give a warning.
         Dim safeInvID As String = If(pInvID, "").Replace("'", "''")
         ' Three checks run in order, and each later one runs only while the count so far is 0.
@@ -833,7 +833,7 @@ Public Class InvoiceDAL
         If result > 0 Then
             _return = 1
         Else
-            'BUG #1420 - No payments applied. But ensure er remove any credits that have been applied against this invoice.
+            'No payments applied. But ensure er remove any credits that have been applied against this invoice.
             'so clear anything in transaction_item.invoice_id_on that is pointing to this invoice 
             strSql = "UPDATE transaction_items SET invoice_id_on = NULL WHERE invoice_id_on = '" & safeInvID & "'"
             mdlData.gf_ExecuteQuery(HttpContext.Current.Session("cnGlobal"), strSql)
@@ -843,7 +843,6 @@ Public Class InvoiceDAL
             Alert.Show("Payments have been applied against this invoice." & vbCr & "You must first delete the payments before this invoice can be deleted.")
             Return False
         End If
-        'End BUG #1420
 
         Invoice.deleteAnyInvoice(pInvID, pProjID, HttpContext.Current.Session("gs_ol_client").ToString, False)
         Return True

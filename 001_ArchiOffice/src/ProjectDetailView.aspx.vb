@@ -36,15 +36,15 @@ Partial Public Class ProjectDetails
             If Request.QueryString("cancel") IsNot Nothing AndAlso Request.QueryString("cancel") <> "" Then
                 If Request.QueryString("cancel") = "detailstab" Then
 
-                    ScriptManager.RegisterStartupScript(Me, Me.GetType(), "tab", "show_Page('ProjectDetails.aspx','detailstab')", True) 'TFS #48
+                    ScriptManager.RegisterStartupScript(Me, Me.GetType(), "tab", "show_Page('ProjectDetails.aspx','detailstab')", True)
 
                 ElseIf Request.QueryString("cancel") = "generalTab" Then
 
-                    ScriptManager.RegisterStartupScript(Me, Me.GetType(), "tab", "show_Page('ProjectGeneral.aspx','generalTab')", True) 'TFS #48
+                    ScriptManager.RegisterStartupScript(Me, Me.GetType(), "tab", "show_Page('ProjectGeneral.aspx','generalTab')", True)
 
                 ElseIf Request.QueryString("cancel") = "documentsTab" Then
 
-                    ScriptManager.RegisterStartupScript(Me, Me.GetType(), "tab", "show_Page('ProjectDocuments.aspx','documentsTab')", True) 'TFS #48
+                    ScriptManager.RegisterStartupScript(Me, Me.GetType(), "tab", "show_Page('ProjectDocuments.aspx','documentsTab')", True)
 
                 ElseIf Request.QueryString("cancel").Contains("logsTab") Then
                     If Request.QueryString("cancel").Contains("^^") Then
@@ -55,11 +55,11 @@ Partial Public Class ProjectDetails
 
                 ElseIf Request.QueryString("cancel") = "eventsTab" Then
 
-                    ScriptManager.RegisterStartupScript(Me, Me.GetType(), "tab", "show_Page('ProjectEvents.aspx','eventsTab')", True) 'TFS #48
+                    ScriptManager.RegisterStartupScript(Me, Me.GetType(), "tab", "show_Page('ProjectEvents.aspx','eventsTab')", True)
 
                 ElseIf Request.QueryString("cancel").Contains("slipstab") Then
 
-                    ScriptManager.RegisterStartupScript(Me, Me.GetType(), "tab", "show_Page('ProjectSlips.aspx','slipstab')", True) 'TFS #48
+                    ScriptManager.RegisterStartupScript(Me, Me.GetType(), "tab", "show_Page('ProjectSlips.aspx','slipstab')", True)
 
                 ElseIf Request.QueryString("cancel").Contains("checklistsTab") Then
                     ScriptManager.RegisterStartupScript(Me, Me.GetType(), "tab", "show_Page('ProjectCheckLists.aspx','checklistsTab')", True)
@@ -230,7 +230,7 @@ Partial Public Class ProjectDetails
             ScriptManager.RegisterStartupScript(Me, Me.GetType(), "msg", "AlertProjectNotDelete();", True)
 
         Else
-            ' Change Saved View for Project load with MyList TFS#92
+            ' Change Saved View for Project load with MyList
             AOCulture.gf_SaveUserPageView(Me, Security.SecModules.Projects, "MyList", "")
 
             Dim strSql As String

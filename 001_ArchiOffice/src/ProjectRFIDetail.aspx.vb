@@ -158,7 +158,6 @@ Public Class ProjectRFIDetail
 
 		End Try
         : AOCulture.gf_AddDateFormatInfo(Me)
-        'BugID#26976 - Error Message after Save
     End Sub
     '---------------------------------------------------------------------------------------
     Private Sub downLoadFile()

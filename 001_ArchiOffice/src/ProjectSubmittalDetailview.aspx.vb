@@ -180,9 +180,9 @@ Partial Public Class ProjectSubmittalDetailview
 
     Sub fp_VaidateEditSecurity()
         Try
-            'only disable fields with view security rights :AOWEB-2216
+            'only disable fields with view security rights
             If Session("Submittal")(9) = "0" And (Session("ActionMode") Is Nothing Or Session("ActionMode") = "") Then 'view sec only
-                hdndisablelink.Value = "true" '----to hide the assign links based on edit rights ARONE-44
+                hdndisablelink.Value = "true" '----to hide the assign links based on edit rights
                 lnkbtnAssignDoc.Enabled = False
                 lnkbtnassignproject.Enabled = False
                 txtCreatedDate.Enabled = False
@@ -219,7 +219,7 @@ Partial Public Class ProjectSubmittalDetailview
         Dim sPath As String
         Try
             sPath = hdnStoreDocPath.Value
-            Document.gf_DownloadFile(Me, sPath, "") ''''WW-2622 downloading only the image in IE(in firefox it is working fine)
+            Document.gf_DownloadFile(Me, sPath, "") ''''downloading only the image in IE(in firefox it is working fine)
 
         Catch ex As Exception
 
@@ -725,7 +725,7 @@ Partial Public Class ProjectSubmittalDetailview
             End With
 
 
-            'SAVE CONTACT ASSOCIATIONS, if necessary TFS-88
+            'SAVE CONTACT ASSOCIATIONS, if necessary
             With submittalcontact
                 .submittal_contact_id = Guid.NewGuid
                 .submittal_id = submittals.submittal_id

@@ -468,7 +468,7 @@ Public Class ProjectTransaction
 
             End If
 
-            'JIRA 5081 : Simplify ContactType in invoice module and create report
+            'Simplify ContactType in invoice module and create report
             'we don't show billtype year anymore so we always send false
             LinvNo = Invoice.gf_GenerateInvoice(Session("Pid").ToString, Me, gf_ConvertToSystemDate(hdninvoicedate.Value), beginBillingDate, endBillingDate, False, True, CBool(hdnPermitted.Value), hdnCustInvNo.Value)
             If LinvNo = "4" Then

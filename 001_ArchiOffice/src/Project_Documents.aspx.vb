@@ -669,9 +669,7 @@ Public Class Project_Documents
             Dim elemID As String
             elemID = "ProjectDocumentListSortOrder" + "|" + Session("gs_user_Id").ToString
             allHdrSortStyle = allHdrSortStyle & "|" & Me.ViewState("OrderBy")
-            ' AO-13765  Doesn´t saved when performing in inverse mode Start
             gf_WriteSettings("", elemID, allHdrSortStyle)
-            ' AO-13765  Doesn´t saved when performing in inverse mode End
             If chkShowAll.Checked Then
                 fp_FillGrid()
             Else
@@ -2444,9 +2442,7 @@ Public Class Project_Documents
         Dim elemValue As String
         elemID = "PROJECT_DOCUMENTS_" & grid.ID & "_" & Session("gs_user_Id")
         elemValue = ddrowsel.SelectedItem.Text
-        ' AO-13765  Doesn´t saved when performing in inverse mode Start
         gf_WriteSettings("", elemID, elemValue)
-        ' AO-13765  Doesn´t saved when performing in inverse mode End
 
         If chkShowAll.Checked Then
             fp_FillGrid()
@@ -2481,7 +2477,7 @@ Public Class Project_Documents
             Dim olddocPath As String = hdnStoreDocPath.Value
             hdnNodePath.Value = hdnNodePath.Value.Replace("\", "")
             hdnNodePath.Value = hdnNodePath.Value.Replace("*|*", "\")
-            hdnNodePath.Value = Server.UrlDecode(hdnNodePath.Value)  'AO-12743 handles selected folders with special characters
+            hdnNodePath.Value = Server.UrlDecode(hdnNodePath.Value)  'handles selected folders with special characters
             Dim retstring() As String
             retstring = taSelecedRowsinfo.Value.ToString.Split("^")
             Dim parentid As String = fp_parentId(hdnNodePath.Value)
@@ -2714,7 +2710,7 @@ Public Class Project_Documents
         Return fileFull.StartsWith(baseFull, StringComparison.OrdinalIgnoreCase)
     End Function
     Private Sub fp_setGridtotalRecords(ByVal totalrec As Single)
-        Try       ' AO-13765  Doesn´t saved when performing in inverse mode Start
+        Try
             fp_getGridSortOrder()
             ScriptManager.RegisterStartupScript(Me, Me.GetType(), "Tot", "gf_SetGridTotalRecords('grid', " & totalrec & ", 15)", True)
         Catch ex As Exception

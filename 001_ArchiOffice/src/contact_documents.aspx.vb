@@ -49,7 +49,6 @@ Public Class contact_documents
         End If
 
 
-        'TKT-4292
         If Not DDproj Is Nothing Then
             For Each item As ListItem In DDproj.Items
                 item.Attributes.Add("Title", item.Text)
@@ -279,9 +278,8 @@ Public Class contact_documents
     Private Sub cmdDeletedocumentboth_Click(ByVal sender As Object, ByVal e As System.EventArgs) Handles cmdDeletedocumentboth.Click
         Dim l_objContact As New Contact
         Me.pnlactionstrip.Enabled = True
-        l_objContact.DeletedocumentDetail(Guid.Parse(Me.ViewState("doc_id")))     'TKT-2848
+        l_objContact.DeletedocumentDetail(Guid.Parse(Me.ViewState("doc_id")))
         Me.PanelDeletedocumentAlert.Visible = False
-        'TKT-2222 
         fp_GetContactDocuments()
     End Sub
 
@@ -292,9 +290,8 @@ Public Class contact_documents
     Private Sub cmdPnlDeletedocumentlink_Click(ByVal sender As Object, ByVal e As System.EventArgs) Handles cmdPnlDeletedocumentlink.Click
         Dim l_objContact As New Contact
         Me.pnlactionstrip.Enabled = True
-        l_objContact.DeletedocumentDetail(Guid.Parse(Me.ViewState("doc_id")))     'TKT-2848
+        l_objContact.DeletedocumentDetail(Guid.Parse(Me.ViewState("doc_id")))
         Me.PanelDeletedocumentAlert.Visible = False
-        'TKT-2222
         fp_GetContactDocuments()
     End Sub
 
@@ -344,7 +341,7 @@ Public Class contact_documents
                 e.Item.Cells(_iSort).ToolTip = toolTipText
             End If
         Next _iSort
-        If Not (e.Item.ItemType = ListItemType.Footer Or e.Item.ItemType = ListItemType.Header) Then ' TKT-2016
+        If Not (e.Item.ItemType = ListItemType.Footer Or e.Item.ItemType = ListItemType.Header) Then
             If Session("SecContact")(5).ToString <> "1" Then
                 CType(e.Item.FindControl("cmd_deleteDoc"), ImageButton).Attributes.Add("onclick", "javascript: ShowSecurityMessage('Delete','Documents'); return false;")
             End If

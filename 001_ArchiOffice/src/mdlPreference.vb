@@ -305,7 +305,7 @@ Module mdlPreference
 
         If Not ltblDeleteEvents Is Nothing AndAlso ltblDeleteEvents.Rows.Count > 0 Then
             For Each ldr_event In ltblDeleteEvents.Rows
-                rowmatch = ctblevents.Select("event_id =" & ldr_event("event_id")) 'added at 24 feb 2016 SFTO-1929
+                rowmatch = ctblevents.Select("event_id =" & ldr_event("event_id")) 'added at 24 feb 2016
                 If Not rowmatch Is Nothing AndAlso rowmatch.Length > 0 Then
                     lrow_sync_deleted_items = dt_sync_deleted_items.NewRow
                     lrow_sync_deleted_items("sync_deleted_item_id") = Guid.NewGuid

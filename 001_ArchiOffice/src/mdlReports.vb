@@ -141,9 +141,7 @@ Public Module mdlReports
             End If
         End If
         ReportURL = ReportURL & "&ReportCenterConfigInfo=" & ReportContent
-        'adding bug 95361
         gf_WriteSettings("", "CLIENTDATE", System.Web.HttpContext.Current.Session("ClientDate").Date)
-        'end of adding bug 95361
         Return ReportURL
     End Function
 

@@ -181,7 +181,6 @@ Partial Public Class ProjectGeneral
             Dim strUserInitials As String
             Dim projectmisc As New project_misc
             strProjID = Session("pid").ToString
-            ''CAR 701 27-OCT-2009
             If ViewState("projectmiscid") = Nothing Then
                 projectmisc.project_misc_id = Guid.NewGuid
                 projectmisc.Insert_project_misc()
@@ -278,7 +277,7 @@ Partial Public Class ProjectGeneral
             Dim objEvent As New clsEvents
             objEvent.DeleteEntry(e.Item.Cells(4).Text)
             fb_bindGridMilestone()
-            fp_fillDropDownPrefMilestones() 'CAR 933 07-OCT-2009
+            fp_fillDropDownPrefMilestones()
             If gridInfoprjMilestone.PageCount = 1 Then
                 gridInfoprjMilestone.CurrentPageIndex = 0
                 fb_bindGridMilestone()
