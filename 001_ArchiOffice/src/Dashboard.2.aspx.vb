@@ -118,10 +118,10 @@ Partial Public Class Dashboard
         End If
 
         If Not Page.IsPostBack Then
-            '(AO-3803): For handling notification linking from dashboard. if mode changed from Basic to Pro, then no need for report center to launch.
+            'For handling notification linking from dashboard. if mode changed from Basic to Pro, then no need for report center to launch.
             gp_LaunchReportCenterApplication(False)
 
-            'AO-3629: Dashboard should honor a manual change to the users short date format.
+            'Dashboard should honor a manual change to the users short date format.
             AOCulture.gf_AddDateFormatAndCurrencyInfo(Me)
             HttpContext.Current.Session("DetailPage") = Security.SecModules.System.ToString
             ' Must be set before fp_SetSecurityForCharts, which indexes this value. That method
@@ -152,7 +152,7 @@ Partial Public Class Dashboard
                     ls_Key = ""
                     lTimeZoneID = "UsersForUpdatePatchNotification"
                     ls_UsersForUpdatePatchNotification = gf_GetSettings(ls_Key, lTimeZoneID, "", "String")
-                    'AO-4431 Single patch notes are not showing.
+                    'Single patch notes are not showing.
                     If ls_UsersForUpdatePatchNotification.Trim <> "" Then
                         ' Entries in the stored list are separated by Chr(254). Wrapping the whole
                         ' list in quotes and turning each separator into "','" quotes every entry,
@@ -180,12 +180,12 @@ Partial Public Class Dashboard
                                     ' exists in session. Otherwise the label shows whatever
                                     ' PatchUpdateMessage already holds.
                                     If Session.Item("PatchUpdateMessage") IsNot Nothing OrElse Session.Item("PathMessageSelectd") IsNot Nothing Then
-                                        Session.Item("PatchUpdateMessage") = gp_GetUpdates(True) 'AO-4064 Added boolean for include double patch.
+                                        Session.Item("PatchUpdateMessage") = gp_GetUpdates(True) 'Added boolean for include double patch.
                                         Session.Item("PathMessageSelectd") = "1"
                                     End If
                                     lblMainMessage.Text = Session.Item("PatchUpdateMessage")
                                     ' The box is shown only for a non-empty message.
-                                    If lblMainMessage.Text <> "" Then 'AO-4094 Blank box appears on dashboard for .eom user
+                                    If lblMainMessage.Text <> "" Then 'Blank box appears on dashboard for .eom user
                                         info.Visible = True
                                         lblMainMessage.Visible = True
                                     End If
@@ -196,11 +196,11 @@ Partial Public Class Dashboard
                             End If
                         Else
                             If Session.Item("PatchUpdateMessage") IsNot Nothing OrElse Session.Item("PathMessageSelectd") IsNot Nothing Then
-                                Session.Item("PatchUpdateMessage") = gp_GetUpdates(True) 'AO-4064 Added boolean for include double patch.
+                                Session.Item("PatchUpdateMessage") = gp_GetUpdates(True) 'Added boolean for include double patch.
                                 Session.Item("PathMessageSelectd") = "1"
                             End If
                             lblMainMessage.Text = Session.Item("PatchUpdateMessage")
-                            If lblMainMessage.Text <> "" Then 'AO-4094 Blank box appears on dashboard for .eom user
+                            If lblMainMessage.Text <> "" Then 'Blank box appears on dashboard for .eom user
                                 info.Visible = True
                                 lblMainMessage.Visible = True
                             End If
@@ -249,8 +249,6 @@ Partial Public Class Dashboard
                 chkPayments.Enabled = False
             End If
         End If
-        '(AO-18372)
-        'AO-18848
         If Not Session("SecDashBoard")(1) Is Nothing Then
             If Session("SecDashBoard")(1) <> "1" Then
                 ' Returning false cancels the click, so the box cannot be toggled and the
@@ -282,7 +280,6 @@ Partial Public Class Dashboard
                 fp_GetProjectsPerformanceAccured(lf_GetSortOrder("gridProjectPerformanceAccured", "iProfitCash"))
             End If
         End If
-        'AO-18848
     End Function
     Public Function fp_ReadNews()
 

@@ -7,7 +7,7 @@ Imports System.Web.UI.WebControls
 Partial Public Class TEDetail
     Inherits System.Web.UI.Page
 
-    '' The following lines of code are used for the Require Approval Process as per ARC-4909 and ARC-6429
+    '' The following lines of code are used for the Require Approval Process
     Protected Sub chkrequireApproval_CheckedChanged(sender As Object, e As EventArgs) Handles chkrequireApproval.CheckedChanged
         Try
             ''Checking the event Source it Should be checkbox changed only for keep the code works only if chckbox is checked or unchecked
@@ -33,7 +33,7 @@ Partial Public Class TEDetail
                 If Security.gf_GetOneSecurity(Security.SecModules.TimeExpense, "mark_approved") = False Then
                     Exit Sub
                 End If
-                If chkrequireApproval.Checked = True AndAlso _timeexpenseObj.charge_status_id <> "-1" Then 'ARC-6429
+                If chkrequireApproval.Checked = True AndAlso _timeexpenseObj.charge_status_id <> "-1" Then
                     fp_CreateUpdate_TimeExpense(True)
                 Else
                     ''In case require Approval is disbaled including the tota control statement
@@ -88,7 +88,6 @@ Partial Public Class TEDetail
     ''' </summary>
     ''' <remarks>
     ''' Modifications        : Global variable _timeexpenseObj,_slipinselectdindexchanged have been used and used for marking a flag for cahnge checkbox require apporval flase;In case of selecetd index go atlast of slip which is already Billed 
-    ''' Issue Id             : ARC-6429 && ARC-4909
     ''' </remarks>
     Protected Sub gridDetails_SelectedIndexChanged(sender As Object, e As EventArgs) Handles gridDetails.SelectedIndexChanged
         _slipID = gridDetails.SelectedDataKey.Value.ToString
@@ -305,7 +304,6 @@ Partial Public Class TEDetail
     ''' </summary>
     ''' <remarks>
     ''' Modifications        : Defined the code lines to open the documents within the browser
-    ''' Issue Id             : ARC-6429 && ARC-4909
     ''' </remarks>
     Protected Sub lnkrcpt_Click(ByVal sender As Object, ByVal e As System.EventArgs) Handles lnkrcpt.Click
         Try

@@ -86,7 +86,7 @@ Partial Public Class TEFilter
             sSql = "select isnull(invoice_amount,0) from invoice where invoice_id = '" & kInvoiceId & "'"
             dblInvoice = gf_ExecuteQueryScalar(sSql, Session("cnGlobal"))
 
-            'updated default billrate Task# 20160107162303
+            'updated default billrate
             sSql = "update time_expense set hours = '" & kDraftHold & "' " & " where time_expense_id = '" & strTimeExpenseId & "'"
             gf_ExecuteQuery(System.Web.HttpContext.Current.Session("cnGlobal"), sSql)
 
@@ -95,7 +95,6 @@ Partial Public Class TEFilter
                    " where time_expense_id = '" & strTimeExpenseId & "'"
             gf_ExecuteQuery(System.Web.HttpContext.Current.Session("cnGlobal"), sSql)
 
-            '' Task#20151106163149: Date 11/16/2015
             '' Calculating total_with_tax, Non_billable total_with_tax should be = total
             sSql = "update time_expense set total_with_tax = CASE UPPER(ISNULL(tax_method,'NO_TAX')) WHEN 'NO_TAX' THEN total " & _
             "WHEN 'TWO_RATES' THEN (total * tax2) + (total * tax1)  + total else (total * tax1) + total END " & _
@@ -182,14 +181,13 @@ Partial Public Class TEFilter
                 End If
             End If
 
-            'updated default billrate Task# 20160107162303
-            ' #20160205165536 Changed Slip Amout Calculations for non billable slips
+            'updated default billrate
+            ' Changed Slip Amout Calculations for non billable slips
 
             sSql = "update time_expense set total = CASE rate_type_id WHEN 1 THEN bill_rate * hours WHEN 2 THEN bill_rate END " & _
                    " where time_expense_id = '" & Convert.ToString(objInvoiceDetailsBill.time_expense_id) & "'"
             gf_ExecuteQuery(System.Web.HttpContext.Current.Session("cnGlobal"), sSql)
 
-            '' Task#20151106163149: Date 11/16/2015
             '' Calculating total_with_tax, Non_billable total_with_tax should be = total
             sSql = "update time_expense set total_with_tax = CASE UPPER(ISNULL(tax_method,'NO_TAX')) WHEN 'NO_TAX' THEN total " & _
             "WHEN 'TWO_RATES' THEN (total * tax2) + (total * tax1)  + total else (total * tax1) + total END " & _
@@ -355,7 +353,6 @@ Partial Public Class TEFilter
                 End If
             End If
 
-            '' #20160303162941: Date 03/10/2016
             '' Creating tax1 & Tax2 amount  and calculating invoice amount
             If intSplitType = 0 Then
                 strTimeExpenseId = arrParams(0)
@@ -510,7 +507,6 @@ Partial Public Class TEFilter
 
                     '----------------
                     If intChargeStatusID = 1 Then
-                        ' code changed task # 20131010134604 - 7-24-2014
                         ' Want to sure to deduct adjustment on fees from slips.  Change in code don many times so deduct all ways on slip amount - now deducting also
                         sSql = "select isnull(adjustment_type,0) as adjustment_type , isnull(adjustment_amount,0) as adjustment_amount , isnull(adjustment_by,-1) as adjustment_by from invoice_options  where invoice_id = '" & kInvoiceId & "'"
                         dt = gf_GetDataTable2(Session("cnGlobal"), sSql)

@@ -341,7 +341,6 @@ Partial Public Class Time1
 
 
     Private Function fp_GetWeekStartDate(ByVal pDate As Date, Optional ByVal pStartOfWeek As Microsoft.VisualBasic.FirstDayOfWeek = Microsoft.VisualBasic.FirstDayOfWeek.Sunday) As Date
-        'Modified on 9/2/09  to fix SD#1621 
         Dim ldt_weekstart As Date
         ' DatePart("w") gives 1 to 7 counted from pStartOfWeek, so this steps back to the first
         ' day of the week. DateSerial rolls a day of 0 or less into the previous month. Example:
