@@ -1,7 +1,7 @@
 ''' <summary>
-''' Issue 28: pictures uploaded on the contact, document and user pages are served by the site, and
-''' a contact's projects tab adds the project picked in both its lists. Issue 39: the contact's
-''' name, events and pictures, and the lists' counts, as the pages' script posts them.
+''' Pictures uploaded on the contact, document and user pages are served by the site, and a
+''' contact's projects tab adds the project picked in both its lists; the contact's name, events
+''' and pictures, and the lists' counts, as the pages' script posts them.
 ''' </summary>
 Public Class ContactTests
 

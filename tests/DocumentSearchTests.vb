@@ -1,5 +1,5 @@
 ''' <summary>
-''' Issue 14: the document, checklist-task, note, drawing and submittal searches hand their
+''' The document, checklist-task, note, drawing and submittal searches hand their
 ''' results to the list pages (new, extend, reduce, no match) with links to the detail pages, the
 ''' RFI list finds, a document is made from a template for a contact, a stored email shows and
 ''' hands out its attachment, and the AJAX handler answers autocomplete lookups.

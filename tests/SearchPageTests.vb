@@ -1,8 +1,8 @@
 ''' <summary>
-''' Issue 25: the pages the code opens that the first commit lacked (the project, contact and RFI
+''' The pages the code opens that the first commit lacked (the project, contact and RFI
 ''' searches, a user's default home screens, the admin folder browser), the report centre's
-''' Search, the project list's My list and the redirects to it; issue 28 item 7: the contact
-''' list's Find, Refind and Print. Projects, contacts and RFIs are test data put in the database.
+''' Search, the project list's My list and the redirects to it; the contact list's Find, Refind
+''' and Print. Projects, contacts and RFIs are test data put in the database.
 ''' </summary>
 Public Class SearchPageTests
 
