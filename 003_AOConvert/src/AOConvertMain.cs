@@ -3003,7 +3003,7 @@ namespace AOConvert
                     fp_ByPassError(cnDestination, "IF EXISTS (SELECT name from sys.indexes WHERE name = N'EV_ProjID') DROP INDEX EV_ProjID ON Event.project_id; CREATE NONCLUSTERED INDEX EV_ProjID ON Event(project_id);");
                     fp_UpdateAppVersion(86);
                 }
-                if (_MinorVer < 89) // SC-253
+                if (_MinorVer < 89)
                 {
                     _dcmd.CommandText = "UPDATE security_privilege SET name = 'Access Billing Tab / Quick View' WHERE name = 'Access General Tab / Quick View';";
                     _dcmd.ExecuteNonQuery();
