@@ -87,16 +87,16 @@ Partial Public Class AOAjax
             ' Ensure that nothing is generated in case function is invoked unexpectedly (EmailID should always have a value)
             If pEmailID Is Nothing Then
                 ls_Sql &= " AND 1=2 "
-            ElseIf CStr(pEmailID) = "" Then
+            ElseIf pEmailID = "" Then
                 ls_Sql &= " AND 1=2 "
             End If
 
             ' In case EmailID is passed, the query is based on that email ID regardless of any other value
-            If CStr(pEmailID) <> "" Then
+            If pEmailID <> "" Then
                 ls_Sql &= " AND E.email_id = '" & Replace(pEmailID, "'", "''") & "' "
             Else
                 ' Check Last Sync Date only where email id is blank
-                If CStr(pLastSyncDate) <> "" AndAlso IsDate(ConvertToUSDateFormat(pLastSyncDate)) Then
+                If pLastSyncDate <> "" AndAlso IsDate(ConvertToUSDateFormat(pLastSyncDate)) Then
                     ls_Sql &= "AND ((E.modify_date > USO.last_sync_emails) OR (E.modify_date IS NULL OR USO.last_sync_emails IS NULL)) "
                 End If
 
@@ -149,7 +149,7 @@ Partial Public Class AOAjax
                     ls_Sql &= "ON D.document_id = DP.document_id "
                     ls_Sql &= "LEFT JOIN [document_contact] DC "
                     ls_Sql &= "ON D.document_id = DC.document_id AND DC.is_default_contact = 1 "
-                    If CStr(pEmailID) <> "" Then
+                    If pEmailID <> "" Then
                         ls_Sql &= "WHERE "
                         ls_Sql &= "E.email_id ='" & Replace(pEmailID, "'", "''") & "' "
                     End If
@@ -178,7 +178,7 @@ Partial Public Class AOAjax
                     End If
                 End If
 
-                If CStr(pEmailID) <> "" Then
+                If pEmailID <> "" Then
                     Dim ls_ProjectFolder As String = ""
                     ls_SqlFieldList = ""
                     ls_SqlFieldList &= "SELECT "
@@ -215,7 +215,7 @@ Partial Public Class AOAjax
 
                     ' Build Where criteria
                     '---------------------------------------------------------------------------------------
-                    If CStr(pEmailID) <> "" Then
+                    If pEmailID <> "" Then
                         ls_Sql &= "WHERE "
                         ls_Sql &= "E.email_id = '" & Replace(pEmailID, "'", "''") & "' "
                         ' This filter drops rows with no default contact, so an email without one

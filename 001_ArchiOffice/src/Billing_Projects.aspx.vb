@@ -118,14 +118,14 @@ Public Class Billing_Projects
                 If Not Date.TryParse(startTxt.Text, fromdate) Then
                     DateFromValue = Nothing
                 Else
-                    DateFromValue = CDate(fromdate)
+                    DateFromValue = fromdate
                 End If
             End If
             If Not String.IsNullOrEmpty(toTxt.Text) Then
                 If Not Date.TryParse(toTxt.Text, todate) Then
                     DateToValue = Nothing
                 Else
-                    DateToValue = CDate(todate)
+                    DateToValue = todate
                 End If
             End If
             If Not String.IsNullOrEmpty(ddlDepartment.SelectedValue) Then

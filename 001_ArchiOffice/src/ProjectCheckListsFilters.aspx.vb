@@ -321,19 +321,19 @@ Partial Public Class ProjectCheckListsFilters
 
     Private Sub cmbStatus_SelectedIndexChanged(ByVal sender As Object, ByVal e As System.EventArgs) Handles cmbStatus.SelectedIndexChanged
         fp_bindGridCheckListsBottom()
-        Session("StsIdx") = CType(Me.cmbStatus.SelectedItem.Text, String)
+        Session("StsIdx") = Me.cmbStatus.SelectedItem.Text
         hdnSelectedTaskId.Value = "" 'removing the selected task
     End Sub
 
     Private Sub cmbType_SelectedIndexChanged(ByVal sender As Object, ByVal e As System.EventArgs) Handles cmbType.SelectedIndexChanged
         fp_bindGridCheckListsBottom()
-        Session("TypeIdx") = CType(Me.cmbType.SelectedItem.Text, String)
+        Session("TypeIdx") = Me.cmbType.SelectedItem.Text
         hdnSelectedTaskId.Value = ""
     End Sub
 
     Private Sub cmbResp_SelectedIndexChanged(ByVal sender As Object, ByVal e As System.EventArgs) Handles cmbResp.SelectedIndexChanged
         fp_bindGridCheckListsBottom()
-        Session("RespIdx") = CType(Me.cmbResp.SelectedItem.Text, String)
+        Session("RespIdx") = Me.cmbResp.SelectedItem.Text
         hdnSelectedTaskId.Value = ""
     End Sub
 

@@ -274,7 +274,7 @@ Partial Public Class ProjectEvents
                 CType(e.Item.FindControl("cmd_EditEvent"), ImageButton).Attributes.Add("onclick", "javascript: ShowSecurityMessage('Edit Events ','Calender');return false;")
             Else
 
-                CType(e.Item.FindControl("cmd_EditEvent"), ImageButton).Attributes.Add("onclick", "javascript: parent.window.location = '../Cal/CalendarDetailView.aspx?SelectedTab=EventDetails&Page=Calendar&pEventID=" & CInt(li_eventid) & "'; return false;")
+                CType(e.Item.FindControl("cmd_EditEvent"), ImageButton).Attributes.Add("onclick", "javascript: parent.window.location = '../Cal/CalendarDetailView.aspx?SelectedTab=EventDetails&Page=Calendar&pEventID=" & li_eventid & "'; return false;")
             End If
 
         End If

@@ -70,7 +70,7 @@ Public Class Project_Documents
                         txtContains.Text = CStr(Session("Doc_txtContains"))
                     End If
                     If (Session("Doc_ddlTypeFilter") <> "") Then
-                        ddlTypeFilter.SelectedValue = CStr(Session("Doc_ddlTypeFilter").ToString)
+                        ddlTypeFilter.SelectedValue = Session("Doc_ddlTypeFilter").ToString
                     End If
                     If Boolean.Parse(CStr(Session("Doc_chkUseFilter"))) Then
                         chkUseFilter.Checked = Boolean.Parse(CStr(Session("Doc_chkUseFilter")))
@@ -1760,7 +1760,7 @@ Public Class Project_Documents
         Try
             If Not tvDocuments.SelectedNode Is Nothing Then
 
-                If CType(tvDocuments.SelectedNode.Text, String) = "Project Documents" Then
+                If tvDocuments.SelectedNode.Text = "Project Documents" Then
                     Exit Sub
                 End If
                 If CheckNodeIsSaved(tvDocuments.SelectedNode) = False Then
@@ -2206,7 +2206,7 @@ Public Class Project_Documents
 
             End With
             ls_Guid = CType(clDocument.document_id, Guid)
-            ff_AddTemplatesDocs = CType(ls_Guid.ToString, String)
+            ff_AddTemplatesDocs = ls_Guid.ToString
 
         Catch ex As Exception
 

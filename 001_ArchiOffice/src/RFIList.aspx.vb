@@ -221,7 +221,7 @@ Public Class RFIList
 
                 ViewState("sortBy") = lsGridSetting.Split("|")(2)
                 Dim num As Integer = CInt(lsGridSetting.Split("|")(0))
-                grid_RFIList.Columns(CInt(num)).HeaderStyle.CssClass = lsGridSetting.Split("|")(1)
+                grid_RFIList.Columns(num).HeaderStyle.CssClass = lsGridSetting.Split("|")(1)
 
             End If
         Catch ex As Exception

@@ -298,7 +298,7 @@ Public Class UsersOtherOptions
                 chkCalenderFilter.Checked = CBool(dtUserDetails.Rows(0)("calendar_set_assigned"))
             End If
             If dtUserDetails.Rows(0)("web_map_url_id").ToString <> "" Then
-                ddMapWebsite.SelectedValue = CStr(dtUserDetails.Rows(0)("web_map_url_id").ToString)
+                ddMapWebsite.SelectedValue = dtUserDetails.Rows(0)("web_map_url_id").ToString
             End If
 
             If dtUserDetails.Rows(0)("skype_default_option") IsNot DBNull.Value Then

@@ -59,7 +59,7 @@ Partial Public Class ProjectAddress
                 maxSortOrder = mdlData.gf_ExecuteQueryScalar(sqlcmdsort, cnGlobal)
                 ' Duplicate sort_order values at the root level are spread out before the
                 ' neighbour lookup. The lookups below assume a value picks out a single row.
-                fp_ManageSortOrder(prjId, CInt(maxsrtOrdInt))
+                fp_ManageSortOrder(prjId, maxsrtOrdInt)
                 If sortType = "MoveUp" Then
                     If preSortOrder = "" Or preSortOrder = "1" Then
                         ' Already first at the root: duplicates are still spread before leaving,

@@ -1118,7 +1118,7 @@ Public Class ProjectPhasesJobCodes
     Protected Sub treeviewPhases_SelectedNodeChanged(ByVal sender As Object, ByVal e As System.EventArgs) Handles treeviewPhases.SelectedNodeChanged
 
         Try
-            If Convert.ToString(treeviewPhases.SelectedValue) = "" Then
+            If treeviewPhases.SelectedValue = "" Then
                 Exit Sub
             End If
 

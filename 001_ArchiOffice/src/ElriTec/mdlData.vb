@@ -389,10 +389,10 @@ Imports System.Web.UI.WebControls
                         ls_tmp = "NULL"
                     Else
                         ln_value = ""
-                        ln_value = CDec(gf_ConvertUSNumToGlobalDecimal(CStr(ls_tmp)))
+                        ln_value = CDec(gf_ConvertUSNumToGlobalDecimal(ls_tmp))
                         If IsNumeric(ln_value) Then
                             ln_value = gf_ConvertNumToUSDecimal(ln_value)
-                            ls_tmp = CStr(ln_value)
+                            ls_tmp = ln_value
                         Else
                             ls_tmp = ""
                             Exit Function
@@ -450,10 +450,10 @@ Imports System.Web.UI.WebControls
                         ls_tmp = "NULL"
                     Else
                         ln_value = ""
-                        ln_value = CDec(gf_ConvertUSNumToGlobalDecimal(CStr(ls_tmp)))
+                        ln_value = CDec(gf_ConvertUSNumToGlobalDecimal(ls_tmp))
                         If IsNumeric(ln_value) Then
                             ln_value = gf_ConvertNumToUSDecimal(ln_value)
-                            ls_tmp = CStr(ln_value)
+                            ls_tmp = ln_value
                         Else
                             ls_tmp = ""
                         End If
