@@ -1919,8 +1919,7 @@ Public Class Time_Expense
                     .Transaction = tran
                 End With
                 Dim isPercetComplete = cmd.ExecuteScalar()
-                Dim fper = If(Not isPercetComplete Is Nothing AndAlso IsNumeric(isPercetComplete), isPercetComplete, 0)
-                Return fper
+                Return If(Not isPercetComplete Is Nothing AndAlso IsNumeric(isPercetComplete), isPercetComplete, 0)
             Catch ex As Exception
                 Return 0
             End Try

@@ -94,8 +94,7 @@ Public Class TransactionItemDALC
         TypeHelper.gf_InitilizeUpdateCommand(_cmd, "transaction_items", fields, "transaction_item_id", _transItem)
 
 
-        Dim rowaffected As Integer = _cmd.ExecuteNonQuery()
-        Return rowaffected
+        Return _cmd.ExecuteNonQuery()
     End Function
 
     ''' <summary>
@@ -109,8 +108,7 @@ Public Class TransactionItemDALC
         _cmd.CommandType = CommandType.Text
         _cmd.Parameters.Clear()
         _cmd.Parameters.Add(New SqlParameter("@transaction_item_id", SqlDbType.UniqueIdentifier)).Value = transactionitemid
-        Dim rowaffected As Integer = _cmd.ExecuteNonQuery()
-        Return rowaffected
+        Return _cmd.ExecuteNonQuery()
     End Function
 
     ''' <summary>
