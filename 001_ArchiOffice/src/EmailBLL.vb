@@ -511,7 +511,7 @@ Public Class EmailBLL
             If _email.project_id Is Nothing OrElse _email.project_id = Guid.Empty Then
                 Return Guid.Empty
             End If
-            Dim sPath As String = Document.get_DocumentPath(_email.project_id.ToString, 0)
+            Dim sPath As String = Document.get_DocumentPath(_email.project_id.ToString, DocumentType.Project)
             Dim sPathEmail As String = sPath & "Emails"
             ' The folder document is created only when the directory is created here. If the
             ' directory already exists, an existing document titled EMAILS with is_folder=1 must

@@ -73,7 +73,7 @@ Public Class NewContactDocument
                 If Session("contactid") IsNot Nothing Then
                     hdn_contact.Value = Session("contactid")
                     AddTemporaryContact()
-                    hdnDocPath.Value = Document.get_DocumentPath(Session("contactid"), 2)
+                    hdnDocPath.Value = Document.get_DocumentPath(Session("contactid"), DocumentType.Contact)
                     hdnDocPath.Value = hdnDocPath.Value.Replace("/", "\") & "C" & hdn_contact.Value & "\"
                     If System.IO.Directory.Exists(hdnDocPath.Value & "_Temp") Then
                         System.IO.Directory.Delete(hdnDocPath.Value & "_Temp", True)
@@ -205,7 +205,7 @@ Public Class NewContactDocument
     Private Sub fp_project_docs(Optional ByVal pCaller As String = "Project")
         If Not ((Hidden_Project_Name.Value = "") Or (Hidden_Project_Name.Value = "|.")) Then
             Dim lsParentPath As String
-            lsParentPath = Document.get_DocumentPath(Hidden_Project_Name.Value.Split("|")(0), 0)
+            lsParentPath = Document.get_DocumentPath(Hidden_Project_Name.Value.Split("|")(0), DocumentType.Project)
             tvProjectStructure.Nodes.Clear()
             Dim NewParentNode As New TreeNode("Project Documents")
             tvProjectStructure.Nodes.Add(NewParentNode)
@@ -217,7 +217,7 @@ Public Class NewContactDocument
     Private Sub CreateContactDocument()
         Try
             If hdnCallFrom.Value = "Contact Document" Then
-                Dim newFldr As String = Document.get_DocumentPath("", 2) & "C" & Session("contactid")
+                Dim newFldr As String = Document.get_DocumentPath("", DocumentType.Contact) & "C" & Session("contactid")
                 newFldr = newFldr.Replace("/", "\")
                 If Not System.IO.Directory.Exists(newFldr) Then
                     System.IO.Directory.CreateDirectory(newFldr)
@@ -391,7 +391,7 @@ Public Class NewContactDocument
                 hdnDocType.Value = ""
             Else
                 If lf_CheckFileExists(tv.SelectedNode.Value.Split("^")(2).Replace("/", "\"), "AllDocs") = True Then
-                    fp_bindData(tv.SelectedNode.Value, Document.get_DocumentPath(Session("pid"), 0) & tv.SelectedNode.Text)
+                    fp_bindData(tv.SelectedNode.Value, Document.get_DocumentPath(Session("pid"), DocumentType.Project) & tv.SelectedNode.Text)
                     fp_IsSystemDocument()
                 End If
             End If
@@ -525,11 +525,11 @@ Public Class NewContactDocument
             Dim contact_id As String
             Dim newFldr As String
             If Hidden_Project_Number.Value <> "" And Hidden_Project_Number.Value <> ".|" Then
-                newFldr = Document.get_DocumentPath(Hidden_Project_Number.Value, 0) & "_Temp/"
+                newFldr = Document.get_DocumentPath(Hidden_Project_Number.Value, DocumentType.Project) & "_Temp/"
             Else
                 contact_id = Session("ContactId")
                 If contact_id <> "" Then
-                    newFldr = Document.get_DocumentPath(Hidden_Project_Number.Value, 2) & "C" & contact_id & "/_Temp/"
+                    newFldr = Document.get_DocumentPath(Hidden_Project_Number.Value, DocumentType.Contact) & "C" & contact_id & "/_Temp/"
                 Else
                     Alert.Show("Project field is empty")
                     Exit Sub
@@ -610,7 +610,7 @@ Public Class NewContactDocument
             If ViewState("TVProjectNodePath") IsNot Nothing Then
                 newFldr = ViewState("TVProjectNodePath")
             Else
-                newFldr = Document.get_DocumentPath("", 2) & "C" & Session("contactid")
+                newFldr = Document.get_DocumentPath("", DocumentType.Contact) & "C" & Session("contactid")
                 newFldr = newFldr.Replace("/", "\")
                 If Not System.IO.Directory.Exists(newFldr) Then
                     System.IO.Directory.CreateDirectory(newFldr)
@@ -1279,7 +1279,7 @@ Public Class NewContactDocument
     End Sub
     Private Sub tv_quickdocs_SelectedNodeChanged(ByVal sender As Object, ByVal e As System.EventArgs) Handles tv_quickdocs.SelectedNodeChanged
         If lf_CheckFileExists(tv_quickdocs.SelectedNode.Value, "") Then
-            fp_bindData(tv_quickdocs.SelectedNode.Value, Document.get_DocumentPath(Session("pid"), 0) & tv_quickdocs.SelectedNode.Text)
+            fp_bindData(tv_quickdocs.SelectedNode.Value, Document.get_DocumentPath(Session("pid"), DocumentType.Project) & tv_quickdocs.SelectedNode.Text)
             'check nodeparentid is null so not needed of projectNameExists and parentid in documentTable
             fp_IsSystemDocument()
         End If

@@ -889,9 +889,9 @@ Public Class ProjectNotesDetailview_aspx
         Dim _strFolderPath As String
 
         If Not String.IsNullOrEmpty(Session("pid")) Then
-            _strFolderPath = Document.DocumentPath(Session("pid"), 0) & "Attached Docs/"
+            _strFolderPath = Document.DocumentPath(Session("pid"), DocumentType.Project) & "Attached Docs/"
         ElseIf Not String.IsNullOrEmpty(Session("ContactId")) Then
-            _strFolderPath = Document.DocumentPath(Session("ContactId"), 2) & Session("ContactId") & "/Attached Docs/"
+            _strFolderPath = Document.DocumentPath(Session("ContactId"), DocumentType.Contact) & Session("ContactId") & "/Attached Docs/"
         End If
 
         _strFolderPath = _strFolderPath.Replace("/", "\")

@@ -863,10 +863,10 @@ Public Class ProjectRFIDetail
         'Setting Document Path Based On the Attached File is Added From Contact or Project
         If (Not String.IsNullOrEmpty(Session("pid"))) Then
             'Add to Project
-            strDocPath = Document.get_DocumentPath(Session("pid"), 0) & "Attached Docs/"
+            strDocPath = Document.get_DocumentPath(Session("pid"), DocumentType.Project) & "Attached Docs/"
         ElseIf (Not String.IsNullOrEmpty(Session("ContactId"))) Then
             'Add to Contact
-            strDocPath = Document.get_DocumentPath(Session("ContactId"), 2) & Session("ContactId") & "/Attached Docs/"
+            strDocPath = Document.get_DocumentPath(Session("ContactId"), DocumentType.Contact) & Session("ContactId") & "/Attached Docs/"
         End If
 
         strDocPath = strDocPath.Replace("/", "\")

@@ -1405,10 +1405,10 @@ Partial Public Class ProjectSubmittalDetailview
     Private Sub fp_AttachFiles()
         Dim strDestinationPath As String
         If Not String.IsNullOrEmpty(Session("pid")) Then
-            strDestinationPath = Document.get_DocumentPath(Session("pid"), 0) & "Attached Docs/"
+            strDestinationPath = Document.get_DocumentPath(Session("pid"), DocumentType.Project) & "Attached Docs/"
 
         ElseIf Not String.IsNullOrEmpty(Session("ContactId")) Then
-            strDestinationPath = Document.get_DocumentPath(Session("ContactId"), 2) & Session("ContactId") & "/" & "Attached Docs/"
+            strDestinationPath = Document.get_DocumentPath(Session("ContactId"), DocumentType.Contact) & Session("ContactId") & "/" & "Attached Docs/"
         End If
         strDestinationPath = strDestinationPath.Replace("/", "\")
         If Not System.IO.Directory.Exists(strDestinationPath) Then

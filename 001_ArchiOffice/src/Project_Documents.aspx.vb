@@ -48,7 +48,7 @@ Public Class Project_Documents
                     hdnDeleteDoc.Value = "0"
                 End If
                 Session("contactid") = Nothing
-                Me.ViewState("StoragePathWin") = Document.get_DocumentPath(CStr(Session("pid")), 0)
+                Me.ViewState("StoragePathWin") = Document.get_DocumentPath(CStr(Session("pid")), DocumentType.Project)
                 Me.ViewState("ShowDocColorScheme") = Document.Show_document_colorScheme(Session("gs_user_id").ToString)
 
                 fp_getDocumentTemplates()
@@ -416,7 +416,7 @@ Public Class Project_Documents
             Dim clObjDocument As New Document
             Dim docId As String
             docId = CType(tvDocuments.SelectedNode.Value.Split("^")(2), String).Replace("/", "\")
-            Dim docName As String = Document.get_DocumentPath(CStr(Session("pid")), 0) & tvDocuments.SelectedNode.Text
+            Dim docName As String = Document.get_DocumentPath(CStr(Session("pid")), DocumentType.Project) & tvDocuments.SelectedNode.Text
             Dim nodeToexpand As System.Web.UI.WebControls.TreeNode
             If IO.Directory.Exists(docId) Then
 
@@ -1023,7 +1023,7 @@ Public Class Project_Documents
             tvDocuments.Nodes(0).Selected = True
 
 
-            Dim dirPath As String = Document.get_DocumentPath(CStr(Session("pid")), 0)
+            Dim dirPath As String = Document.get_DocumentPath(CStr(Session("pid")), DocumentType.Project)
 
 
             Document.gf_Create_Directory(dirPath)
@@ -2128,14 +2128,14 @@ Public Class Project_Documents
             If pPhysicalPath = "" Then
                 If prefParentId = "" Then
 
-                    DocumentParentPath = Document.get_DocumentPath(CStr(Session("pid")), 0)
+                    DocumentParentPath = Document.get_DocumentPath(CStr(Session("pid")), DocumentType.Project)
                     pPhysicalPath = DocumentParentPath & dRow("file_title").ToString
                 Else
                     DocumentParentPath = Document.getdocFileUNCPath(prefParentId, True, CStr(Session("pid")))
                     If DocumentParentPath <> "" Then
                         pPhysicalPath = DocumentParentPath & "\" & dRow("file_title").ToString
                     Else
-                        DocumentParentPath = Document.get_DocumentPath(CStr(Session("pid")), 0)
+                        DocumentParentPath = Document.get_DocumentPath(CStr(Session("pid")), DocumentType.Project)
                         pPhysicalPath = DocumentParentPath & dRow("file_title").ToString
                     End If
                 End If
@@ -2223,7 +2223,7 @@ Public Class Project_Documents
 
     Protected Sub lnkSaveAll_Click(ByVal sender As Object, ByVal e As System.EventArgs) Handles lnkSaveAll.Click
 
-        Dim storagePathWin As String = Document.get_DocumentPath(CStr(Session("pid")), 0)
+        Dim storagePathWin As String = Document.get_DocumentPath(CStr(Session("pid")), DocumentType.Project)
         fp_GetAllDocuments(storagePathWin)
         tvDocuments.Nodes.Clear()
         fp_PopulateRootLevel()
@@ -2701,7 +2701,7 @@ Public Class Project_Documents
 
     End Sub
     Private Function fp_IsInProjectFolder(ByVal filePath As String) As Boolean
-        Dim basePath As String = Document.get_DocumentPath(CStr(Session("pid")), 0)
+        Dim basePath As String = Document.get_DocumentPath(CStr(Session("pid")), DocumentType.Project)
         If String.IsNullOrEmpty(basePath) Then
             Return False
         End If
