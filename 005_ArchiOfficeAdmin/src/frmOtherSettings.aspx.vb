@@ -263,7 +263,7 @@ Public Class frmOtherSettings
             lMsg &= "\nFor help with setting the folder paths and permissions, please refer to \n"
             lMsg = lMsg + "the installation guide and help file."
             lMsg = lMsg + "\nYou can specify this path later under \nPreferences -> Documents -> Paths."
-            ' Update the template 2016 and the doc link path 2016 (TFS Item# - 305)
+            ' Update the template 2016 and the doc link path 2016
         Else
 
 
@@ -276,7 +276,7 @@ Public Class frmOtherSettings
             lPathSql = "SELECT doc_storage_path_win FROM preferences;"
             lOldPaths = gf_ExecuteQueryScalar(lPathSql, HttpContext.Current.Session("cnGlobal"))
 
-            Dim lNewDocLinkPath As String = "" 'validation TFS Item#10
+            Dim lNewDocLinkPath As String = "" 'validation
             lPathSql = "SELECT doc_link_path_win FROM preferences;"
             lNewDocLinkPath = gf_ExecuteQueryScalar(lPathSql, HttpContext.Current.Session("cnGlobal"))
 
