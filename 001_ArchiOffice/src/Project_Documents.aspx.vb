@@ -48,7 +48,7 @@ Public Class Project_Documents
                     hdnDeleteDoc.Value = "0"
                 End If
                 Session("contactid") = Nothing
-                Me.ViewState("StoragePathWin") = Document.get_DocumentPath(CStr(Session("pid")), 0)
+                Me.ViewState("StoragePathWin") = Document.get_DocumentPath(CStr(Session("pid")), DocumentType.Project)
                 Me.ViewState("ShowDocColorScheme") = Document.Show_document_colorScheme(Session("gs_user_id").ToString)
 
                 fp_getDocumentTemplates()
@@ -70,7 +70,7 @@ Public Class Project_Documents
                         txtContains.Text = CStr(Session("Doc_txtContains"))
                     End If
                     If (Session("Doc_ddlTypeFilter") <> "") Then
-                        ddlTypeFilter.SelectedValue = CStr(Session("Doc_ddlTypeFilter").ToString)
+                        ddlTypeFilter.SelectedValue = Session("Doc_ddlTypeFilter").ToString
                     End If
                     If Boolean.Parse(CStr(Session("Doc_chkUseFilter"))) Then
                         chkUseFilter.Checked = Boolean.Parse(CStr(Session("Doc_chkUseFilter")))
@@ -416,7 +416,7 @@ Public Class Project_Documents
             Dim clObjDocument As New Document
             Dim docId As String
             docId = CType(tvDocuments.SelectedNode.Value.Split("^")(2), String).Replace("/", "\")
-            Dim docName As String = Document.get_DocumentPath(CStr(Session("pid")), 0) & tvDocuments.SelectedNode.Text
+            Dim docName As String = Document.get_DocumentPath(CStr(Session("pid")), DocumentType.Project) & tvDocuments.SelectedNode.Text
             Dim nodeToexpand As System.Web.UI.WebControls.TreeNode
             If IO.Directory.Exists(docId) Then
 
@@ -669,9 +669,7 @@ Public Class Project_Documents
             Dim elemID As String
             elemID = "ProjectDocumentListSortOrder" + "|" + Session("gs_user_Id").ToString
             allHdrSortStyle = allHdrSortStyle & "|" & Me.ViewState("OrderBy")
-            ' AO-13765  Doesn´t saved when performing in inverse mode Start
             gf_WriteSettings("", elemID, allHdrSortStyle)
-            ' AO-13765  Doesn´t saved when performing in inverse mode End
             If chkShowAll.Checked Then
                 fp_FillGrid()
             Else
@@ -1025,7 +1023,7 @@ Public Class Project_Documents
             tvDocuments.Nodes(0).Selected = True
 
 
-            Dim dirPath As String = Document.get_DocumentPath(CStr(Session("pid")), 0)
+            Dim dirPath As String = Document.get_DocumentPath(CStr(Session("pid")), DocumentType.Project)
 
 
             Document.gf_Create_Directory(dirPath)
@@ -1762,7 +1760,7 @@ Public Class Project_Documents
         Try
             If Not tvDocuments.SelectedNode Is Nothing Then
 
-                If CType(tvDocuments.SelectedNode.Text, String) = "Project Documents" Then
+                If tvDocuments.SelectedNode.Text = "Project Documents" Then
                     Exit Sub
                 End If
                 If CheckNodeIsSaved(tvDocuments.SelectedNode) = False Then
@@ -2130,14 +2128,14 @@ Public Class Project_Documents
             If pPhysicalPath = "" Then
                 If prefParentId = "" Then
 
-                    DocumentParentPath = Document.get_DocumentPath(CStr(Session("pid")), 0)
+                    DocumentParentPath = Document.get_DocumentPath(CStr(Session("pid")), DocumentType.Project)
                     pPhysicalPath = DocumentParentPath & dRow("file_title").ToString
                 Else
                     DocumentParentPath = Document.getdocFileUNCPath(prefParentId, True, CStr(Session("pid")))
                     If DocumentParentPath <> "" Then
                         pPhysicalPath = DocumentParentPath & "\" & dRow("file_title").ToString
                     Else
-                        DocumentParentPath = Document.get_DocumentPath(CStr(Session("pid")), 0)
+                        DocumentParentPath = Document.get_DocumentPath(CStr(Session("pid")), DocumentType.Project)
                         pPhysicalPath = DocumentParentPath & dRow("file_title").ToString
                     End If
                 End If
@@ -2208,7 +2206,7 @@ Public Class Project_Documents
 
             End With
             ls_Guid = CType(clDocument.document_id, Guid)
-            ff_AddTemplatesDocs = CType(ls_Guid.ToString, String)
+            ff_AddTemplatesDocs = ls_Guid.ToString
 
         Catch ex As Exception
 
@@ -2225,7 +2223,7 @@ Public Class Project_Documents
 
     Protected Sub lnkSaveAll_Click(ByVal sender As Object, ByVal e As System.EventArgs) Handles lnkSaveAll.Click
 
-        Dim storagePathWin As String = Document.get_DocumentPath(CStr(Session("pid")), 0)
+        Dim storagePathWin As String = Document.get_DocumentPath(CStr(Session("pid")), DocumentType.Project)
         fp_GetAllDocuments(storagePathWin)
         tvDocuments.Nodes.Clear()
         fp_PopulateRootLevel()
@@ -2444,9 +2442,7 @@ Public Class Project_Documents
         Dim elemValue As String
         elemID = "PROJECT_DOCUMENTS_" & grid.ID & "_" & Session("gs_user_Id")
         elemValue = ddrowsel.SelectedItem.Text
-        ' AO-13765  Doesn´t saved when performing in inverse mode Start
         gf_WriteSettings("", elemID, elemValue)
-        ' AO-13765  Doesn´t saved when performing in inverse mode End
 
         If chkShowAll.Checked Then
             fp_FillGrid()
@@ -2481,7 +2477,7 @@ Public Class Project_Documents
             Dim olddocPath As String = hdnStoreDocPath.Value
             hdnNodePath.Value = hdnNodePath.Value.Replace("\", "")
             hdnNodePath.Value = hdnNodePath.Value.Replace("*|*", "\")
-            hdnNodePath.Value = Server.UrlDecode(hdnNodePath.Value)  'AO-12743 handles selected folders with special characters
+            hdnNodePath.Value = Server.UrlDecode(hdnNodePath.Value)  'handles selected folders with special characters
             Dim retstring() As String
             retstring = taSelecedRowsinfo.Value.ToString.Split("^")
             Dim parentid As String = fp_parentId(hdnNodePath.Value)
@@ -2705,7 +2701,7 @@ Public Class Project_Documents
 
     End Sub
     Private Function fp_IsInProjectFolder(ByVal filePath As String) As Boolean
-        Dim basePath As String = Document.get_DocumentPath(CStr(Session("pid")), 0)
+        Dim basePath As String = Document.get_DocumentPath(CStr(Session("pid")), DocumentType.Project)
         If String.IsNullOrEmpty(basePath) Then
             Return False
         End If
@@ -2714,7 +2710,7 @@ Public Class Project_Documents
         Return fileFull.StartsWith(baseFull, StringComparison.OrdinalIgnoreCase)
     End Function
     Private Sub fp_setGridtotalRecords(ByVal totalrec As Single)
-        Try       ' AO-13765  Doesn´t saved when performing in inverse mode Start
+        Try
             fp_getGridSortOrder()
             ScriptManager.RegisterStartupScript(Me, Me.GetType(), "Tot", "gf_SetGridTotalRecords('grid', " & totalrec & ", 15)", True)
         Catch ex As Exception
