@@ -152,7 +152,6 @@ Partial Public Class Dashboard
                     ls_Key = ""
                     lTimeZoneID = "UsersForUpdatePatchNotification"
                     ls_UsersForUpdatePatchNotification = gf_GetSettings(ls_Key, lTimeZoneID, "", "String")
-                    'Single patch notes are not showing.
                     If ls_UsersForUpdatePatchNotification.Trim <> "" Then
                         ' Entries in the stored list are separated by Chr(254). Wrapping the whole
                         ' list in quotes and turning each separator into "','" quotes every entry,
