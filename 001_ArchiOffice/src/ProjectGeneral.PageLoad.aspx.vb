@@ -18,7 +18,7 @@ Partial Public Class ProjectGeneral
         hdnAOMode.Value = Session("Mode")
         JS.RegisterHiddenField("hdnFlavor", TimeLockRegLic.gs_ProdFlavorFullName)
         JS.RegisterHiddenField("hdnMode", gs_ProductMode)
-        JS.RegisterHiddenField("hdnDocPath", Document.get_DocumentPath(CStr(Session("pid")), 0).Replace("/", "\"))
+        JS.RegisterHiddenField("hdnDocPath", Document.get_DocumentPath(CStr(Session("pid")), DocumentType.Project).Replace("/", "\"))
         Try
             If Not Page.IsPostBack Then
                 If Session("radioAccured") Is Nothing Then
@@ -95,7 +95,7 @@ Partial Public Class ProjectGeneral
                         fp_FillProjectPhotoGrid(String.Empty)
                     ElseIf Request.Form(postEventSourceID).Trim = "downloadphoto" Then
                         Dim photoPath As String = Server.UrlDecode(Request.Form(postEventArgumentID).Trim)
-                        If fp_IsInsideFolder(photoPath, Document.get_DocumentPath(CStr(Session("pid")), 0)) Then
+                        If fp_IsInsideFolder(photoPath, Document.get_DocumentPath(CStr(Session("pid")), DocumentType.Project)) Then
                             Document.gf_DownloadFile(Response, photoPath)
                         End If
                     Else
@@ -110,7 +110,7 @@ Partial Public Class ProjectGeneral
 
                                 Try
 
-                                    Dim doc_PathwithPrefix As String = Document.get_DocumentPath(CStr(Session("pid")), 0)
+                                    Dim doc_PathwithPrefix As String = Document.get_DocumentPath(CStr(Session("pid")), DocumentType.Project)
 
                                     doc_PathwithPrefix += "/Project_Photos\" + Session("pid")
 
@@ -189,7 +189,7 @@ Partial Public Class ProjectGeneral
             projectDocument.Delete_document_project(Guid.Parse(documentId), documentId)
             documentContact.Delete_document_contact(Guid.Parse(documentId), documentId)
             If DocType = "Both" Then
-                If fp_IsInsideFolder(filePath, Document.get_DocumentPath(CStr(Session("pid")), 0)) AndAlso IO.File.Exists(filePath) Then IO.File.Delete(filePath)
+                If fp_IsInsideFolder(filePath, Document.get_DocumentPath(CStr(Session("pid")), DocumentType.Project)) AndAlso IO.File.Exists(filePath) Then IO.File.Delete(filePath)
             End If
             If Session("Mode") = "HOST" Then
                 fp_FillProjectPhotoGrid(String.Empty)

@@ -128,7 +128,7 @@ Partial Public Class ProjectGeneral
         Try
 
             Dim basePath As String
-            basePath = Document.get_DocumentPath(Session("pid"), 0)
+            basePath = Document.get_DocumentPath(Session("pid"), DocumentType.Project)
             Dim nodeDesignDocuments As New TreeNode("Project Documents")
             tvProjectStructure.Nodes.Add(nodeDesignDocuments)
             Dim folder As String

@@ -538,7 +538,7 @@ Partial Class TEDetail
       ' Allow an update to Expense but without sending a considered ‘new’ Receipt.
       lf_DeleteRecipt(obj.project_id.ToString, lnkrcpt.Text, _IsUpdate)
 
-      Dim receiptpath As String = Document.get_DocumentPath(obj.project_id.ToString(), 0)
+      Dim receiptpath As String = Document.get_DocumentPath(obj.project_id.ToString(), DocumentType.Project)
       ' if  project does not contains "Expense_Receipts"  folder create new.
 
       If (Not (Directory.Exists(receiptpath & "/Expense_Receipts"))) Then
