@@ -18,7 +18,7 @@ Partial Public Class calenderslip
 
         If Not IsPostBack Then
             Dim _array As Array = Request.Params("arguments").Split(",")
-            Dim eventid As String = _array(0)
+            Dim projectid As String = _array(0)
             ViewState("event_id") = _array(1)
             If _array.Length() = 3 Then
                 If _array(2) = True Then
@@ -27,7 +27,7 @@ Partial Public Class calenderslip
                     Me.ddTeamMembers.Style.Add("display", "block")
                     Dim ls_sql As String = "SELECT contact.contact_name, project_member.user_id "
                     ls_sql = ls_sql & "FROM project_member, [user_table] u, contact "
-                    ls_sql = ls_sql & "WHERE project_member.project_id = '" & eventid.Replace("'", "''") & "' "
+                    ls_sql = ls_sql & "WHERE project_member.project_id = '" & projectid.Replace("'", "''") & "' "
                     ls_sql = ls_sql & "AND u.user_id = project_member.user_id "
                     ls_sql = ls_sql & "AND contact.contact_id = u.contact_id "
                     ls_sql = ls_sql & "ORDER BY contact.contact_name ASC"
@@ -37,7 +37,7 @@ Partial Public Class calenderslip
                     ddTeamMembers.DataBind()
                 End If
             End If
-            Hidden_Project_id.Value = eventid
+            Hidden_Project_id.Value = projectid
         End If
     End Sub
 
