@@ -924,12 +924,12 @@ Public Class Contact_Log
 
 
             Dim rfinoteID As String
-            Dim sessionrfiid As String
+            Dim sessionrfiuserid As String
             rfinoteID = e.Row.Cells(0).Text
 
-            sessionrfiid = (CType(e.Row.FindControl("hdnrfiuserid"), HiddenField)).Value
+            sessionrfiuserid = (CType(e.Row.FindControl("hdnrfiuserid"), HiddenField)).Value
 
-            If (Session("SecContact")(29) = "0" And Session("gs_user_id") = sessionrfiid) Or (Session("SecContact")(30) = "0" And Not Session("gs_user_id") = sessionrfiid) Then
+            If (Session("SecContact")(29) = "0" And Session("gs_user_id") = sessionrfiuserid) Or (Session("SecContact")(30) = "0" And Not Session("gs_user_id") = sessionrfiuserid) Then
 
                 If Session("SecContact")(29) = "0" Then
 
@@ -939,10 +939,10 @@ Public Class Contact_Log
 
                 End If
             Else
-                CType(e.Row.FindControl("cmd_EditRFI"), ImageButton).Attributes.Add("onclick", "window.open('../Project/ProjectRFIDetailview.aspx?LogPage=Contact&cancel=Contact_Log.aspx^^RFI&RFI_ID=" & rfinoteID & "&createUserID=" & sessionrfiid & "&Project_ID=" & HttpUtility.UrlEncode(e.Row.Cells(7).Text) & "','newwin','toolbar=no,menubar=no,scrollbars=no,statusbar=no,resizable:no,height=665,width=1125,left=80,top=10');")
+                CType(e.Row.FindControl("cmd_EditRFI"), ImageButton).Attributes.Add("onclick", "window.open('../Project/ProjectRFIDetailview.aspx?LogPage=Contact&cancel=Contact_Log.aspx^^RFI&RFI_ID=" & rfinoteID & "&createUserID=" & sessionrfiuserid & "&Project_ID=" & HttpUtility.UrlEncode(e.Row.Cells(7).Text) & "','newwin','toolbar=no,menubar=no,scrollbars=no,statusbar=no,resizable:no,height=665,width=1125,left=80,top=10');")
             End If
 
-            If (Session("SecContact")(26) = "0" And Session("gs_user_id") = sessionrfiid) Or (Session("SecContact")(27) = "0" And Not Session("gs_user_id") = sessionrfiid) Then
+            If (Session("SecContact")(26) = "0" And Session("gs_user_id") = sessionrfiuserid) Or (Session("SecContact")(27) = "0" And Not Session("gs_user_id") = sessionrfiuserid) Then
 
                 If Session("SecContact")(26) = "0" Then
                     CType(e.Row.FindControl("cmd_delete"), ImageButton).Attributes.Add("onclick", "javascript: ShowSecurityMessage('Delete RFIs (Personal)','RFIs');return false;")
