@@ -1176,19 +1176,19 @@ Partial Public Class EventDetails
 
         'Get recurring details associated with the defined calendar
         Dim ltable As DataTable
-        Dim llrsmc As Integer
+        Dim li_Row As Integer
         Dim lc_connection As SqlClient.SqlConnection = clsEvents.Connection
         ltable = gf_GetDataTable2(lc_connection, ls_SQL)
         'Revision 6-28-2007 TimeLk 8.9.1.9.0.0 Queries Repeating event
-        For llrsmc = 0 To (ltable.Rows.Count - 1)
+        For li_Row = 0 To (ltable.Rows.Count - 1)
             lb_Condition = False
-            If ltable.Rows(llrsmc).Item("pattern") = "Daily" Then
-                If ltable.Rows(llrsmc).Item("patternType") = 1 Then
-                    ll_Frequency = Val(ltable.Rows(llrsmc).Item("frequency"))
+            If ltable.Rows(li_Row).Item("pattern") = "Daily" Then
+                If ltable.Rows(li_Row).Item("patternType") = 1 Then
+                    ll_Frequency = Val(ltable.Rows(li_Row).Item("frequency"))
                     If ll_Frequency = 1 Then
                         lb_Condition = True
                     Else
-                        ll_DayDiff = DateDiff(DateInterval.Day, CDate(ltable.Rows(llrsmc).Item("start_datetime")), ldt_Date)
+                        ll_DayDiff = DateDiff(DateInterval.Day, CDate(ltable.Rows(li_Row).Item("start_datetime")), ldt_Date)
                         If (CShort(ll_DayDiff Mod ll_Frequency)) = False Then
                             lb_Condition = True
                         Else
@@ -1203,13 +1203,13 @@ Partial Public Class EventDetails
                         lb_Condition = False
                     End If
                 End If
-            ElseIf ltable.Rows(llrsmc).Item("pattern") = "Weekly" Then
-                ll_Frequency = Val(ltable.Rows(llrsmc).Item("frequency"))
+            ElseIf ltable.Rows(li_Row).Item("pattern") = "Weekly" Then
+                ll_Frequency = Val(ltable.Rows(li_Row).Item("frequency"))
                 ll_Frequency = ll_Frequency * 7
-                ll_DayDiff = DateDiff(DateInterval.Day, CDate(ltable.Rows(llrsmc).Item("start_datetime")), ldt_Date)
+                ll_DayDiff = DateDiff(DateInterval.Day, CDate(ltable.Rows(li_Row).Item("start_datetime")), ldt_Date)
                 If (CShort(ll_DayDiff Mod ll_Frequency)) < 7 Then
                     ll_DayDiff = Weekday(ldt_Date)
-                    If Mid(ltable.Rows(llrsmc).Item("days_of_week"), ll_DayDiff, 1) <> "" Then
+                    If Mid(ltable.Rows(li_Row).Item("days_of_week"), ll_DayDiff, 1) <> "" Then
                         lb_Condition = True
                     Else
                         lb_Condition = False
@@ -1217,13 +1217,13 @@ Partial Public Class EventDetails
                 Else
                     lb_Condition = False
                 End If
-            ElseIf ltable.Rows(llrsmc).Item("pattern") = "monthly" Then
-                If ltable.Rows(llrsmc).Item("patterntype") = 1 Then
-                    ll_Frequency = CShort(ltable.Rows(llrsmc).Item("frequency"))
+            ElseIf ltable.Rows(li_Row).Item("pattern") = "monthly" Then
+                If ltable.Rows(li_Row).Item("patterntype") = 1 Then
+                    ll_Frequency = CShort(ltable.Rows(li_Row).Item("frequency"))
                     ll_DayDiff = Day(ldt_Date)
                     If ll_Frequency = ll_DayDiff Then
-                        ll_value2 = CShort(ltable.Rows(llrsmc).Item("Value2"))
-                        ll_DayDiff = DateDiff(DateInterval.Month, CDate(ltable.Rows(llrsmc).Item("StartDate")), ldt_Date)
+                        ll_value2 = CShort(ltable.Rows(li_Row).Item("Value2"))
+                        ll_DayDiff = DateDiff(DateInterval.Month, CDate(ltable.Rows(li_Row).Item("StartDate")), ldt_Date)
 
                         If CShort(ll_DayDiff Mod ll_value2) = 0 Then
                             lb_Condition = True
@@ -1234,11 +1234,11 @@ Partial Public Class EventDetails
                         lb_Condition = False
                     End If
                 Else
-                    ll_Frequency = Val(ltable.Rows(llrsmc).Item("Value1"))
-                    ll_value2 = Val(ltable.Rows(llrsmc).Item("Value2"))
-                    ll_Value3 = Val(ltable.Rows(llrsmc).Item("Value3"))
+                    ll_Frequency = Val(ltable.Rows(li_Row).Item("Value1"))
+                    ll_value2 = Val(ltable.Rows(li_Row).Item("Value2"))
+                    ll_Value3 = Val(ltable.Rows(li_Row).Item("Value3"))
 
-                    ll_DayDiff = DateDiff(DateInterval.Month, CDate(ltable.Rows(llrsmc).Item("StartDate")), ldt_Date)
+                    ll_DayDiff = DateDiff(DateInterval.Month, CDate(ltable.Rows(li_Row).Item("StartDate")), ldt_Date)
                     If (CShort(ll_DayDiff Mod ll_Value3)) = False Then
                         ll_Frequency = CShort(ll_Frequency + ll_value2)
                         If ValidateMonthlyValue(ldt_Date, ll_Frequency) Then
@@ -1250,13 +1250,13 @@ Partial Public Class EventDetails
                         lb_Condition = False
                     End If
                 End If
-            ElseIf ltable.Rows(llrsmc).Item("RepeatType") = 4 Then
-                If ltable.Rows(llrsmc).Item("OptionSelected") = 1 Then
-                    ll_value2 = CShort(ltable.Rows(llrsmc).Item("Value2"))
+            ElseIf ltable.Rows(li_Row).Item("RepeatType") = 4 Then
+                If ltable.Rows(li_Row).Item("OptionSelected") = 1 Then
+                    ll_value2 = CShort(ltable.Rows(li_Row).Item("Value2"))
                     ll_DayDiff = Day(ldt_Date)
                     If ll_value2 = ll_DayDiff Then
                         ll_DayDiff = Month(ldt_Date)
-                        ll_Value3 = Val(ltable.Rows(llrsmc).Item("Value1"))
+                        ll_Value3 = Val(ltable.Rows(li_Row).Item("Value1"))
                         If ll_DayDiff = ll_Value3 Then
                             lb_Condition = True
                         Else
@@ -1267,9 +1267,9 @@ Partial Public Class EventDetails
                     End If
                 Else
                     ll_Value3 = Month(ldt_Date)
-                    If ll_Value3 = Val(ltable.Rows(llrsmc).Item("Value3")) Then
-                        ll_Frequency = Val(ltable.Rows(llrsmc).Item("Value1"))
-                        ll_value2 = Val(ltable.Rows(llrsmc).Item("Value2"))
+                    If ll_Value3 = Val(ltable.Rows(li_Row).Item("Value3")) Then
+                        ll_Frequency = Val(ltable.Rows(li_Row).Item("Value1"))
+                        ll_value2 = Val(ltable.Rows(li_Row).Item("Value2"))
                         ll_Frequency = ll_Frequency + ll_value2
                         If ValidateMonthlyValue(ldt_Date, ll_Frequency) Then
                             lb_Condition = True
@@ -1290,16 +1290,16 @@ Partial Public Class EventDetails
                 ReDim Preserve pl_calID(ll_CalDetail - 1)
 
                 If Session("gs_DataProvider") = "SQL" Then
-                    pl_calID(ll_CalDetail - 1) = CType(ltable.Rows(llrsmc).Item("CalendarDetailID"), Int32)
+                    pl_calID(ll_CalDetail - 1) = CType(ltable.Rows(li_Row).Item("CalendarDetailID"), Int32)
                 Else
-                    pl_calID(ll_CalDetail - 1) = CType(ltable.Rows(llrsmc).Item("CalendarDetails.CalendarDetailID"), Int32)
+                    pl_calID(ll_CalDetail - 1) = CType(ltable.Rows(li_Row).Item("CalendarDetails.CalendarDetailID"), Int32)
                 End If
 
                 ' Set function return as True
 
                 lb_Applied = True
             End If
-        Next llrsmc
+        Next li_Row
         ff_getRecurringCalDetails = lb_Applied
     End Function
 
