@@ -1038,7 +1038,7 @@ Partial Public Class EventDetails
         tblEvents.Columns.Add("EndDate", Type.GetType("System.DateTime"))
 
         'Get the calendar events
-        Dim llong As Boolean = ff_getRecurringCalDetails(dDate, "abc", ll_Temp, CShort(0))
+        Dim lb_Recurring As Boolean = ff_getRecurringCalDetails(dDate, "abc", ll_Temp, CShort(0))
 
         Try
 
@@ -1073,7 +1073,7 @@ Partial Public Class EventDetails
 
             rspTemp.Close()
             'Revision 7-11-07 TimeLok 8.9.1.9.0.0 Bug #1885 Read not thrown properly
-            If llong Then
+            If lb_Recurring Then
                 'Add events' data to the table
                 strSQL = "Select Events.*," & _
                          "Events_Recurrence.* " & _
