@@ -1699,13 +1699,13 @@ Public Class NewContactDocument
                     'Populate the quick docs Tree
                     fp_QuicdocsFilter(fFilter)
                     'Populate the alldocs tree
-                    fpalldpcsFilter(fFilter)
+                    fp_AllDocsFilter(fFilter)
                 End If
             End If
         Catch ex As Exception
         End Try
     End Sub
-    Private Sub fpalldpcsFilter(ByVal fFilter As String)
+    Private Sub fp_AllDocsFilter(ByVal fFilter As String)
         Try
 
             Dim FileUncPathList As New List(Of String)
