@@ -357,13 +357,13 @@ Public Class NewContactDocument
     Private Sub fp_populate_ddtype()
         Try
             'Popualte the dropdown list
-            Dim strabc As String
+            Dim strSQL As String
             Dim dt As New DataTable
-            strabc = "SELECT DISTINCT ext_type,pref_document_type_id FROM pref_document_type ORDER BY ext_type asc;"
-            dt = gf_GetDataTable2(CType(HttpContext.Current.Session("cnGlobal"), SqlClient.SqlConnection), strabc)
-            Dim drrr As DataRow
-            drrr = dt.NewRow()
-            dt.Rows.InsertAt(drrr, 0)
+            strSQL = "SELECT DISTINCT ext_type,pref_document_type_id FROM pref_document_type ORDER BY ext_type asc;"
+            dt = gf_GetDataTable2(CType(HttpContext.Current.Session("cnGlobal"), SqlClient.SqlConnection), strSQL)
+            Dim drBlank As DataRow
+            drBlank = dt.NewRow()
+            dt.Rows.InsertAt(drBlank, 0)
             ddlTypeFilter.DataSource = dt
             ddlTypeFilter.DataTextField = "ext_type"
             ddlTypeFilter.DataValueField = "pref_document_type_id"
