@@ -500,19 +500,19 @@ Partial Public Class ProjectSubmittalDetailview
             varCode = "Select flag_csi_format FROM preferences;"
             varCode = gf_ExecuteQueryScalar(varCode, Session("cnGlobal"))
 
-            Dim var1 As String
+            Dim csiListID As String
             If varCode = 0 Then
-                var1 = 13
+                csiListID = 13
             ElseIf varCode = "1" Then
-                var1 = 26
+                csiListID = 26
             End If
 
 
-            varCode = "SELECT distinct code, code + ' |. ' +  CAST(vl_values_id AS VARCHAR(100))+ ' : ' + description  as ID From value_lists_values where vl_id='" & var1 & "';"
+            varCode = "SELECT distinct code, code + ' |. ' +  CAST(vl_values_id AS VARCHAR(100))+ ' : ' + description  as ID From value_lists_values where vl_id='" & csiListID & "';"
             Session("CSI_Code_ajax") = gf_GetDataTable(Session("cnGlobal"), varCode, 0, 4, Session("MaximumRecords"), True)
 
             varCode = ""
-            varCode = "SELECT distinct description + ' |. ' +  CAST(vl_values_id AS VARCHAR(100))+ ' : ' + code  as ID From value_lists_values where vl_id='" & var1 & "';"
+            varCode = "SELECT distinct description + ' |. ' +  CAST(vl_values_id AS VARCHAR(100))+ ' : ' + code  as ID From value_lists_values where vl_id='" & csiListID & "';"
             Session("CSI_Name_ajax") = gf_GetDataTable(Session("cnGlobal"), varCode, 0, 4, Session("MaximumRecords"), True)
 
         Catch ex As Exception
