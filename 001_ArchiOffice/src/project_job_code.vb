@@ -566,7 +566,7 @@ Public Class project_job_code
     ''' Numbers one set of siblings and recurses into each of them. k is passed ByRef so the count
     ''' carries on across every level, and the shared sequence stays unbroken down the tree.
     ''' </summary>
-    Private Shared Sub fp_UpdateJobCodeChildSortOrder(ByRef dtTemp As DataTable, ByVal dChildRows() As DataRow, ByVal pPhaseId As String, ByRef k As Integer, ByVal pNodeLevel As Integer)
+    Private Shared Sub fp_UpdateJobCodeChildSortOrder(ByRef dtTemp As DataTable, ByVal dChildRows() As DataRow, ByVal pParentId As String, ByRef k As Integer, ByVal pNodeLevel As Integer)
         Try
             If dChildRows.Length > 0 Then
                 ' pNodeLevel comes in as the parent's level and is raised once before the loop, so

@@ -299,7 +299,7 @@ Public Class project_task
     ''' k is ByRef so numbering carries across recursion levels; each call adds one level, so all
     ''' rows passed in share a depth.
     ''' </summary>
-    Private Shared Sub fp_UpdateTaskChildSortOrder(ByRef dtTemp As DataTable, ByVal dChildRows() As DataRow, ByVal pPhaseId As String, ByRef k As Integer, ByVal pNodeLevel As Integer)
+    Private Shared Sub fp_UpdateTaskChildSortOrder(ByRef dtTemp As DataTable, ByVal dChildRows() As DataRow, ByVal pParentId As String, ByRef k As Integer, ByVal pNodeLevel As Integer)
         Try
             If dChildRows.Length > 0 Then
                 pNodeLevel = pNodeLevel + 1
