@@ -785,7 +785,7 @@ Public Class UsersDetails
         fp_Save()
     End Sub
 
-    Public Function getUserAddType(ByVal userid As String)
+    Public Function getUserAddType(ByVal contactid As String)
         Try
             Dim myTable As New Hashtable
 
@@ -797,20 +797,20 @@ Public Class UsersDetails
 
             'Checking if the key user ID exist once again
             For Each i As Object In myTable.Keys
-                If i = userid Then
+                If i = contactid Then
                     myTable.Item(i) = ddType.SelectedValue
                     Exit Function
                 End If
             Next
 
-            myTable.Add(userid, ddType.SelectedValue)
+            myTable.Add(contactid, ddType.SelectedValue)
             Session("AddressType") = myTable
         Catch ex As Exception
 
         End Try
     End Function
 
-    Public Function setUserAddType(ByVal userid As String)
+    Public Function setUserAddType(ByVal contactid As String)
         Try
             Dim myTable As New Hashtable
 
@@ -821,7 +821,7 @@ Public Class UsersDetails
             myTable = Session("AddressType")
 
             For Each value As Object In myTable.Keys
-                If value = userid Then
+                If value = contactid Then
                     'Setting the dropdown with the value saved in the hashtable
                     ddType.SelectedIndex = -1
                     ddType.SelectedValue = myTable.Item(value)
