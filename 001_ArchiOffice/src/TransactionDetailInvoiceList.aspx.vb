@@ -731,10 +731,10 @@ Public Class TransactionDetailInvoiceList
                             ' back to the transaction.
                             If _transac.account_code Is Nothing AndAlso _transac.account_text Is Nothing Then
 
-                                Dim mahdrow = (From ac In _aCodeTable.AsEnumerable
+                                Dim checkingAccountRow = (From ac In _aCodeTable.AsEnumerable
                                                Where ac.Field(Of String)("name").ToUpper = "Checking Account".ToUpper).DefaultIfEmpty.First
-                                If Not mahdrow Is Nothing Then
-                                    _transac.account_code = CType(mahdrow.Item("code"), String)
+                                If Not checkingAccountRow Is Nothing Then
+                                    _transac.account_code = CType(checkingAccountRow.Item("code"), String)
                                     _transac.account_text = "Checking Account"
                                     _transaction.account_code = _transac.account_code
                                     _transaction.account_name = _transac.account_text
