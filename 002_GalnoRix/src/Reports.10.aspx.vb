@@ -28,12 +28,12 @@ Partial Public Class Reports
     ''' </summary>
     Private Sub fp_RememberLastUsedFilters() 'memory
         Dim sString As String = "SELECT report_id, IsCustom, base_table_name FROM report WHERE report_id = '" & Session("Reports_report_id").ToString.Replace("'", "''") & "'"
-        Dim otemp1 As New SQLNative
+        Dim oSQLNative As New SQLNative
 
         Dim dr As SqlDataReader
         Dim odf As report_filters = New report_filters
 
-        dr = otemp1.ExecuteSqlReader(sString)
+        dr = oSQLNative.ExecuteSqlReader(sString)
 
 
         ' Filters are collected only when the report row exists. The save further down runs either
