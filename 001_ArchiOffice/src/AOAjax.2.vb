@@ -904,15 +904,15 @@ Partial Public Class AOAjax
                                                 End If
                                                 Try
                                                     If pMoreEmailInfo <> "" Then
-                                                        Dim lplistar() As String = pMoreEmailInfo.Split("<")
-                                                        For pl As Integer = 0 To lplistar.Length - 1
-                                                            If lplistar(pl).Split("^").Length >= 3 Then
-                                                                If lplistar(pl).Split("^")(0).ToString() = ArrList(1) Then
-                                                                    If lplistar(pl).Split(CChar("^"))(1) <> "" Then
-                                                                        objEmailBLL.email_from = lplistar(pl).Split(CChar("^"))(1)
+                                                        Dim moreEmailInfoList() As String = pMoreEmailInfo.Split("<")
+                                                        For pl As Integer = 0 To moreEmailInfoList.Length - 1
+                                                            If moreEmailInfoList(pl).Split("^").Length >= 3 Then
+                                                                If moreEmailInfoList(pl).Split("^")(0).ToString() = ArrList(1) Then
+                                                                    If moreEmailInfoList(pl).Split(CChar("^"))(1) <> "" Then
+                                                                        objEmailBLL.email_from = moreEmailInfoList(pl).Split(CChar("^"))(1)
                                                                     End If
-                                                                    If lplistar(pl).Split(CChar("^"))(2) <> "" AndAlso IsDate(lplistar(pl).Split(CChar("^"))(2)) Then
-                                                                        objEmailBLL.email_sent_on = CDate(lplistar(pl).Split(CChar("^"))(2))
+                                                                    If moreEmailInfoList(pl).Split(CChar("^"))(2) <> "" AndAlso IsDate(moreEmailInfoList(pl).Split(CChar("^"))(2)) Then
+                                                                        objEmailBLL.email_sent_on = CDate(moreEmailInfoList(pl).Split(CChar("^"))(2))
                                                                     End If
                                                                     Exit For
                                                                 End If
