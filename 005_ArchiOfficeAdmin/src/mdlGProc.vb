@@ -983,14 +983,14 @@ Public Module mdlGProc
       End If
 
 
-      Dim objVar1 As Object, inc As Integer
+      Dim objValue As Object, inc As Integer
       For inc = 0 To lODT.Rows.Count - 1
         If lTotalRows = inc Then
           Exit For
         End If
-        objVar1 = lODT.Rows(inc).Item(pFieldName)
-        pDS.Tables(pTableName).Rows(inc).Item(pFieldName) = objVar1
-        objVar1 = Nothing
+        objValue = lODT.Rows(inc).Item(pFieldName)
+        pDS.Tables(pTableName).Rows(inc).Item(pFieldName) = objValue
+        objValue = Nothing
       Next
 
       'Step 3.1 Update the table
