@@ -357,13 +357,13 @@ Public Class NewContactDocument
     Private Sub fp_populate_ddtype()
         Try
             'Popualte the dropdown list
-            Dim strabc As String
+            Dim strSQL As String
             Dim dt As New DataTable
-            strabc = "SELECT DISTINCT ext_type,pref_document_type_id FROM pref_document_type ORDER BY ext_type asc;"
-            dt = gf_GetDataTable2(CType(HttpContext.Current.Session("cnGlobal"), SqlClient.SqlConnection), strabc)
-            Dim drrr As DataRow
-            drrr = dt.NewRow()
-            dt.Rows.InsertAt(drrr, 0)
+            strSQL = "SELECT DISTINCT ext_type,pref_document_type_id FROM pref_document_type ORDER BY ext_type asc;"
+            dt = gf_GetDataTable2(CType(HttpContext.Current.Session("cnGlobal"), SqlClient.SqlConnection), strSQL)
+            Dim drBlank As DataRow
+            drBlank = dt.NewRow()
+            dt.Rows.InsertAt(drBlank, 0)
             ddlTypeFilter.DataSource = dt
             ddlTypeFilter.DataTextField = "ext_type"
             ddlTypeFilter.DataValueField = "pref_document_type_id"
@@ -1699,13 +1699,13 @@ Public Class NewContactDocument
                     'Populate the quick docs Tree
                     fp_QuicdocsFilter(fFilter)
                     'Populate the alldocs tree
-                    fpalldpcsFilter(fFilter)
+                    fp_AllDocsFilter(fFilter)
                 End If
             End If
         Catch ex As Exception
         End Try
     End Sub
-    Private Sub fpalldpcsFilter(ByVal fFilter As String)
+    Private Sub fp_AllDocsFilter(ByVal fFilter As String)
         Try
 
             Dim FileUncPathList As New List(Of String)
