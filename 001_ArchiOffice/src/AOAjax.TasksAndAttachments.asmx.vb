@@ -166,8 +166,9 @@ Partial Public Class AOAjax
                         ' appended.
                         emailAttachmetnpath = emailAttachmetnpath & (If(emailAttachmetnpath.Trim().EndsWith("\"), "", "\"))
                         If (lblnIsContact) Then
+                            Dim lsContactPathTemplate As String = strFullpath
                             For Each row In ldtContacts.Rows
-                                strFullpath = strFullpath.Replace("[DocTypeNO]", "C" & row("contact_id").ToString())
+                                strFullpath = lsContactPathTemplate.Replace("[DocTypeNO]", "C" & row("contact_id").ToString())
                                 ' Once the default contact's folder exists, no other contact
                                 ' folders are created.
                                 If (row("IS_DEFAULT_CONTACT").ToString() = "1") Then
@@ -189,6 +190,7 @@ Partial Public Class AOAjax
                         End If
                     End If
                 End If
+                If (lblnIsContact) Then strFullpath = strFullpath.Replace("[DocTypeNO]", "C" & ldtContacts.Rows(0)("contact_id").ToString())
                 Dim lsUploadLocation = strFullpath
 
                 ' Both paths are resolved before comparing. The save is refused when the file
@@ -205,9 +207,10 @@ Partial Public Class AOAjax
 
                 If Not Directory.Exists(lsUploadLocation & emailAttachmetnpath) Then Directory.CreateDirectory(lsUploadLocation & emailAttachmetnpath)
                 ' FileMode.Create overwrites an attachment already saved under the same name.
-                Dim fls As New FileStream(lsTargetFile, FileMode.Create)
-                fls.Write(lbyVBInput, 0, lbyVBInput.Length)
-                fls.Close()
+                Using fls As New FileStream(lsTargetFile, FileMode.Create)
+                    fls.Write(lbyVBInput, 0, lbyVBInput.Length)
+                    fls.Close()
+                End Using
 
 
             End If
