@@ -102,7 +102,8 @@ Partial Public Class AOAjax
                                     objAddress.InsertAddressDetails()
                                     Dim lcommoId As Integer = 1
 
-                                    Dim lCommGuid As Guid = If(lCommuicationType.Select("system_type_id=1")(0)("communication_type_id") Is Nothing, New Guid(), CType(lCommuicationType.Select("system_type_id=1")(0)("communication_type_id"), Guid))
+                                    Dim lCommRows As DataRow() = lCommuicationType.Select("system_type_id=1")
+                                    Dim lCommGuid As Guid = If(lCommRows.Length = 0 OrElse IsDBNull(lCommRows(0)("communication_type_id")), New Guid(), CType(lCommRows(0)("communication_type_id"), Guid))
                                     If ArrList(25).Trim <> "" Then
                                         lcommoId = ff_Save_Commuication(lCommGuid, ArrList(25), 1, lAddressID, lcontact_id, lcommoId, ArrList(32))
                                     End If
@@ -290,6 +291,8 @@ Partial Public Class AOAjax
                             Dim ldefaultContact_id As String = ""
                             Dim lProjectNumber As String
                             For R As Integer = 1 To ArrListAllData.Count - 1
+                                lLocationID = ""
+                                ldefaultContact_id = ""
                                 Dim objEvent As New clsEvents
                                 Dim objAttendee As New clsEvent_Attendees
                                 Dim objDocument As New Document
@@ -864,7 +867,7 @@ Partial Public Class AOAjax
                                                 If ArrList(4).ToUpper.Contains("PROJECT EMAILS") Then
                                                     Dim fullDirectory As String = ArrList(4).Substring(ArrList(4).LastIndexOf("\") + 1)
                                                     Dim projectNumber As String = fullDirectory.Substring(0, fullDirectory.LastIndexOf(":"))
-                                                    Dim projectId As String = gf_ExecuteQueryScalar("SELECT Project_id FROM Project WHERE Project_Number='" & projectNumber.Replace("'", "''") & "'", CType(HttpContext.Current.Session("cnGlobal"), SqlConnection))
+                                                    Dim projectId As String = gf_ExecuteQueryScalar("SELECT Project_id FROM Project WHERE Project_Number='" & projectNumber.Replace("'", "''") & "' AND ol_Client_ID=" & CType(HttpContext.Current.Session("gs_ol_client"), Integer), CType(HttpContext.Current.Session("cnGlobal"), SqlConnection))
                                                     If projectId <> "" Then
                                                         objEmailBLL.project_id = Guid.Parse(projectId)
                                                         IsProjectMail = True
@@ -919,13 +922,14 @@ Partial Public Class AOAjax
                                                             End If
                                                         Next
                                                         If objEmailBLL.email_from <> "" Then
-                                                            contactList = contactList & ",'" & objEmailBLL.email_from.Replace("'", "''") & "'"
+                                                            contactList = If(contactList <> "", contactList & ",", "") & "'" & objEmailBLL.email_from.Replace("'", "''") & "'"
                                                         End If
                                                     End If
                                                 Catch ex As Exception
 
                                                 End Try
 
+                                                If contactList = "" Then contactList = "NULL"
                                                 Dim lQueryString As String = "SELECT Distinct C.Contact_ID " + _
                                                                               " FROM Contact C INNER JOIN Address A ON C.Contact_ID=A.Contact_ID" + _
                                                                               " INNER JOIN Communications CO ON A.address_id=CO.address_ID "
@@ -948,12 +952,13 @@ Partial Public Class AOAjax
                                                         If objEmailBLL.EmailContacts Is Nothing OrElse objEmailBLL.EmailContacts.Rows.Count = 0 Then
                                                             Continue For
                                                         End If
-                                                        lstoragefolderpath = gf_ExecuteQueryScalar("SELECT doc_link_path_win FROM Preferences", CType(HttpContext.Current.Session("cnGlobal"), SqlConnection))
+                                                        lstoragefolderpath = gf_ExecuteQueryScalar("SELECT doc_link_path_win FROM Preferences WHERE ol_client_ID=" & CType(HttpContext.Current.Session("gs_ol_client"), Integer), CType(HttpContext.Current.Session("cnGlobal"), SqlConnection))
                                                         lstoragefolderpath &= "\Storage\Contact Docs\C" & objEmailBLL.EmailContacts.Rows(0).Item(0).ToString() & "\EmailAttachments\EmailID_" & lemailid
                                                         lCloudStorageFodler = "\EmailAttachments\EmailID_" & lemailid
                                                     End If
                                                     lstoragefolderpath = lstoragefolderpath.Replace("\", "/")
                                                     lCloudStorageFodler = lCloudStorageFodler.Replace("/", "\")
+                                                    If fp_FinalizeSync <> "" AndAlso Not fp_FinalizeSync.EndsWith("^") Then fp_FinalizeSync &= "^"
                                                     For AttNo As Integer = 0 To AttachmentArr.Length - 1
                                                         Dim objEmailAttachment = New EmailAttactmentBLL()
                                                         objEmailBLL.Attachments.Add(objEmailAttachment)
@@ -1010,16 +1015,16 @@ Partial Public Class AOAjax
 
                             Dim strSqlDirective = "DELETE doc FROM document doc "
                             strSqlDirective &= "INNER JOIN email ON doc.document_Id=email.document_id LEFT JOIN user_sync_email ON email.email_id=user_sync_email.email_id  "
-                            Dim strSqlDirectiveWhere As String = "WHERE user_sync_email.user_id IS NULL OR user_sync_email.user_id='" & Guid.Parse(CStr(HttpContext.Current.Session("gs_user_id"))).ToString & "' AND (user_sync_email.sync_id_apple IS NULL AND user_sync_email.sync_id_entourage IS NULL AND sync_id_outlook IS NULL) ;"
-                            If gf_ExecuteQuery(CType(HttpContext.Current.Session("cnGlobal"), SqlConnection), strSqlDirective & strSqlDirectiveWhere) > 0 Then
+                            Dim strSqlDirectiveWhere As String = "WHERE (user_sync_email.user_id IS NULL OR user_sync_email.user_id='" & Guid.Parse(CStr(HttpContext.Current.Session("gs_user_id"))).ToString & "') AND (user_sync_email.sync_id_apple IS NULL AND user_sync_email.sync_id_entourage IS NULL AND sync_id_outlook IS NULL) "
+                            If gf_ExecuteQuery(CType(HttpContext.Current.Session("cnGlobal"), SqlConnection), strSqlDirective & strSqlDirectiveWhere & " AND doc.ol_client_id=" & CType(HttpContext.Current.Session("gs_ol_client"), Integer) & ";") > 0 Then
                                 strSqlDirective = "DELETE e FROM email e "
                                 strSqlDirective &= "LEFT JOIN user_sync_email ON e.email_id=user_sync_email.email_id  "
-                                gf_ExecuteQuery(CType(HttpContext.Current.Session("cnGlobal"), SqlConnection), strSqlDirective & strSqlDirectiveWhere)
+                                gf_ExecuteQuery(CType(HttpContext.Current.Session("cnGlobal"), SqlConnection), strSqlDirective & strSqlDirectiveWhere & " AND e.ol_client_id=" & CType(HttpContext.Current.Session("gs_ol_client"), Integer) & ";")
                                 strSqlDirective = "DELETE ea FROM email_attachment ea "
                                 strSqlDirective &= "LEFT JOIN user_sync_email ON ea.email_id=user_sync_email.email_id "
-                                gf_ExecuteQuery(CType(HttpContext.Current.Session("cnGlobal"), SqlConnection), strSqlDirective & strSqlDirectiveWhere)
+                                gf_ExecuteQuery(CType(HttpContext.Current.Session("cnGlobal"), SqlConnection), strSqlDirective & strSqlDirectiveWhere & " AND ea.ol_client_id=" & CType(HttpContext.Current.Session("gs_ol_client"), Integer) & ";")
                                 strSqlDirective = "DELETE FROM user_sync_email "
-                                gf_ExecuteQuery(CType(HttpContext.Current.Session("cnGlobal"), SqlConnection), strSqlDirective & strSqlDirectiveWhere)
+                                gf_ExecuteQuery(CType(HttpContext.Current.Session("cnGlobal"), SqlConnection), strSqlDirective & strSqlDirectiveWhere & ";")
                             End If
                     End Select
 

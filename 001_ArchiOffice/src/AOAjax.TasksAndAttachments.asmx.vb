@@ -130,7 +130,9 @@ Partial Public Class AOAjax
 
                 End If
 
-                Dim dtTemp As DataTable = TypeHelper.gf_GetDataTable("SELECT doc_link_path_win, doc_storage_path_mac, doc_link_path_win, doc_link_path_mac,project_folder_prefix FROM [preferences] ;")
+                Dim lcmdPreferences As New SqlCommand("SELECT doc_link_path_win, doc_storage_path_mac, doc_link_path_win, doc_link_path_mac,project_folder_prefix FROM [preferences] WHERE ol_client_id=@ol_client_id;")
+                lcmdPreferences.Parameters.AddWithValue("@ol_client_id", CInt(HttpContext.Current.Session("gs_ol_client")))
+                Dim dtTemp As DataTable = TypeHelper.gf_GetDataTable(lcmdPreferences)
 
                 If dtTemp IsNot Nothing AndAlso dtTemp.Rows.Count > 0 Then
                     lsDocLinkPath = dtTemp.Rows(0)("doc_link_path_win").ToString().Replace("\", "/")
