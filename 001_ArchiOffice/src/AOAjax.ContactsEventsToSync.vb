@@ -328,7 +328,7 @@ Partial Public Class AOAjax
                 lsSQL = lsSQL & "LEFT JOIN [communications] CO "
                 ' Each attendee contributes the e-mail with the lowest sort_order on their
                 ' directory address.
-                lsSQL = lsSQL & "ON A.address_id = CO.address_id AND CO.communication_id = (SELECT CO2.communication_id FROM communications CO2 WHERE CO2.address_id = A.address_id AND CO2.system_type_id = 4 AND CO2.sort_order = (SELECT MIN(CO3.sort_order) from communications CO3 WHERE CO3.address_id = A.address_id and CO3.system_type_id = 4)) "
+                lsSQL = lsSQL & "ON A.address_id = CO.address_id AND CO.communication_id = (SELECT TOP 1 CO2.communication_id FROM communications CO2 WHERE CO2.address_id = A.address_id AND CO2.system_type_id = 4 AND CO2.sort_order = (SELECT MIN(CO3.sort_order) from communications CO3 WHERE CO3.address_id = A.address_id and CO3.system_type_id = 4)) "
                 lsSQL = lsSQL & "WHERE "
                 ' The event ID goes in unquoted, as the numeric value read by the first query.
                 lsSQL = lsSQL & "E.event_id = " & ldt_Contacts(i)("ID") & " AND "
@@ -343,7 +343,7 @@ Partial Public Class AOAjax
                 lsSQL = lsSQL & "LEFT JOIN [address] A "
                 lsSQL = lsSQL & "ON C.contact_id = A.contact_id AND A.directory_flag = 1 "
                 lsSQL = lsSQL & "LEFT JOIN [communications] CO "
-                lsSQL = lsSQL & "ON A.address_id = CO.address_id AND CO.communication_id = (SELECT CO2.communication_id FROM communications CO2 WHERE CO2.address_id = A.address_id AND CO2.system_type_id = 4 AND CO2.sort_order = (SELECT MIN(CO3.sort_order) from communications CO3 WHERE CO3.address_id = A.address_id and CO3.system_type_id = 4)) "
+                lsSQL = lsSQL & "ON A.address_id = CO.address_id AND CO.communication_id = (SELECT TOP 1 CO2.communication_id FROM communications CO2 WHERE CO2.address_id = A.address_id AND CO2.system_type_id = 4 AND CO2.sort_order = (SELECT MIN(CO3.sort_order) from communications CO3 WHERE CO3.address_id = A.address_id and CO3.system_type_id = 4)) "
                 lsSQL = lsSQL & "WHERE "
                 lsSQL = lsSQL & "E.event_id = " & ldt_Contacts(i)("ID") & ""
 

@@ -831,7 +831,7 @@ Partial Public Class AOAjax
                                                 If ArrList(14) = "" Then
                                                     Dim lQuery As String = "SELECT "
                                                     lQuery &= " DISTINCT(U.user_id), "
-                                                    lQuery &= "(SELECT CO.description FROM communications CO WHERE CO.address_id = A.address_id AND CO.system_type_id = 4 AND CO.sort_order = (SELECT MIN(CO2.sort_order) from communications CO2 WHERE CO2.address_id = A.address_id and CO2.system_type_id = 4)) as Email1 "
+                                                    lQuery &= "(SELECT TOP 1 CO.description FROM communications CO WHERE CO.address_id = A.address_id AND CO.system_type_id = 4 AND CO.sort_order = (SELECT MIN(CO2.sort_order) from communications CO2 WHERE CO2.address_id = A.address_id and CO2.system_type_id = 4)) as Email1 "
                                                     lQuery &= "FROM "
                                                     lQuery &= "[user_table] U "
                                                     lQuery &= "INNER JOIN [contact] C "
