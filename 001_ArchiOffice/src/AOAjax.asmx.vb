@@ -232,7 +232,7 @@ Partial Public Class AOAjax
             Dim mySelectedRows() As Data.DataRow
 
             'Select the row to be updated
-            mySelectedRows = dsSync.Tables("Contact").Select("ContactID='" & pData & "'")
+            mySelectedRows = dsSync.Tables("Contact").Select("ContactID='" & strArr(0) & "'")
 
             'put values into those fields
             If mySelectedRows.Length > 0 Then
