@@ -287,13 +287,13 @@ Partial Public Class AOAjax
                 Try
                     Dim ContactDT As DataTable = TypeHelper.gf_GetDataTable(ffoSQL)
                     oPath = gf_ExecuteQueryScalar("SELECT doc_link_path_win FROM Preferences", System.Web.HttpContext.Current.Session("cnGlobal"))
-                    ' If no row has is_default_contact=1, indexing throws here, the error is
-                    ' swallowed and oPath stays Nothing. The Replace below then throws, the outer
-                    ' Catch logs it, and nothing is copied.
+                    ' If no row has is_default_contact=1, indexing throws here; the error is
+                    ' logged and nothing is copied.
                     Dim contactid As String = ContactDT.Select("is_default_contact=1")(0)(0).ToString
                     oPath = oPath + "\Storage\Contact Docs\C" & contactid & pFilePath & "\" & pFileName
                 Catch ex As Exception
-
+                    fp_LogSyncError(ex, "fp_AddToDownloadFolder")
+                    Exit Function
                 End Try
             Else
                 sorgsql = "SELECT clc_project_id from document WHERE document_id='" & Replace(pDocID, "'", "''") & "';"
