@@ -95,7 +95,7 @@ Partial Public Class AOAjax
             If llLength > 0 Then
                 Dim lbyVBInput(llLength - 1) As Byte
 
-                pInputStr.Read(lbyVBInput, 0, llLength)
+                Dim lnRead As Integer = fp_ReadStream(pInputStr, lbyVBInput)
                 pInputStr.Close()
 
                 Dim lsFileNamePath As String = pFileNamePath
@@ -210,7 +210,7 @@ Partial Public Class AOAjax
                 If Not Directory.Exists(lsUploadLocation & emailAttachmetnpath) Then Directory.CreateDirectory(lsUploadLocation & emailAttachmetnpath)
                 ' FileMode.Create overwrites an attachment already saved under the same name.
                 Using fls As New FileStream(lsTargetFile, FileMode.Create)
-                    fls.Write(lbyVBInput, 0, lbyVBInput.Length)
+                    fls.Write(lbyVBInput, 0, lnRead)
                     fls.Close()
                 End Using
 

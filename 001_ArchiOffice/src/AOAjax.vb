@@ -151,7 +151,7 @@ Partial Public Class AOAjax
             fp_GetNewProjectNumber = lsProjectNumber
 
         Catch ex As Exception
-
+            fp_LogSyncError(ex, "fp_GetNewProjectNumber", "", "", "")
         End Try
     End Function
     Private Sub SaveDashboardState(ByVal paramValue As String)
@@ -182,8 +182,21 @@ Partial Public Class AOAjax
             End If
             fp_DownloadAttachmentsToClient = lsFiles
         Catch ex As Exception
-
+            fp_LogSyncError(ex, "fp_DownloadAttachmentsToClient", "", "", "")
         End Try
+    End Function
+    ''' <summary>
+    ''' Reads the stream into pBuffer until it is full or the stream ends; returns the number of bytes read.
+    ''' </summary>
+    Private Shared Function fp_ReadStream(ByVal pInputStr As Stream, ByVal pBuffer() As Byte) As Integer
+        Dim lnRead As Integer = 0
+        Dim lnCount As Integer
+        Do While lnRead < pBuffer.Length
+            lnCount = pInputStr.Read(pBuffer, lnRead, pBuffer.Length - lnRead)
+            If lnCount <= 0 Then Exit Do
+            lnRead += lnCount
+        Loop
+        Return lnRead
     End Function
     Private Function fp_SaveUploadedFile(ByRef pInputStr As Stream, pFileNamePath As String) As String
         Dim lnFileSize As Long
@@ -195,13 +208,16 @@ Partial Public Class AOAjax
             lnFileSize = pInputStr.Length
             If lnFileSize > 0 Then
                 ReDim lbFileData(lnFileSize - 1)
-                pInputStr.Read(lbFileData, 0, lnFileSize)
+                Dim lnRead As Integer = fp_ReadStream(pInputStr, lbFileData)
                 pInputStr.Close()
                 pFileNamePath = pFileNamePath.Replace("/", "\")
 
                 lsFileNamePath = ""
                 For lnFolderLayer = 0 To pFileNamePath.Split("\").Length - 2
-                    If lnFolderLayer = 0 Then Continue For
+                    If lnFolderLayer = 0 Then
+                        lsFileNamePath = pFileNamePath.Split("\")(0)
+                        Continue For
+                    End If
                     lsFileNamePath = lsFileNamePath & "\" & pFileNamePath.Split("\")(lnFolderLayer)
                     Try
                         If Not System.IO.Directory.Exists(lsFileNamePath) Then
@@ -212,9 +228,10 @@ Partial Public Class AOAjax
                     End Try
 
                 Next
-                Dim MyFileStream As System.IO.FileStream = New System.IO.FileStream(pFileNamePath, System.IO.FileMode.Create)
-                MyFileStream.Write(lbFileData, 0, lbFileData.Length)
-                MyFileStream.Close()
+                Using MyFileStream As System.IO.FileStream = New System.IO.FileStream(pFileNamePath, System.IO.FileMode.Create)
+                    MyFileStream.Write(lbFileData, 0, lnRead)
+                    MyFileStream.Close()
+                End Using
 
             End If
 
@@ -262,22 +279,22 @@ Partial Public Class AOAjax
             If Not (lrsSyncSystem Is Nothing) Then
                 If lrsSyncSystem.Rows.Count > 0 Then
 
-                    If (lrsSyncSystem(0).Item("use_sync_flag") & "") <> "1" Then
+                    If (lrsSyncSystem.Rows(0).Item("use_sync_flag") & "") <> "1" Then
                         Return "You have turned off Sync for the current User in Preferences.""Sync cannot continue."
                     End If
 
-                    If (lrsSyncSystem(0).Item("sync_folder") & "") = "" Then
+                    If (lrsSyncSystem.Rows(0).Item("sync_folder") & "") = "" Then
                     End If
 
-                    If (lrsSyncSystem(0).Item("mac_contacts_client") & "") = "" Then
+                    If (lrsSyncSystem.Rows(0).Item("mac_contacts_client") & "") = "" Then
                         Return "You have not specified what Mac App to use for Contact Sync in Preferences. " & vbCrLf & "Sync cannot continue."
                     End If
 
-                    If (lrsSyncSystem(0).Item("mac_events_client") & "") = "" Then
+                    If (lrsSyncSystem.Rows(0).Item("mac_events_client") & "") = "" Then
                         Return "You have not specified what Mac App to use for Event Sync in Preferences. " & vbCrLf & "Sync cannot continue."
                     End If
 
-                    If (lrsSyncSystem(0).Item("mac_email_client") & "") = "" Then
+                    If (lrsSyncSystem.Rows(0).Item("mac_email_client") & "") = "" Then
                         Return "You have not specified what Mac App to use for Mail Sync in Preferences. " & vbCrLf & "Sync cannot continue."
                     End If
 
