@@ -143,7 +143,11 @@ Public Class AccountsReceivable
                     ViewState("31-60") = ViewState("31-60").ToString.Replace("WHERE", "  INNER JOIN PROJECT_MEMBER PM ON PM.user_ID='" & Session("gs_user_id") & "' AND PM.Project_ID=P.Project_ID  WHERE P.Status = 'Active' AND ")
                     ViewState("61-90") = ViewState("61-90").ToString.Replace("WHERE", "  INNER JOIN PROJECT_MEMBER PM ON PM.user_ID='" & Session("gs_user_id") & "' AND PM.Project_ID=P.Project_ID  WHERE P.Status = 'Active' AND ")
                     ViewState(">90") = ViewState(">90").ToString.Replace("WHERE", "  INNER JOIN PROJECT_MEMBER PM ON PM.user_ID='" & Session("gs_user_id") & "' AND PM.Project_ID=P.Project_ID  WHERE P.Status = 'Active' AND ")
-                    where = where.Replace("WHERE", " left join project p on p.project_id=i.project_id  INNER JOIN PROJECT_MEMBER PM ON PM.user_ID='" & Session("gs_user_id") & "' AND PM.Project_ID=P.Project_ID  WHERE P.Status = 'Active' AND ")
+                    If filters.listPrincipal IsNot Nothing OrElse filters.listDepartment IsNot Nothing Then
+                        where = where.Replace("WHERE", "  INNER JOIN PROJECT_MEMBER PM ON PM.user_ID='" & Session("gs_user_id") & "' AND PM.Project_ID=P.Project_ID  WHERE P.Status = 'Active' AND ")
+                    Else
+                        where = where.Replace("WHERE", " left join project p on p.project_id=i.project_id  INNER JOIN PROJECT_MEMBER PM ON PM.user_ID='" & Session("gs_user_id") & "' AND PM.Project_ID=P.Project_ID  WHERE P.Status = 'Active' AND ")
+                    End If
                 End If
 
                 If filters.listLeader IsNot Nothing Then
@@ -242,7 +246,7 @@ Public Class AccountsReceivable
             AR_Chart.ChartAreas("chartArea").AxisX.MajorGrid.Enabled = False
 
         Catch ex As Exception
-
+            System.Diagnostics.Trace.TraceError(ex.ToString())
         Finally
             f_dt = Nothing
             If dr IsNot Nothing Then dr.Close()
