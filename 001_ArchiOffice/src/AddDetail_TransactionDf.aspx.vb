@@ -14,8 +14,23 @@ Public Class TransactionDetail
     Inherits System.Web.UI.Page
 
 #Region "Variables"
-    Public Shared _projectId As Guid?
-    Public Shared _clientid As Guid?
+    ' Kept in the user's session, so one user's request can't overwrite another's ids.
+    Public Shared Property _projectId As Guid?
+        Get
+            Return HttpContext.Current.Session("TransactionDetail_projectId")
+        End Get
+        Set(value As Guid?)
+            HttpContext.Current.Session("TransactionDetail_projectId") = value
+        End Set
+    End Property
+    Public Shared Property _clientid As Guid?
+        Get
+            Return HttpContext.Current.Session("TransactionDetail_clientid")
+        End Get
+        Set(value As Guid?)
+            HttpContext.Current.Session("TransactionDetail_clientid") = value
+        End Set
+    End Property
     Dim _transaction As Transaction
     Dim _transactiontype As TransactionType
 #End Region
@@ -168,7 +183,7 @@ Public Class TransactionDetail
             End If
 
         Catch ex As Exception
-
+            Throw
         Finally
             AOCulture.gf_AddDateFormatAndCurrencyInfo(Me)
         End Try
@@ -280,9 +295,9 @@ Public Class TransactionDetail
                 _transaction.AfecttedInvoices = _transaction.InvoiceCollection
                 _transaction.flag_exported_to_accounting = If(chkexported.Checked, 1, 0)
                 _transaction.gf_save()
-                If Not Page.IsPostBack Then
-                    Session("ProjectTotalInvoice") = Project.gf_ProjectTotalInvoiced(_projectId.Value, Session("gs_ol_client"), True)
-                    Session("ProjectTotalPaid") = Project.gf_ProjectTotalPaid(_projectId.Value, Session("gs_ol_client"))
+                If _transaction.project_id.HasValue Then
+                    Session("ProjectTotalInvoice") = Project.gf_ProjectTotalInvoiced(_transaction.project_id.Value, Session("gs_ol_client"), True)
+                    Session("ProjectTotalPaid") = Project.gf_ProjectTotalPaid(_transaction.project_id.Value, Session("gs_ol_client"))
                 End If
             End If
             ClientScript.RegisterStartupScript(Me.Page.GetType, "close", "<script>closeMe();</script>")
@@ -356,7 +371,7 @@ Public Class TransactionDetail
             billingclinetTXt.Text = trans.clc_contact_name
             transnoTxt.Text = trans.trans_no.ToString
         Catch ex As Exception
-
+            Throw
         End Try
 
     End Sub
@@ -747,7 +762,7 @@ Public Class TransactionDetail
             End If
 
         Catch ex As Exception
-
+            Throw
         End Try
 
 
