@@ -61,7 +61,7 @@ Public Class Alert
         cleanMessage = cleanMessage.Replace("\\n".ToCharArray(), "<br>")
 
         sb.Append("function ShowMessage(pMessage){ ")
-        sb.Append(" $(""<div> <br/>" & cleanMessage & "</div>"").dialog({" & vbCrLf)
+        sb.Append(" $(""<div> <br/>"" + pMessage + ""</div>"").dialog({" & vbCrLf)
         sb.Append(" title: ""Alert""," & vbCrLf)
         sb.Append(" modal: true," & vbCrLf)
         sb.Append(" width: 450," & vbCrLf)
@@ -219,8 +219,8 @@ Public Class JS
         Dim DialogForIExplorer As String = ""
         DialogForIExplorer = "dialogHeight:" & pHeight & "px;"
         DialogForIExplorer &= "dialogWidth:" & pWidth & "px;"
-        DialogForIExplorer &= "dialogTop:"" + calcTop + ""px;"
-        DialogForIExplorer &= "dialogLeft:"" + calcLeft + ""px;"
+        DialogForIExplorer &= "dialogTop:' + calcTop + 'px;"
+        DialogForIExplorer &= "dialogLeft:' + calcLeft + 'px;"
 
         Dim DialogForOtherBrowsers As String = ""
         DialogForOtherBrowsers = "dialogHeight:" & pHeight & "px;"
