@@ -154,13 +154,13 @@ Public Class BillingSearch
                     ' every column; with 10 earlier rows of which 3 match, 7 remain.
                     Dim queryResults = dtPreviousTable.AsEnumerable().Except(dtSearchedTable.AsEnumerable(), DataRowComparer.Default)
 
-                    dataTableFromSearch = Nothing
+                    dataTableFromSearch = dtPreviousTable.Clone()
                     If Not queryResults Is Nothing AndAlso queryResults.Count > 0 Then
                         dataTableFromSearch = queryResults.CopyToDataTable()
                     End If
 
-                    ' An empty difference stores Nothing, so the next extend or reduce rebuilds
-                    ' the previous rows from the stored query.
+                    ' An empty difference stores an empty table, so the next extend or reduce
+                    ' starts from no rows.
                     Session("dtPreviousSearchTableBill") = dataTableFromSearch
 
                     If Not dataTableFromSearch Is Nothing Then
@@ -170,6 +170,8 @@ Public Class BillingSearch
                     End If
 
                     SearchedResultSet.FillSearchedResultSet(Me, "Invoice", Search.SearchedDataTable)
+                Else
+                    Search.SearchedDataTable = dtPreviousTable
                 End If
 
             ElseIf pSearchType = "NEW" Then
@@ -188,8 +190,8 @@ Public Class BillingSearch
             Session("BillingSearchControl") = oSearch.PageControlsWithValues
             If bRequestFromReport = True Then
                 Dim intSearchedRecord = 0
-                If Not IsNothing(dtSearchedTable) Then
-                    intSearchedRecord = dtSearchedTable.Rows.Count
+                If Not IsNothing(Search.SearchedDataTable) Then
+                    intSearchedRecord = Search.SearchedDataTable.Rows.Count
                 End If
                 ' In report mode the count goes back to the client script instead of opening the
                 ' list.
@@ -200,6 +202,7 @@ Public Class BillingSearch
                 Server.Transfer(sReturnPage)
             End If
         Catch ex As Exception
+            Throw
         End Try
     End Sub
 End Class
