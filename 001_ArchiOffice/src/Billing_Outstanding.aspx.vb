@@ -204,9 +204,9 @@ Partial Public Class Billing_Outstanding
 
             ' The count and sums cover all filtered rows, not only the current grid page.
             lblNo.Text = CStr(dtData.Rows.Count)
-            lblInvTotals.Text = CStr(dtData.Compute("Sum(AMT)", ""))
-            lblBalanceDue.Text = CStr(dtData.Compute("Sum(REMAINING)", ""))
-            lblTotalPaid.Text = CStr(dtData.Compute("Sum(PAID)", ""))
+            lblInvTotals.Text = CStr(fp_SumOrZero(dtData, "Sum(AMT)"))
+            lblBalanceDue.Text = CStr(fp_SumOrZero(dtData, "Sum(REMAINING)"))
+            lblTotalPaid.Text = CStr(fp_SumOrZero(dtData, "Sum(PAID)"))
 
             Dim strSeprator, strInvoiceIDs As String
 
@@ -227,6 +227,12 @@ Partial Public Class Billing_Outstanding
         End Try
 
     End Sub
+
+    Private Function fp_SumOrZero(ByVal dt As DataTable, ByVal strExpr As String) As Object
+        Dim objSum As Object = dt.Compute(strExpr, "")
+        If IsDBNull(objSum) Then Return 0
+        Return objSum
+    End Function
 
 #End Region
 
@@ -317,9 +323,9 @@ Partial Public Class Billing_Outstanding
         strValue = headerColumnClass & "|" & Me.ViewState("sortBy")
         gf_WriteSettings(String.Empty, strKey, strValue)
 
-        Dim dv As DataView = TryCast(outstandingGrd.DataSource, DataView)
-        If dv IsNot Nothing Then
-            Dim dt1 As DataTable = dv.ToTable()
+        Dim dtSource As DataTable = TryCast(outstandingGrd.DataSource, DataTable)
+        If dtSource IsNot Nothing Then
+            Dim dt1 As DataTable = dtSource
             If dt1 IsNot Nothing Then
                 Dim dataView As DataView = New DataView(dt1)
                 dataView.Sort = CStr(Me.ViewState("sortBy"))
