@@ -84,13 +84,19 @@ Public Class CalendarDetailView
         End If
     End Sub
     Protected Sub cmdPnlDeleteCurrentEvent_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles cmdPnlDeleteCurrentEvent.Click
+        If Not fp_CanDelete(gf_ExecuteQueryScalar("select created_by_id from event WHERE event_id = " & fp_SqlNumber(hdnEventId.Value) & ";", clsEvents.Connection) & "") Then
+            Exit Sub
+        End If
         'call add_in deleted_if required
         Call gpAddIn_sync_deleted_items(hdnEventId.Value, False, "", False, False)
 
-        If Session("EventListIDs").ToString.Contains(hdnEventId.Value & "|.") Then
-            Session("EventListIDs") = Session("EventListIDs").ToString.Replace(hdnEventId.Value & "|.", "#")
-        ElseIf Session("EventListIDs").ToString.EndsWith("|." & hdnEventId.Value) Then
-            Session("EventListIDs") = Session("EventListIDs").ToString.Replace("|." & hdnEventId.Value, "#")
+        Dim eventList As String = Session("EventListIDs").ToString
+        If eventList.StartsWith(hdnEventId.Value & "|.") Then
+            Session("EventListIDs") = "#" & eventList.Substring((hdnEventId.Value & "|.").Length)
+        ElseIf eventList.Contains("|." & hdnEventId.Value & "|.") Then
+            Session("EventListIDs") = eventList.Replace("|." & hdnEventId.Value & "|.", "|.#")
+        ElseIf eventList.EndsWith("|." & hdnEventId.Value) Then
+            Session("EventListIDs") = eventList.Substring(0, eventList.Length - ("|." & hdnEventId.Value).Length) & "#"
         End If
 
         If Session("EventListIDs").ToString.EndsWith("|.") Then
@@ -156,6 +162,11 @@ Public Class CalendarDetailView
     End Function
 
     Protected Sub cmdPnlDeletewholeSeries_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles cmdPnlDeletewholeSeries.Click
+        For Each creator As DataRow In gf_GetDataTable2(clsEvents.Connection, "select DISTINCT created_by_id from event WHERE event_recurrence_id = '" & hdnRepeating.Value.Replace("'", "''") & "';").Rows
+            If Not fp_CanDelete(creator(0).ToString) Then
+                Exit Sub
+            End If
+        Next
         'call add_in deleted_if required
         Call gpAddIn_sync_deleted_items(hdnRepeating.Value, True, "", False, False)
         Dim query As String
@@ -166,10 +177,13 @@ Public Class CalendarDetailView
         Dim idstring As String
         idstring = gf_ExecuteQueryScalar(query, clsEvents.Connection)
         If idstring <> "" Then
-            If Session("EventListIDs").ToString.Contains(idstring & "|.") Then
-                Session("EventListIDs") = Session("EventListIDs").ToString.Replace(idstring & "|.", "#")
-            ElseIf Session("EventListIDs").ToString.EndsWith("|." & idstring) Then
-                Session("EventListIDs") = Session("EventListIDs").ToString.Replace("|." & idstring, "#")
+            Dim eventList As String = Session("EventListIDs").ToString
+            If eventList.StartsWith(idstring & "|.") Then
+                Session("EventListIDs") = "#" & eventList.Substring((idstring & "|.").Length)
+            ElseIf eventList.Contains("|." & idstring & "|.") Then
+                Session("EventListIDs") = eventList.Replace("|." & idstring & "|.", "|.#")
+            ElseIf eventList.EndsWith("|." & idstring) Then
+                Session("EventListIDs") = eventList.Substring(0, eventList.Length - ("|." & idstring).Length) & "#"
             End If
 
             If Session("EventListIDs").ToString.EndsWith("|.") Then
@@ -214,6 +228,16 @@ Public Class CalendarDetailView
     Private Sub Page_PreRender(ByVal sender As Object, ByVal e As System.EventArgs) Handles Me.PreRender
         lnkDelete.Attributes.Add("onclick", "javascript:ShowConfirmationDialog(); return false;")
     End Sub
+
+    Private Function fp_CanDelete(ByVal createdById As String) As Boolean
+        If IsNothing(Session("CalenderSec")) Then
+            Session("CalenderSec") = Security.gf_getSecurity(Security.SecModules.Calendar)
+        End If
+        If createdById = Session("gs_user_id").ToString Then
+            Return Session("CalenderSec")(1) <> "0"
+        End If
+        Return Session("CalenderSec")(2) <> "0"
+    End Function
 
     Private Function fp_SqlNumber(ByVal value As String) As String
         Dim number As Long
