@@ -58,16 +58,13 @@ Public Class CalendarFilter
             End Try
             fp_getGridSortOrder()
             fp_FillFilters()
+            Dim strKey As String = System.Reflection.MethodBase.GetCurrentMethod().DeclaringType.Name + "_" + grdCalendar.ID + "_" & Session("gs_user_Id")
+            'Paging
+            ddlrowsno.SelectedValue = gf_GetSettings("", strKey, "", "String")
             fpFillGrid(True)
         End If
         'this will convert ui date to cultureInfo
         gf_AddDateFormatInfo(Me)
-        If IsPostBack = False Then
-
-            Dim strKey As String = System.Reflection.MethodBase.GetCurrentMethod().DeclaringType.Name + "_" + grdCalendar.ID + "_" & Session("gs_user_Id")
-            'Paging
-            ddlrowsno.SelectedValue = gf_GetSettings("", strKey, "", "String")
-        End If
 
         If IsPostBack = False Then
             gf_SaveUserPageView(Me, Security.SecModules.Calendar, "CalendarFilter", "")
@@ -112,7 +109,7 @@ Public Class CalendarFilter
             If ddlProjectNo.SelectedValue <> "" AndAlso Guid.Parse(ddlProjectNo.SelectedValue) <> Guid.Empty Then
                 strSQL += " AND E.project_id ='" & ddlProjectNo.SelectedValue.ToString() & "' "
                 Session("CalendarFilter_ddlProjectNo") = ddlProjectNo.SelectedValue.ToString()
-                strWhere = "AND E.project_id ='" & ddlProjectNo.SelectedValue.ToString() & "' "
+                strWhere += " AND E.project_id ='" & ddlProjectNo.SelectedValue.ToString() & "' "
             Else
                 If Not isLoad Then
                     Session("CalendarFilter_ddlProjectNo") = ""
@@ -174,6 +171,7 @@ Public Class CalendarFilter
                 strSQL = strSQL & " AND E.created_by_id='" + Session("gs_user_id").ToString() + "'"
                 strWhere += " AND E.created_by_id='" + Session("gs_user_id").ToString() + "'"
             End If
+            strWhere = strWhere.Replace(" WHERE  AND", " WHERE ")
             strWhere = If(strWhere.Trim().EndsWith("WHERE"), strWhere.Replace(" WHERE ", " "), strWhere)
             strWhere = If(strWhere.Trim().EndsWith("And"), strWhere.Trim().Substring(0, strWhere.Trim().Length - 3), strWhere)
             Session("CalFilterBY") = strWhere
