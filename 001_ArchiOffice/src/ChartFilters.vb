@@ -246,13 +246,13 @@ Public Class ChartFilters
 
             ' Charge status is read only for these two charts, and reimbursement status only for
             ' the first of them.
-            If "281CD783-2A42-4F31-ADAB-7F29CC6C61CA 8F517A2F-664D-493F-8126-39B14DEEB9BE".Contains(chart_id) Then
+            If "281CD783-2A42-4F31-ADAB-7F29CC6C61CA 8F517A2F-664D-493F-8126-39B14DEEB9BE".Contains(chart_id.ToString.ToUpper) Then
 
                 If dt.Rows(0)("ChargeStatus") IsNot Nothing Then
                     filterData.chargeStatus = CType(dt.Rows(0)("ChargeStatus"), chartRTFilters.ChargeCats)
                 End If
 
-                If "281CD783-2A42-4F31-ADAB-7F29CC6C61CA".Contains(chart_id) Then
+                If "281CD783-2A42-4F31-ADAB-7F29CC6C61CA".Contains(chart_id.ToString.ToUpper) Then
                     If dt.Rows(0)("reimbStatus") IsNot Nothing Then
                         filterData.reimbStatus = CType(dt.Rows(0)("reimbStatus"), chartRTFilters.ReimbCats)
                     End If
