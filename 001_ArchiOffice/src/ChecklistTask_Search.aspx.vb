@@ -131,7 +131,8 @@ Public Class ChecklistTaskSearch
                     dtTaskShow.Merge(dtPreviousSearchTableTask)
                     ' Distinct rows across all columns remove duplicates from the merge. For
                     ' example, 5 new rows and 8 previous rows sharing 3 give 10 rows.
-                    Session("dtPreviousSearchTableTask") = dtTaskShow.DefaultView.ToTable(True)
+                    dtTaskShow = dtTaskShow.DefaultView.ToTable(True)
+                    Session("dtPreviousSearchTableTask") = dtTaskShow
                     Search.SearchedDataTable = Session("dtPreviousSearchTableTask")
                 Else
                     Search.SearchedDataTable = dtPreviousSearchTableTask
