@@ -1292,7 +1292,7 @@ Public Class Contact
                 "Try deleting the Submittals first before attempting to delete this Contact."
 
         ElseIf Integer.Parse(mdlData.gf_ExecuteQueryScalar("SELECT COUNT(PT.project_task_id) FROM project_task PT WHERE PT.ol_client_id = '" & HttpContext.Current.Session("gs_ol_client") & "'" _
-                                                   & " AND PT.project_task_id IN (SELECT PTU.task_id FROM project_task_user PTU WHERE PTU.user_id = '" & contact_id.ToString & "')", HttpContext.Current.Session("cnGlobal"))) > 0 Then
+                                                   & " AND PT.project_task_id IN (SELECT PTU.task_id FROM project_task_user PTU WHERE PTU.user_id IN (SELECT U.user_id FROM [user_table] U WHERE U.contact_id = '" & contact_id.ToString & "'))", HttpContext.Current.Session("cnGlobal"))) > 0 Then
 
             Return "This Contact can not be deleted." & vbCrLf &
                 "This Contact has contributed Tasks to the system." & vbCrLf &
