@@ -193,7 +193,7 @@ Public Class ContactMiscellaneousDetails
         data_access.AddParameter("@notes_secure", SqlDbType.NVarChar, notes_secure)
         updatestring.Append(", notes_secure = @notes_secure")
         Dim SqlString As String = String.Format("Update contact_misc Set {0} Where contacts_misc_id = @contacts_misc_id", updatestring.ToString)
-        data_access.ExecuteSqlReader(SqlString)
+        data_access.ExecuteSql(SqlString, True)
     End Sub
 
     ''' <summary>
