@@ -191,7 +191,7 @@ Public Class Contact_Event
                         .Event_Type_ID = Guid.Parse(ls_EventTypeID)
                     ElseIf Session("dt_eventtype") IsNot Nothing Then
                         Dim dt As DataTable = CType(Session("dt_eventtype"), DataTable)
-                        .Event_Type_ID = Guid.Parse(dt(0)(0).ToString.Split(" ")(2))
+                        .Event_Type_ID = Guid.Parse(dt(0)(0).ToString.Split(" ").Last())
                     End If
 
                     .create_date = (DateTime.UtcNow)
@@ -215,7 +215,6 @@ Public Class Contact_Event
                     ls_sql = "select event_id from event where GUIDevent_id = '" & oClsEvent.GUIDevent_id.ToString & "';"
                     lnEventid = CInt(gf_ExecuteQueryScalar(ls_sql, HttpContext.Current.Session("cnGlobal")))
                     lnEventid = lnEventid
-                End If
 
                 oattendee.Event_id_Attendee = lnEventid
                 oattendee.user_id_Attendee = CStr(HttpContext.Current.Session("gs_user_id"))
@@ -230,6 +229,7 @@ Public Class Contact_Event
                     oattendee2.contact_id_Attendee = Session("ContactId").ToString
                     oattendee2.clc_user_name_Attendee = gf_ExecuteQueryScalar("SELECT Contact_Name FROM Contact WHERE Contact_ID='" & Session("ContactId").ToString & "'", Session("cnGlobal")) & ""
                     oattendee2.Insert_AssignProjectContactstoAsAttendee("")
+                End If
                 End If
 
                 fp_fillgrid()
@@ -284,7 +284,7 @@ Public Class Contact_Event
                 dtDodate = (DateTime.Now.AddYears(100)).Date
             End If
 
-            ls_sql += " AND E.event_date BETWEEN '" & dtfromdate & "' AND '" & dtDodate & "'"
+            ls_sql += " AND E.event_date BETWEEN '" & dtfromdate.ToString("yyyyMMdd", System.Globalization.CultureInfo.InvariantCulture) & "' AND '" & dtDodate.ToString("yyyyMMdd", System.Globalization.CultureInfo.InvariantCulture) & "'"
 
             ' type filter Assigned to filter 
             If dd_Assigned.SelectedItem IsNot Nothing Then
