@@ -235,7 +235,7 @@ Public Class Contact_Log
 
             csFilterValue = Session("ContactId").ToString()
 
-            ls_sql = "SELECT DISTINCT VLV.description,VLV.vl_values_id FROM rfi R INNER JOIN rfi_contact RC ON R.rfi_id = RC.rfi_id INNER JOIN value_lists_values VLV ON R.status_id = VLV.vl_values_id WHERE R.ol_client_id = 1 "
+            ls_sql = "SELECT DISTINCT VLV.description,VLV.vl_values_id FROM rfi R INNER JOIN rfi_contact RC ON R.rfi_id = RC.rfi_id INNER JOIN value_lists_values VLV ON R.status_id = VLV.vl_values_id WHERE R.ol_client_id = " & CInt(Session("gs_ol_client")) & " "
             If csFilterValue <> "" Then
                 ls_sql &= "AND RC.contact_id = '" & csFilterValue & "' "
             Else
@@ -320,6 +320,14 @@ Public Class Contact_Log
             lg_value = Guid.Empty
         End If
         Return lg_value.ToString()
+    End Function
+
+    Private Function fp_CanDelete(ByVal ls_table As String, ByVal ls_key As String, ByVal lg_id As Guid, ByVal li_own As Integer) As Boolean
+        Dim ls_owner As String = gf_ExecuteQueryScalar("SELECT created_by_id FROM " & ls_table & " WHERE " & ls_key & " = '" & lg_id.ToString() & "'", CType(Session("cnGlobal"), SqlConnection)) & ""
+        If String.Equals(ls_owner, Session("gs_user_id").ToString(), StringComparison.OrdinalIgnoreCase) Then
+            Return Session("SecContact")(li_own).ToString() <> "0"
+        End If
+        Return Session("SecContact")(li_own + 1).ToString() <> "0"
     End Function
 
     Private Sub fp_fillgrid(ByVal grid As GridView)
@@ -451,7 +459,7 @@ Public Class Contact_Log
 
 
                     grid_Submittals.DataSource = Nothing
-                    grid_Submittals.DataSource = gf_GetDataTable(CType(Session("cnGlobal"), SqlConnection), ls_sql, grid_notes.PageIndex, 4, CInt(Session("MaximumRecords")), True)
+                    grid_Submittals.DataSource = gf_GetDataTable(CType(Session("cnGlobal"), SqlConnection), ls_sql, grid_Submittals.PageIndex, 4, CInt(Session("MaximumRecords")), True)
                     grid_Submittals.DataBind()
 
                 End If
@@ -511,7 +519,7 @@ Public Class Contact_Log
                     End If
 
                     grid_Drawings.DataSource = Nothing
-                    grid_Drawings.DataSource = gf_GetDataTable(CType(Session("cnGlobal"), SqlConnection), ls_sql, grid_notes.PageIndex, 4, CInt(Session("MaximumRecords")), True)
+                    grid_Drawings.DataSource = gf_GetDataTable(CType(Session("cnGlobal"), SqlConnection), ls_sql, grid_Drawings.PageIndex, 4, CInt(Session("MaximumRecords")), True)
                     grid_Drawings.DataBind()
 
                 End If
@@ -546,6 +554,7 @@ Public Class Contact_Log
 
                     If Not String.IsNullOrEmpty(dateto_filter_RFI.Text) Then
                         ldt_dateto = CDate(dateto_filter_RFI.Text)
+                        ldt_dateto = mdlGlobalFunctions.gf_GetMeDate(DateAdd(DateInterval.Day, 1, ldt_dateto).ToString)
                     Else
                         ldt_dateto = CDate("01/01/2200")
 
@@ -568,7 +577,7 @@ Public Class Contact_Log
                     End If
 
                     grid_RFI.DataSource = Nothing
-                    grid_RFI.DataSource = gf_GetDataTable(CType(Session("cnGlobal"), SqlConnection), ls_sql, grid_notes.PageIndex, 4, CInt(Session("MaximumRecords")), True)
+                    grid_RFI.DataSource = gf_GetDataTable(CType(Session("cnGlobal"), SqlConnection), ls_sql, grid_RFI.PageIndex, 4, CInt(Session("MaximumRecords")), True)
                     grid_RFI.DataBind()
 
 
@@ -658,16 +667,20 @@ Public Class Contact_Log
                         note_id = Guid.Parse(e.CommandArgument.ToString())
 
                     End If
+                    If Not fp_CanDelete("note", "note_id", note_id, 8) Then
+                        Exit Select
+                    End If
                     Dim lo_Note As New ArchiOffice.note
                     Dim lo_note_contact As New note_contact
                     Dim lo_note_project As New note_project
                     lo_Note.Delete_note(note_id)
                     lo_note_contact.Delete_note_contact(note_id, Guid.Parse(Session("ContactId")))
                     lo_note_project.Delete_note_project(note_id, "")
+                    fp_fillgrid(grid_notes)
+                    fp_FillNotesFilters()
             End Select
-            fp_fillgrid(grid_notes)
-            fp_FillNotesFilters()
         Catch ex As Exception
+            ClientScript.RegisterStartupScript(Me.GetType(), "noteDeleteError", "alert('The note could not be deleted.');", True)
         End Try
 
     End Sub
@@ -734,6 +747,9 @@ Public Class Contact_Log
                     If e.CommandArgument <> "" Then
                         Drawing_id = Guid.Parse(e.CommandArgument)
                     End If
+                    If Not fp_CanDelete("drawing", "drawing_id", Drawing_id, 14) Then
+                        Exit Select
+                    End If
                     'drawing drawing_project drawing_contact
                     Dim lo_drawing As New ArchiOffice.drawing
                     Dim lo_Drawing_project As New drawing_project
@@ -745,6 +761,8 @@ Public Class Contact_Log
                     fp_fillgrid(grid_Drawings)
             End Select
         Catch ex As Exception
+            ClientScript.RegisterStartupScript(Me.GetType(), "drawingDeleteError", "alert('The drawing could not be deleted.');", True)
+            fp_fillgrid(grid_Drawings)
         End Try
 
     End Sub
@@ -807,6 +825,9 @@ Public Class Contact_Log
                     If e.CommandArgument <> "" Then
                         submittal_id = Guid.Parse(e.CommandArgument.ToString())
 
+                    End If
+                    If Not fp_CanDelete("submittal", "submittal_id", submittal_id, 20) Then
+                        Exit Select
                     End If
 
                     Dim lo_submittal As New submittal
@@ -897,6 +918,9 @@ Public Class Contact_Log
                     If e.CommandArgument <> "" Then
                         Rfiid = Guid.Parse(e.CommandArgument.ToString())
 
+                    End If
+                    If Not fp_CanDelete("rfi", "rfi_id", Rfiid, 26) Then
+                        Exit Select
                     End If
                     Dim lo_rfi As New rfi
                     Dim lo_rfi_contact As New rfi_contact
@@ -1015,6 +1039,7 @@ Public Class Contact_Log
 
         gf_WriteSettings("", primaryKey, classList)
 
+        ViewState("sortDrawingsBy") = ViewState("sortByDrawing")
         If grid_Drawings.DataSource Is Nothing Then
             fp_fillgrid(grid_Drawings)
         End If
@@ -1078,13 +1103,8 @@ Public Class Contact_Log
 
         gf_WriteSettings("", primaryKey, classList)
 
-        table = TryCast(grid_notes.DataSource, DataTable)
-        If table IsNot Nothing Then
-            Dim dv As New DataView(table)
-            dv.Sort = ViewState("sortByNotes")
-            grid_notes.DataSource = dv
-            grid_notes.DataBind()
-        End If
+        ViewState("sortNotesBy") = ViewState("sortByNotes")
+        fp_fillgrid(grid_notes)
     End Sub
 
 
@@ -1137,13 +1157,8 @@ Public Class Contact_Log
 
         gf_WriteSettings("", primaryKey, classList)
 
-        table = TryCast(grid_RFI.DataSource, DataTable)
-        If table IsNot Nothing Then
-            Dim dv As New DataView(table)
-            dv.Sort = ViewState("sortByRfi")
-            grid_RFI.DataSource = dv
-            grid_RFI.DataBind()
-        End If
+        ViewState("sortRFIBy") = ViewState("sortByRfi")
+        fp_fillgrid(grid_RFI)
 
     End Sub
     Private Sub grid_Submittals_Sorting(sender As Object, e As System.Web.UI.WebControls.GridViewSortEventArgs) Handles grid_Submittals.Sorting
@@ -1195,13 +1210,8 @@ Public Class Contact_Log
 
         gf_WriteSettings("", primaryKey, classList)
 
-        table = TryCast(grid_Submittals.DataSource, DataTable)
-        If table IsNot Nothing Then
-            Dim dv As New DataView(table)
-            dv.Sort = ViewState("sortBySubmittal")
-            grid_Submittals.DataSource = dv
-            grid_Submittals.DataBind()
-        End If
+        ViewState("sortSubmittalsBy") = ViewState("sortBySubmittal")
+        fp_fillgrid(grid_Submittals)
     End Sub
 
     Private Sub dd_project_filter_sub_SelectedIndexChanged(sender As Object, e As EventArgs) Handles _
