@@ -72,8 +72,7 @@ Public Class Contact_Miscellaneous : Inherits System.Web.UI.Page
     ''' <summary>
     ''' isLineItem is the action name: UploadDoc, UploadLineItemPic, ChangePic or DeletePic. Files
     ''' go to ~/AOPhotos/ContactMisc, named by id plus extension, for example "&lt;contact
-    ''' id&gt;.jpg". Any exception is swallowed, so a failed upload leaves the page unchanged with
-    ''' no message.
+    ''' id&gt;.jpg". Any exception is passed on to the caller.
     ''' </summary>
     Private Sub UploadImage(ByVal isLineItem As String, Optional ByVal rowIndex As Integer = 0)
         Dim ext As String
@@ -90,9 +89,9 @@ Public Class Contact_Miscellaneous : Inherits System.Web.UI.Page
                     Dim formimagename As String = fileUploaddocument.FileName
                     ext = fi.Extension
 
-                    ' The match is case-sensitive against the listed spellings, so ".Jpg" is
-                    ' rejected.
-                    If Not validext.Contains(ext) Then
+                    ' The extension is lower-cased before it is matched against the listed
+                    ' spellings.
+                    If Not validext.Contains(ext.ToLowerInvariant()) Then
                         Return
                     End If
                 End If
@@ -147,6 +146,7 @@ Public Class Contact_Miscellaneous : Inherits System.Web.UI.Page
                 End If
             End If
         Catch ex As Exception
+            Throw
         End Try
     End Sub
 
@@ -263,9 +263,11 @@ Public Class Contact_Miscellaneous : Inherits System.Web.UI.Page
 
             cmd.field_name = txtContactMiscTitle.Text.Trim
             cmd.field_value = txtContactMiscDescription.Text.Trim
-            ' Unlike insert, this takes SelectedIndex as is, so sort_order becomes -1 when no row
-            ' is selected.
-            cmd.sort_order = gridContactMiscellaneous.SelectedIndex
+            ' Unlike insert, this takes SelectedIndex as is, and keeps the stored sort_order when no
+            ' row is selected.
+            If gridContactMiscellaneous.SelectedIndex >= 0 Then
+                cmd.sort_order = gridContactMiscellaneous.SelectedIndex
+            End If
             cmd.shuffle = 0
             cmd.ol_client_id = CInt(Session("gs_ol_client"))
             cmd.contact_id = Guid.Parse(Session("ContactId"))
@@ -405,7 +407,7 @@ Public Class Contact_Miscellaneous : Inherits System.Web.UI.Page
             End If
             LogoPic.ImageUrl = ""
         Catch ex As Exception
-
+            Throw
         End Try
     End Sub
 
@@ -420,6 +422,7 @@ Public Class Contact_Miscellaneous : Inherits System.Web.UI.Page
                 obj.UpdateMiscellaneousDetails()
             End If
         Catch ex As System.Exception
+            Throw
         End Try
     End Sub
 
