@@ -88,7 +88,7 @@ Public Class Contact_Transaction
                                        & "ELSE 0 end,0) AS PAYMENT, COALESCE(CASE WHEN upper( TI.trans_type) = 'CREDIT' THEN TI.amount ELSE 0 end,0) AS CREDIT, " _
                                        & " COALESCE(CASE WHEN upper( TI.trans_type) = 'RETAINER' AND T.flag_payment_to_retainer = 1 THEN TI.amount" _
                                        & " WHEN upper(TI.trans_type) = 'RETAINER' AND T.flag_payment_from_retainer = 1 THEN TI.amount * -1" _
-                                       & " WHEN upper(TI.trans_type) = 'RETAINER' AND T.flag_payment_from_retainer = 2 OR T.flag_payment_from_retainer = 3 THEN TI.amount " _
+                                       & " WHEN upper(TI.trans_type) = 'RETAINER' AND (T.flag_payment_from_retainer = 2 OR T.flag_payment_from_retainer = 3) THEN TI.amount " _
                                        & " ELSE 0 END,0) AS 'Retainer',COALESCE(CASE WHEN upper( TI.trans_type) = 'REFUND' THEN TI.amount ELSE 0 end,0,0) AS REFUND , " _
                                        & " T.project_id " _
                                 & " FROM [transaction_items] TI " _
@@ -138,7 +138,7 @@ Public Class Contact_Transaction
             End If
             If dt IsNot Nothing AndAlso dt.Rows.Count <= grid_Transaction.PageSize Then
                 grid_Transaction.CurrentPageIndex = 0
-            ElseIf dt IsNot Nothing AndAlso grid_Transaction.CurrentPageIndex <= CInt(dt.Rows.Count / grid_Transaction.PageSize) Then
+            ElseIf dt IsNot Nothing AndAlso grid_Transaction.CurrentPageIndex * grid_Transaction.PageSize < dt.Rows.Count Then
                 grid_Transaction.CurrentPageIndex = grid_Transaction.CurrentPageIndex
             Else
                 grid_Transaction.CurrentPageIndex = 0
