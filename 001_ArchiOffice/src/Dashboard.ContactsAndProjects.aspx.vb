@@ -206,9 +206,9 @@ Partial Public Class Dashboard
                 'Execute the sql 
                 Dim leTableSQL As New DataTable
                 Dim leConnSQL As SqlClient.SqlConnection = HttpContext.Current.Session("cnGlobal")
-                ' With no saved row, Rows(0) throws. The empty Catch then leaves the grid and
-                ' totals unbound.
+                ' With no saved row, no saved filter is applied.
                 leTableSQL = gf_GetDataTable2(leConnSQL, leStrSQL)
+                If leTableSQL.Rows.Count > 0 Then
 
                 'Principal
                 If leTableSQL.Rows(0).Item("userfilter") <> Nothing Then
@@ -252,6 +252,7 @@ Partial Public Class Dashboard
                 If leTableSQL.Rows(0).Item("flagActiveProjects") = 0 Then
                     f_sql = f_sql.Replace("P.status = 'Active' AND", "P.status like '%%' AND ")
                 End If
+                End If
 
             End If
             ' Must run after every filter so the stacked placeholder becomes the single WHERE
@@ -263,19 +264,19 @@ Partial Public Class Dashboard
             Session("grid_project_performance_SQL") = f_sql.Replace("Select  * from", "Select  project_id as ID from")
             f_sql &= "order By " & orderBy
             grid_project_performance.DataSource = Nothing
-            ld_Table = gf_GetDataTable(CType(Session("cnGlobal"), SqlConnection), f_sql, grid_Projects.PageIndex, 4, Session("MaximumRecords"), True)
+            ld_Table = gf_GetDataTable(CType(Session("cnGlobal"), SqlConnection), f_sql, grid_project_performance.PageIndex, 4, Session("MaximumRecords"), True)
             grid_project_performance.DataSource = ld_Table
             ' Totals and margin are computed from the rows in ld_Table.
             lblCost.Text = AOCulture.gf_ApplyCurrencyFormat(ld_Table.Compute("Sum(iTotalCost)", ""), 0)
             lblPayment.Text = AOCulture.gf_ApplyCurrencyFormat(ld_Table.Compute("Sum(iNetAmountCash)", ""), 0)
             lblProfit.Text = AOCulture.gf_ApplyCurrencyFormat(ld_Table.Compute("Sum(iProfitCash)", ""), 0)
-            If ld_Table.Rows.Count > 0 Then
+            If ld_Table.Rows.Count > 0 AndAlso ld_Table.Compute("Sum(iNetAmountCash)", "") <> 0 Then
                 ' The margin is total profit over total payments, not an average of row margins.
                 ' For example, profits 450 and -50 with payments 1000 and 500 give 400 / 1500 =
                 ' 26.67 %.
                 lblProfitPercnt.Text = AOCulture.gf_ApplyDecimalFormat(((ld_Table.Compute("Sum(iProfitCash)", "")) / (ld_Table.Compute("Sum(iNetAmountCash)", "")) * 100), 2) & " %"
             Else
-                ' With no rows the margin is shown as 0 % rather than dividing empty sums.
+                ' With no rows or no payments the margin is shown as 0 % rather than dividing by zero.
                 lblProfitPercnt.Text = "0 %"
             End If
 
@@ -452,13 +453,13 @@ Partial Public Class Dashboard
             Session("gridProjectPerformanceAccured_SQL") = f_sql.Replace("Select * from ", "Select  project_id as ID from")
             f_sql &= "order By " & orderBy
             gridProjectPerformanceAccured.DataSource = Nothing
-            ld_Table = gf_GetDataTable(CType(Session("cnGlobal"), SqlConnection), f_sql, grid_Projects.PageIndex, 4, Session("MaximumRecords"), True)
+            ld_Table = gf_GetDataTable(CType(Session("cnGlobal"), SqlConnection), f_sql, gridProjectPerformanceAccured.PageIndex, 4, Session("MaximumRecords"), True)
             gridProjectPerformanceAccured.DataSource = ld_Table
             lblCostAccured.Text = AOCulture.gf_ApplyCurrencyFormat(ld_Table.Compute("Sum(iTotalCost)", ""), 0)
             ' Payments here are the accrued income column, iNetAccured.
             lblPaymentAccured.Text = AOCulture.gf_ApplyCurrencyFormat(ld_Table.Compute("Sum(iNetAccured)", ""), 0)
             lblProfitAccured.Text = AOCulture.gf_ApplyCurrencyFormat(ld_Table.Compute("Sum(iProfitCash)", ""), 0)
-            If ld_Table.Rows.Count > 0 Then
+            If ld_Table.Rows.Count > 0 AndAlso ld_Table.Compute("Sum(iNetAccured)", "") <> 0 Then
                 lblProfitPercntAccured.Text = AOCulture.gf_ApplyDecimalFormat(((ld_Table.Compute("Sum(iProfitCash)", "")) / (ld_Table.Compute("Sum(iNetAccured)", "")) * 100), 2) & " %"
 
             Else
