@@ -113,8 +113,8 @@ Partial Public Class Dashboard
             e.Row.Cells(1).Attributes.Add("onclick", "javascript:window.location.href='../Project/ProjectDetailView.aspx?pid=" & e.Row.Cells(0).Text & "&pnum= " & e.Row.Cells(1).Text & "&pname= " & e.Row.Cells(2).Text & "&page=Project'")
             e.Row.Cells(1).Attributes.Add("onMouseOver", "this.style.cursor='pointer'")
             e.Row.Cells(1).ToolTip = "Edit Project"
-            e.Row.Cells(1).Text = TypeHelper.TruncateString(e.Row.Cells(1).Text, 15, True)
             e.Row.Cells(2).Attributes.Add("onclick", "javascript:window.location.href='../Project/ProjectDetailView.aspx?pid=" & e.Row.Cells(0).Text & "&pnum= " & e.Row.Cells(1).Text & "&pname= " & e.Row.Cells(2).Text & "&page=Project'")
+            e.Row.Cells(1).Text = TypeHelper.TruncateString(e.Row.Cells(1).Text, 15, True)
             e.Row.Cells(2).Attributes.Add("onMouseOver", "this.style.cursor='pointer'")
             e.Row.Cells(2).ToolTip = e.Row.Cells(2).Text
             e.Row.Cells(2).Text = TypeHelper.TruncateString(e.Row.Cells(2).Text, 28, True)
