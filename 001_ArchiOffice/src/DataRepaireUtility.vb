@@ -90,7 +90,7 @@ Public Class DataRepaireUtility
     Public Shared gs_Query As String = "address:DELETE FROM [address] WHERE  ( contact_id IS NULL  OR contact_id NOT IN( SELECT contact_id FROM [contact]) )|" & _
                                         " communications:DELETE FROM [communications] WHERE  ( address_id IS NULL  OR address_id NOT IN( SELECT address_id FROM [address]) ) AND ( contact_id IS NULL  OR contact_id NOT IN( SELECT contact_id FROM [contact]) )|" & _
                                         " contact_checkbox:DELETE FROM [contact_checkbox] WHERE  ( contact_id IS NULL  OR contact_id NOT IN( SELECT contact_id FROM [contact]) )|" & _
-                                        " document:DELETE FROM [document] WHERE  ( parent_id IS NOT NULL  AND document_id NOT IN( SELECT document_id FROM [document]) )|" & _
+                                        " document:DELETE FROM [document] WHERE  ( parent_id IS NOT NULL  AND parent_id NOT IN( SELECT document_id FROM [document]) )|" & _
                                         " document_contact:DELETE FROM [document_contact] WHERE  ( document_id IS NULL  OR document_id NOT IN( SELECT document_id FROM [document]) ) AND ( contact_id IS NULL  OR contact_id NOT IN( SELECT contact_id FROM [contact]) )|" & _
                                         " document_project:DELETE FROM [document_project] WHERE  ( document_id IS NULL  OR document_id NOT IN( SELECT document_id FROM [document]) ) AND ( project_id IS NULL  OR project_id NOT IN( SELECT project_id FROM [project]) )|" & _
                                         " drawing_contact:DELETE FROM [drawing_contact] WHERE  ( drawing_id IS NULL  OR drawing_id NOT IN( SELECT drawing_id FROM [drawing]) ) AND ( contact_id IS NULL  OR contact_id NOT IN( SELECT contact_id FROM [contact]) )|" & _
@@ -106,12 +106,12 @@ Public Class DataRepaireUtility
                                         " note_contact:DELETE FROM [note_contact] WHERE  ( note_id IS NULL  OR note_id NOT IN( SELECT note_id FROM [note]) )|" & _
                                         " note_document:DELETE FROM [note_document] WHERE  ( note_id IS NULL  OR note_id NOT IN( SELECT note_id FROM [note]) ) AND (document_id IS NULL  OR document_id NOT IN( SELECT document_id FROM [document]) )|" & _
                                         " note_project:DELETE FROM [note_project] WHERE  ( note_id IS NULL  OR note_id NOT IN( SELECT note_id FROM [note]) ) AND (project_id IS NULL  OR project_id NOT IN( SELECT project_id FROM [project]) )|" & _
-                                        " pref_document_template:DELETE FROM [pref_document_template] WHERE  (parent_id IS NOT  NULL  AND pref_document_template_id NOT IN( SELECT pref_document_template_id FROM [pref_document_template]) )|" & _
-                                        " pref_job_code:DELETE FROM [pref_job_codes] WHERE  ( parent_id IS NOT  NULL  AND pref_job_code_id NOT IN( SELECT pref_job_code_id FROM [pref_job_codes]) )|" & _
-                                        " pref_phase:DELETE FROM [pref_phases] WHERE  ( parent_id IS NOT  NULL  AND pref_phase_id NOT IN( SELECT pref_phase_id FROM [pref_phases]) )|" & _
+                                        " pref_document_template:DELETE FROM [pref_document_template] WHERE  (parent_id IS NOT  NULL  AND parent_id NOT IN( SELECT pref_document_template_id FROM [pref_document_template]) )|" & _
+                                        " pref_job_code:DELETE FROM [pref_job_codes] WHERE  ( parent_id IS NOT  NULL  AND parent_id NOT IN( SELECT pref_job_code_id FROM [pref_job_codes]) )|" & _
+                                        " pref_phase:DELETE FROM [pref_phases] WHERE  ( parent_id IS NOT  NULL  AND parent_id NOT IN( SELECT pref_phase_id FROM [pref_phases]) )|" & _
                                         " pref_phases_job_codes:DELETE FROM [pref_phases_job_codes] WHERE  ( pref_phase_id IS NULL  OR pref_phase_id NOT IN( SELECT pref_phase_id FROM [pref_phases]) ) AND (pref_job_code_id IS NULL  OR pref_job_code_id NOT IN( SELECT pref_job_code_id FROM [pref_job_codes]) )|" & _
                                         " pref_project_team_member:DELETE FROM [pref_project_team_member] WHERE  ( pref_project_team_id  IS NULL  OR pref_project_team_id NOT IN( SELECT pref_project_team_id FROM [pref_project_team]) ) AND (user_id IS NULL  OR user_id NOT IN( SELECT user_id FROM [user_table]) )|" & _
-                                        " pref_task:DELETE FROM [pref_task] WHERE  ( parent_id IS NOT  NULL  AND pref_task_id NOT IN( SELECT pref_task_id FROM [pref_task]) )|" & _
+                                        " pref_task:DELETE FROM [pref_task] WHERE  ( parent_id IS NOT  NULL  AND parent_id NOT IN( SELECT pref_task_id FROM [pref_task]) )|" & _
                                         " pref_task_type:DELETE FROM [pref_task_type] WHERE  ( pref_phase_id IS NULL  OR pref_phase_id NOT IN( SELECT pref_phase_id FROM [pref_phases]) )|" & _
                                         " pref_task_user:DELETE FROM [pref_task_user] WHERE  ( pref_task_id IS NULL  OR pref_task_id NOT IN( SELECT pref_task_id FROM [pref_task]) ) AND (user_id IS NULL  OR user_id NOT IN( SELECT user_id FROM [user_table]) )|" & _
                                         " preferences_user:DELETE FROM [preferences_user] WHERE  ( user_id IS NULL  OR user_id NOT IN( SELECT user_id FROM [user_table]) )|" & _
@@ -121,14 +121,14 @@ Public Class DataRepaireUtility
                                         " project_contact:DELETE FROM [project_contact] WHERE  ( project_id IS NULL  OR project_id NOT IN( SELECT project_id FROM [project]) )|" & _
                                         " project_custom_field:DELETE FROM [project_custom_field] WHERE  ( pref_project_custom_field_id IS NULL  OR pref_project_custom_field_id NOT IN( SELECT pref_project_custom_field_id FROM [pref_project_custom_field]) )|" & _
                                         " project_function_codes:DELETE FROM [project_function_codes] WHERE  ( project_id IS NULL  OR project_id NOT IN( SELECT project_id FROM [project]) ) AND (Project_function_code_id IS NULL  OR Project_function_code_id NOT IN( SELECT Project_function_code_id FROM [project_function_codes]) )|" & _
-                                        " project_job_code:DELETE FROM [project_job_code] WHERE  ( project_id IS NULL  OR project_id NOT IN( SELECT project_id FROM [project]) ) AND (parent_id IS NOT NULL  AND project_job_code_id NOT IN( SELECT project_job_code_id FROM [project_job_code]) )|" & _
+                                        " project_job_code:DELETE FROM [project_job_code] WHERE  ( project_id IS NULL  OR project_id NOT IN( SELECT project_id FROM [project]) ) AND (parent_id IS NULL  OR parent_id NOT IN( SELECT project_job_code_id FROM [project_job_code]) )|" & _
                                         " project_member:DELETE FROM [project_member] WHERE  ( user_id IS NULL  OR user_id NOT IN( SELECT user_id FROM [user_table]) ) AND ( project_id IS NULL  OR project_id NOT IN( SELECT project_id FROM [project]) )|" & _
                                         " project_misc:DELETE FROM [project_misc] WHERE  ( project_id IS NULL  OR project_id NOT IN( SELECT project_id FROM [project]) )|" & _
-                                        " project_phase:DELETE FROM [project_phase] WHERE  ( project_id IS NULL  OR project_id NOT IN( SELECT project_id FROM [project]) ) AND ( parent_id IS NOT NULL  AND project_phase_id NOT IN( SELECT project_phase_id FROM [project_phase]) )|" & _
+                                        " project_phase:DELETE FROM [project_phase] WHERE  ( project_id IS NULL  OR project_id NOT IN( SELECT project_id FROM [project]) ) AND ( parent_id IS NULL  OR parent_id NOT IN( SELECT project_phase_id FROM [project_phase]) )|" & _
                                         " project_phase_job_code:DELETE FROM [project_phase_job_code] WHERE  ( project_phase_id IS NULL  OR project_phase_id NOT IN( SELECT project_phase_id FROM [project_phase]) ) AND ( project_job_code_id  IS NULL  OR project_job_code_id NOT IN( SELECT project_job_code_id FROM [project_job_code]) )|" & _
                                         " project_profile_code:DELETE FROM [project_profile_code] WHERE  ( project_id IS NULL  OR project_id NOT IN( SELECT project_id FROM [project]) ) AND (project_profile_code_id IS NULL  OR project_profile_code_id NOT IN( SELECT project_profile_code_id FROM [project_profile_code]) )|" & _
                                         " project_publication:DELETE FROM [project_publication] WHERE  ( project_id  IS NULL  OR project_id NOT IN( SELECT project_id FROM [project]) )|" & _
-                                        " project_task:DELETE FROM [project_task] WHERE  ( phase_id  IS NULL  OR phase_id NOT IN( SELECT phase_id FROM [project_phase]) ) AND (project_id  IS NULL  OR project_id NOT IN( SELECT project_id FROM [project]) ) AND ( parent_id IS NOT NULL  AND project_task_id NOT IN( SELECT project_task_id FROM [project_task]) )|" & _
+                                        " project_task:DELETE FROM [project_task] WHERE  ( phase_id  IS NULL  OR phase_id NOT IN( SELECT phase_id FROM [project_phase]) ) AND (project_id  IS NULL  OR project_id NOT IN( SELECT project_id FROM [project]) ) AND ( parent_id IS NULL  OR parent_id NOT IN( SELECT project_task_id FROM [project_task]) )|" & _
                                         " project_task_contact:DELETE FROM [project_task_contact] WHERE  ( task_id  IS NULL  OR task_id NOT IN( SELECT task_id FROM [project_task]) ) AND ( contact_id  IS NULL  OR contact_id NOT IN( SELECT contact_id FROM [contact]) )|" & _
                                         " project_task_type:DELETE FROM [project_task_type] WHERE  ( project_phase_id  IS NULL  OR project_phase_id NOT IN( SELECT project_phase_id FROM [project_phase]) )|" & _
                                         " project_task_user:DELETE FROM [project_task_user] WHERE  ( user_id  IS NULL  OR user_id NOT IN( SELECT user_id FROM [user_table]) ) AND (task_id  IS NULL  OR task_id NOT IN( SELECT task_id FROM [project_task]) )|" & _
@@ -342,20 +342,20 @@ Public Class DataRepaireUtility
             If Not dt Is Nothing AndAlso dt.Rows.Count > 0 Then
                 For Each row As DataRow In dt.Rows
                     'Invoice - Paid
-                    ls_sql = "UPDATE invoice i SET i.invoice_paid = (SELECT ROUND(COALESCE(SUM(ti.amount),0),2) FROM transaction_items ti WHERE ti.invoice_id = i.invoice_id) WHERE i.project_id = '" + row("project_id").ToString().Replace("'", "''") + "'"
+                    ls_sql = "UPDATE i SET i.invoice_paid = (SELECT ROUND(COALESCE(SUM(ti.amount),0),2) FROM transaction_items ti WHERE ti.invoice_id = i.invoice_id) FROM invoice i WHERE i.project_id = '" + row("project_id").ToString().Replace("'", "''") + "'"
                     mdlData.gf_ExecuteQuery(HttpContext.Current.Session("cnGlobal"), ls_sql)
                     'Invoice - Remaining
-                    ls_sql = "UPDATE invoice i SET i.invoice_remaining = ROUND(i.invoice_amount - i.invoice_paid,2) WHERE i.project_id = '" + row("project_id").ToString().Replace("'", "''") + "'"
+                    ls_sql = "UPDATE i SET i.invoice_remaining = ROUND(i.invoice_amount - i.invoice_paid,2) FROM invoice i WHERE i.project_id = '" + row("project_id").ToString().Replace("'", "''") + "'"
                     mdlData.gf_ExecuteQuery(HttpContext.Current.Session("cnGlobal"), ls_sql)
                     'Invoice - Fully Paid
-                    ls_sql = "UPDATE invoice i SET i.flag_fully_paid = CASE WHEN ROUND(i.invoice_remaining,2) = 0 THEN 1 WHEN i.flag_fully_paid = 1 THEN 1 ELSE 0 END WHERE i.project_id = '" + row("project_id").ToString().Replace("'", "''") + "'"
+                    ls_sql = "UPDATE i SET i.flag_fully_paid = CASE WHEN ROUND(i.invoice_remaining,2) = 0 THEN 1 WHEN i.flag_fully_paid = 1 THEN 1 ELSE 0 END FROM invoice i WHERE i.project_id = '" + row("project_id").ToString().Replace("'", "''") + "'"
                     mdlData.gf_ExecuteQuery(HttpContext.Current.Session("cnGlobal"), ls_sql)
                     'Invoice - Balance Due
-                    ls_sql = "UPDATE invoice i SET i.clc_balance_due = ROUND(i.invoice_remaining, 2) WHERE i.project_id = '" + row("project_id").ToString().Replace("'", "''") + "'"
+                    ls_sql = "UPDATE i SET i.clc_balance_due = ROUND(i.invoice_remaining, 2) FROM invoice i WHERE i.project_id = '" + row("project_id").ToString().Replace("'", "''") + "'"
                     mdlData.gf_ExecuteQuery(HttpContext.Current.Session("cnGlobal"), ls_sql)
                     'Transaction Table
 
-                    ls_sql = "UPDATE transaction_table SET clc_amount_remaining = 0, amount = COALESCE(SUM(ti.amount),0) from transaction_items ti INNER JOIN transaction_table t ON ti.trans_id = t.trans_id WHERE t.clc_amount_remaining <> 0 AND ti.project_id = '" + row("project_id").ToString().Replace("'", "''") + "'"
+                    ls_sql = "UPDATE t SET clc_amount_remaining = 0, amount = s.amount FROM transaction_table t INNER JOIN (SELECT ti.trans_id, COALESCE(SUM(ti.amount),0) AS amount FROM transaction_items ti WHERE ti.project_id = '" + row("project_id").ToString().Replace("'", "''") + "' GROUP BY ti.trans_id) s ON s.trans_id = t.trans_id WHERE t.clc_amount_remaining <> 0"
                     mdlData.gf_ExecuteQuery(HttpContext.Current.Session("cnGlobal"), ls_sql)
                 Next
             End If
