@@ -27,7 +27,7 @@ Public Class _Default
         If Request.IsLocal = True Then
             Session("IsLocalRequest") = True
         ElseIf (lsIPAddress.StartsWith("192.168") Or lsIPAddress.StartsWith("10.") _
-           Or ((lsIPAddress.Substring(0, 6) >= "172.16" And (lsIPAddress.Substring(0, 6) <= "172.31")))) Then
+           Or (lsIPAddress.StartsWith("172.") AndAlso Val(lsIPAddress.Split("."c)(1)) >= 16 AndAlso Val(lsIPAddress.Split("."c)(1)) <= 31)) Then
 
             Session("IsLocalRequest") = True
         Else
@@ -143,7 +143,7 @@ Public Class _Default
 
 
                                 If HttpContext.Current.Session("cnGlobal") IsNot Nothing Then
-                                    If CType(HttpContext.Current.Session("cnGlobal"), SqlConnection).ConnectionString = HttpContext.Current.Session("gs_ConnectStringWithoutPassword") Then
+                                    If fp_WithoutPassword(CType(HttpContext.Current.Session("cnGlobal"), SqlConnection).ConnectionString) = fp_WithoutPassword(HttpContext.Current.Session("gs_ConnectString")) Then
                                         If CType(HttpContext.Current.Session("cnGlobal"), SqlConnection).State = ConnectionState.Closed Then
                                             Try
                                                 CType(HttpContext.Current.Session("cnGlobal"), SqlConnection).Open()
@@ -279,15 +279,14 @@ Public Class _Default
                 Session("constant_DocumentTypeFolder") = Guid.Parse("00000016-0000-0000-0000-000000000000")
 
                 If HttpContext.Current.Session("cnGlobal") IsNot Nothing Then
-                    If CType(HttpContext.Current.Session("cnGlobal"), SqlConnection).ConnectionString = HttpContext.Current.Session("gs_ConnectString") Then
+                    If fp_WithoutPassword(CType(HttpContext.Current.Session("cnGlobal"), SqlConnection).ConnectionString) = fp_WithoutPassword(HttpContext.Current.Session("gs_ConnectString")) Then
                         If CType(HttpContext.Current.Session("cnGlobal"), SqlConnection).State = ConnectionState.Closed Then
                             Try
                                 CType(HttpContext.Current.Session("cnGlobal"), SqlConnection).Open()
                             Catch ex As Exception
                                 ls_Message = HttpContext.Current.Session("gs_MyProductName") & " encountered problem when trying to open your database.<BR><BR>"
-                                ls_Message += "Database Connection String : " & HttpContext.Current.Session("gs_ConnectString") & "<BR>"
+                                ls_Message += "Database Connection String : " & fp_WithoutPassword(HttpContext.Current.Session("gs_ConnectString")) & "<BR>"
                                 ls_Message += "Error Message:-  " & ex.Message & "<BR>"
-                                ls_Message += "Error Stack Trace :-  " & ex.StackTrace & "<BR>"
                                 ls_Message += "Error Source :-  " & ex.Source & "<BR><BR><BR>"
                                 ls_CaptionString = "Please contact System administrator and refer to installation guide section - Security Permission.<BR>"
                                 HttpContext.Current.Response.Write(gf_BuildHTMLErrMsg(ls_Message, ls_CaptionString, HttpContext.Current.Session("strAdminPage")))
@@ -303,9 +302,8 @@ Public Class _Default
 
                         Catch ex As SqlException
                             ls_Message = HttpContext.Current.Session("gs_MyProductName") & " encountered problem when trying to open your database.<BR><BR>"
-                            ls_Message += "Database Connection String : " & HttpContext.Current.Session("gs_ConnectString") & "<BR>"
+                            ls_Message += "Database Connection String : " & fp_WithoutPassword(HttpContext.Current.Session("gs_ConnectString")) & "<BR>"
                             ls_Message += "Error Message:-  " & ex.Message & "<BR>"
-                            ls_Message += "Error Stack Trace :-  " & ex.StackTrace & "<BR>"
                             ls_Message += "Error Source :-  " & ex.Source & "<BR><BR><BR>"
                             ls_CaptionString = "Please contact System administrator and refer to installation guide section - Security Permission.<BR>"
                             HttpContext.Current.Response.Write(gf_BuildHTMLErrMsg(ls_Message, ls_CaptionString, HttpContext.Current.Session("strAdminPage")))
@@ -322,7 +320,7 @@ Public Class _Default
 
                         If sqlex.Message.ToLower().Contains("login failed for user") Then
                             ls_Message = HttpContext.Current.Session("gs_MyProductName") & " encountered problem when trying to open your database.<BR><BR>"
-                            ls_Message += "Database Connection String : " & HttpContext.Current.Session("gs_ConnectString") & "<BR>"
+                            ls_Message += "Database Connection String : " & fp_WithoutPassword(HttpContext.Current.Session("gs_ConnectString")) & "<BR>"
                             ls_Message += "Your database password is incorrect. "
                             ls_CaptionString = "If you are administrator, please click on below link and open your existing data file."""
                             ls_CaptionString += "To open database screen, you will be prompted with Windows Authentication Logon Dialog.<BR>"
@@ -330,9 +328,8 @@ Public Class _Default
                             HttpContext.Current.Response.End()
                         End If
                         ls_Message = HttpContext.Current.Session("gs_MyProductName") & " encountered problem when trying to open your database.<BR><BR>"
-                        ls_Message += "Database Connection String : " & HttpContext.Current.Session("gs_ConnectString") & "<BR>"
+                        ls_Message += "Database Connection String : " & fp_WithoutPassword(HttpContext.Current.Session("gs_ConnectString")) & "<BR>"
                         ls_Message += "Error Message:-  " & sqlex.Message & "<BR>"
-                        ls_Message += "Error Stack Trace :-  " & sqlex.StackTrace & "<BR>"
                         ls_Message += "Error Source :-  " & sqlex.Source & "<BR><BR><BR>"
                         ls_CaptionString = "Please contact System administrator and refer to installation guide section - Security Permission.<BR>"
                         HttpContext.Current.Response.Write(gf_BuildHTMLErrMsg(ls_Message, ls_CaptionString, HttpContext.Current.Session("strAdminPage")))
@@ -340,9 +337,8 @@ Public Class _Default
 
                     Catch ex As Exception
                         ls_Message = HttpContext.Current.Session("gs_MyProductName") & " encountered problem when trying to open your database.<BR><BR>"
-                        ls_Message += "Database Connection String : " & HttpContext.Current.Session("gs_ConnectString") & "<BR>"
+                        ls_Message += "Database Connection String : " & fp_WithoutPassword(HttpContext.Current.Session("gs_ConnectString")) & "<BR>"
                         ls_Message += "Error Message:-  " & ex.Message & "<BR>"
-                        ls_Message += "Error Stack Trace :-  " & ex.StackTrace & "<BR>"
                         ls_Message += "Error Source :-  " & ex.Source & "<BR><BR><BR>"
                         ls_CaptionString = "Please contact System administrator and refer to installation guide section - Security Permission.<BR>"
                         HttpContext.Current.Response.Write(gf_BuildHTMLErrMsg(ls_Message, ls_CaptionString, HttpContext.Current.Session("strAdminPage")))
@@ -428,6 +424,12 @@ Public Class _Default
             Throw ex
         End Try
     End Sub
+
+    Private Function fp_WithoutPassword(ByVal as_ConnectString As String) As String
+        Dim lo_Builder As New SqlConnectionStringBuilder(as_ConnectString)
+        lo_Builder.Remove("Password")
+        Return lo_Builder.ConnectionString
+    End Function
 
 #End Region
 
@@ -572,6 +574,8 @@ Public Class _Default
             End If
 
         Catch ex As Exception
+            lblStatus.Visible = True
+            lblStatus.Text = "Unable to log in at this time. Please try again later or contact your administrator."
         End Try
 
     End Sub
