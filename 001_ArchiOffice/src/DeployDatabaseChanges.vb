@@ -33,10 +33,10 @@ Public Class DeployDatabaseChanges
             ll_CurrentMinorVer = mdlData.gf_ExecuteQueryScalar("SELECT minor_version FROM ol_client;", HttpContext.Current.Session("cnGlobal"), "Integer")
             HttpContext.Current.Session("minor_version") = ll_CurrentMinorVer
             If (Not HttpContext.Current.Session("Mode") Is Nothing) Then
-                ' In HOST mode, a stored version above 48 with a build of 48 is reset to 0, so
-                ' every block below runs again.
+                ' In HOST mode, a stored version above 48 with a build of 48 is treated as
+                ' current, so no block below runs.
                 If HttpContext.Current.Session("Mode") = "HOST" AndAlso ll_CurrentMinorVer > 48 And li_newBuild = 48 Then
-                    ll_CurrentMinorVer = 0
+                    ll_CurrentMinorVer = li_newBuild
                 End If
             End If
             If ll_CurrentMinorVer = li_newBuild Then
@@ -205,7 +205,7 @@ Public Class DeployDatabaseChanges
                 ' Applies to every privilege; names without "Mark Slip" come back unchanged. The
                 ' length test chooses the short form: a 42-character name containing "Mark Slip"
                 ' would grow by 8 to 50, which is not under 50, so it takes the T/E branch.
-                ls_sql = "UPDATE security_privilege SET name = CASE WHEN LEN(REPLACE(name, 'Mark Slip', 'Mark Time/Expense')) < 50 THEN REPLACE(name, 'Mark Slip', 'Time/Expense') ELSE REPLACE(name, 'Mark Slip', 'T/E') END;"
+                ls_sql = "UPDATE security_privilege SET name = CASE WHEN LEN(REPLACE(name, 'Mark Slip', 'Mark Time/Expense')) < 50 THEN REPLACE(name, 'Mark Slip', 'Mark Time/Expense') ELSE REPLACE(name, 'Mark Slip', 'T/E') END;"
                 mdlData.gf_ExecuteQuery(HttpContext.Current.Session("cnGlobal"), ls_sql)
                 ls_sql = "UPDATE security_privilege SET name = REPLACE(name, 'Edit Slip', 'Edit Time/Expense');"
                 mdlData.gf_ExecuteQuery(HttpContext.Current.Session("cnGlobal"), ls_sql)
@@ -310,6 +310,7 @@ Public Class DeployDatabaseChanges
                 fp_UpdateAppVersion(56)
             End If
 
+            Return True
         Catch ex As Exception
             Return False
         End Try
@@ -539,7 +540,7 @@ Public Class DeployDatabaseChanges
         mdlData.gf_ExecuteQuery(HttpContext.Current.Session("cnGlobal"), strSQL)
 
         strSQL = "IF NOT EXISTS (SELECT name FROM sysindexes WHERE name = 'pk_timeexpense_createdate')"
-        strSQL += " CREATE INDEX pk_timeexpense_createdate ON Project(create_date);"
+        strSQL += " CREATE INDEX pk_timeexpense_createdate ON time_expense(create_date);"
         mdlData.gf_ExecuteQuery(HttpContext.Current.Session("cnGlobal"), strSQL)
 
         strSQL = "IF NOT EXISTS (SELECT name FROM sysindexes WHERE name = 'pk_timeExpense_starttime')"
@@ -636,10 +637,11 @@ Public Class DeployDatabaseChanges
             Next
 
             Try
-                ' Errors from the write are ignored. Rows go out one command at a time, so rows
-                ' sent before a failing one stay, and the caller still records its version.
+                ' Errors from the write are passed on. Rows go out one command at a time, so rows
+                ' sent before a failing one stay, and the caller does not record its version.
                 da.Update(ds, sTableName)
             Catch ex As Exception
+                Throw
             End Try
         Catch ex As Exception
             Throw ex
@@ -660,6 +662,10 @@ Public Class DeployDatabaseChanges
             End If
             If da IsNot Nothing Then
                 da.Dispose()
+            End If
+            If sqlConnection IsNot Nothing Then
+                sqlConnection.Close()
+                sqlConnection.Dispose()
             End If
         End Try
     End Sub
