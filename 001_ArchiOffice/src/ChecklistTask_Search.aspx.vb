@@ -161,14 +161,14 @@ Public Class ChecklistTaskSearch
                         ' CopyToDataTable throws on an empty sequence, hence the count check.
                         dtResult = result.CopyToDataTable
                     End If
-                    ' When every previous row matched, the cache becomes Nothing and the previous
-                    ' table is shown instead.
+                    ' When every previous row matched, the cache becomes Nothing and an empty table
+                    ' with the previous columns is shown.
                     Session("dtPreviousSearchTableTask") = dtResult
 
                     If Not dtResult Is Nothing Then
                         Search.SearchedDataTable = dtResult
                     Else
-                        Search.SearchedDataTable = dtPreviousSearchTableTask
+                        Search.SearchedDataTable = dtPreviousSearchTableTask.Clone()
                     End If
                     SearchedResultSet.FillSearchedResultSet(Me, "project_task", Search.SearchedDataTable)
                 End If

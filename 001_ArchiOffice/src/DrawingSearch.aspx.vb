@@ -78,6 +78,7 @@ Public Class DrawingSearch
 				pnlmain.Controls.Add(theHiddenField)
 			End If
 		Catch ex As Exception
+			Throw
 		End Try
 	End Sub
 
@@ -215,11 +216,11 @@ Public Class DrawingSearch
                         ' Extend or Reduce rebuilds its base table from the stored condition.
                         Session("dtPreviousSearchTableDrawing") = ResultTable
 
-                        ' When no rows remain, the list is given the previous table unchanged.
+                        ' When no rows remain, the list is given an empty table with the previous columns.
                         If ResultTable IsNot Nothing Then
                             Search.SearchedDataTable = ResultTable
                         Else
-                            Search.SearchedDataTable = ldtb_PreviousSearchTable
+                            Search.SearchedDataTable = ldtb_PreviousSearchTable.Clone()
                         End If
 
                         SearchedResultSet.FillSearchedResultSet(Me, "DRAWING", Search.SearchedDataTable)
@@ -257,6 +258,7 @@ Public Class DrawingSearch
             End With
 
         Catch ex As System.Exception
+            Throw
         End Try
     End Sub
 

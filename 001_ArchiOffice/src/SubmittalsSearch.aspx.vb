@@ -150,8 +150,8 @@ Public Class SubmittalsSearch
                     Dim dtNewTable As DataTable = Nothing
                     ' REDUCE keeps the earlier rows that the new criteria do not match, comparing
                     ' every column value. For example, 10 earlier rows with 3 of them matched
-                    ' leaves 7. When none remain, the session stores Nothing, and the list still
-                    ' shows the earlier rows.
+                    ' leaves 7. When none remain, the session stores Nothing, and the list shows an
+                    ' empty table with the earlier columns.
                     Dim result As IEnumerable(Of DataRow) = dtPrevious.AsEnumerable().Except(dtCurrentTable.AsEnumerable(), DataRowComparer.Default)
                     If result IsNot Nothing AndAlso result.Count > 0 Then
                         dtNewTable = result.CopyToDataTable
@@ -160,7 +160,7 @@ Public Class SubmittalsSearch
                     If dtNewTable IsNot Nothing Then
                         Search.SearchedDataTable = dtNewTable
                     Else
-                        Search.SearchedDataTable = dtPrevious
+                        Search.SearchedDataTable = dtPrevious.Clone()
                     End If
                     SearchedResultSet.FillSearchedResultSet(Me, "submittal", Search.SearchedDataTable)
                 End If

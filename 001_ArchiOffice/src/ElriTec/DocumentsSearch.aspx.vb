@@ -240,14 +240,14 @@ Partial Public Class DocumentsSearch
                     End If
 
                     ' An empty remainder stores Nothing here, so the next EXTEND or REDUCE
-                    ' rebuilds the table from the stored query. For display, the previous table is
-                    ' used instead.
+                    ' rebuilds the table from the stored query. For display, an empty table with
+                    ' the previous columns is used.
                     Session("dtPreviousSearchTableDoc") = dtRefine
                     If (Not dtRefine Is Nothing) Then
                         ' if there is no matching record then dt SearchedResultSet can not be filled
                         Search.SearchedDataTable = dtRefine
                     Else
-                        Search.SearchedDataTable = dtPreviousSearchResult
+                        Search.SearchedDataTable = dtPreviousSearchResult.Clone()
                     End If
                     SearchedResultSet.FillSearchedResultSet(Me, "Document", Search.SearchedDataTable)
                 End If
