@@ -351,9 +351,9 @@ Partial Public Class AOAjax
             End If
 
             If lbolIsEntourage Then
-                lstrSQL = lstrSQL & "AND [sync_id_entourage] IS NOT NULL OR ([sync_id_entourage] IS NULL AND [sync_id_apple] IS NULL AND [sync_id_outlook] IS NULL) "
+                lstrSQL = lstrSQL & "AND ([sync_id_entourage] IS NOT NULL OR ([sync_id_entourage] IS NULL AND [sync_id_apple] IS NULL AND [sync_id_outlook] IS NULL)) "
             Else
-                lstrSQL = lstrSQL & "AND [sync_id_apple] IS NOT NULL OR ([sync_id_entourage] IS NULL AND [sync_id_apple] IS NULL AND [sync_id_outlook] IS NULL) "
+                lstrSQL = lstrSQL & "AND ([sync_id_apple] IS NOT NULL OR ([sync_id_entourage] IS NULL AND [sync_id_apple] IS NULL AND [sync_id_outlook] IS NULL)) "
             End If
 
             lstrSQL = lstrSQL & ";"
@@ -411,7 +411,7 @@ Partial Public Class AOAjax
 
                 lalMERFileContents.Add(lstrRow(0))
 
-                For llngX = 0 To lstrRow.Length - 1
+                For llngX = 1 To lstrRow.Length - 1
                     lstrLine = lstrRow(llngX)
                     lalMERFileContents.Add(lstrLine)
                 Next
