@@ -89,7 +89,7 @@ Public Class ContactAjax
                 SQL = "Select count(*) from ( " & SQL & " ) AO "
                 context.Response.Write(gf_ExecuteQueryScalar(SQL, HttpContext.Current.Session("cnGlobl")))
             Else
-                context.Response.Write(SQL)
+                context.Response.Write(HttpUtility.HtmlEncode(SQL))
             End If
 
         Catch ex As Exception
@@ -160,7 +160,7 @@ Public Class ContactAjax
             Dim ls_contactId As String = context.Request.Form("ContactId")
             Dim dt As DataTable
             Dim responseRecord As String = ""
-            If ls_contactId IsNot Nothing Or ls_contactId <> "" Then
+            If ls_contactId IsNot Nothing AndAlso ls_contactId <> "" Then
                 ls_SQL = "SELECT DISTINCT  Case WHEN convert(varchar(100),[value_lists_values].description)='' THEN 'undefined' ELSE convert(varchar(100),[value_lists_values].description) END  AS tab_name"
                 ls_SQL = ls_SQL & " from  [value_lists_values] where vl_id=19 AND "
                 ls_SQL = ls_SQL & "convert(varchar(100),[value_lists_values].description ) NOT IN "
