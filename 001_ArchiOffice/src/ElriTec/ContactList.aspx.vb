@@ -90,6 +90,7 @@ Partial Public Class ContactList
                 End If
             End If
         Catch ex As Exception
+            If Not TypeOf ex Is System.Threading.ThreadAbortException Then Alert.Show("The contact list could not be loaded.")
         End Try
     End Sub
 
@@ -319,9 +320,9 @@ Partial Public Class ContactList
                 strText = " ../DocumentManagement/EmailInfo.aspx?id=" & LogID & ""
             End If
             ScriptManager.RegisterClientScriptBlock(Me, Me.GetType(), "_go", _
-              "_openAssignedWindows('" & strText.Replace("\", "/") & "',1120,702)", True)
+              "_openAssignedWindows('" & HttpUtility.JavaScriptStringEncode(strText.Replace("\", "/")) & "',1120,702)", True)
         Catch ex As Exception
-
+            Alert.Show("The contact could not be assigned.")
         End Try
     End Sub
     Private Sub AssignContactToUser(ByVal url As String, ByVal UserId As String, ByVal contactid As String)
@@ -451,9 +452,11 @@ Partial Public Class ContactList
                                      "without any search criterion, leave the search box blank and click on Find.'); " & _
                                      "</script>")
 
-                ViewState("fs_ContactsSQL") = ViewState("strSQL") & ViewState("ContactOrderBY") & ";" 'assign SQL
+                ViewState("fs_ContactsSQL") = ViewState("strSQL") & If(ViewState("OrderBy") Is Nothing, " " & ViewState("ContactOrderBY"), "") & ";" 'assign SQL
                 gridContacts.CurrentPageIndex = 0
                 dt = gf_GetDataTable2(CType(Session("cnGlobal"), SqlClient.SqlConnection), CStr(ViewState("fs_ContactsSQL")))
+                gridContacts.DataSource = dt
+                gridContacts.DataBind()
                 gridContacts.SelectedIndex = -1
                 txtFinder.Text = ""
 
@@ -482,7 +485,8 @@ Partial Public Class ContactList
                 txtFinder.Text = txtFinder.Text.Replace("''", "'")
             End If
         Catch ex As Exception
-
+            txtFinder.Text = txtFinder.Text.Replace("''", "'")
+            Alert.Show("The search could not be completed.")
         End Try
 
 
@@ -610,11 +614,11 @@ Partial Public Class ContactList
 
             End If
 lbl_skip:
-            Response.Redirect("../Project/ProjectDetailView.aspx?pid=" & strPrjId & "&pnum= " & PNumber & "&pname=" & PName & "&_setTab=" & _setTab + "&Page=Project")
+            Response.Redirect("../Project/ProjectDetailView.aspx?pid=" & strPrjId & "&pnum= " & HttpUtility.UrlEncode(PNumber) & "&pname=" & HttpUtility.UrlEncode(PName) & "&_setTab=" & _setTab + "&Page=Project")
 
 
         Catch ex As Exception
-
+            If Not TypeOf ex Is System.Threading.ThreadAbortException Then Alert.Show("The contact could not be assigned to the project.")
         End Try
     End Sub
     Private Sub gridContacts_SortCommand(ByVal source As Object, ByVal e As System.Web.UI.WebControls.DataGridSortCommandEventArgs) Handles gridContacts.SortCommand
