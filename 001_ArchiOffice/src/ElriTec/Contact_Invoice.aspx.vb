@@ -319,6 +319,7 @@ Public Class Contact_Invoice
     ''' postback refills the grid again.
     ''' </summary>
     Protected Sub dd_Invoice_projectfilter_SelectedIndexChanged(ByVal sender As Object, ByVal e As System.EventArgs) Handles dd_Invoice_projectfilter.SelectedIndexChanged, InvoiceFilter_FromDate.TextChanged, InvoiceFilter_ToDate.TextChanged
+        grid_invoice.CurrentPageIndex = 0
         Call fp_fillgrid()
     End Sub
     Protected Sub clr_filter_Click(ByVal sender As Object, ByVal e As System.Web.UI.ImageClickEventArgs) Handles clr_filter.Click
@@ -384,6 +385,7 @@ Public Class Contact_Invoice
             fp_FillInvoiceFilters()
         Catch ex As Exception
             Session("pid") = Nothing
+            Alert.Show(ex.Message)
         End Try
     End Sub
     Private Sub fp_getGridSortOrder()
@@ -433,7 +435,7 @@ Public Class Contact_Invoice
             End If
 
         Catch ex As Exception
-
+            Alert.Show(ex.Message)
         End Try
     End Sub
     Private Sub fp_EmailInvoices(ByVal skipEmailFlagCheck As Boolean, Optional ByVal strOption As String = "Client", Optional ByVal pToEmailOrToPDF As String = "EMAIL")
