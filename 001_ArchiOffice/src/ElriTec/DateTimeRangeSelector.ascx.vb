@@ -43,10 +43,11 @@ Partial Class DateTimeRangeSelector
         End Get
         Set(value As Nullable(Of Date))
             If _fromeDate Is Nothing Then _fromeDate = New Date
-            If Date.TryParse(value.Value, _fromeDate) Then
+            If value.HasValue AndAlso Date.TryParse(value.Value, _fromeDate) Then
                 _fromeDate = value
             Else
                 _fromeDate = Nothing
+                txtfromdate.Text = ""
 
 
             End If
@@ -69,10 +70,11 @@ Partial Class DateTimeRangeSelector
         End Get
         Set(value As Nullable(Of Date))
             If _toDate Is Nothing Then _toDate = New Date
-            If Date.TryParse(value.Value, _toDate) Then
+            If value.HasValue AndAlso Date.TryParse(value.Value, _toDate) Then
                 _toDate = value
             Else
                 _toDate = Nothing
+                txttodate.Text = ""
 
 
             End If
