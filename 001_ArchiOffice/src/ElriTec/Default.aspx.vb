@@ -77,6 +77,7 @@ Public Class ProjectPhasesJobCodes
             End If
 
         Catch ex As Exception
+            Alert.Show("The page could not be loaded completely.")
         Finally
             gf_AddDateFormatAndCurrencyInfo(Me)
         End Try
@@ -109,7 +110,7 @@ Public Class ProjectPhasesJobCodes
     Private Sub fp_PopulateNodes(ByVal dt As DataTable, ByVal nodes As TreeNodeCollection)
         For Each dr As DataRow In dt.Rows
             Dim tn As New TreeNode
-            tn.Text = dr("description").ToString()
+            tn.Text = HttpUtility.HtmlEncode(dr("description").ToString())
             tn.Value = dr("pref_phase_id").ToString()
             tn.SelectAction = TreeNodeSelectAction.SelectExpand
             nodes.Add(tn)
@@ -343,7 +344,7 @@ Public Class ProjectPhasesJobCodes
     Private Sub PopulateJobCodeNodes(ByVal dt As DataTable, ByVal nodes As TreeNodeCollection)
         For Each dr As DataRow In dt.Rows
             Dim tn As New TreeNode
-            tn.Text = dr("description").ToString()
+            tn.Text = HttpUtility.HtmlEncode(dr("description").ToString())
             tn.Value = dr("pref_job_code_id").ToString()
             tn.SelectAction = TreeNodeSelectAction.SelectExpand
             tn.Checked = fp_GetCheckState(tn.Value)
@@ -435,7 +436,7 @@ Public Class ProjectPhasesJobCodes
         If treeviewJobCodes.SelectedNode.Parent Is Nothing = False Then
             radBasic.Enabled = False
             radAdditional.Enabled = False
-            txtJobcodeParent.Text = treeviewJobCodes.SelectedNode.Parent.Text
+            txtJobcodeParent.Text = HttpUtility.HtmlDecode(treeviewJobCodes.SelectedNode.Parent.Text)
             hdnParentJojcodeId.Value = _dt.Rows(0).Item("parent_id").ToString
         Else
             txtJobcodeParent.Text = ""
@@ -573,10 +574,11 @@ Public Class ProjectPhasesJobCodes
 
             Dim pph As New pref_phases
 
-            pph.Delete_pref_phases(Guid.Parse(treeviewPhases.SelectedNode.Value))
-
             fp_DeletPhaseTasks(treeviewPhases.SelectedNode.Value)
             fp_DeletPhaseJobCodes(treeviewPhases.SelectedNode.Value)
+            fp_DeleteChildPhases(treeviewPhases.SelectedNode.Value)
+
+            pph.Delete_pref_phases(Guid.Parse(treeviewPhases.SelectedNode.Value))
             Dim selectnode As TreeNode = treeviewPhases.SelectedNode
             'delete the child records of the slected record if the selected record is the root node
             If treeviewPhases.SelectedNode.Parent Is Nothing Then
@@ -616,6 +618,16 @@ Public Class ProjectPhasesJobCodes
         pph.Delete_pref_phases(Guid.Parse(pPhaseId))
     End Sub
 
+    Private Sub fp_DeleteChildPhases(pParentId As String)
+        Dim _dt As DataTable = fp_GetChildRows("SELECT pref_phase_id FROM pref_phases WHERE parent_id=@parent_id;", pParentId)
+        For Each dr As DataRow In _dt.Rows
+            fp_DeletPhaseTasks(dr("pref_phase_id").ToString())
+            fp_DeletPhaseJobCodes(dr("pref_phase_id").ToString())
+            fp_DeleteChildPhases(dr("pref_phase_id").ToString())
+            fp_DeletePhase(dr("pref_phase_id").ToString())
+        Next
+    End Sub
+
     Public Sub fp_ClearControls()
         txtPhaseDetails.Text = ""
         txtBudgetHrs.Text = ""
@@ -639,7 +651,7 @@ Public Class ProjectPhasesJobCodes
             dbPhases.pref_phase_id = Guid.NewGuid
             dbPhases.ol_client_id = CInt(Session("gs_ol_client").ToString())
 
-            Dim sortorder As String = gf_ExecuteQueryScalar("SELECT max(sort_order) FROM pref_phases WHERE ol_client_id = 1;", CType(HttpContext.Current.Session("cnGlobal"), SqlConnection))
+            Dim sortorder As String = gf_ExecuteQueryScalar("SELECT max(sort_order) FROM pref_phases WHERE ol_client_id = " & dbPhases.ol_client_id & ";", CType(HttpContext.Current.Session("cnGlobal"), SqlConnection))
 
             If sortorder = "" Then
                 dbPhases.sort_order = 1
@@ -705,7 +717,7 @@ Public Class ProjectPhasesJobCodes
         dbPhases.pref_phase_id = Guid.NewGuid
         dbPhases.ol_client_id = CInt(Session("gs_ol_client").ToString())
 
-        Dim sortorder As String = gf_ExecuteQueryScalar("SELECT max(sort_order) FROM pref_phases WHERE ol_client_id = 1;", CType(HttpContext.Current.Session("cnGlobal"), SqlConnection))
+        Dim sortorder As String = gf_ExecuteQueryScalar("SELECT max(sort_order) FROM pref_phases WHERE ol_client_id = " & dbPhases.ol_client_id & ";", CType(HttpContext.Current.Session("cnGlobal"), SqlConnection))
 
         If sortorder = "" Then
             dbPhases.sort_order = 1
@@ -971,7 +983,7 @@ Public Class ProjectPhasesJobCodes
 
                     If treeviewJobCodes.SelectedNode.Parent Is Nothing = False Then
                         ' if deleted child node exist then update child count check ,change starts
-                        strCount = "SELECT COUNT(pref_phase_id) FROM pref_phases WHERE parent_id='" + treeviewJobCodes.SelectedNode.Parent.Value + "'"
+                        strCount = "SELECT COUNT(pref_job_code_id) FROM pref_job_codes WHERE parent_id='" + treeviewJobCodes.SelectedNode.Parent.Value + "'"
                         strCount = gf_ExecuteQueryScalar(strCount, CType(HttpContext.Current.Session("cnGlobal"), SqlConnection))
                         If CInt(strCount) = 0 Then
                             Dim dsg As New pref_job_codes
@@ -996,7 +1008,7 @@ Public Class ProjectPhasesJobCodes
     Public Sub fp_JobCodeClearControls()
         txtJobCodeDetails.Text = ""
         txtBillRate.Text = ""
-        chkActive.Checked = False
+        chkJovcodeActive.Checked = False
         radAdditional.Checked = False
         radBasic.Checked = True
     End Sub
@@ -1180,7 +1192,7 @@ Public Class ProjectPhasesJobCodes
                 End If
                 If treeviewPhases.SelectedNode.Parent Is Nothing = False Then
 
-                    txtParentPhase.Text = treeviewPhases.SelectedNode.Parent.Text
+                    txtParentPhase.Text = HttpUtility.HtmlDecode(treeviewPhases.SelectedNode.Parent.Text)
                     hdnParentPhaseId.Value = _dr("parent_id").ToString
 
 
@@ -1225,7 +1237,7 @@ Public Class ProjectPhasesJobCodes
 
 
         Catch ex As Exception
-
+            Alert.Show("The selected phase could not be loaded.")
         End Try
 
     End Sub
@@ -1261,7 +1273,7 @@ Public Class ProjectPhasesJobCodes
         dbPhases.ol_client_id = CInt(Session("gs_ol_client").ToString())
 
 
-        Dim sortorder As String = gf_ExecuteQueryScalar("SELECT max(sort_order) FROM pref_phases WHERE ol_client_id = 1;", CType(HttpContext.Current.Session("cnGlobal"), SqlConnection))
+        Dim sortorder As String = gf_ExecuteQueryScalar("SELECT max(sort_order) FROM pref_phases WHERE ol_client_id = " & dbPhases.ol_client_id & ";", CType(HttpContext.Current.Session("cnGlobal"), SqlConnection))
 
         If sortorder = "" Then
             dbPhases.sort_order = 1
@@ -1307,7 +1319,7 @@ Public Class ProjectPhasesJobCodes
         dbPhases.pref_phase_id = Guid.NewGuid
         dbPhases.ol_client_id = CInt(Session("gs_ol_client").ToString())
 
-        Dim sortorder As String = gf_ExecuteQueryScalar("SELECT max(sort_order) FROM pref_phases WHERE ol_client_id = 1;", CType(HttpContext.Current.Session("cnGlobal"), SqlConnection))
+        Dim sortorder As String = gf_ExecuteQueryScalar("SELECT max(sort_order) FROM pref_phases WHERE ol_client_id = " & dbPhases.ol_client_id & ";", CType(HttpContext.Current.Session("cnGlobal"), SqlConnection))
 
         If sortorder = "" Then
             dbPhases.sort_order = 1
@@ -1345,7 +1357,7 @@ Public Class ProjectPhasesJobCodes
             dbPhases.pref_phase_id = Guid.NewGuid
             dbPhases.ol_client_id = CInt(Session("gs_ol_client").ToString())
 
-            Dim sortorder As String = gf_ExecuteQueryScalar("SELECT max(sort_order) FROM pref_phases WHERE ol_client_id = 1 AND parent_id='" + pParentId + "';", CType(HttpContext.Current.Session("cnGlobal"), SqlConnection))
+            Dim sortorder As String = gf_ExecuteQueryScalar("SELECT max(sort_order) FROM pref_phases WHERE ol_client_id = " & dbPhases.ol_client_id & " AND parent_id='" + pParentId + "';", CType(HttpContext.Current.Session("cnGlobal"), SqlConnection))
 
             If sortorder = "" Then
                 dbPhases.sort_order = 1
@@ -1427,7 +1439,7 @@ Public Class ProjectPhasesJobCodes
         dbJobCodes.pref_job_code_id = Guid.NewGuid
         dbJobCodes.ol_client_id = CInt(Session("gs_ol_client").ToString())
 
-        Dim sortorder As String = gf_ExecuteQueryScalar("SELECT max(sort_order) FROM pref_job_codes WHERE ol_client_id = 1;", CType(HttpContext.Current.Session("cnGlobal"), SqlConnection))
+        Dim sortorder As String = gf_ExecuteQueryScalar("SELECT max(sort_order) FROM pref_job_codes WHERE ol_client_id = " & dbJobCodes.ol_client_id & ";", CType(HttpContext.Current.Session("cnGlobal"), SqlConnection))
 
         If sortorder = "" Then
             dbJobCodes.sort_order = 1
@@ -1642,6 +1654,7 @@ Public Class ProjectPhasesJobCodes
             lsSql = "delete from pref_task_type WHERE pref_phase_id='" + pPhaseId + "'"
             gf_ExecuteQuery(CType(HttpContext.Current.Session("cnGlobal"), SqlConnection), lsSql)
         Catch ex As Exception
+            Throw
 
 
         End Try
@@ -1733,7 +1746,8 @@ Public Class ProjectPhasesJobCodes
                 End If
             Else
                 If _node.ChildNodes.Count > 0 Then
-                    _slastChildren = "SELECT max(sort_order) FROM pref_job_codes WHERE ol_client_id = 1  AND parent_id IS NULL;"
+                    _slastChildren = "SELECT max(sort_order) FROM pref_job_codes WHERE ol_client_id = 1  AND parent_id='" & _node.Parent.Value & "';"
+                    _slastChildren = gf_ExecuteQueryScalar(_slastChildren, CType(HttpContext.Current.Session("cnGlobal"), SqlConnection))
                 Else
                     _slastChildren = "SELECT max(sort_order) FROM pref_job_codes WHERE ol_client_id = 1  AND parent_id='" & _node.Parent.Value & "';"
                     _slastChildren = gf_ExecuteQueryScalar(_slastChildren, CType(HttpContext.Current.Session("cnGlobal"), SqlConnection))
