@@ -150,8 +150,8 @@ Partial Public Class DocumentsSearch
             End If
 
             Dim sExStr As String = ""
-            ' The contact join is needed only when a contact name is given, and only the NEW
-            ' search appends it.
+            ' The contact join is needed only when a contact name is given, and every search
+            ' type appends it.
             If txtcontact_name_ft.Text <> "" Then
 
                 sExStr = " LEFT JOIN document_contact dc  ON dc.document_id=Document.document_id LEFT JOIN contact  ON dc.contact_id=contact.contact_id "
@@ -200,7 +200,7 @@ Partial Public Class DocumentsSearch
                 End If
 
 
-                dt = SearchInstance.SearchResultSet(Me, DocumentList.gs_SQL, "Document", DocumentList.gs_JoinClaus, DocumentList.gs_WhereClaus, SearchedAndNewQuery, "EXTEND", "")
+                dt = SearchInstance.SearchResultSet(Me, DocumentList.gs_SQL, "Document", DocumentList.gs_JoinClaus + sExStr, DocumentList.gs_WhereClaus, SearchedAndNewQuery, "EXTEND", "")
 
                 If (Not IsNothing(dt)) Then
                     Session("PreviousSearchQueryDoc") = SearchedAndNewQuery
@@ -224,7 +224,7 @@ Partial Public Class DocumentsSearch
                     dtPreviousSearchResult = DirectCast(Session("dtPreviousSearchTableDoc"), DataTable)
                 End If
 
-                dt = SearchInstance.SearchResultSet(Me, DocumentList.gs_SQL, "Document", DocumentList.gs_JoinClaus, "", SearchedAndNewQuery, "", "")
+                dt = SearchInstance.SearchResultSet(Me, DocumentList.gs_SQL, "Document", DocumentList.gs_JoinClaus + sExStr, "", SearchedAndNewQuery, "", "")
                 If (Not IsNothing(dt)) Then
                     Session("PreviousSearchQueryDoc") = SearchedAndNewQuery
 
@@ -275,11 +275,10 @@ Partial Public Class DocumentsSearch
             If (bRequestFromReport) Then
 
                 Dim iRecordCount As Integer = 0
-                ' dt holds this run's rows. In EXTEND it also holds the merged previous rows
-                ' before duplicates are removed. In REDUCE it holds the rows taken out, not the
-                ' remainder.
-                If Not IsNothing(dt) Then
-                    iRecordCount = dt.Rows.Count
+                ' SearchedDataTable holds the result shown for this search type: duplicates
+                ' removed in EXTEND and the remainder in REDUCE.
+                If Not IsNothing(Search.SearchedDataTable) Then
+                    iRecordCount = Search.SearchedDataTable.Rows.Count
                 End If
 
                 ClientScript.RegisterStartupScript(Page.GetType, "close", "<script>fp_SetRecordCount(" & iRecordCount & ");</script>")
@@ -298,7 +297,7 @@ Partial Public Class DocumentsSearch
             End If
 
         Catch ex As Exception
-
+            ClientScript.RegisterStartupScript(Page.GetType, "searchError", "<script>alert('The search could not be completed. Please check the entered values and try again.');</script>")
         End Try
 
     End Sub
