@@ -78,7 +78,7 @@ Partial Public Class ProjectAddress
                 txtStartDate.Text = If((dt.Rows(0)("start_date") & "") <> "", AOCulture.gf_ApplyDateFormat(AOCulture.gf_ConvertToSystemDate(dt.Rows(0)("start_date").ToString)), "")
                 txtEndDate.Text = If((dt.Rows(0)("end_date") & "") <> "", AOCulture.gf_ApplyDateFormat(AOCulture.gf_ConvertToSystemDate(dt.Rows(0)("end_date").ToString)), "")
 
-                If dt.Rows(0)("flag_active") <> "0" And dt.Rows(0)("flag_active").ToString <> "" Then
+                If dt.Rows(0)("flag_active").ToString <> "0" And dt.Rows(0)("flag_active").ToString <> "" Then
                     chkActive.Checked = True
                 Else
                     chkActive.Checked = False
@@ -123,9 +123,9 @@ Partial Public Class ProjectAddress
                 fp_fillCheckList()
             End If
 
-            If dt.Rows(0)("node_has_children").ToString = "1" Then
+            If dt.Rows.Count > 0 AndAlso dt.Rows(0)("node_has_children").ToString = "1" Then
                 treeviewJobCodes.Visible = False
-            Else
+            ElseIf dt.Rows.Count > 0 Then
                 treeviewJobCodes.Visible = True
             End If
 
@@ -137,6 +137,7 @@ Partial Public Class ProjectAddress
                 chkHourly.Enabled = False
             End If
         Catch ex As Exception
+            ScriptManager.RegisterStartupScript(Me, Me.GetType, "msg", "alert('Unable to load the phase details.');", True)
         End Try
     End Sub
 
@@ -185,7 +186,7 @@ Partial Public Class ProjectAddress
             project_member.user_id = System.Guid.Parse(hdn_EmpId.Value)
             project_member.flag_active = 1
             project_member.shuffle = 0
-            project_member.bill_rate = dt.Rows(0).Item(0)
+            project_member.bill_rate = If(dt.Rows.Count > 0, dt.Rows(0).Item(0), 0)
             project_member.ol_client_id = 1
 
             project_member.sort_order = CDbl(strSortOrder) + 1
@@ -283,6 +284,7 @@ Partial Public Class ProjectAddress
             bindGrid()
 
         Catch ex As Exception
+            ScriptManager.RegisterStartupScript(Me, Me.GetType, "msg", "alert('Unable to add all team members to the project.');", True)
         End Try
     End Sub
 
@@ -324,6 +326,7 @@ Partial Public Class ProjectAddress
             End If
 
         Catch ex As Exception
+            ScriptManager.RegisterStartupScript(Me, Me.GetType, "msg", "alert('Unable to update all member rates.');", True)
         End Try
     End Sub
     Protected Sub btnBillingClient_Click(sender As Object, e As EventArgs) Handles btnBillingClient.Click
