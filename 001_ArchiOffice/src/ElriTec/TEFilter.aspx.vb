@@ -113,21 +113,21 @@ Partial Public Class TEFilter
             If drSlipsDate.FromDate IsNot Nothing AndAlso drSlipsDate.ToDate IsNot Nothing Then
                 sFromDate = CStr(drSlipsDate.FromDate.Value)
                 sToDate = CStr(drSlipsDate.ToDate.Value)
-                str += " slip_date>='" & CDate(sFromDate) & "' AND slip_date <='" & CDate(sToDate) & "'"
-                Condition += " slip_date>='" & CDate(sFromDate) & "' AND slip_date <='" & CDate(sToDate) & "'"
+                str += " slip_date>='" & CDate(sFromDate).ToString("yyyyMMdd HH:mm:ss", System.Globalization.CultureInfo.InvariantCulture) & "' AND slip_date <='" & CDate(sToDate).ToString("yyyyMMdd HH:mm:ss", System.Globalization.CultureInfo.InvariantCulture) & "' And "
+                Condition += " slip_date>='" & CDate(sFromDate).ToString("yyyyMMdd HH:mm:ss", System.Globalization.CultureInfo.InvariantCulture) & "' AND slip_date <='" & CDate(sToDate).ToString("yyyyMMdd HH:mm:ss", System.Globalization.CultureInfo.InvariantCulture) & "' And "
                 Session("TEFilter_txtFromDate") = CDate(sFromDate)
                 Session("TEFilter_txtdateto") = CDate(sToDate)
 
             ElseIf drSlipsDate.FromDate IsNot Nothing Then
                 sFromDate = CStr(drSlipsDate.FromDate.Value)
-                str += " slip_date>='" & CDate(sFromDate) & "' And  "
-                Condition += " slip_date>='" & CDate(sFromDate) & "' And  "
+                str += " slip_date>='" & CDate(sFromDate).ToString("yyyyMMdd HH:mm:ss", System.Globalization.CultureInfo.InvariantCulture) & "' And  "
+                Condition += " slip_date>='" & CDate(sFromDate).ToString("yyyyMMdd HH:mm:ss", System.Globalization.CultureInfo.InvariantCulture) & "' And  "
                 Session("TEFilter_txtFromDate") = CDate(sFromDate)
 
             ElseIf drSlipsDate.ToDate IsNot Nothing Then
                 sToDate = CStr(drSlipsDate.ToDate.Value)
-                str += " slip_date <='" & CDate(sToDate) & "'"
-                Condition += " slip_date <='" & CDate(sToDate) & "'"
+                str += " slip_date <='" & CDate(sToDate).ToString("yyyyMMdd HH:mm:ss", System.Globalization.CultureInfo.InvariantCulture) & "' And "
+                Condition += " slip_date <='" & CDate(sToDate).ToString("yyyyMMdd HH:mm:ss", System.Globalization.CultureInfo.InvariantCulture) & "' And "
                 Session("TEFilter_txtdateto") = CDate(sToDate)
             End If
             If Not gf_GetOneSecurity(SecModules.TimeExpense, "view_all") Then
@@ -236,6 +236,7 @@ Partial Public Class TEFilter
             End If
             'endregion
         Catch ex As Exception
+            ClientScript.RegisterStartupScript(Me.GetType(), "TEFilterGridError", "alert('Time and expense slips could not be loaded.');", True)
         End Try
     End Sub
 
@@ -296,6 +297,7 @@ Partial Public Class TEFilter
             Dim li As New ListItem("", "")
             ddProject.Items.Insert(0, li)
         Catch exc As Exception
+            ClientScript.RegisterStartupScript(Me.GetType(), "TEFilterProjectError", "alert('Projects could not be loaded.');", True)
         End Try
     End Sub
     Private Sub fp_FillProjectnameDD()
