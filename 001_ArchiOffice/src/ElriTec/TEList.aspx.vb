@@ -35,7 +35,7 @@ Partial Public Class TEList
             End If
 
         Catch ex As Exception
-
+            ScriptManager.RegisterStartupScript(Me, Me.GetType(), "DeleteError", "alert('The selected entries could not be deleted.');", True)
         End Try
     End Sub
     Private Sub cmdFind_Click(sender As Object, e As ImageClickEventArgs) Handles cmdFind.Click
