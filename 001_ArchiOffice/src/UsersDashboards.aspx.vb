@@ -23,7 +23,7 @@ Public Class UsersDashboards
         If Not IsPostBack Then
             ' Filter saved in the Session
             If Session.Item("gridUser_Filter_txtStartText") & "" <> "" Then txtStart.Text = Session.Item("gridUser_Filter_txtStartText")
-            If Session.Item("gridUser_Filter_ddOrAnd") & "" <> "" Then ddOrAnd.SelectedItem.Value = Session.Item("gridUser_Filter_ddOrAnd")
+            If Session.Item("gridUser_Filter_ddOrAnd") & "" <> "" Then ddOrAnd.SelectedValue = Session.Item("gridUser_Filter_ddOrAnd")
             If Session.Item("gridUser_Filter_txtContains") & "" <> "" Then txtContains.Text = Session.Item("gridUser_Filter_txtContains")
             If Session.Item("gridUser_Filter_chkActive") & "" <> "" Then chkActive.Checked = Session.Item("gridUser_Filter_chkActive")
             If Session.Item("gridUser_Filter_chkOnLeave") & "" <> "" Then chkOnLeave.Checked = Session.Item("gridUser_Filter_chkOnLeave")

@@ -43,7 +43,7 @@ Public Class UsersDetails
             End If
 
             If Session("gridUser_Filter_ddOrAnd") & "" <> "" Then
-                ddOrAnd.SelectedItem.Value = Session("gridUser_Filter_ddOrAnd")
+                ddOrAnd.SelectedValue = Session("gridUser_Filter_ddOrAnd")
             End If
 
             If Session("gridUser_Filter_txtContains") & "" <> "" Then

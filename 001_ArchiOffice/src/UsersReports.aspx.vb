@@ -49,7 +49,7 @@ Public Class UsersReports
             End If
 
             If Session("gridUser_Filter_ddOrAnd") & "" <> "" Then
-                ddOrAnd.SelectedItem.Value = Session("gridUser_Filter_ddOrAnd")
+                ddOrAnd.SelectedValue = Session("gridUser_Filter_ddOrAnd")
             End If
 
             If Session("gridUser_Filter_txtContains") & "" <> "" Then

@@ -32,7 +32,7 @@ Public Class UsersTimeExpense
             Me.ViewState("SetStrongPassword") = CBool(gf_GetSettings("", "GENERAL_STRONG_PWD", "0", "String"))
             'CF Bare in mind that this fix is to allow the filters to set when the user comes back from time expense tabs or Export to Report:
             If Session("gridUser_Filter_txtStartText") & "" <> "" Then txtStart.Text = Session("gridUser_Filter_txtStartText")
-            If Session("gridUser_Filter_ddOrAnd") & "" <> "" Then ddOrAnd.SelectedItem.Value = Session("gridUser_Filter_ddOrAnd")
+            If Session("gridUser_Filter_ddOrAnd") & "" <> "" Then ddOrAnd.SelectedValue = Session("gridUser_Filter_ddOrAnd")
 
             If Session("gridUser_Filter_txtContains") & "" <> "" Then txtContains.Text = Session("gridUser_Filter_txtContains")
 
@@ -469,7 +469,9 @@ Public Class UsersTimeExpense
     End Sub
     Private Sub lnkSave_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles lnkSave.Click
         cmdSave_Click(Nothing, Nothing)
-        ScriptManager.RegisterStartupScript(Page, GetType(ContactEdit), "Alert Message", "javascript: gf_DisplayUpdateAddMessage('Information saved successfully.','MID');", True)
+        If gridUser.SelectedItem IsNot Nothing Then
+            ScriptManager.RegisterStartupScript(Page, GetType(ContactEdit), "Alert Message", "javascript: gf_DisplayUpdateAddMessage('Information saved successfully.','MID');", True)
+        End If
     End Sub
 #End Region
 
