@@ -40,6 +40,7 @@ Imports System.Web.UI.WebControls
                 End If
                 Return lo_DataScalar.ToString()
             Catch ex As Exception
+                gp_ExceptionHandler(ex)
                 Return String.Empty
             Finally
                 sql = Nothing
@@ -221,6 +222,7 @@ Imports System.Web.UI.WebControls
                 Return DtData
 
             Catch ex As Exception
+                gp_ExceptionHandler(ex)
                 Return Nothing
             Finally
                 DtData.Dispose()
@@ -285,7 +287,7 @@ Imports System.Web.UI.WebControls
 
         Public Sub gf_GetAllPaginatedRecordsCount(ByVal pcnGlobal As SqlConnection, ByVal Query As String, ByVal Pk As String, ByRef totalRecords As Integer)
             Query = "Select Count(" & Pk & ") from (" & Query & " ) AO"
-            totalRecords = CInt(gf_ExecuteQueryScalar(Query, pcnGlobal))
+            totalRecords = CInt(Val(gf_ExecuteQueryScalar(Query, pcnGlobal)))
         End Sub
         Public Sub gf_GetPaginatedQuery(ByRef Query As String, ByVal SortBy As String, ByVal startIndex As Integer, ByVal pageSize As Integer)
             Query = "Select * from ( SELECT  ROW_NUMBER() OVER(ORDER BY  " & SortBy & " ) AS rowNumber, * FROM ( " & Query & ") AS AOTable) As AO WHERE  rowNumber >= " & startIndex & " AND rowNumber <  " & startIndex + pageSize
@@ -544,7 +546,7 @@ Imports System.Web.UI.WebControls
                             ls_OpenConnectStr = HttpContext.Current.Session("gs_ConnectString").ToString.Replace(HttpContext.Current.Session("gs_saPWD").ToString, "*****")
                         End If
                         If HttpContext.Current.Session("Password") <> "" Then
-                            ls_OpenConnectStr = HttpContext.Current.Session("gs_ConnectString").ToString.Replace(HttpContext.Current.Session("Password").ToString, "*****")
+                            ls_OpenConnectStr = If(ls_OpenConnectStr, HttpContext.Current.Session("gs_ConnectString").ToString).Replace(HttpContext.Current.Session("Password").ToString, "*****")
                         End If
                     Else
                         ls_OpenConnectStr = ""
@@ -591,6 +593,7 @@ Imports System.Web.UI.WebControls
                         cn = New SqlConnection(HttpContext.Current.Session("gs_ConnectString"))
                         Try
                             cn.Open()
+                            CType(HttpContext.Current.Session("cnGlobal"), SqlConnection).Close()
                             HttpContext.Current.Session("cnGlobal") = cn
 
                         Catch sqlex As SqlException
