@@ -47,7 +47,7 @@ Partial Public Class AOAjax
             Return Me.formatterWithTimeMeridian
         Else
             If pDateString.Contains(":") = True Then
-                Return Me.formatterWithDateOnly
+                Return "MM/dd/yyyy H:mm:ss"
             Else
                 Return Me.formatterWithDateOnly
             End If
@@ -61,7 +61,7 @@ Partial Public Class AOAjax
             Return Me.formatterWithTimeMeridianArray
         Else
             If pDateString.Contains(":") = True Then
-                Return Me.formatterWithDateOnlyArray
+                Return New String() {"MM/dd/yyyy H:mm:ss", "M/dd/yyyy H:mm:ss", "M/d/yyyy H:mm:ss", "MM/d/yyyy H:mm:ss"}
             Else
                 Return Me.formatterWithDateOnlyArray
             End If
