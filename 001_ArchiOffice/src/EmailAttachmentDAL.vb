@@ -25,7 +25,7 @@ Public Class EmailAttachmentDAL
     ''' Returns the number of rows inserted.
     ''' </summary>
     Public Shared Function gf_save(_emailAtchmnt As EmailAttactmentBLL, _con As SqlConnection, _trn As SqlTransaction) As Integer
-        _cmd = _con.CreateCommand
+        Dim _cmd As SqlCommand = _con.CreateCommand
         With _cmd
             .CommandText = "insert into email_attachment(  email_attachment_id, email_id, filepath, " & _
                 "create_date, created_by_id, modified_by_id, modify_date, ol_client_id, document_id, filename_original," & _
