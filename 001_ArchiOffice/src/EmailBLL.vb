@@ -116,9 +116,10 @@ Public Class EmailBLL
                         Next
                     End If
                 End If
-                ' CreateDocument reads modified_by_id.Value, so modified_by_id must already hold a
-                ' value here. If it does not, the exception ends the save through the catch below,
-                ' with no email row written.
+                ' CreateDocument reads modified_by_id.Value, so an unset modified_by_id takes the
+                ' creator here. If neither holds a value, the exception ends the save through the
+                ' catch below, with no email row written.
+                If Me.modified_by_id Is Nothing Then Me.modified_by_id = Me.created_by_id
                 Me.document_id = Me.CreateDocument()
 
                 Dim iRowCount As Byte = 1
@@ -244,7 +245,7 @@ Public Class EmailBLL
             .clc_file_ext = "eml"
             .created_by_id = _email.modified_by_id.Value
             .modified_by_id = _email.modified_by_id.Value
-            .clc_project_number = _email.clc_project_name
+            .clc_project_number = _email.project_number
             .clc_project_name = _email.clc_project_name
             ' Guid.Empty when the email has no project.
             .clc_project_id = If(_email.project_id IsNot Nothing, _email.project_id, Guid.Empty).Value
@@ -536,7 +537,7 @@ Public Class EmailBLL
                     With doc
                         .created_by_id = _email.modified_by_id.Value
                         .modified_by_id = _email.modified_by_id.Value
-                        .clc_project_number = _email.clc_project_name
+                        .clc_project_number = _email.project_number
                         .clc_project_name = _email.clc_project_name
                         .clc_project_id = If(_email.project_id IsNot Nothing, _email.project_id, Guid.Empty).Value
                         .document_status = "Active"
@@ -636,7 +637,7 @@ Public Class EmailBLL
                 .ol_client_id = 1
                 .clc_file_type_id = Guid.NewGuid
                 .clc_file_type = "EmailAttachment"
-                .clc_file_ext = "eml"
+                .clc_file_ext = ext
                 .created_by_id = _email.modified_by_id.Value
                 .modified_by_id = _email.modified_by_id.Value
                 ' LIKE '%…%' matches the extension anywhere in ext_pc, and the first row wins. The
@@ -658,7 +659,8 @@ Public Class EmailBLL
     End Function
 
     ''' <summary>
-    ''' When the user has a sync options row, the signature replaces both the text and HTML bodies.
+    ''' When the user has a sync options row, the signature is appended to the text body, and the
+    ''' HTML body is set to the result.
     ''' Without a row, the bodies stay unchanged.
     ''' </summary>
     Sub lf_AddSignature()
@@ -670,8 +672,8 @@ Public Class EmailBLL
 
             Dim dt As DataTable = TypeHelper.gf_GetDataTable("select top(1) ISNULL(email_signature,'') as email_signature, isnull(email_signature_type,'') as email_signature_type from user_sync_options where user_id='" & Me.Email_From_id.Value.ToString() & "'")
             For Each dr In dt.Rows
-                Me.email_text_body = Environment.NewLine.ToString() & Environment.NewLine.ToString()
-                Me.email_text_body = dr("email_signature")
+                Me.email_text_body = Me.email_text_body & Environment.NewLine.ToString() & Environment.NewLine.ToString()
+                Me.email_text_body = Me.email_text_body & dr("email_signature")
                 Me.email_html_body = Me.email_text_body
 
             Next
