@@ -24,7 +24,7 @@ Public Class EmailDAL
     ''' caller and are not caught here. Returns the number of rows inserted.
     ''' </summary>
     Public Shared Function gf_save(_email As EmailBLL, _con As SqlConnection, _trn As SqlTransaction) As Integer
-        _cmd = _con.CreateCommand
+        Dim _cmd As SqlCommand = _con.CreateCommand
         With _cmd
             ' Each column here needs a parameter of the same name below. Parameters bind by
             ' name, so their Add order need not follow this list, which is why @email_date and
@@ -81,7 +81,7 @@ Public Class EmailDAL
     ''' email_id and the object. Returns the number of rows affected.
     ''' </summary>
     Public Shared Function gf_Update(_email As EmailBLL, _con As SqlConnection, _trn As SqlTransaction) As Integer
-        _cmd = _con.CreateCommand
+        Dim _cmd As SqlCommand = _con.CreateCommand
 
         ' This list includes not_in_email, which gf_save never writes.
         Dim _ColumnsSetNotRequired As String = "email_id, category, created_by_id, " & _
@@ -90,6 +90,7 @@ Public Class EmailDAL
                 "email_text_body, email_to, modify_date, modified_by_id, not_in_email, receive_date, ol_client_id, email_path, clc_project_name "
 
         TypeHelper.gf_InitilizeUpdateCommand(_cmd, " EMAIL", _ColumnsSetNotRequired, "email_id", _email)
+        _cmd.Transaction = _trn
 
         Return _cmd.ExecuteNonQuery
 
