@@ -204,10 +204,10 @@ Public Class EventDAO
         If pOptSel = "2" And event_recurrence_id <> "" Then
             gpAddIn_sync_deleted_items(event_recurrence_id, True, "", False, False)
             gf_ExecuteQuery(clsEvents.Connection, "DELETE FROM user_sync_event where event_id in (select event_id from event where event_recurrence_id='" & event_recurrence_id & "')")
-            gf_ExecuteQuery(clsEvents.Connection, "delete from event where event_recurrence_id = '" & event_recurrence_id & "'")
             gf_ExecuteQuery(clsEvents.Connection, "delete from event_attendee where event_id IN (select event_id from event where event_recurrence_id='" & event_recurrence_id & "')")
             gf_ExecuteQuery(clsEvents.Connection, "delete from event_recurrence where event_recurrence_id = '" & event_recurrence_id & "'")
             gf_ExecuteQuery(clsEvents.Connection, "delete from [event_document] where event_id IN (select event_id from event where event_recurrence_id='" & event_recurrence_id & "')")
+            gf_ExecuteQuery(clsEvents.Connection, "delete from event where event_recurrence_id = '" & event_recurrence_id & "'")
         Else
             gpAddIn_sync_deleted_items(id, False, "", False, False)
             gf_ExecuteQuery(clsEvents.Connection, "delete from event where event_id=" & id & "")
@@ -277,7 +277,7 @@ Public Class EventDAO
         cmd.Parameters.AddWithValue("@event_type_id", cevent.event_type_id)
         cmd.Parameters.AddWithValue("@st_time", starttime)
         cmd.Parameters.AddWithValue("@end_time", endtime)
-        cmd.Parameters.AddWithValue("@event_date", cevent.start)
+        cmd.Parameters.AddWithValue("@event_date", CDate(startdate))
         cmd.Parameters.AddWithValue("@rfi_id", cevent.rfi_id)
         cmd.Parameters.AddWithValue("@create_date", DateTime.Now)
         cmd.Parameters.AddWithValue("@submittal_id", Guid.Empty.ToString)
