@@ -214,9 +214,9 @@ Partial Public Class EventDetails
         fsSQL = "Select event_attendee_id, " _
                 & "MAX(clc_user_name) AS clc_user_name, " _
                 & "MAX(EA.description) AS description, " _
-                & "MAX(CONVERT(VARCHAR(50), CASE WHEN EA.user_id IS NOT NULL OR EA.user_id <> '00000000-0000-0000-0000-000000000000' THEN C.contact_id ELSE EA.contact_id END)) AS linkContact, " _
+                & "MAX(CONVERT(VARCHAR(50), CASE WHEN EA.user_id IS NOT NULL AND EA.user_id <> '00000000-0000-0000-0000-000000000000' THEN C.contact_id ELSE EA.contact_id END)) AS linkContact, " _
                 & "MAX(CONVERT(VARCHAR(50),EA.user_id)) AS user_id, " _
-                & "MAX(CASE WHEN EA.user_id IS NOT NULL OR EA.user_id <> '00000000-0000-0000-0000-000000000000' THEN 'UserID' ELSE 'ContactType' END) as IDType, " _
+                & "MAX(CASE WHEN EA.user_id IS NOT NULL AND EA.user_id <> '00000000-0000-0000-0000-000000000000' THEN 'UserID' ELSE 'ContactType' END) as IDType, " _
                 & "MAX(CASE WHEN (E.start_datetime >= TBL.start_datetime AND E.start_datetime <= TBL.end_datetime) OR (E.end_datetime >= TBL.start_datetime AND E.end_datetime <= TBL.end_datetime) THEN 1 ELSE 0 END) AS clc_event_conflict " _
                 & " FROM event_attendee EA" _
                 & " LEFT JOIN event E ON E.event_id = EA.event_id" _
@@ -374,6 +374,8 @@ Partial Public Class EventDetails
 
                     If (dr("IDType").ToString() = "UserID") Then
                         fs_datefield = " ea.user_id "
+                    Else
+                        fs_datefield = " ea.contact_id "
                     End If
 
                     Dim contactguid As Guid
@@ -748,6 +750,7 @@ Partial Public Class EventDetails
 
         'event object declaration
         Dim newEvent As New clsEvents
+        Dim lb_NewMode As Boolean = (ViewState("Mode") = "New")
 
         If ViewState("Mode") = "New" Then
 
@@ -761,7 +764,7 @@ Partial Public Class EventDetails
                     strCount = 1
                 End If
 
-                Dim lds_Event_Id As Int16
+                Dim lds_Event_Id As Integer
                 lds_Event_Id = CInt(strCount) + 1
 
 
@@ -944,7 +947,7 @@ Partial Public Class EventDetails
 
                 .clc_flag_outlook = If(chkOutlook.Checked = True, 1, 0)
 
-                .SaveRecord(ViewState("sEventID").ToString(), Request.Params("pSelectedDate"))
+                If Not .SaveRecord(ViewState("sEventID").ToString(), Request.Params("pSelectedDate")) Then Exit Sub
 
                 hdnSavedEvent_id.Value = ViewState("sEventID").ToString()
 
@@ -960,7 +963,7 @@ Partial Public Class EventDetails
             End With
         End If
 
-        Me.Page.ClientScript.RegisterClientScriptBlock(GetType(ContactEdit), "Alert Message", "<script language=Javascript> gf_DisplayUpdateAddMessage('" & If(ViewState("Mode") = "New", "Event Saved Successfully.", "Event Updated Successfully.") & "','MID'); </script>")
+        Me.Page.ClientScript.RegisterClientScriptBlock(GetType(ContactEdit), "Alert Message", "<script language=Javascript> gf_DisplayUpdateAddMessage('" & If(lb_NewMode, "Event Saved Successfully.", "Event Updated Successfully.") & "','MID'); </script>")
 
     End Sub
 
@@ -971,7 +974,7 @@ Partial Public Class EventDetails
     ''' <param name="objParam" type="Object"></param>
     ''' <returns type="Boolean">
     ''' False  - if Object is either Null or DBNull
-    ''' True  - if Object is neither Null nor DBNull
+    ''' The value as a Boolean - if Object is not DBNull (a flag bound to a check box)
     ''' </returns>
     ''' <remarks>
     ''' IsDBNULl checks if the object which is resulted from the table is null
@@ -1041,7 +1044,7 @@ Partial Public Class EventDetails
                      " Events_Recurrence.Events_Recurrence_id " & _
                      "FROM Events " & _
                      "LEFT JOIN  Events_Recurrence " & _
-                     "ON Events.Recurrence_id=Events_Recurrence.Recurrence_id"
+                     "ON Events.Recurrence_id=Events_Recurrence.Recurrence_id "
 
             strSQL = strSQL & "Where Events.start_datetime=" & dDate.ToOADate() - CDbl(2)
 
@@ -1125,7 +1128,7 @@ Partial Public Class EventDetails
         Finally
             tblEvents = Nothing
             rowEvent = Nothing
-            rspTemp.Close()
+            If rspTemp IsNot Nothing Then rspTemp.Close()
         End Try
 
     End Sub
@@ -1306,7 +1309,7 @@ Partial Public Class EventDetails
         Dim ll_TestValue As Short
 
 
-        ls_FirstDateOfMonth = DateAdd(DateInterval.Day, 0 - (Day(pDate) + 1), pDate)
+        ls_FirstDateOfMonth = DateAdd(DateInterval.Day, 0 - (Day(pDate) - 1), pDate)
         ll_WeekOfMonth = DateDiff(DateInterval.WeekOfYear, ls_FirstDateOfMonth, pDate)
         'Set Algo value
         Select Case ll_WeekOfMonth
@@ -1401,6 +1404,7 @@ Partial Public Class EventDetails
     End Function
 
     Private Sub gridEventAttendee_DeleteCommand(source As Object, e As DataGridCommandEventArgs) Handles gridEventAttendee.DeleteCommand
+        If Session("CalenderSec")(3) = "0" Then Exit Sub
 
         Dim lcs_DeleteAttendee As String = "delete from event_attendee where event_attendee_id='{" & e.Item.Cells(0).Text & "}'"
         gf_ExecuteQuery(Session("cnGlobal"), lcs_DeleteAttendee)
@@ -1495,7 +1499,7 @@ Partial Public Class EventDetails
 
                 If Session("ClientDate") IsNot Nothing Then
                     Dim ld_TempDate As New DateTime(Session("ClientDate").Year, Session("ClientDate").Month, Session("ClientDate").Day, _
-                                            (String.Format("{0:hh}", Session("ClientDate"))), 0, 0)
+                                            Session("ClientDate").Hour, 0, 0)
                     txtStartTime.Text = String.Format("{0:t}", ld_TempDate)
                     txtEndTime.Text = String.Format("{0:t}", ld_TempDate.AddMinutes(30))
                 Else
@@ -1575,7 +1579,7 @@ Partial Public Class EventDetails
                     lnkAssignDoc.Enabled = False
                     lnkAssignDoc.Attributes.Remove("OnClick")
                     LnkAssignOthersC.Enabled = False
-                    lnkAssignDoc.Attributes.Remove("OnClick")
+                    LnkAssignOthersC.Attributes.Remove("OnClick")
                     LnkAssignTeam.Enabled = False
                     LnkAssignTeam.Attributes.Remove("OnClick")
                     LnkCreateSlip.Enabled = False
