@@ -122,7 +122,7 @@ Public Class HumanResources
                         chart_Hrs.Series.Clear()
                     Else
                         'no filters, need to load current year by default.
-                        strFilterParam = "WHERE TE.Slip_Date BETWEEN '" & CStr(DateAdd(Microsoft.VisualBasic.DateInterval.Year, -1, Microsoft.VisualBasic.Today)) & "' AND '" & CStr(Microsoft.VisualBasic.Today) & "' AND "
+                        strFilterParam = "WHERE TE.Slip_Date BETWEEN '" & CStr(gf_ConvertToSystemDate(DateAdd(Microsoft.VisualBasic.DateInterval.Year, -1, Microsoft.VisualBasic.Today))) & "' AND '" & CStr(gf_ConvertToSystemDate(Microsoft.VisualBasic.Today)) & "' AND "
                         strQuery = strQuery.Replace("WHERE", strFilterParam)
                         strSeries1 = strSeries1.Replace("WHERE", strFilterParam)
                         strSeries2 = strSeries2.Replace("WHERE", strFilterParam)
