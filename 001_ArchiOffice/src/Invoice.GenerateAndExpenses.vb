@@ -127,7 +127,7 @@ Partial Public Class Invoice
 
             ' The invoice passed in is excluded, so this finds the date of the previous invoice.
             ' Any failure gives today's date.
-            datLastInvdate = gf_ExecuteQueryScalar("SELECT MAX(invoice_date) FROM invoice WHERE ol_client_id = 1 AND project_id = '{" & objinv.project_id.ToString & "}' AND invoice_id <> '{" & objinv.invoice_id.ToString & "}'", HttpContext.Current.Session("cnGlobal"))
+            datLastInvdate = gf_ExecuteQueryScalar("SELECT MAX(invoice_date) FROM invoice WHERE ol_client_id = " & HttpContext.Current.Session("gs_ol_client") & " AND project_id = '{" & objinv.project_id.ToString & "}' AND invoice_id <> '{" & objinv.invoice_id.ToString & "}'", HttpContext.Current.Session("cnGlobal"))
         Catch ex As Exception
             datLastInvdate = Today
         End Try
@@ -150,7 +150,7 @@ Partial Public Class Invoice
 
         Try
             lrsProjects_gp = gf_GetDataTable2(HttpContext.Current.Session("cnGlobal"), "SELECT * FROM project_bill WHERE project_id = '" & Replace(pProjId, "'", "''") & "'")
-            If lrsProjects_gp IsNot Nothing And lrsProjects_gp.Rows.Count > 0 Then
+            If lrsProjects_gp IsNot Nothing AndAlso lrsProjects_gp.Rows.Count > 0 Then
 
                 ' Non-numeric or null cap and markup amounts are set to 0 in the loaded row, so
                 ' later reads need no checks.
@@ -281,7 +281,7 @@ Partial Public Class Invoice
         strSQLString = ""
         '- edited 14-12-2012 changed slip_type_id from 1,3 to only 2
         ' 11-24-2015 - invoice any charge state regardless of charged
-        strSQLString = "SELECT TE.time_expense_id FROM time_expense TE, [user_table] U, contact C WHERE TE.ol_client_id = 1 AND TE.project_id = '" & objInv.project_id.ToString & "' AND (TE.completion_image LIKE '%slip_complete%' " _
+        strSQLString = "SELECT TE.time_expense_id FROM time_expense TE, [user_table] U, contact C WHERE TE.ol_client_id = " & HttpContext.Current.Session("gs_ol_client") & " AND TE.project_id = '" & objInv.project_id.ToString & "' AND (TE.completion_image LIKE '%slip_complete%' " _
             & "OR TE.completion_image LIKE '%slip_approved%' OR TE.completion_image LIKE '%slip_nocharge%') AND (TE.charge_status_id <>-1 AND TE.charge_status_id IS NOT NULL) AND U.contact_id = C.contact_id AND TE.user_id = U.user_id AND TE.slip_type_id = 2 "
 
         ' When the project requires slip approval, only approved slips qualify.
@@ -378,7 +378,7 @@ Partial Public Class Invoice
                         ' instead added once per flagged slip with a nonzero amount, whatever that
                         ' amount is.
                         lcMarkupAmnt = lrsExp.Rows(i).Item("invoiced_amount") * objInv.expenseMarkup
-                    ElseIf (objInv.expense_markup_by = 1) And (lrsExp.Rows(i).Item("flag_markup") & "") = "1" And (lrsExp.Rows(i).Item("invoiced_amount") & "" <> "0") Then
+                    ElseIf (objInv.expense_markup_by = 1) And (lrsExp.Rows(i).Item("flag_markup") & "") = "1" And (IsNumeric(lrsExp.Rows(i).Item("invoiced_amount") & "") AndAlso CDec(lrsExp.Rows(i).Item("invoiced_amount")) <> 0) Then
                         lcMarkupAmnt = objInv.expenseMarkup
                     Else
                         lcMarkupAmnt = 0
