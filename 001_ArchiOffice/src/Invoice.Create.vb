@@ -70,7 +70,7 @@ Partial Public Class Invoice
             objInv.invoice_number = "<" & gf_AutoIncrement(Current.Session, "DRAFT") & ">"
             If fp_checkInvoiceNumberInUse(objInv.invoice_number) Then
                 Do While fp_checkInvoiceNumberInUse(objInv.invoice_number)
-                    objInv.invoice_number = gf_AutoIncrement(Current.Session, "DRAFT")
+                    objInv.invoice_number = "<" & gf_AutoIncrement(Current.Session, "DRAFT") & ">"
                 Loop
             End If
 
