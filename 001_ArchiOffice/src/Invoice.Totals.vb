@@ -353,7 +353,7 @@ Partial Public Class Invoice
     ''' </summary>
     Private Shared Function calculateRetainerRefund(ByRef objinv As Invoice) As Boolean
         Dim val As String
-        val = gf_ExecuteQueryScalar("SELECT SUM(T.amount)" &
+        val = gf_ExecuteQueryScalar("SELECT SUM(TI.amount)" &
                                     " FROM [transaction_table] T INNER JOIN [transaction_items] TI ON T.trans_id = TI.trans_id" &
                                     " WHERE T.ol_client_id  = " & objinv.ol_client_id & " AND T.project_id = " & "'{" & objinv.project_id.ToString() & "}' AND (T.flag_refund_retainer = 1 OR flag_payment_from_retainer = 2)" &
                                     " AND TI.invoice_id_on IS null", System.Web.HttpContext.Current.Session("cnGlobal"))
@@ -368,8 +368,8 @@ Partial Public Class Invoice
 
     ''' <summary>
     ''' Unassigned payments from the retainer (flag 1), with the sign flipped. Items that have an
-    ''' invoice_id go to retainerFrom. Only items without one go to retainerFromForInvoice and add
-    ''' to payments.
+    ''' invoice_id go to retainerFrom. Only items without one go to retainerFromForInvoice, and add
+    ''' to payments when the retainer is hidden.
     ''' </summary>
     Private Shared Function calculateRetainer_from(ByRef objinv As Invoice)
         Dim sqlStr As String
@@ -389,11 +389,10 @@ Partial Public Class Invoice
                     objinv.retainerFrom += dt.Rows(i)("amount") * -1
                 Else
                     objinv.retainerFromForInvoice += dt.Rows(i)("amount") * -1
-                    ' showRetainer decides which running total is added to payments.
+                    ' With the retainer hidden, the item's own amount is added to payments. When it is
+                    ' shown, the balance adds the retainer totals instead.
                     If objinv.showRetainer = "hide" Then
-                        objinv.payments += objinv.retainerFromForInvoice
-                    Else
-                        objinv.payments += objinv.retainerFrom
+                        objinv.payments += dt.Rows(i)("amount") * -1
                     End If
                 End If
             Next
