@@ -224,6 +224,8 @@ Partial Public Class Invoice
                     Else
                         strSQL = strSQL & "0"
                     End If
+                Else
+                    strSQL = strSQL & "0"
                 End If
 
             End If
@@ -449,7 +451,7 @@ Partial Public Class Invoice
         Dim strTotal As String
         Try
             Dim objSQL As New SQLNative
-            strSQL = "SELECT adjustment_amount FROM project_bill pb WHERE TI.ol_client_id = 1 AND TI.project_id = '{" & Replace(pProjectID, "'", "''") & "}' "
+            strSQL = "SELECT adjustment_amount FROM project_bill pb WHERE pb.ol_client_id = " & objinv.ol_client_id & " AND pb.project_id = '{" & Replace(pProjectID, "'", "''") & "}' "
             strTotal = objSQL.ExecuteScalar(strSQL)
             If Not IsNumeric(strTotal) Then strTotal = 0
 
