@@ -35,8 +35,8 @@ Partial Public Class Invoice
 
     Private Shared Function ff_AllTaxCalcs(ByRef objinv As Invoice) As Boolean
         Try
-            objinv.tax_amount1 = objinv.timeTax1 + objinv.expenseTax1 + objinv.fixedFeeTax1 + objinv.timeTaxTotal
-            objinv.tax_amount2 = objinv.timeTax2 + objinv.expenseTax2 + objinv.fixedFeeTax2 + objinv.timeTaxTotal
+            objinv.tax_amount1 = objinv.timeTax1 + objinv.expenseTax1 + objinv.fixedFeeTax1
+            objinv.tax_amount2 = objinv.timeTax2 + objinv.expenseTax2 + objinv.fixedFeeTax2
             objinv.taxTotal = objinv.tax_amount1 + objinv.tax_amount2
         Catch ex As Exception
             Return False
@@ -201,11 +201,15 @@ Partial Public Class Invoice
                     "AND slip_type_id = 1 GROUP BY flag_tax1,flag_tax2"
                 Dim rowsTime As SqlDataReader = sql.ExecuteSqlReader(strSQL)
                 If rowsTime.HasRows Then
-                    rowsTime.Read()
-                    objInv.timeTax1 = rowsTime("Tax1")
-                    objInv.timeTax2 = rowsTime("Tax2")
+                    objInv.timeTax1 = 0
+                    objInv.timeTax2 = 0
+                    objInv.hourlyBasicSvcTotal = 0
+                    While rowsTime.Read()
+                        objInv.timeTax1 += rowsTime("Tax1")
+                        objInv.timeTax2 += rowsTime("Tax2")
+                        objInv.hourlyBasicSvcTotal += rowsTime("Amt")
+                    End While
                     objInv.timeTaxTotal = objInv.timeTax1 + objInv.timeTax2
-                    objInv.hourlyBasicSvcTotal = rowsTime("Amt")
                     If objInv.hourlyBasicSvcTotal > 0 Then
                         objInv.showTimeAdj = "1"
                         objInv.timeTotal += objInv.hourlyBasicSvcTotal
@@ -224,21 +228,21 @@ Partial Public Class Invoice
                     objInv.expenseTax1 = rowsExp("Tax1")
                     objInv.expenseTax2 = rowsExp("Tax2")
 
-                    objInv.expense_tax_percent = objInv.timeTax1 + objInv.timeTax2
+                    objInv.expense_tax_percent = objInv.expenseTax1 + objInv.expenseTax2
 
                     objInv.expenseTotal = rowsExp("Amt")
                     If objInv.expense_amount > 0 Then
                         objInv.expenseTotal += objInv.expense_amount
                     End If
-                    rowsExp.Close()
                 End If
+                rowsExp.Close()
 
             Catch ex As Exception
-
+                Throw
             End Try
 
         Catch ex As Exception
-
+            Throw
         End Try
     End Sub
 
@@ -435,7 +439,7 @@ Partial Public Class Invoice
             End If
 
         Catch ex As Exception
-
+            Throw
         End Try
     End Sub
 
@@ -461,7 +465,7 @@ Partial Public Class Invoice
 
             sql.ExecuteSql(strSQL, False)
         Catch ex As Exception
-
+            Throw
         End Try
     End Sub
 
