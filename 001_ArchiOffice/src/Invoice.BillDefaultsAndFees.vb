@@ -39,6 +39,7 @@ Partial Public Class Invoice
     End Sub
 
     Public Shared Function getFixedFees(ByRef objInv As Invoice, ByVal ls_ProjectID As String, ByVal ol_client_id As String) As Boolean
+        Dim dr As SqlDataReader = Nothing
         Try
             Dim nativeSQL As New SQLNative
             Dim lsSQL As String
@@ -92,7 +93,7 @@ Partial Public Class Invoice
             ' clc_invoiced_percent.
             lsSQL = "SELECT SUM(ISNULL(budget_percent,0)) As BudPer, SUM(ISNULL(invoice_bill_percent, 0)) As InvBillPer, SUM(ISNULL(clc_invoiced_percent,0)) "
             lsSQL += "As PrevInvdAmt FROM project_phase WHERE ol_client_id = " & IntegerText(ol_client_id) & " AND project_id = '{" & QuoteText(ls_ProjectID) & "}'"
-            Dim dr As SqlDataReader = nativeSQL.ExecuteSqlReader(lsSQL)
+            dr = nativeSQL.ExecuteSqlReader(lsSQL)
             If dr.HasRows Then
                 dr.Read()
                 objInv.fixedFeeTotalBudgetPer = dr.Item("BudPer")
@@ -117,12 +118,12 @@ Partial Public Class Invoice
                 objInv.fixedFeeTax1 = CStr(0)
                 objInv.fixedFeeTax2 = CStr(0)
 
-                objInv.fixedFeeTotal_withTax = CStr(CDbl(objInv.fixedFeeTotal) + CDbl(objInv.fixedFeeTax1) + CDbl(objInv.fixedFeeTax2))
-
             End If
+            objInv.fixedFeeTotal_withTax = CStr(CDbl(objInv.fixedFeeTotal) + CDbl(objInv.fixedFeeTax1) + CDbl(objInv.fixedFeeTax2))
             dr.Close()
             getFixedFees = True
         Catch ex As Exception
+            If dr IsNot Nothing Then dr.Close()
             getFixedFees = False
         End Try
     End Function
