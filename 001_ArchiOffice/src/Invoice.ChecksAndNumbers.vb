@@ -203,7 +203,7 @@ Partial Public Class Invoice
             Return cmd.ExecuteScalar()
 
         Catch ex As Exception
-            Return 0
+            Throw
         End Try
     End Function
 
@@ -284,7 +284,7 @@ Partial Public Class Invoice
             Return cmd.ExecuteScalar()
 
         Catch ex As Exception
-            Return 0
+            Throw
         End Try
     End Function
 
@@ -326,7 +326,7 @@ Partial Public Class Invoice
             Return cmd.ExecuteScalar()
 
         Catch ex As Exception
-            Return 0
+            Throw
         End Try
     End Function
 
@@ -451,23 +451,23 @@ Partial Public Class Invoice
             Dim iITemCount As Integer
             For ii As Integer = 0 To asSeparators.Length - 1
                 sCurSeparator = asSeparators(ii)
-                Dim iii As Integer = New System.Text.RegularExpressions.Regex(sCurSeparator).Matches(sOldNum).Count
+                Dim iii As Integer = New System.Text.RegularExpressions.Regex(System.Text.RegularExpressions.Regex.Escape(sCurSeparator)).Matches(sOldNum).Count
                 If iii > 0 Then iITemCount = iii : Exit For
             Next
 
             Dim sLastNumSeperatorPlace As Integer
             If iITemCount > 0 Then
-                sLastNumSeperatorPlace = sOldNum.IndexOf(sCurSeparator, 0)
+                sLastNumSeperatorPlace = sOldNum.LastIndexOf(sCurSeparator)
             Else
                 sLastNumSeperatorPlace = 0
             End If
 
-            Dim sLastString As String = sOldNum.Substring(sOldNum.Length - sLastNumSeperatorPlace)
+            Dim sLastString As String = sOldNum.Substring(sLastNumSeperatorPlace + 1)
 
             Dim iLenOfLastString As Integer = sOldNum.Length - sLastNumSeperatorPlace
             Dim Fixed As String = sOldNum.Substring(0, sOldNum.Length - iLenOfLastString + 1)
 
-            sCurrentNumIncrement = CDbl(sLastString) + 1
+            sCurrentNumIncrement = CDbl(sLastString) - 1
 
             Dim sPad As String = ""
 
@@ -479,7 +479,7 @@ Partial Public Class Invoice
         End If
 
 
-        strSQL = "UPDATE invoice_defaults SET invoice_number='" & sCurrentNum & "'"
+        strSQL = "UPDATE invoice_defaults SET invoice_number='" & sCurrentNum.Replace("'", "''") & "'"
         sql.ExecuteSql(strSQL, False)
 
         Return sCurrentNum
