@@ -106,7 +106,7 @@ Partial Public Class InvoiceDetail
                 refundamountTxt.Text = invoiceData.refund_amount * -1
             End If
 
-            If IsNumeric(Me.invoiceamountTxt.Text) Or IsNumeric(Me.invoiceamountTxt.Text) Or IsNumeric(Me.paymentreceivedTxt.Text) Or IsNumeric(Me.paymentfromretainerTxt1.Text) Or IsNumeric(Me.creditpaymentTxt.Text) Or IsNumeric(Me.refundamountTxt.Text) Then
+            If IsNumeric(Me.invoiceamountTxt.Text) Or IsNumeric(Me.previousbalanceTxt.Text) Or IsNumeric(Me.paymentreceivedTxt.Text) Or IsNumeric(Me.paymentfromretainerTxt1.Text) Or IsNumeric(Me.creditpaymentTxt.Text) Or IsNumeric(Me.refundamountTxt.Text) Then
                 invoiceSum = 0
                 If IsNumeric(Me.invoiceamountTxt.Text) Then
                     invoiceSum = Me.invoiceamountTxt.Text
@@ -143,7 +143,8 @@ Partial Public Class InvoiceDetail
                 'Yes, then there is a retainer set up on this project
                 'Fill in the fields
                 paymenttoretainerTxt.Text = dtRetainerInvoices.Compute("SUM(retainer_payment_to)", "retainer_payment_to IS NOT NULL").ToString
-                paymentfromretainerTxt.Text = dtRetainerInvoices.Compute("SUM(retainer_payment_from)", "retainer_payment_from IS NOT NULL") * -1
+                Dim oRetainerFrom As Object = dtRetainerInvoices.Compute("SUM(retainer_payment_from)", "retainer_payment_from IS NOT NULL")
+                If Not IsDBNull(oRetainerFrom) Then paymentfromretainerTxt.Text = oRetainerFrom * -1
                 retainerrefundTxt.Text = dtRetainerInvoices.Compute("SUM(retainer_refund)", "retainer_refund IS NOT NULL").ToString
 
             End If
@@ -333,7 +334,7 @@ Partial Public Class InvoiceDetail
 
         Dim transactionSql As String = "../ListForms/TransactionList.aspx?Page=Billing&requestFromSearch=true&requestFromInvoiceDetail=true&&PTList=true&Page=Billing&pid=" & Session("pid")
         If Request.QueryString("Contact_id") IsNot Nothing AndAlso Request.QueryString("ReturnPage") IsNot Nothing AndAlso Request.QueryString("InvoiceID") IsNot Nothing Then
-            transactionSql &= "&Contact_Id=" & Request.QueryString("Contact_id") & "&ReturnPage=" & Request.QueryString("ReturnPage") & "&InvoiceID=" & Request.QueryString("InvoiceID")
+            transactionSql &= "&Contact_Id=" & System.Web.HttpUtility.JavaScriptStringEncode(Request.QueryString("Contact_id")) & "&ReturnPage=" & System.Web.HttpUtility.JavaScriptStringEncode(Request.QueryString("ReturnPage")) & "&InvoiceID=" & System.Web.HttpUtility.JavaScriptStringEncode(Request.QueryString("InvoiceID"))
 
         End If
         strSQL = TransactionListf.gs_SQL + " transaction_table " + TransactionListf.gs_JoinClaus + " WHERE "
@@ -412,7 +413,7 @@ Partial Public Class InvoiceDetail
         If Request.QueryString("ReturnPage") IsNot Nothing And Request.QueryString("ReturnPage") <> String.Empty Then
 
             If listSql.IndexOf("ReturnPage") = -1 Then
-                listSql = listSql & "&ReturnPage=" & Request.QueryString("ReturnPage")
+                listSql = listSql & "&ReturnPage=" & System.Web.HttpUtility.JavaScriptStringEncode(Request.QueryString("ReturnPage"))
             End If
         End If
         Dim CurrentPID As String = ""
@@ -425,7 +426,7 @@ Partial Public Class InvoiceDetail
 
         If Request.QueryString("Contact_Id") IsNot Nothing Then
             If listSql.IndexOf("Contact_Id") = -1 Then
-                listSql = listSql & "&Contact_Id=" & Request.QueryString("Contact_Id")
+                listSql = listSql & "&Contact_Id=" & System.Web.HttpUtility.JavaScriptStringEncode(Request.QueryString("Contact_Id"))
             End If
         End If
         dt = gf_GetDataTable2(CType(Context.Session("cnGlobal"), SqlClient.SqlConnection), strSQL)
@@ -468,7 +469,7 @@ Partial Public Class InvoiceDetail
                     "&SelTab=Drafts&headerPage=Billing"
             End If
             If searchSql.IndexOf("ReturnPage") = -1 Then
-                searchSql = searchSql & "&ReturnPage=" & Request.QueryString("ReturnPage")
+                searchSql = searchSql & "&ReturnPage=" & System.Web.HttpUtility.JavaScriptStringEncode(Request.QueryString("ReturnPage"))
             End If
         End If
         ScriptManager.RegisterStartupScript(Me, Me.GetType(), "refresh", "javascript:window.opener.parent.parent.location='" & searchSql & "'; window.close();", True)
@@ -488,7 +489,7 @@ Partial Public Class InvoiceDetail
             cmd.ExecuteNonQuery()
 
         Catch ex As Exception
-
+            Throw
         End Try
     End Sub
 
@@ -530,7 +531,7 @@ Partial Public Class InvoiceDetail
                 aoCmdBuilder.ConflictOption = ConflictOption.OverwriteChanges
                 For Each rwCurrentInvoice In dtCurrentInvoice.Rows
                     For Each rwInvoiceLineItem In dsUpdateInvoice.Tables(0).Rows
-                        If rwCurrentInvoice("project_phase_id") = rwInvoiceLineItem("project_phase_id") Then
+                        If Not IsDBNull(rwCurrentInvoice("project_phase_id")) AndAlso rwCurrentInvoice("project_phase_id").Equals(rwInvoiceLineItem("project_phase_id")) Then
                             rwInvoiceLineItem.BeginEdit()
                             rwInvoiceLineItem("clc_invoiced_fees_fixed") = rwInvoiceLineItem("clc_invoiced_fees_fixed") - rwCurrentInvoice("amount")
                             If Decimal.Parse(rwInvoiceLineItem("clc_budget_fees_fixed")) > 0 Then
@@ -546,6 +547,7 @@ Partial Public Class InvoiceDetail
                 aoInvoiceLineItemAdapter.Update(dsUpdateInvoice)
             Next
         Catch ex As Exception
+            Throw
         End Try
     End Sub
 
