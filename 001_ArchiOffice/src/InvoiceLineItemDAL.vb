@@ -3,7 +3,7 @@ Option Explicit On
 Public Class InvoiceLineItemDAL
 
     ''' <summary>
-    ''' One command shared by all callers; every insert replaces it before building its parameters.
+    ''' Not used by the insert, which builds its own command on each call.
     ''' </summary>
     Private Shared _cmd As System.Data.SqlClient.SqlCommand
 
@@ -18,7 +18,7 @@ Public Class InvoiceLineItemDAL
     ''' </summary>
     Public Shared Function gf_CreateNewInvoiceLineItem(ByVal newinvoicelineitem As InvoiceLineItem, ByVal _con As System.Data.SqlClient.SqlConnection, ByVal _trn As System.Data.SqlClient.SqlTransaction) As Integer
 
-        _cmd = New System.Data.SqlClient.SqlCommand
+        Dim _cmd As New System.Data.SqlClient.SqlCommand
         ' Session("cnGlobal") is read late-bound. Without a session value the command has no
         ' connection, and ExecuteNonQuery throws.
         _cmd.Connection = System.Web.HttpContext.Current.Session("cnGlobal")
