@@ -84,7 +84,7 @@ Partial Public Class Invoicing
                 Invoicing_Chart.Series.Clear()
             Else
                 'no filters, need to load current year by default.
-                ViewState("FullQuery") = ViewState("FullQuery").ToString().Replace("WHERE", "WHERE I.invoice_date BETWEEN '" & CStr(DateAdd(Microsoft.VisualBasic.DateInterval.Year, -1, Microsoft.VisualBasic.Today)) & "' AND '" & CStr(Microsoft.VisualBasic.Today) & "' AND ")
+                ViewState("FullQuery") = ViewState("FullQuery").ToString().Replace("WHERE", "WHERE I.invoice_date BETWEEN '" & DateAdd(Microsoft.VisualBasic.DateInterval.Year, -1, Microsoft.VisualBasic.Today).ToString("yyyyMMdd", System.Globalization.CultureInfo.InvariantCulture) & "' AND '" & Microsoft.VisualBasic.Today.ToString("yyyyMMdd", System.Globalization.CultureInfo.InvariantCulture) & "' AND ")
 
             End If
             If ViewState("FullQuery") IsNot Nothing Then
@@ -119,6 +119,7 @@ Partial Public Class Invoicing
             sdr = Nothing
 
         Catch ex As Exception
+            System.Diagnostics.Trace.TraceError("Invoicing chart failed to build: " & ex.ToString())
         Finally
             f_dt = Nothing
 
