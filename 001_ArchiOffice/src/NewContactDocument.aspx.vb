@@ -429,9 +429,9 @@ Public Class NewContactDocument
                 Dim file_unc_path As String
                 If Not lblDocIsUnsaved.Visible Then
                     If hdnFileUncPath.Value.Contains("'") Then
-                        file_unc_path = hdnFileUncPath.Value.Replace("'", "\'")
+                        file_unc_path = HttpUtility.JavaScriptStringEncode(hdnFileUncPath.Value)
                     Else
-                        file_unc_path = hdnFileUncPath.Value
+                        file_unc_path = HttpUtility.JavaScriptStringEncode(hdnFileUncPath.Value)
                     End If
                     ClientScript.RegisterStartupScript(Page.GetType(), "stropenApplet", "<script>try{gf_LaunchDoc('" & file_unc_path & "');}catch(e){}</script>")
                 End If
@@ -589,7 +589,7 @@ Public Class NewContactDocument
     Private Sub downLoadFile()
         Try
             If txt_pathdesc.Text.Trim = "" Then Exit Sub
-            Dim lspath As String = ViewState("TempDoc") & txt_pathdesc.Text
+            Dim lspath As String = ViewState("TempDoc") & System.IO.Path.GetFileName(txt_pathdesc.Text.Trim)
             If lspath <> "" Then
                 lspath = lspath.Replace("/", "\")
                 lspath = lspath.Replace("\\", "\")
@@ -677,9 +677,9 @@ Public Class NewContactDocument
             End If
             Dim file_unc_path As String
             If hdnFileUncPath.Value.Contains("'") Then
-                file_unc_path = hdnFileUncPath.Value.Replace("'", "\'")
+                file_unc_path = HttpUtility.JavaScriptStringEncode(hdnFileUncPath.Value)
             Else
-                file_unc_path = hdnFileUncPath.Value
+                file_unc_path = HttpUtility.JavaScriptStringEncode(hdnFileUncPath.Value)
             End If
 
             ClientScript.RegisterStartupScript(Page.GetType(), "stropenApplet", "<script>try{gf_LaunchDoc('" & file_unc_path & "')}catch(e){}</script>")
@@ -810,7 +810,7 @@ Public Class NewContactDocument
                     Dim FileExt As String = System.IO.Path.GetExtension(fileUncPath)
                     .clc_file_ext = FileExt
                     If docName.Contains(".") Then
-                        doctypeid = pref_document_type.gf_GetDocType(docName.Split(".")(1), False)
+                        doctypeid = pref_document_type.gf_GetDocType(docName.Substring(docName.LastIndexOf(".") + 1), False)
                     Else
                         doctypeid = pref_document_type.gf_GetDocType(docName, False)
                     End If
@@ -1035,7 +1035,9 @@ Public Class NewContactDocument
                         Dim pParentpath As String = ViewState("TVProjectNodePath")
                         ls_sql = "SELECT d.document_id  FROM document d INNER JOIN document_project dp on d.document_id=dp.document_id WHERE dp.project_id='" & clc_project_id.Replace("'", "''") & "' AND d.file_unc_path='" & pParentpath.Replace("/", "\").Replace("'", "''") & "';"
                         ls_sql = gf_ExecuteQueryScalar(ls_sql, CType(HttpContext.Current.Session("cnGlobal"), SqlClient.SqlConnection))
-                        .parent_id = Guid.Parse(ls_sql)
+                        If ls_sql <> "" Then
+                            .parent_id = Guid.Parse(ls_sql)
+                        End If
                     End If
                     .sort_order = dt_result.Rows(0)("sort_order")
                     .ol_client_id = 1
@@ -1131,7 +1133,7 @@ Public Class NewContactDocument
                 lblDocIsUnsaved.Visible = True
             End If
         Catch ex As Exception
-
+            lblDocIsUnsaved.Visible = True
         End Try
     End Sub
     Private Sub fp_SaveFileQuickDocument()
@@ -1732,6 +1734,7 @@ Public Class NewContactDocument
                     Dim lsCurDirDelFileName As String = New System.IO.DirectoryInfo(FileUncPathList(i)).Parent.FullName
                     Dim lscurdirname As String = FileUncPathList(i).Remove(FileUncPathList(i).LastIndexOf("\"))
                     Dim lcurDir As New System.IO.DirectoryInfo(lscurdirname)
+                    NewTreeNode = New TreeNode()
                     NewTreeNode.Text = lcurDir.Name
                     NewTreeNode.Value = "folder^^" & lcurDir.FullName & "^" & lcurDir.Name & "^" & lcurDir.CreationTime & "^" & "0"
                     If lcurDir.Exists Then
@@ -1745,14 +1748,18 @@ Public Class NewContactDocument
                             If tv.Nodes(0).ChildNodes.Count = 0 Then
                                 tv.Nodes(0).ChildNodes.Add(NewTreeNode)
                             End If
+                            Dim lbFolderFound As Boolean = False
                             For c As Integer = 0 To tv.Nodes(0).ChildNodes.Count - 1
                                 Dim curname As String = tv.Nodes(0).ChildNodes(c).Value.Split("^")(2)
-                                If tv.Nodes(0).ChildNodes(c).Value.Split("^")(2) <> lcurDir.FullName And tv.Nodes(0).ChildNodes(c).Value.Split("^")(0) <> "file" Then
-                                    NewTreeNode.Value = "folder^^" & lcurDir.FullName & "^" & lcurDir.Name & _
-                                                "^" & lcurDir.CreationTime & "^" & "0"
-                                    tv.Nodes(0).ChildNodes.Add(NewTreeNode)
+                                If curname = lcurDir.FullName And tv.Nodes(0).ChildNodes(c).Value.Split("^")(0) <> "file" Then
+                                    NewTreeNode = tv.Nodes(0).ChildNodes(c)
+                                    lbFolderFound = True
+                                    Exit For
                                 End If
                             Next
+                            If Not lbFolderFound Then
+                                tv.Nodes(0).ChildNodes.Add(NewTreeNode)
+                            End If
                             Dim lcurfile As New System.IO.FileInfo(FileUncPathList(i).ToString)
                             Dim newfileNode As New TreeNode(lcurfile.Name)
                             newfileNode.Value = "file" & "^" & lcurfile.Extension & "^" & lcurfile.FullName & "^" & lcurfile.Name & _

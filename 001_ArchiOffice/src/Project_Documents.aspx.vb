@@ -1114,7 +1114,7 @@ Public Class Project_Documents
                     .clc_file_ext = fileExt
 
                     If docName.Contains(".") Then
-                        extName = pref_document_type.gf_GetDocType(docName.Split(".")(1), False)
+                        extName = pref_document_type.gf_GetDocType(docName.Substring(docName.LastIndexOf(".") + 1), False)
                     Else
                         extName = pref_document_type.gf_GetDocType(docName, False)
 
