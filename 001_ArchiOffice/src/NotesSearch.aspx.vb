@@ -156,6 +156,8 @@ Public Class NotesSearch
                         ' rows remain.
                         If result.Count > 0 Then
                             dt3 = result.CopyToDataTable
+                        Else
+                            dt3 = lo_dt.Clone()
                         End If
                     End If
                     Session("dtPreviousSearchTableNotes") = dt3
@@ -182,8 +184,8 @@ Public Class NotesSearch
             Session("NotesSearchFindControlHidden") = lo_searchnotes.PageControlsWithHiddenFields
             If bRequestFromReport Then
                 Dim iCount As Integer = 0
-                If Not IsNothing(lDs) Then
-                    iCount = lDs.Rows.Count
+                If Not IsNothing(lDs) AndAlso Not IsNothing(Search.SearchedDataTable) Then
+                    iCount = Search.SearchedDataTable.Rows.Count
                 End If
                 ClientScript.RegisterStartupScript(Page.GetType, "close", "<script>fp_SetRecordCount(" & iCount & ");</script>")
                 ' The flag is reset so later requests are not treated as coming from the report
@@ -195,7 +197,7 @@ Public Class NotesSearch
 
 
         Catch ex As Exception
-
+            Throw
         End Try
     End Sub
 End Class
