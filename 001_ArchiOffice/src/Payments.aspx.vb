@@ -112,9 +112,9 @@ Public Class Payments
 
             Else
 
-                ViewState("FullQuery_Payments") = ViewState("FullQuery_Payments").ToString.Replace("WHERE  T.ol_client_id = 1", "WHERE  T.ol_client_id = 1 AND T.transaction_date BETWEEN '" & DateAdd(DateInterval.Year, -1, Today()) & "' AND '" & Today() & "' ").Replace("WHERE  T.ol_client_id = 1", "WHERE  T.ol_client_id = 1 AND T.transaction_date BETWEEN '" & DateAdd(DateInterval.Year, -1, Today()) & "' AND '" & Today() & "' ")
-                ViewState("FullQuery_Retainer") = ViewState("FullQuery_Retainer").ToString.Replace("WHERE  T.ol_client_id = 1", "WHERE  T.ol_client_id = 1 AND T.transaction_date BETWEEN '" & DateAdd(DateInterval.Year, -1, Today()) & "' AND '" & Today() & "' ").Replace("WHERE  T.ol_client_id = 1", "WHERE  T.ol_client_id = 1 AND T.transaction_date BETWEEN '" & DateAdd(DateInterval.Year, -1, Today()) & "' AND '" & Today() & "' ")
-                ViewState("Unionquery") = ViewState("Unionquery").ToString.Replace("WHERE  T.ol_client_id = 1", "WHERE  T.ol_client_id = 1 AND T.transaction_date BETWEEN '" & DateAdd(DateInterval.Year, -1, Today()) & "' AND '" & Today() & "' ").Replace("WHERE  T.ol_client_id = 1", "WHERE  T.ol_client_id = 1 AND T.transaction_date BETWEEN '" & DateAdd(DateInterval.Year, -1, Today()) & "' AND '" & Today() & "' ")
+                ViewState("FullQuery_Payments") = ViewState("FullQuery_Payments").ToString.Replace("WHERE  T.ol_client_id = 1", "WHERE  T.ol_client_id = 1 AND T.transaction_date BETWEEN '" & DateAdd(DateInterval.Year, -1, Today()).ToString("yyyyMMdd") & "' AND '" & Today().ToString("yyyyMMdd") & "' ").Replace("WHERE  T.ol_client_id = 1", "WHERE  T.ol_client_id = 1 AND T.transaction_date BETWEEN '" & DateAdd(DateInterval.Year, -1, Today()).ToString("yyyyMMdd") & "' AND '" & Today().ToString("yyyyMMdd") & "' ")
+                ViewState("FullQuery_Retainer") = ViewState("FullQuery_Retainer").ToString.Replace("WHERE  T.ol_client_id = 1", "WHERE  T.ol_client_id = 1 AND T.transaction_date BETWEEN '" & DateAdd(DateInterval.Year, -1, Today()).ToString("yyyyMMdd") & "' AND '" & Today().ToString("yyyyMMdd") & "' ").Replace("WHERE  T.ol_client_id = 1", "WHERE  T.ol_client_id = 1 AND T.transaction_date BETWEEN '" & DateAdd(DateInterval.Year, -1, Today()).ToString("yyyyMMdd") & "' AND '" & Today().ToString("yyyyMMdd") & "' ")
+                ViewState("Unionquery") = ViewState("Unionquery").ToString.Replace("WHERE  T.ol_client_id = 1", "WHERE  T.ol_client_id = 1 AND T.transaction_date BETWEEN '" & DateAdd(DateInterval.Year, -1, Today()).ToString("yyyyMMdd") & "' AND '" & Today().ToString("yyyyMMdd") & "' ").Replace("WHERE  T.ol_client_id = 1", "WHERE  T.ol_client_id = 1 AND T.transaction_date BETWEEN '" & DateAdd(DateInterval.Year, -1, Today()).ToString("yyyyMMdd") & "' AND '" & Today().ToString("yyyyMMdd") & "' ")
             End If
 
 
@@ -165,6 +165,7 @@ Public Class Payments
 
 
         Catch ex As Exception
+            System.Diagnostics.Trace.TraceError(ex.ToString())
 
         Finally
             f_dt = Nothing
