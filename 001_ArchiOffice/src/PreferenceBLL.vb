@@ -46,7 +46,7 @@ Public Class PreferenceBLL
 
 
         Catch ex As Exception
-
+            Throw
         End Try
     End Sub
     Private Shared Sub fp_RecalcTaskParents(ByVal pPTId As String, ByRef _dtTask As DataTable)
@@ -60,6 +60,7 @@ Public Class PreferenceBLL
                 End If
             End If
         Catch ex As Exception
+            Throw
         End Try
 
     End Sub
