@@ -164,11 +164,11 @@ Public Class Profitability
 
             Else
                 If 1 = 1 Then
-                    ViewState("FullQueryGross") = ViewState("FullQueryGross").ToString().Replace("WHERE", "WHERE I.invoice_date BETWEEN '" & DateAdd(DateInterval.Year, -1, Today()) & "' AND '" & Today() & "' AND ")
+                    ViewState("FullQueryGross") = ViewState("FullQueryGross").ToString().Replace("WHERE", "WHERE I.invoice_date BETWEEN '" & DateAdd(DateInterval.Year, -1, Today()).ToString("yyyyMMdd", Globalization.CultureInfo.InvariantCulture) & "' AND '" & Today().ToString("yyyyMMdd", Globalization.CultureInfo.InvariantCulture) & "' AND ")
 
-                    ViewState("FullQueryCost") = ViewState("FullQueryCost").ToString().Replace("WHERE", "WHERE TE.slip_date BETWEEN '" & DateAdd(DateInterval.Year, -1, Today()) & "' AND '" & Today() & "' AND ")
+                    ViewState("FullQueryCost") = ViewState("FullQueryCost").ToString().Replace("WHERE", "WHERE TE.slip_date BETWEEN '" & DateAdd(DateInterval.Year, -1, Today()).ToString("yyyyMMdd", Globalization.CultureInfo.InvariantCulture) & "' AND '" & Today().ToString("yyyyMMdd", Globalization.CultureInfo.InvariantCulture) & "' AND ")
 
-                    ViewState("Unionquery") = ViewState("Unionquery").ToString().Replace("WHERE  I.ol_client_id = 1 AND", "WHERE  I.ol_client_id = 1 AND I.invoice_date BETWEEN '" & DateAdd(DateInterval.Year, -1, Today()) & "' AND '" & Today() & "' AND ").Replace("WHERE TE.ol_client_id = 1 AND", "WHERE TE.ol_client_id = 1 AND TE.slip_date BETWEEN '" & DateAdd(DateInterval.Year, -1, Today()) & "' AND '" & Today() & "' AND ")
+                    ViewState("Unionquery") = ViewState("Unionquery").ToString().Replace("WHERE  I.ol_client_id = 1 AND", "WHERE  I.ol_client_id = 1 AND I.invoice_date BETWEEN '" & DateAdd(DateInterval.Year, -1, Today()).ToString("yyyyMMdd", Globalization.CultureInfo.InvariantCulture) & "' AND '" & Today().ToString("yyyyMMdd", Globalization.CultureInfo.InvariantCulture) & "' AND ").Replace("WHERE TE.ol_client_id = 1 AND", "WHERE TE.ol_client_id = 1 AND TE.slip_date BETWEEN '" & DateAdd(DateInterval.Year, -1, Today()).ToString("yyyyMMdd", Globalization.CultureInfo.InvariantCulture) & "' AND '" & Today().ToString("yyyyMMdd", Globalization.CultureInfo.InvariantCulture) & "' AND ")
 
                 End If
             End If
@@ -232,6 +232,7 @@ Public Class Profitability
             f_dt = Nothing
 
         Catch ex As Exception
+            System.Diagnostics.Trace.TraceError(ex.ToString())
         Finally
             f_dt = Nothing
 
