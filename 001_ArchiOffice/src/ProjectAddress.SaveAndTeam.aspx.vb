@@ -128,6 +128,7 @@ Partial Public Class ProjectAddress
             BindData()
 
         Catch ex As Exception
+            ScriptManager.RegisterStartupScript(Me, Me.GetType(), "UpdateError", "alert('Project detail could not be updated.');", True)
         End Try
     End Sub
 
@@ -226,6 +227,9 @@ Partial Public Class ProjectAddress
                      " WHERE ol_client_id =1;"
             projectFolder = gf_ExecuteQueryScalar(query, HttpContext.Current.Session("cnGlobal"))
 
+            If txtPrjNo.Text.Trim.IndexOfAny(Path.GetInvalidFileNameChars()) >= 0 OrElse txtPrjNo.Text.Contains("\") OrElse txtPrjNo.Text.Trim.Trim("."c) = "" Then
+                Throw New ArgumentException("Invalid project number.")
+            End If
             objProject.folder = projectFolder & txtPrjNo.Text.Trim
 
             DocumentPath = Document.DocumentPath(Session("pid"), 0)
@@ -241,6 +245,7 @@ Partial Public Class ProjectAddress
             fp_ValidateProjectNumber()
 
         Catch ex As Exception
+            ScriptManager.RegisterStartupScript(Me, Me.GetType(), "FolderError", "alert('Project folder could not be updated.');", True)
         End Try
     End Sub
     Private Sub UpdateFileUncPath(ByVal OldpNum As String, ByVal NewpNum As String)
@@ -385,7 +390,10 @@ Partial Public Class ProjectAddress
                 objProjectMember.member_role = CType(e.Item.FindControl("txtRole"), TextBox).Text
                 objProjectMember.bill_rate = AOCulture.gf_ConvertAOCurrencyFormatedValueToSystemDecimalValue(CType(e.Item.FindControl("txtBillRate"), TextBox).Text)
                 Dim rolrid As String = gf_ExecuteQueryScalar("Select vl_values_id FROM [value_lists_values] WHERE vl_id=4 and description = '" & objProjectMember.member_role.Replace("'", "''") & "'", HttpContext.Current.Session("cnGlobal"))
-                objProjectMember.role_id = Guid.Parse(rolrid)
+                ' With no role found, role_id is left unassigned on the record.
+                If Not String.IsNullOrEmpty(rolrid) Then
+                    objProjectMember.role_id = Guid.Parse(rolrid)
+                End If
                 If CType(e.Item.FindControl("chkFlagActive"), CheckBox).Checked = True Then
                     objProjectMember.flag_active = 1
                 Else
