@@ -159,6 +159,7 @@ Partial Public Class ProjectAddress
                 dbPhase.project_id = Guid.Parse(Session("pid"))
                 dbPhase.project_phase_id = Guid.NewGuid
                 dbPhase.ol_client_id = Session("gs_ol_client").ToString()
+                dbPhase.parent_id = Guid.Parse(lsValuePathParent)
                 ' An empty scalar result means no sibling phases exist yet, so numbering starts at
                 ' 1. Otherwise the new phase goes after the highest order, e.g. a max of 4 gives
                 ' 5.
@@ -227,7 +228,7 @@ Partial Public Class ProjectAddress
             dbPhase.project_id = Guid.Parse(Session("pid"))
             dbPhase.project_phase_id = Guid.NewGuid
             dbPhase.ol_client_id = Session("gs_ol_client").ToString()
-            strMaxSortOrder = gf_ExecuteQueryScalar("SELECT max(sort_order) FROM project_phase WHERE ol_client_id = 1 AND project_id='" & dbPhase.project_id.ToString & "' AND parent_id='" & dbPhase.parent_id.ToString & "';", HttpContext.Current.Session.Item("cnGlobal"))
+            strMaxSortOrder = gf_ExecuteQueryScalar("SELECT max(sort_order) FROM project_phase WHERE ol_client_id = 1 AND project_id='" & dbPhase.project_id.ToString & "' AND (parent_id IS NULL OR parent_id='" & dbPhase.parent_id.ToString & "');", HttpContext.Current.Session.Item("cnGlobal"))
             If strMaxSortOrder = "" Then
                 dbPhase.sort_order = 1
             Else
@@ -347,6 +348,7 @@ Partial Public Class ProjectAddress
             Page.ClientScript.RegisterClientScriptBlock(GetType(ContactEdit), "Alert Message", "<script language=Javascript> gf_DisplayUpdateAddMessage('Project phase updated successfully.','MID'); </script>")
 
         Catch ex As Exception
+            Page.ClientScript.RegisterClientScriptBlock(GetType(ContactEdit), "Error Message", "<script language=Javascript> alert('Project phase could not be updated. Please check the values entered and try again.'); </script>")
         End Try
     End Sub
 
@@ -372,7 +374,7 @@ Partial Public Class ProjectAddress
             temp_budget = gf_ExecuteQueryScalar(tmp_query_budget, HttpContext.Current.Session.Item("cnGlobal"))
 
 
-            tmp_query_budget = "UPDATE project_phase SET budget_hours=" & temp_budget & ",clc_budget_hours=" & temp_budget & " WHERE project_phase_id = '" & previous_phase & "';"
+            tmp_query_budget = "UPDATE project_phase SET budget_hours=" & temp_budget.ToString(System.Globalization.CultureInfo.InvariantCulture) & ",clc_budget_hours=" & temp_budget.ToString(System.Globalization.CultureInfo.InvariantCulture) & " WHERE project_phase_id = '" & previous_phase & "';"
             gf_ExecuteQuery(HttpContext.Current.Session.Item("cnGlobal"), tmp_query_budget)
             ' Recursion must go bottom-up, because each level sums values that the level below has
             ' just written.
@@ -577,6 +579,9 @@ Partial Public Class ProjectAddress
             End If
 
         Catch ex As Exception
+            treeviewPhases.Nodes.Clear()
+            fp_PopulateRootLevel()
+            Page.ClientScript.RegisterClientScriptBlock(GetType(ContactEdit), "Error Message", "<script language=Javascript> alert('Project phase could not be deleted completely. Please review the phases and try again.'); </script>")
         End Try
     End Sub
 
