@@ -121,7 +121,7 @@ Partial Class ProjectAddress
 
                     strInsertParentId = strInsertParentId & fp_InsertPhase(dRowFirst)
 
-                    strInsertParentId = strInsertParentId & fp_FindPrefPhaseChildren(dt, hdn_phase.Value, strInsertParentId)
+                    strInsertParentId = fp_FindPrefPhaseChildren(dt, hdn_phase.Value, strInsertParentId)
 
                     If Not strInsertParentId.Trim = String.Empty Then
 
@@ -174,7 +174,7 @@ Partial Class ProjectAddress
             End If
 
         Catch ex As Exception
-
+            ScriptManager.RegisterStartupScript(Me, Me.GetType(), "PhaseError", "alert('The phases could not be added completely.');", True)
         End Try
 
     End Sub
@@ -228,7 +228,7 @@ Partial Class ProjectAddress
             Return strInsert
 
         Catch ex As Exception
-
+            Throw
         End Try
 
     End Function
@@ -237,11 +237,11 @@ Partial Class ProjectAddress
         Try
             For Each dR As DataRow In dtTemp.Select("parent_id='" & pParentID & "'")
                 lsTemp = lsTemp & fp_InsertPhase(dR)
-                lsTemp = lsTemp & fp_FindPrefPhaseChildren(dtTemp, dR.Item("pref_phase_id").ToString, lsTemp)
+                lsTemp = fp_FindPrefPhaseChildren(dtTemp, dR.Item("pref_phase_id").ToString, lsTemp)
             Next
             Return lsTemp
         Catch ex As Exception
-
+            Throw
         End Try
 
     End Function
@@ -336,7 +336,7 @@ Partial Class ProjectAddress
             PopulateJobCodeRootLevel()
             LoadTemplateJobcodes()
         Catch ex As Exception
-
+            ScriptManager.RegisterStartupScript(Me, Me.GetType(), "JobcodeError", "alert('The job codes could not be added completely.');", True)
         End Try
 
     End Sub
@@ -391,7 +391,7 @@ Partial Class ProjectAddress
             End If
 
         Catch ex As Exception
-
+            Throw
         End Try
 
     End Sub
