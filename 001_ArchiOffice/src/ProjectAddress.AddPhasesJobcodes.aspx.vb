@@ -37,6 +37,7 @@ Partial Public Class ProjectAddress
                 If dt.Rows.Count > 0 Then
                     For i As Integer = 0 To dt.Rows.Count - 1
 
+                        obj = New project_job_code
                         obj.project_job_code_id = System.Guid.NewGuid
                         obj.pref_job_code_id = dt.Rows(i)("pref_job_code_id")
                         obj.ol_client_id = Session("gs_ol_client").ToString
@@ -77,7 +78,7 @@ Partial Public Class ProjectAddress
                 End If
             End If
         Catch ex As Exception
-
+            Throw
         End Try
     End Sub
 
@@ -187,7 +188,7 @@ Partial Public Class ProjectAddress
             fp_addSubPhase()
 
         Catch ex As Exception
-
+            ScriptManager.RegisterStartupScript(Me, Me.GetType(), "", "javascript: alert('The sub-phase could not be added.');", True)
         End Try
     End Sub
 
@@ -327,7 +328,7 @@ Partial Public Class ProjectAddress
 
             End If
         Catch ex As Exception
-
+            ScriptManager.RegisterStartupScript(Me, Me.GetType(), "", "javascript: alert('The sub-phase could not be completed.');", True)
         End Try
     End Sub
 

@@ -269,6 +269,7 @@ Partial Class ProjectAddress
                 If dtTable IsNot Nothing AndAlso dtTable.Rows.Count > 0 Then
                     Dim irowCount As Integer
                     For irowCount = 0 To dtTable.Rows.Count - 1
+                        oprojectJobcode = New project_job_code
                         oprojectJobcode.project_job_code_id = Guid.NewGuid
                         oprojectJobcode.pref_job_code_id = If(dtTable.Rows(irowCount).Item("pref_job_code_id") Is Nothing, Nothing, CType(dtTable.Rows(irowCount).Item("pref_job_code_id"), Guid))
                         oprojectJobcode.ol_client_id = CShort(Session("gs_ol_client").ToString)
@@ -359,6 +360,7 @@ Partial Class ProjectAddress
             If dtTable IsNot Nothing AndAlso dtTable.Rows.Count > 0 Then
                 Dim irowCount As Integer
                 For irowCount = 0 To dtTable.Rows.Count - 1
+                    oprojectjobCode = New project_job_code
                     oprojectjobCode.project_job_code_id = Guid.NewGuid
                     oprojectjobCode.pref_job_code_id = If(dtTable.Rows(irowCount).Item("pref_job_code_id") Is Nothing, Nothing, CType(dtTable.Rows(irowCount).Item("pref_job_code_id"), Guid))
                     oprojectjobCode.ol_client_id = CShort(Session("gs_ol_client").ToString)
