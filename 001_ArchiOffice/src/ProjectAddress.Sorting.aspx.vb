@@ -48,7 +48,8 @@ Partial Public Class ProjectAddress
                 End If
             Else
                 If _node.ChildNodes.Count > 0 Then
-                    sOrderNo = "SELECT max(sort_order) FROM project_phase WHERE ol_client_id = 1 AND project_id='" & prjId & "' AND parent_id IS NULL;"
+                    sOrderNo = "SELECT max(sort_order) FROM project_phase WHERE ol_client_id = 1 AND project_id='" & prjId & "' AND parent_id='" & sParentId & "';"
+                    sOrderNo = mdlData.gf_ExecuteQueryScalar(sOrderNo, HttpContext.Current.Session("cnGlobal"))
                 Else
                     sOrderNo = "SELECT max(sort_order) FROM project_phase WHERE ol_client_id = 1 AND project_id='" & prjId & "' AND parent_id='" & sParentId & "';"
                     sOrderNo = mdlData.gf_ExecuteQueryScalar(sOrderNo, HttpContext.Current.Session("cnGlobal"))
@@ -58,6 +59,7 @@ Partial Public Class ProjectAddress
 
                     Dim sNewOrderNo As String = mdlData.gf_ExecuteQueryScalar("SELECT MAX(sort_order) FROM project_phase WHERE project_id='" & prjId & "' AND sort_order < '" & CInt(sOLDOrderNo) & "' AND parent_id='" & sParentId & "';", HttpContext.Current.Session("cnGlobal"))
                     Dim sPhasePrevID As String = mdlData.gf_ExecuteQueryScalar("SELECT project_phase_id FROM project_phase WHERE project_id='" & prjId & "' AND sort_order='" & sNewOrderNo & "' AND parent_id='" & sParentId & "';", HttpContext.Current.Session("cnGlobal"))
+                    If sPhasePrevID = "" Then GoTo lblRefresh
 
                     sReUpdateOrderQueryforChildnodes = "UPDATE project_phase SET sort_order='" & CInt(sOLDOrderNo) & "' WHERE project_id='" & prjId & "' AND project_phase_id='" & sPhasePrevID & "';"
                     mdlData.gf_ExecuteQuery(HttpContext.Current.Session("cnGlobal"), sReUpdateOrderQueryforChildnodes)
@@ -109,7 +111,8 @@ Partial Public Class ProjectAddress
                 End If
             Else
                 If _node.ChildNodes.Count > 0 Then
-                    sOrderNo = "SELECT max(invoice_sort_order) FROM project_phase WHERE ol_client_id = 1 AND project_id='" & prjId & "' AND parent_id IS NULL;"
+                    sOrderNo = "SELECT max(invoice_sort_order) FROM project_phase WHERE ol_client_id = 1 AND project_id = '" & prjId & "' AND parent_id = '" & sParentId & "';"
+                    sOrderNo = mdlData.gf_ExecuteQueryScalar(sOrderNo, HttpContext.Current.Session("cnGlobal"))
                 Else
                     sOrderNo = "SELECT max(invoice_sort_order) FROM project_phase WHERE ol_client_id = 1 AND project_id = '" & prjId & "' AND parent_id = '" & sParentId & "';"
                     sOrderNo = mdlData.gf_ExecuteQueryScalar(sOrderNo, HttpContext.Current.Session("cnGlobal"))
@@ -118,10 +121,13 @@ Partial Public Class ProjectAddress
                     If sOLDOrderNo = "" Or sOLDOrderNo = "1" Then
                     Else
                         Dim sNewOrderNo As String = mdlData.gf_ExecuteQueryScalar("SELECT project_phase_id FROM project_phase WHERE project_id='" & prjId & "' AND invoice_sort_order = '" & CInt(sOLDOrderNo) - 1 & "' AND parent_id = '" & sParentId & "';", HttpContext.Current.Session("cnGlobal"))
-                        Dim sOrderQuery1 As String = "UPDATE project_phase SET invoice_sort_order = '" & CInt(sOLDOrderNo) & "' WHERE project_id = '" & prjId & "' AND project_phase_id = '" & sNewOrderNo & "';"
-                        mdlData.gf_ExecuteQuery(HttpContext.Current.Session("cnGlobal"), sOrderQuery1)
-                        Dim sOrderQuery2 As String = "UPDATE project_phase SET invoice_sort_order = '" & CInt(sOLDOrderNo) - 1 & "' WHERE project_id = '" & prjId & "' AND project_phase_id = '" & selNodeVal & "';"
-                        mdlData.gf_ExecuteQuery(HttpContext.Current.Session("cnGlobal"), sOrderQuery2)
+                        If sNewOrderNo = "" Then
+                        Else
+                            Dim sOrderQuery1 As String = "UPDATE project_phase SET invoice_sort_order = '" & CInt(sOLDOrderNo) & "' WHERE project_id = '" & prjId & "' AND project_phase_id = '" & sNewOrderNo & "';"
+                            mdlData.gf_ExecuteQuery(HttpContext.Current.Session("cnGlobal"), sOrderQuery1)
+                            Dim sOrderQuery2 As String = "UPDATE project_phase SET invoice_sort_order = '" & CInt(sOLDOrderNo) - 1 & "' WHERE project_id = '" & prjId & "' AND project_phase_id = '" & selNodeVal & "';"
+                            mdlData.gf_ExecuteQuery(HttpContext.Current.Session("cnGlobal"), sOrderQuery2)
+                        End If
                     End If
                 Else
                     If sOLDOrderNo = "" Or sOLDOrderNo = sOrderNo Then
@@ -143,13 +149,13 @@ lblRefresh:
                 Dim parentNode As TreeNode = treeviewPhases.FindNode(_node.Parent.Value)
                 If Not IsNothing(parentNode) Then
                     parentNode.Expand()
+                    For Each childNode As TreeNode In parentNode.ChildNodes
+                        If childNode.Value = _node.Value Then
+                            childNode.Selected = True
+                            Exit For
+                        End If
+                    Next
                 End If
-                For Each childNode As TreeNode In parentNode.ChildNodes
-                    If childNode.Value = _node.Value Then
-                        childNode.Selected = True
-                        Exit For
-                    End If
-                Next
             Else
                 treeviewPhases.FindNode(_node.Value).Selected = True
             End If
