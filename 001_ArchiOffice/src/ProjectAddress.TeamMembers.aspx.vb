@@ -46,7 +46,7 @@ Partial Public Class ProjectAddress
                 End If
                 ' Rate type 1 bills per hour, for example 150 * 2.5 hours = 375. Rate type 2 bills
                 ' the flat rate. Any other type gets a NULL total, because the CASE has no ELSE.
-                sqlSelect = "update time_expense set bill_rate ='" & decRate & "',total = Case rate_type_id When 1 then  " & decRate & " * hours When 2 then  " & decRate & " End	,role_id = '" & Replace(strRoleID, "'", "''") & "',employee_role = '" & Replace(EID, "'", "''") & "' where slip_type_id = 1 and (completion_image not like '%slip_billed%' and completion_image not like '%slip_draft%') " & _
+                sqlSelect = "update time_expense set bill_rate ='" & decRate.ToString(System.Globalization.CultureInfo.InvariantCulture) & "',total = Case rate_type_id When 1 then  " & decRate.ToString(System.Globalization.CultureInfo.InvariantCulture) & " * hours When 2 then  " & decRate.ToString(System.Globalization.CultureInfo.InvariantCulture) & " End	,role_id = '" & Replace(strRoleID, "'", "''") & "',employee_role = '" & Replace(EID, "'", "''") & "' where slip_type_id = 1 and (completion_image not like '%slip_billed%' and completion_image not like '%slip_draft%') " & _
                     "  and project_id = '" & Replace(strProjectId, "'", "''") & "' and user_id = '" & Replace(strUserId, "'", "''") & "'"
                 gf_ExecuteQuery(Session("cnGlobal"), sqlSelect)
                 ' Must run after the total update, since it reads the new total. With tax1 0.08, a
@@ -55,7 +55,7 @@ Partial Public Class ProjectAddress
                 sqlSelect = "update time_expense set total_with_tax = CASE UPPER(ISNULL(tax_method,'NO_TAX')) WHEN 'NO_TAX' THEN total WHEN 'TWO_RATES' THEN (total * tax2) + (total * tax1)  + total else (total * tax1) + total END where slip_type_id = 1 and (completion_image not like '%slip_billed%' and completion_image not like '%slip_draft%')  and project_id = '" & Replace(strProjectId, "'", "''") & "' and user_id = '" & Replace(strUserId, "'", "''") & "'"
                 gf_ExecuteQuery(Session("cnGlobal"), sqlSelect)
             ElseIf strFlagSetHours = "true" Then
-                sqlSelect = "update time_expense set bill_rate ='" & decRate & "',total = Case rate_type_id When 1 then  " & decRate & " * hours When 2 then  " & decRate & " End	 where slip_type_id = 1 and (completion_image not like '%slip_billed%' and completion_image not like '%slip_draft%') " & _
+                sqlSelect = "update time_expense set bill_rate ='" & decRate.ToString(System.Globalization.CultureInfo.InvariantCulture) & "',total = Case rate_type_id When 1 then  " & decRate.ToString(System.Globalization.CultureInfo.InvariantCulture) & " * hours When 2 then  " & decRate.ToString(System.Globalization.CultureInfo.InvariantCulture) & " End	 where slip_type_id = 1 and (completion_image not like '%slip_billed%' and completion_image not like '%slip_draft%') " & _
                     "  and project_id = '" & Replace(strProjectId, "'", "''") & "' and user_id = '" & Replace(strUserId, "'", "''") & "'"
                 gf_ExecuteQuery(Session("cnGlobal"), sqlSelect)
                 sqlSelect = "update time_expense set total_with_tax = CASE UPPER(ISNULL(tax_method,'NO_TAX')) WHEN 'NO_TAX' THEN total WHEN 'TWO_RATES' THEN (total * tax2) + (total * tax1)  + total else (total * tax1) + total END where slip_type_id = 1 and (completion_image not like '%slip_billed%' and completion_image not like '%slip_draft%') " & _
