@@ -70,9 +70,9 @@ Partial Class ProjectAddress
 
             If lsSQL = "" Then lsSQL = "0"
 
-            ' CInt rounds half to even, so a summed amount of 0.4 or 0.5 counts as no invoice, 0.6
-            ' counts as invoiced, and a negative total counts as none.
-            If CInt(lsSQL) > 0 Then
+            ' Any positive summed amount counts as invoiced, and a zero or negative total counts
+            ' as none.
+            If CDbl(lsSQL) > 0 Then
                 phase_HasInvoice = True
             End If
 
@@ -362,7 +362,7 @@ Partial Class ProjectAddress
         Try
 
             ' Recursion ends at a root node. Checking a code at depth 2 inserts one link here for
-            ' the parent and one for the grandparent.
+            ' the parent and one for the grandparent, each only when not already linked.
             If pnode.Parent Is Nothing Then Exit Sub
             pnode = pnode.Parent
             pValue = pnode.Value
@@ -377,7 +377,7 @@ Partial Class ProjectAddress
                 vl_project_phase_job_code.project_phase_job_code_id = Guid.NewGuid()
                 vl_project_phase_job_code.project_phase_id = Guid.Parse(lsPhaseId)
                 vl_project_phase_job_code.project_job_code_id = Guid.Parse(pValue)
-                vl_project_phase_job_code.Insert_project_phase_job_code()
+                If Not CBool(fp_GetCheckState(pValue)) Then vl_project_phase_job_code.Insert_project_phase_job_code()
             End If
             ' When unchecked, the walk still climbs to the root but changes nothing.
             AssignParents(pChecked, pValue, pnode)
@@ -482,7 +482,7 @@ Partial Class ProjectAddress
             Else
                 vl_project_job_code.flag_cap = 1
             End If
-            lssql = gf_ExecuteQueryScalar("SELECT max(sort_order) FROM project_job_code WHERE ol_client_id = 1 AND project_id='" & vl_project_job_code.project_id.ToString & "' AND parent_id='" & vl_project_job_code.parent_id.ToString & "';", Web.HttpContext.Current.Session("cnGlobal"))
+            lssql = gf_ExecuteQueryScalar("SELECT max(sort_order) FROM project_job_code WHERE ol_client_id = '" & Replace(vl_project_job_code.ol_client_id.ToString, "'", "''") & "' AND project_id='" & vl_project_job_code.project_id.ToString & "' AND parent_id='" & vl_project_job_code.parent_id.ToString & "';", Web.HttpContext.Current.Session("cnGlobal"))
             ' With no siblings, MAX returns NULL and the scalar comes back empty, so numbering
             ' starts at 1. If the siblings have orders 1, 2 and 5, the new code gets 6.
             If lssql = "" Then
@@ -558,7 +558,7 @@ Partial Class ProjectAddress
 
             vl_project_phase_job_code = New project_phase_job_code
             'Delete
-            vl_project_phase_job_code.Delete_project_phase_job_code_By_PhaseID(Guid.Parse(treeviewPhases.SelectedNode.Value), Guid.Parse(treeviewJobCodes.SelectedNode.Value), True)
+            If treeviewPhases.SelectedNode IsNot Nothing Then vl_project_phase_job_code.Delete_project_phase_job_code_By_PhaseID(Guid.Parse(treeviewPhases.SelectedNode.Value), Guid.Parse(treeviewJobCodes.SelectedNode.Value), True)
 
             SelectedParentNode = treeviewJobCodes.SelectedNode
             For Each TreeIndex In treeviewJobCodes.SelectedNode.ChildNodes
@@ -566,7 +566,7 @@ Partial Class ProjectAddress
                 TreeIndex.Expanded = True
                 fp_DeleteJobCode(TreeIndex.Value)
                 'Delete
-                vl_project_phase_job_code.Delete_project_phase_job_code_By_PhaseID(Guid.Parse(treeviewPhases.SelectedNode.Value), Guid.Parse(TreeIndex.Value), True)
+                If treeviewPhases.SelectedNode IsNot Nothing Then vl_project_phase_job_code.Delete_project_phase_job_code_By_PhaseID(Guid.Parse(treeviewPhases.SelectedNode.Value), Guid.Parse(TreeIndex.Value), True)
                 fp_FindJobcodeChildren()
             Next
 
@@ -611,7 +611,7 @@ Partial Class ProjectAddress
     Public Sub fp_JobCodeClearControls()
         txtJobCodeDetails.Text = ""
         txtBillRate.Text = ""
-        chkActive.Checked = False
+        chkJovcodeActive.Checked = False
         radAdditional.Checked = False
         radBasic.Checked = True
         treeviewJobCodes.Nodes.Clear()
@@ -653,15 +653,16 @@ Partial Class ProjectAddress
                 vl_project_job_code.flag_cap = 0
             End If
 
-            ' The cap type is pushed down to every descendant in the tree, which keeps child codes
-            ' matching their parent; child codes cannot change it themselves, because their radios
-            ' are disabled.
+            ' The cap type is pushed down to every descendant, loaded in the tree or not, which
+            ' keeps child codes matching their parent; child codes cannot change it themselves,
+            ' because their radios are disabled.
             If treeviewJobCodes.SelectedNode.ChildNodes.Count > 0 Then
                 updateJobcodeFlagCap(treeviewJobCodes.SelectedNode, vl_project_job_code.flag_cap.Value)
                 Dim lssql As String
                 lssql = "Update project_job_code SET node_has_children = 1 WHERE project_job_code_id ='" & vl_project_job_code.project_job_code_id.ToString & "'"
                 gf_ExecuteQuery(Web.HttpContext.Current.Session("cnGlobal"), lssql)
             End If
+            If vl_project_job_code.flag_cap.HasValue Then fp_UpdateJobcodeFlagCapByParent(lsSelectedValue, vl_project_job_code.flag_cap.Value)
 
             ' In Visual Basic, CInt(True) is -1, so Math.Abs turns a checked box into 1; an
             ' unchecked box gives 0.
@@ -698,6 +699,25 @@ Partial Class ProjectAddress
                 vl_project_job_code.project_job_code_id = Guid.Parse(Node.Value)
                 vl_project_job_code.Update_project_job_code(Guid.Parse(Node.Value))
                 updateJobcodeFlagCap(Node, flagcap)
+            Next
+        Catch ex As Exception
+
+        End Try
+    End Sub
+
+    Private Sub fp_UpdateJobcodeFlagCapByParent(ByVal pParentId As String, ByVal flagcap As Integer)
+        Try
+            Dim cmd As New SqlCommand("SELECT project_job_code_id FROM project_job_code WHERE parent_id = @parent_id", CType(Web.HttpContext.Current.Session("cnGlobal"), SqlConnection))
+            cmd.Parameters.Add(New SqlParameter("@parent_id", SqlDbType.UniqueIdentifier)).Value = Guid.Parse(pParentId)
+            Dim ldtbJobCodes As New DataTable
+            Dim da As New SqlDataAdapter(cmd)
+            da.Fill(ldtbJobCodes)
+            Dim vl_project_job_code As New project_job_code
+            For Each drow As DataRow In ldtbJobCodes.Rows
+                vl_project_job_code.flag_cap = flagcap
+                vl_project_job_code.project_job_code_id = Guid.Parse(drow("project_job_code_id").ToString)
+                vl_project_job_code.Update_project_job_code(Guid.Parse(drow("project_job_code_id").ToString))
+                fp_UpdateJobcodeFlagCapByParent(drow("project_job_code_id").ToString, flagcap)
             Next
         Catch ex As Exception
 
