@@ -28,10 +28,10 @@ Public Class ProjectAjax
     Protected Sub CheckProjectDuplicate(ByVal context As Web.HttpContext)
         Dim projectNumber As String = context.Request.Form("pnum")
         Dim projectName As String = context.Request.Form("pname")
-        Dim restricted() = {"\"}
+        Dim restricted() = {"\", "/", "?", "*", ":", "<", ">"}
         If (projectNumber <> "" AndAlso projectNumber <> "undefined") Then
             For Each letter As Char In projectNumber.ToCharArray
-                If restricted.Contains(letter) Then
+                If restricted.Contains(letter) OrElse projectNumber.EndsWith(".") Then
                     context.Response.write("The Project Number cannot contain restricted characters\n" _
                                             & " Such as '/?*:<>\' \n" _
                                             & " or end with a space or period")
@@ -45,7 +45,7 @@ Public Class ProjectAjax
         End If
         If (projectName <> "" AndAlso projectName <> "undefined") Then
             For Each letter As Char In projectName.ToCharArray
-                If restricted.Contains(letter) Then
+                If restricted.Contains(letter) OrElse projectName.EndsWith(".") Then
                     context.Response.write("The Project Name cannot contain restricted characters\n" _
                                             & " Such as '/?*:<>\' \n" _
                                             & " or end with a space or period")
