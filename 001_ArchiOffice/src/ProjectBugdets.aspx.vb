@@ -163,6 +163,7 @@ Public Class ProjectBugdets
                 hdnFixedFeeToo.Value = pdt(0)("clc_phase_t_bgt_fees_fix").ToString()
             End If
         End If
+        objReader.Close()
     End Sub
 
     Public Function TruncateString(ByVal strText As String, ByVal truncteove As Integer) As String
@@ -196,6 +197,7 @@ Public Class ProjectBugdets
             End If
             Return True
         Catch ex As Exception
+            Alert.Show("This Job code could not be deleted.")
             Return False
         End Try
     End Function
@@ -236,6 +238,7 @@ Public Class ProjectBugdets
 
             sql = "SELECT * FROM project_bill WHERE project_id = '" & hdnProjectId.Value.ToString & "'"
             reader = ds.ExecuteSqlReader(sql)
+            Try
 
             If reader.HasRows Then
                 reader.Read()
@@ -254,6 +257,9 @@ Public Class ProjectBugdets
                 ds.ExecuteScalar(sql)
 
             End If
+            Finally
+                reader.Close()
+            End Try
         End If
     End Sub
 
@@ -580,7 +586,7 @@ Public Class ProjectBugdets
 
 
         Catch ex As Exception
-
+            Alert.Show("The invoice could not be generated.")
         End Try
     End Sub
 
@@ -635,7 +641,7 @@ Public Class ProjectBugdets
             End If
 
         Catch ex As Exception
-
+            Alert.Show("The draft invoice could not be deleted.")
         Finally
             reader.Close()
         End Try
