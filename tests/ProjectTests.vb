@@ -119,6 +119,33 @@ Public Class ProjectTests
     End Sub
 
     <Fact>
+    Public Sub TemplateJobCodesAreCopiedEachWithItsOwnRate()
+        Dim number = Unique("PJ")
+        Dim id = NewProject(number)
+        Dim type = Guid.NewGuid()
+        ' the template: Root > A (rate 100), B (no rate) > B1 (rate 100), B2 (no rate)
+        Dim codes As New Dictionary(Of String, Guid)
+        For Each c In {"Root::", "A:Root:100", "B:Root:", "B1:B:100", "B2:B:"}
+            Dim part = c.Split(":"c), code = Guid.NewGuid()
+            codes(part(0)) = code
+            Exec("INSERT INTO pref_job_codes (pref_job_code_id, description, parent_id, bill_rate, cap_flag, active_flag, ol_client_id, pref_project_types_id, sort_order) VALUES (@p0, @p1, @p2, @p3, 1, 1, 1, @p4, @p5)",
+                 code, part(0) & " " & number, If(part(1) = "", CObj(DBNull.Value), codes(part(1))), If(part(2) = "", CObj(DBNull.Value), CDbl(part(2))), type, codes.Count)
+        Next
+        Try
+            Dim user = OpenProject(id)
+            user.Get("/Project/ProjectDetails.aspx")
+            user.Post(Fields("txtPrjNo", number, "txtPrjName", "Project " & number, "hdnProjectTypeId", type.ToString(), "hdn_jobcode", codes("Root").ToString()), button:="btnjobcodeOk")
+
+            Dim rate = Function(name As String) Exec("SELECT bill_rate FROM project_job_code WHERE project_id=@p0 AND job_code_name=@p1", id, name & " " & number)
+            Assert.Equal(100.0, CDbl(rate("B1")))
+            Assert.Equal(DBNull.Value, rate("B"))
+            Assert.Equal(DBNull.Value, rate("B2"))
+        Finally
+            Exec("DELETE FROM pref_job_codes WHERE pref_project_types_id=@p0", type)
+        End Try
+    End Sub
+
+    <Fact>
     Public Sub GeneralTabSavesTheMiscData()
         Dim id = NewProject(Unique("PG"))
         Dim user = OpenProject(id)
