@@ -220,6 +220,39 @@ Public Class ContactCalendarTests
         Assert.Contains("Your search did not return any data.", user.Html)
     End Sub
 
+    <Fact>
+    Public Sub AContactWhoseUserHasATaskIsNotDeleted()
+        Dim name = Tag("Tasked")
+        Dim id = NewContact(name)
+        Dim userId = Guid.NewGuid(), task = Guid.NewGuid()
+        Exec("INSERT INTO user_table (user_id, contact_id, user_logon, ol_client_id) VALUES (@p0, @p1, @p2, 1)", userId, id, name)
+        Exec("INSERT INTO project_task (project_task_id, ol_client_id) VALUES (@p0, 1)", task)
+        Exec("INSERT INTO project_task_user (project_task_user_id, task_id, user_id, ol_client_id) VALUES (@p0, @p1, @p2, 1)", Guid.NewGuid(), task, userId)
+        Dim user As New WebUser()
+        user.LogIn()
+        user.Get("/Contact/ContactList.aspx?List=FindAll")
+        user.Post(Fields("txtFinder", name), imageButton:="cmdFind")
+
+        user.Post(Fields(), imageButton:=Find(user.Html, "name=""(gridContacts\$[^""]*\$cmd_deleteContact)"""))
+
+        Assert.Contains("This Contact has contributed Tasks to the system.", user.Html)
+        Assert.Equal(1, Count("SELECT COUNT(*) FROM contact WHERE contact_id = @p0", id))
+    End Sub
+
+    <Fact>
+    Public Sub APaymentOnARetainerTransferIsNoRetainer()
+        Dim id = NewContact(Tag("Payer"))
+        Dim project = NewProject(Tag("RT"), id), trans = Guid.NewGuid()
+        Exec("INSERT INTO transaction_table (trans_id, contact_id, project_id, flag_payment_from_retainer, trans_no, transaction_date, ol_client_id) VALUES (@p0, @p1, @p2, 3, 1, @p3, 1)", trans, id, project, Date.Today)
+        Exec("INSERT INTO transaction_items (transaction_item_id, trans_id, project_id, trans_type, amount, ol_client_id) VALUES (@p0, @p1, @p2, 'Payment', 100, 1)", Guid.NewGuid(), trans, project)
+        Dim user = OpenContact(id)
+
+        user.Get("/Contact/Contact_Transaction.aspx")
+
+        Assert.Equal("$100.00", Find(user.Html, "value=""([^""]*)"" name=""txtPayment"""))
+        Assert.Equal("$0.00", Find(user.Html, "value=""([^""]*)"" name=""txtRetainer"""))
+    End Sub
+
     ' ---- the calendar ----
 
     <Fact>
