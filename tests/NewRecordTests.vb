@@ -183,6 +183,14 @@ Public Class NewRecordTests
     End Sub
 
     <Fact>
+    Public Sub ANewContactIsOfferedTheDefaultTabNames()
+        Dim user As New WebUser()
+        user.LogIn()
+        ' the contact page of a new contact sends an empty id
+        Assert.StartsWith("{""valuesLeft"":", Ajax(user, "/Contact/ContactAjax.ashx?operation=CHECKFORDEFAULTTABNAMES", "ContactId", ""))
+    End Sub
+
+    <Fact>
     Public Sub EachDashboardLinkOpensItsPage()
         Dim user As New WebUser()
         user.LogIn()
