@@ -1,5 +1,5 @@
 ''' <summary>
-''' The sync helper's calls to Ajax/AOAjax.ashx (the actions of the Mac sync: deleted items, ...).
+''' The sync helper's calls to Ajax/AOAjax.ashx (the actions of the Mac sync: synced items, deleted items).
 ''' </summary>
 Public Class SyncTests
 
@@ -19,6 +19,18 @@ Public Class SyncTests
         Assert.Equal(0, CInt(Exec(left, mine)))
         Assert.Equal(1, CInt(Exec(left, contact)))
         Assert.Equal(1, CInt(Exec(left, other)))
+    End Sub
+
+    <Fact>
+    Public Sub AnEventSyncedWithATwentyFourHourTimeIsSaved()
+        Dim name = Unique("Site visit")
+        Dim user As New WebUser()
+        user.LogIn()
+        ' ID, SyncID, ..., Subject (9), StartDate (10), EndDate (11), Duration, Body, FullDay, Attendees
+        Dim row = String.Join("|<|", {"0", name, "", "", "", "", "", "", "", name, "12/17/2026 13:05:00", "12/17/2026 14:05:00", "60", "", "0", ""})
+        Dim sent = user.Client.PostAsync(WebBase & "/Ajax/AOAjax.ashx?action=FINALIZESYNC&type=Events&syncApp=iCal", New Net.Http.StringContent("ID,SyncID,Subject|^|" & row)).Result
+        Assert.True(sent.IsSuccessStatusCode)
+        Assert.Equal(New Date(2026, 12, 17, 13, 5, 0), Exec("SELECT start_datetime FROM event WHERE name=@p0", name))
     End Sub
 
 End Class
