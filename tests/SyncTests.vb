@@ -33,4 +33,18 @@ Public Class SyncTests
         Assert.Equal(New Date(2026, 12, 17, 13, 5, 0), Exec("SELECT start_datetime FROM event WHERE name=@p0", name))
     End Sub
 
+    <Fact>
+    Public Sub TheAttachmentsOfTwoSyncedEmailsAreListedApart()
+        Dim number = Unique("EM")
+        Exec("INSERT INTO project (project_id, project_number, project_name, status, ol_client_id) VALUES (@p0, @p1, @p1, 'Active', 1)", Guid.NewGuid(), number)
+        Dim user As New WebUser()
+        user.LogIn()
+        ' ID, SyncID, Date, _, Path (4), _, attachment descriptions (6) and names (7), ..., From (14), _, Subject (16), To (17), Cc (18)
+        Dim mail = Function(file As String) String.Join("|<|", {"0", Unique("S"), "12/17/2026 10:00:00 AM", "", "Mail\Project Emails\" & number & ":Name", "", file, file,
+                                                             "", "", "", "", "", "", "me@example.test", "", "Subject", "boss@example.test", ""})
+        Dim answer = user.Client.PostAsync(WebBase & "/Ajax/AOAjax.ashx?action=FINALIZESYNC&type=Emails&syncApp=AppleMail",
+                                           New Net.Http.StringContent("ID,SyncID|^|" & mail("a1.pdf") & "|^|" & mail("a2.pdf"))).Result.Content.ReadAsStringAsync().Result
+        Assert.Equal({"a1.pdf", "a2.pdf"}, answer.Split("^"c).Select(Function(a) a.Split(";"c)(0)))
+    End Sub
+
 End Class
