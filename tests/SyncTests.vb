@@ -47,4 +47,20 @@ Public Class SyncTests
         Assert.Equal({"a1.pdf", "a2.pdf"}, answer.Split("^"c).Select(Function(a) a.Split(";"c)(0)))
     End Sub
 
+    <Fact>
+    Public Sub AnEventsAttachmentIsNotFiledUnderTheProjectOfTheEventBeforeIt()
+        Dim number = Unique("EP"), file = Unique("plan") & ".pdf"
+        Exec("INSERT INTO project (project_id, project_number, project_name, status, ol_client_id) VALUES (@p0, @p1, @p1, 'Active', 1)", Guid.NewGuid(), number)
+        Dim user As New WebUser()
+        user.LogIn()
+        ' ID, SyncID, ..., attachments path (5), descriptions (6) and names (7), _, Subject ("[number]:title" for a project's) (9), StartDate, EndDate, ...
+        Dim ev = Function(subject As String, attachment As String) String.Join("|<|", {"0", Unique("E"), "", "", "", "x", attachment, attachment, "", subject,
+                                                                                    "12/17/2026 10:00:00 AM", "12/17/2026 11:00:00 AM", "60", "", "0", ""})
+        user.Client.PostAsync(WebBase & "/Ajax/AOAjax.ashx?action=FINALIZESYNC&type=Events&syncApp=iCal",
+                              New Net.Http.StringContent("ID,SyncID|^|" & ev("[" & number & "]:Site meeting", "") & "|^|" & ev("Call", file))).Result.EnsureSuccessStatusCode()
+        Const links As String = "SELECT COUNT(*) FROM document d INNER JOIN {0} l ON l.document_id=d.document_id WHERE d.file_name=@p0"
+        Assert.Equal(1, CInt(Exec(String.Format(links, "event_document"), file)))
+        Assert.Equal(0, CInt(Exec(String.Format(links, "document_project"), file)))
+    End Sub
+
 End Class
