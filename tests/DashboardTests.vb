@@ -73,6 +73,16 @@ Public Class DashboardTests
     End Sub
 
     <Fact>
+    Public Sub ProjectPerformanceShowsItsTotalsToAUserWhoSavedNoFilters()
+        ' a project without payments; no saved filter row for the performance chart (id 0)
+        NewProject("h09-" & Guid.NewGuid().ToString("N").Substring(0, 8))
+        Exec("DELETE FROM chartfilters WHERE user_id = @p0 AND chart_id = @p1", New Guid(AdminId), Guid.Empty)
+        Dim user As New WebUser()
+        user.LogIn()
+        Assert.Matches("id=""lblProfitPercnt"">[^<]+ %<", user.Html)
+    End Sub
+
+    <Fact>
     Public Sub CompletingAToDoMarksItDoneAndTakesItOffTheList()
         Dim tag = "h09-" & Guid.NewGuid().ToString("N").Substring(0, 8)
         Dim project = NewProject(tag)
