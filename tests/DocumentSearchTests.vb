@@ -48,6 +48,9 @@ Public Class DocumentSearchTests
         Assert.DoesNotContain(tag & "Doc Beta", html)
         Assert.Contains(tag & "Doc Alpha", html)
         Assert.Contains(tag & "Other Gamma", html)
+        ' a reduce that every listed row matches leaves none
+        html = Search(user, "/Search/DocumentsSearch.aspx", "txttitle", tag, "btnreduce")
+        Assert.DoesNotContain(">" & tag, html)
 
         html = Search(user, "/Search/DocumentsSearch.aspx", "txttitle", tag & "Nothing", "btnsearch")
         Assert.DoesNotContain(">" & tag, html)
