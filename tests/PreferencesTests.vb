@@ -248,6 +248,26 @@ Public Class PreferencesTests
     End Sub
 
     <Fact>
+    Public Sub DeletingASubphaseDeletesItsOwnSubphases()
+        Dim names = {"A " & Unique(), "B " & Unique()}
+        Dim user = Admin()
+        Dim child As Guid
+        Try
+            AddPhase(user, names(0))
+            user.Post(New Dictionary(Of String, String) From {{"__EVENTTARGET", "linkAddChildPhase"}})
+            user.Post(New Dictionary(Of String, String) From {{"txtPhaseDetails", names(1)}, {"__EVENTTARGET", "lnkbtnSavePhases"}})
+            user.Post(New Dictionary(Of String, String) From {{"__EVENTTARGET", "linkAddChildPhase"}})
+            child = CType(Exec("SELECT pref_phase_id FROM pref_phases WHERE description = @p0", names(1)), Guid)
+            ClickNode(user, "treeviewPhases", names(1))
+            user.Post(New Dictionary(Of String, String), imageButton:="imgbtnDeletePhases")
+
+            Assert.Equal(0, CInt(Exec("SELECT COUNT(*) FROM pref_phases WHERE parent_id = @p0", child)))
+        Finally
+            Exec("DELETE FROM pref_phases WHERE description IN (@p0, @p1) OR parent_id = @p2", names(0), names(1), child)
+        End Try
+    End Sub
+
+    <Fact>
     Public Sub AddsAChecklistTaskTemplateToAPhase()
         Dim name = Unique()
         Dim user = Admin()
