@@ -125,6 +125,7 @@ Public Class ProjectCheckListTaskView
                     "MAX(slip_date) As HSD FROM time_expense GROUP BY task_id) TE ON  project_task.project_task_id = " & _
                     "TE.task_id  where project_task.project_task_id='" & Replace(CStr(Me.ViewState("Task_Id")), "'", "''") & "';"
         sqlReader = sn.ExecuteSqlReader(sqlQuery)
+        Try
 
 
         If sqlReader.HasRows Then
@@ -187,6 +188,9 @@ Public Class ProjectCheckListTaskView
             txtdescription.Text = sqlReader("task_comment").ToString
 
         End If
+        Finally
+            sqlReader.Close()
+        End Try
 
     End Sub
 
@@ -369,7 +373,7 @@ Public Class ProjectCheckListTaskView
             fp_FillControls()
 
         Catch ex As Exception
-
+            Alert.Show("The To Do could not be created.")
         End Try
 
     End Sub
@@ -460,6 +464,8 @@ Public Class ProjectCheckListTaskView
     Protected Sub chkbox_CheckedChanged(ByVal sender As Object, ByVal e As System.EventArgs) Handles chkbox.CheckedChanged
         If chkbox.Checked = True And IsProjectTeamAssigned() Then
             fp_SaveToDo()
+        ElseIf Not chkbox.Checked Then
+            fp_deleteToDO()
         Else
             chkbox.Checked = False
             Alert.Show("You need to make someone responsible for this task before a To Do can be created.")
