@@ -151,13 +151,13 @@ Partial Public Class ProjectCheckListsFilters
 
     End Sub
 
-    Protected Sub gridCheckListBottom_PageIndexChanged(ByVal source As Object, ByVal e As System.Web.UI.WebControls.DataGridPageChangedEventArgs) Handles gridCheckListBottom.PageIndexChanged
+    Private Sub gridCheckListBottom_PageIndexChanging(ByVal sender As Object, ByVal e As GridViewPageEventArgs) Handles gridCheckListBottom.PageIndexChanging
         Me.gridCheckListBottom.PageIndex = e.NewPageIndex
         fp_bindGridCheckListsBottom()
     End Sub
 
     Private Sub gridCheckListBottom_RowCommand(ByVal sender As Object, ByVal e As GridViewCommandEventArgs) Handles gridCheckListBottom.RowCommand
-        If (e.CommandName = "deleterow") And e.CommandArgument <> "" Then
+        If (e.CommandName = "deleterow") And e.CommandArgument <> "" AndAlso Session("ProjectSec")(15) <> "0" Then
             Dim SelectedTaskId As Guid = Guid.Parse(CType(e.CommandArgument, String))
             Dim sSQL As String
             sSQL = "select count(task_id) from time_expense where task_id in(SELECT project_task_id FROM project_task WHERE project_task_id IN( SELECT project_task_id FROM project_task WHERE project_task_id IN ( select project_task_id from project_task WHERE project_task_id = '" & SelectedTaskId.ToString() & "' OR parent_id = '" & SelectedTaskId.ToString() & "') OR parent_id IN (select project_task_id from project_task WHERE project_task_id = '" & SelectedTaskId.ToString() & "' OR parent_id = '" & SelectedTaskId.ToString() & "') OR parent_id IN (SELECT project_task_id FROM project_task WHERE project_task_id IN ( select project_task_id from project_task WHERE project_task_id = '" & SelectedTaskId.ToString() & "'  OR parent_id = '" & SelectedTaskId.ToString() & "') OR parent_id IN (select project_task_id from project_task WHERE project_task_id = '" & SelectedTaskId.ToString() & "'  OR parent_id = '" & SelectedTaskId.ToString() & "'))))"
@@ -471,9 +471,10 @@ Partial Public Class ProjectCheckListsFilters
         gf_ExecuteQuery(HttpContext.Current.Session("cnGlobal"), sSQL)
         sSQL = "UPDATE project_task SET modify_date = '" & Now & "', sort_order = " & fs_SqlNumber(hdnSortOrder.Value) & " WHERE project_task_id = '" & ParentTaskId & "'"
         gf_ExecuteQuery(HttpContext.Current.Session("cnGlobal"), sSQL)
+        Dim sInvoiceOrder As String = Convert.ToString(gf_ExecuteQueryScalar("SELECT invoice_sort_order FROM project_task WHERE project_task_id = '" & fs_SqlText(hdnSelectedTaskId.Value) & "'", HttpContext.Current.Session("cnGlobal")))
         sSQL = "UPDATE project_task SET invoice_sort_order = (SELECT invoice_sort_order FROM project_task WHERE project_task_id = '" & ParentTaskId & "') WHERE project_task_id = '" & fs_SqlText(hdnSelectedTaskId.Value) & "'"
         gf_ExecuteQuery(HttpContext.Current.Session("cnGlobal"), sSQL)
-        sSQL = "UPDATE project_task SET invoice_sort_order = (SELECT invoice_sort_order FROM project_task WHERE project_task_id = '" & fs_SqlText(hdnSelectedTaskId.Value) & "') WHERE project_task_id = '" & ParentTaskId & "'"
+        sSQL = "UPDATE project_task SET invoice_sort_order = " & fs_SqlNumber(sInvoiceOrder) & " WHERE project_task_id = '" & ParentTaskId & "'"
         gf_ExecuteQuery(HttpContext.Current.Session("cnGlobal"), sSQL)
         fp_bindGridCheckListsBottom()
 
@@ -490,7 +491,7 @@ Partial Public Class ProjectCheckListsFilters
         If Not hdnParentId.Value = "" And Not hdnParentId.Value = "undefined" Then
             sSQL &= " AND parent_id = '" & fs_SqlText(hdnParentId.Value) & "'"
         Else
-            sSQL += " AND project_id = '" & fs_SqlText(Session("pid")) & "'"
+            sSQL &= " AND parent_id IS NULL"
         End If
         sSQL &= " AND project_task_type_id = (SELECT project_task_type_id FROM project_task WHERE project_task_id = '" & fs_SqlText(hdnSelectedTaskId.Value) & "')"
         sSQL &= " AND phase_id = '" & fs_SqlText(hdnPhaseId.Value) & "' ORDER BY sort_order"
@@ -500,9 +501,10 @@ Partial Public Class ProjectCheckListsFilters
         gf_ExecuteQuery(HttpContext.Current.Session("cnGlobal"), sSQL)
         sSQL = "UPDATE project_task SET sort_order = " & fs_SqlNumber(hdnSortOrder.Value) & " WHERE project_task_id = '" & ParentTaskId & "'"
         gf_ExecuteQuery(HttpContext.Current.Session("cnGlobal"), sSQL)
+        Dim sInvoiceOrder As String = Convert.ToString(gf_ExecuteQueryScalar("SELECT invoice_sort_order FROM project_task WHERE project_task_id = '" & fs_SqlText(hdnSelectedTaskId.Value) & "'", HttpContext.Current.Session("cnGlobal")))
         sSQL = "UPDATE project_task SET invoice_sort_order = (SELECT invoice_sort_order FROM project_task WHERE project_task_id = '" & ParentTaskId & "') WHERE project_task_id = '" & fs_SqlText(hdnSelectedTaskId.Value) & "'"
         gf_ExecuteQuery(HttpContext.Current.Session("cnGlobal"), sSQL)
-        sSQL = "UPDATE project_task SET invoice_sort_order = (SELECT invoice_sort_order FROM project_task WHERE project_task_id = '" & fs_SqlText(hdnSelectedTaskId.Value) & "') WHERE project_task_id = '" & ParentTaskId & "'"
+        sSQL = "UPDATE project_task SET invoice_sort_order = " & fs_SqlNumber(sInvoiceOrder) & " WHERE project_task_id = '" & ParentTaskId & "'"
         gf_ExecuteQuery(HttpContext.Current.Session("cnGlobal"), sSQL)
         fp_bindGridCheckListsBottom()
 
@@ -598,15 +600,13 @@ Partial Public Class ProjectCheckListsFilters
         Dim dtTask As New DataTable
         Dim sSql As String
         Try
-            sSql = "SELECT parent_id,project_task_id,budget_hours,project_task_id,budget_amount,node_has_children,node_expanded " _
+            sSql = "SELECT parent_id,project_task_id,budget_hours,project_task_id,budget_amount,node_has_children,node_expanded,budget_start_date " _
                     & " from project_task where project_task.phase_id='" & id.ToString & "'"
             dtTask = gf_GetDataTable2(CType(HttpContext.Current.Session("cnGlobal"), SqlClient.SqlConnection), sSql)
             Dim dr2 As DataRow()
             dr2 = dtTask.Select("parent_id IS NULL")
             If dr2.Length > 0 Then
                 For Each dr1 As DataRow In dr2
-                    dtTask.Select("project_task_id = '" & dr1("project_task_id").ToString & "'")(0).Item("budget_hours") = dtTask.Compute("SUM(budget_hours)", "budget_hours IS NOT NULL AND parent_id = '" & dr1("project_task_id").ToString & "'")
-                    dtTask.Select("project_task_id = '" & dr1("project_task_id").ToString & "'")(0).Item("budget_amount") = dtTask.Compute("SUM(budget_amount)", "budget_amount IS NOT NULL AND parent_id = '" & dr1("project_task_id").ToString & "'")
                     Dim drCh() As DataRow
                     drCh = dtTask.Select("parent_id = '" & dr1("project_task_id").ToString & "'")
                     If drCh.Length > 0 Then
@@ -614,6 +614,8 @@ Partial Public Class ProjectCheckListsFilters
                             fp_SetChildSum(dr("project_task_id").ToString, dtTask)
                         Next
                     End If
+                    dtTask.Select("project_task_id = '" & dr1("project_task_id").ToString & "'")(0).Item("budget_hours") = dtTask.Compute("SUM(budget_hours)", "budget_hours IS NOT NULL AND parent_id = '" & dr1("project_task_id").ToString & "'")
+                    dtTask.Select("project_task_id = '" & dr1("project_task_id").ToString & "'")(0).Item("budget_amount") = dtTask.Compute("SUM(budget_amount)", "budget_amount IS NOT NULL AND parent_id = '" & dr1("project_task_id").ToString & "'")
                 Next
             Else
                 Exit Sub    'no line values
@@ -623,7 +625,8 @@ Partial Public Class ProjectCheckListsFilters
                     Dim oTask As New project_task
                     If IsNumeric(row("budget_hours").ToString) Then oTask.budget_hours = CType(row("budget_hours"), Double)
                     If IsNumeric(row("budget_amount").ToString) Then oTask.budget_amount = CType(row("budget_amount"), Double)
-                    If row("node_expanded") Then oTask.node_expanded = CType(row("node_expanded"), Int16)
+                    If Not IsDBNull(row("node_expanded")) AndAlso row("node_expanded") Then oTask.node_expanded = CType(row("node_expanded"), Int16)
+                    If Not IsDBNull(row("budget_start_date")) Then oTask.budget_start_date = CDate(row("budget_start_date"))
                     If row("node_has_children") Then oTask.node_has_children = CType(row("node_has_children"), Int16)
                     oTask.Update_project_task(row("project_task_id"))
                 End If
@@ -638,15 +641,10 @@ Partial Public Class ProjectCheckListsFilters
             drCh = _dtTask.Select("parent_id = '" & pPTId & "'")
             If drCh.Length > 0 Then
                 For Each dr As DataRow In drCh
-                    _dtTask.Select("project_task_id = '" & dr("project_task_id").ToString & "'")(0).Item("budget_hours") = _dtTask.Compute("SUM(budget_hours)", "budget_hours IS NOT NULL AND parent_id = '" & dr("project_task_id").ToString & "'")
-                    _dtTask.Select("project_task_id = '" & dr("project_task_id").ToString & "'")(0).Item("budget_amount") = _dtTask.Compute("SUM(budget_amount)", "budget_amount IS NOT NULL AND parent_id = '" & dr("project_task_id").ToString & "'")
-                    drCh = _dtTask.Select("parent_id = '" & dr("project_task_id").ToString & "'")
-                    If drCh.Length > 0 Then
-                        For Each drgc As DataRow In drCh
-                            fp_SetChildSum(drgc("project_task_id").ToString, _dtTask)
-                        Next
-                    End If
+                    fp_SetChildSum(dr("project_task_id").ToString, _dtTask)
                 Next
+                _dtTask.Select("project_task_id = '" & pPTId & "'")(0).Item("budget_hours") = _dtTask.Compute("SUM(budget_hours)", "budget_hours IS NOT NULL AND parent_id = '" & pPTId & "'")
+                _dtTask.Select("project_task_id = '" & pPTId & "'")(0).Item("budget_amount") = _dtTask.Compute("SUM(budget_amount)", "budget_amount IS NOT NULL AND parent_id = '" & pPTId & "'")
             End If
         Catch ex As Exception
         End Try
