@@ -275,8 +275,11 @@ Partial Public Class ProjectDetails
             Dim DupliStatus As Boolean = False
 
             Project.gf_DuplicateProject(id, strProjNumber, DupliStatus)
+            If Not Response.IsRequestBeingRedirected Then
+                ScriptManager.RegisterStartupScript(Me, Me.GetType(), "dupmsg", "alert('The project could not be duplicated.');", True)
+            End If
         Catch ex As Exception
-
+            ScriptManager.RegisterStartupScript(Me, Me.GetType(), "dupmsg", "alert('The project could not be duplicated.');", True)
         End Try
     End Sub
 
