@@ -9,6 +9,8 @@ Imports ArchiOffice.AOCulture
 Partial Public Class ProjectDrawingDetail
     Inherits System.Web.UI.Page
 
+    Private mb_UpdateFailed As Boolean
+
 #Region "Page Load"
 
     ''' -----------------------------------------------------------------------------
@@ -108,7 +110,7 @@ Partial Public Class ProjectDrawingDetail
                 End If
 
                 'Validate Edit Security
-                If Request.QueryString("drawingID") <> Nothing Or Request.QueryString("drawingID") IsNot String.Empty Then
+                If Not String.IsNullOrEmpty(Request.QueryString("drawingID")) Then
                     fp_ValidateEditSecurity()
                 End If
 
@@ -315,10 +317,12 @@ Partial Public Class ProjectDrawingDetail
             If pRef = "" Then
                 pRef = "Project"
             End If
+            pRef = HttpUtility.JavaScriptStringEncode(HttpUtility.UrlEncode(pRef))
 
             ScriptManager.RegisterStartupScript(Me, Page.GetType(), "keyp3", "parent.window.location='../Project/ProjectDrawingDetailView.aspx?Page=" & pRef & "&LogPage=" & pRef & "&drawingID=" & clsDrawing.drawing_id.ToString() & "','newwin','toolbar=no,menubar=no,scrollbars=no,statusbar=no,resizable:no,height=705,width=1120,left=80,top=18'", True)
             Session("Recall") = Me.ViewState("DrawingID")
         Catch ex As Exception
+            Alert.Show("The drawing could not be created.")
         End Try
     End Sub
 
@@ -368,7 +372,7 @@ Partial Public Class ProjectDrawingDetail
                     txtCreatedDate.Text = CDate(dtDrawing.Rows(0)("create_date")).Date
                 End If
                 If dtDrawing.Rows(0)("create_date") IsNot DBNull.Value Then
-                    txtCreateTime.Text = String.Format("{0:hh:mm tt}", Session("ClientDate"))
+                    txtCreateTime.Text = String.Format("{0:hh:mm tt}", dtDrawing.Rows(0)("create_date"))
                 End If
                 If dtDrawing.Rows(0)("date_issued") IsNot DBNull.Value Then
                     txtDateIssued.Text = dtDrawing.Rows(0)("date_issued")
@@ -494,6 +498,8 @@ Partial Public Class ProjectDrawingDetail
                 ScriptManager.RegisterStartupScript(Me, Page.GetType(), "callProcedures", procName, True)
             End If
         Catch ex As Exception
+            mb_UpdateFailed = True
+            Alert.Show("The drawing could not be saved.")
         End Try
     End Sub
 
@@ -580,6 +586,7 @@ Partial Public Class ProjectDrawingDetail
     ''' </remarks>
     Private Sub gridContact_DeleteCommand(ByVal source As Object, ByVal e As DataGridCommandEventArgs) Handles gridContact.DeleteCommand
         Try
+            If Session("DrawingSec")(5) = "0" Then Exit Sub
 
             Dim drawingContactId As Guid = Guid.Parse(e.Item.Cells(0).Text())
 
@@ -671,6 +678,7 @@ Partial Public Class ProjectDrawingDetail
     Protected Sub donBtn_Click(ByVal sender As Object, ByVal e As EventArgs) Handles donBtn.Click
         'Update Drawing
         fp_Update_Existing_Record()
+        If mb_UpdateFailed Then Exit Sub
         ScriptManager.RegisterStartupScript(Me, Page.GetType(), "closeme", "parent.window.close();try{parent.window.opener.window.refreshPage('Drawing');}catch(e){}", True)
 
     End Sub
@@ -696,7 +704,7 @@ Partial Public Class ProjectDrawingDetail
 
         If Me.ViewState("Project_ID").ToString <> "" Then
             str = "window.parent.close();  window.parent.opener.parent.location = '../Project/ProjectDetailView.aspx?"
-            str &= "pid=" & Me.ViewState("Project_ID").ToString & "&Page=Project';"
+            str &= "pid=" & HttpUtility.JavaScriptStringEncode(HttpUtility.UrlEncode(Me.ViewState("Project_ID").ToString)) & "&Page=Project';"
             ScriptManager.RegisterStartupScript(Me, Page.GetType(), "cls", str, True)
         End If
     End Sub
@@ -738,6 +746,7 @@ Partial Public Class ProjectDrawingDetail
     ''' </remarks>
     Private Sub gridDocs_DeleteCommand(ByVal source As Object, ByVal e As DataGridCommandEventArgs) Handles gridDocs.DeleteCommand
         Try
+            If Session("DrawingSec")(6) = "0" Then Exit Sub
             Dim assignedDocId As Guid = Guid.Parse(e.Item.Cells(1).Text())
 
             Dim drawingdocument As New drawing_document
@@ -760,9 +769,9 @@ Partial Public Class ProjectDrawingDetail
             Dim docpath As String = e.Item.Cells(2).Text
 
             If e.Item.Cells(7).Text.ToUpper = "EMAIL" Then
-                CType(e.Item.FindControl("lnkEditDoc"), Image).Attributes.Add("onclick", "parent.window.location='../DocumentManagement/EmailInfo.aspx?Id=" & DocId & "&Page=" & Request.QueryString("LogPage") & Session("CancelTo") & "','EmailInfo','toolbar=no,menubar=no,scrollbars=no,statusbar=no,resizable:no,height=640,width=920,left=80,top=109.5';")
+                CType(e.Item.FindControl("lnkEditDoc"), Image).Attributes.Add("onclick", "parent.window.location='../DocumentManagement/EmailInfo.aspx?Id=" & DocId & "&Page=" & HttpUtility.JavaScriptStringEncode(HttpUtility.UrlEncode(Request.QueryString("LogPage"))) & Session("CancelTo") & "','EmailInfo','toolbar=no,menubar=no,scrollbars=no,statusbar=no,resizable:no,height=640,width=920,left=80,top=109.5';")
             Else
-                CType(e.Item.FindControl("lnkEditDoc"), Image).Attributes.Add("onclick", "parent.window.location='../Project/ProjectDocumentInfoView.aspx?docId=" & DocId & "&Page=" & Request.QueryString("LogPage") & Session("CancelTo") & "&docPath=" & HttpUtility.UrlEncode(docpath) & "','newwin','toolbar=no,menubar=no,scrollbars=no,statusbar=no,resizable:no,height=600,width=1080,left=80,top=50';")
+                CType(e.Item.FindControl("lnkEditDoc"), Image).Attributes.Add("onclick", "parent.window.location='../Project/ProjectDocumentInfoView.aspx?docId=" & DocId & "&Page=" & HttpUtility.JavaScriptStringEncode(HttpUtility.UrlEncode(Request.QueryString("LogPage"))) & Session("CancelTo") & "&docPath=" & HttpUtility.UrlEncode(docpath) & "','newwin','toolbar=no,menubar=no,scrollbars=no,statusbar=no,resizable:no,height=600,width=1080,left=80,top=50';")
             End If
 
             If Session("DrawingSec")(6) = "0" Then
@@ -793,6 +802,9 @@ Partial Public Class ProjectDrawingDetail
         ElseIf Not String.IsNullOrEmpty(Session("ContactId")) Then
             Dim contactPath As String = Document.get_DocumentPath(Session("ContactId"), DocumentType.Contact)
             folderPath = contactPath & Session("ContactId") & "/Attached Docs/"
+        Else
+            Alert.Show("The document could not be attached.")
+            Exit Sub
         End If
 
 
@@ -875,7 +887,7 @@ Partial Public Class ProjectDrawingDetail
 
                 'Determine document extension type
                 Dim fi As New IO.FileInfo(.file_name)
-                Dim docTypeId As String = pref_document_type.gf_GetDocType(fi.Extension.Split(".")(1), False)
+                Dim docTypeId As String = pref_document_type.gf_GetDocType(fi.Extension.TrimStart("."c), False)
                 If docTypeId <> "" Then
                     .clc_file_type_id = Guid.Parse(docTypeId)
                     Dim selectSQLString As String = "SELECT ext_type,clc_image_scaled from pref_document_type where pref_document_type_id='" & _
