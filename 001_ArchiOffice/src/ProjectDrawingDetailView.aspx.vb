@@ -87,6 +87,7 @@ Public Class ProjectDrawingDetailView
             AOCulture.gf_AddDateFormatInfo(Me)
 
         Catch ex As Exception
+            Throw
 
         End Try
 
@@ -150,7 +151,7 @@ Public Class ProjectDrawingDetailView
             Else
                 toDate = gf_GetMeDate(DateAdd(DateInterval.Day, 1, Date.Today).ToString)
             End If
-            s_query += "AND	D.date_issued BETWEEN '" & fromDate & "' AND '" & toDate & "' "
+            s_query += "AND	D.date_issued BETWEEN '" & fromDate.ToString("yyyyMMdd HH:mm:ss", System.Globalization.CultureInfo.InvariantCulture) & "' AND '" & toDate.ToString("yyyyMMdd HH:mm:ss", System.Globalization.CultureInfo.InvariantCulture) & "' "
 
 
             s_query += " ORDER BY D.date_issued DESC;"
@@ -166,6 +167,7 @@ Public Class ProjectDrawingDetailView
                 gridDrawing.DataBind()
             End If
         Catch ex As Exception
+            Throw
 
         End Try
     End Sub
@@ -239,6 +241,7 @@ Public Class ProjectDrawingDetailView
             dt.Dispose()
 
         Catch ex As Exception
+            Throw
 
         End Try
     End Sub
@@ -252,6 +255,10 @@ Public Class ProjectDrawingDetailView
             Dim clsDc As New drawing_contact
 
             Dim DrawingID As String = hdn_drawingID.Value
+            Dim cmdOwner As New System.Data.SqlClient.SqlCommand("SELECT created_by_id FROM drawing WHERE drawing_id = @drawing_id", HttpContext.Current.Session("cnGlobal"))
+            cmdOwner.Parameters.AddWithValue("@drawing_id", Guid.Parse(DrawingID))
+            Dim isCreator As Boolean = String.Equals(Convert.ToString(cmdOwner.ExecuteScalar()), Convert.ToString(Session("gs_user_id")), StringComparison.OrdinalIgnoreCase)
+            If (isCreator And Session("DrawingSec")(3) = 0) Or (Not isCreator And Session("DrawingSec")(4) = 0) Then Exit Sub
 
             clsD.Delete_drawing(Guid.Parse(DrawingID))
             clsDp.Delete_drawing_project(Guid.Parse(DrawingID), DrawingID)
@@ -259,6 +266,7 @@ Public Class ProjectDrawingDetailView
             Session("_currwindowLog") = "pnlDrawing"
             ScriptManager.RegisterStartupScript(Me, Me.GetType(), "closeme", "window.close();try{window.opener.window.refreshPage('Drawing');}catch(e){}", True)
         Catch ex As Exception
+            Throw
 
         End Try
 
