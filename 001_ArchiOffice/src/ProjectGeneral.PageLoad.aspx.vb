@@ -73,7 +73,7 @@ Partial Public Class ProjectGeneral
                 gf_SaveUserPageView(Me, Security.SecModules.Projects, "ProjectGeneral", Session("pid"))
             Else
 
-                If Request.Form(postEventSourceID).Trim = "changeSortOrder" Then
+                If Request.Form(postEventSourceID) IsNot Nothing AndAlso Request.Form(postEventSourceID).Trim = "changeSortOrder" Then
 
                     Dim arr As Array = Request.Form(postEventArgumentID).Trim.Split(",")
                     Dim FirstChange As Integer = Convert.ToInt32(arr(0))
@@ -132,7 +132,7 @@ Partial Public Class ProjectGeneral
                                     Dim filvalidationmsg As String = String.Empty
 
                                     While File.Exists(doc_PathwithPrefix + "/" + fileName)
-                                        fileName = Left(uploadPhoto.PostedFile.FileName, uploadPhoto.PostedFile.FileName.Length - 5) + counter.ToString + "." + extension
+                                        fileName = Path.GetFileNameWithoutExtension(uploadPhoto.FileName) + counter.ToString + "." + extension
 
                                         filvalidationmsg = "project photo with the same name already exists for this Project \n The photo has been renamed to:[" + System.Web.HttpUtility.JavaScriptStringEncode(fileName) + "]"
 
@@ -150,7 +150,8 @@ Partial Public Class ProjectGeneral
                                     End If
 
                                 Catch ex As Exception
-
+                                    System.Diagnostics.Trace.TraceError(ex.ToString())
+                                    ScriptManager.RegisterStartupScript(Me, Me.GetType(), "uploadError", "alert('The project photo could not be uploaded.');", True)
                                 End Try
 
                             End If
@@ -166,6 +167,8 @@ Partial Public Class ProjectGeneral
             gf_RemoveFormat(Format.AODate, txtComplete, txtDateStarted)
 
         Catch ex As Exception
+            System.Diagnostics.Trace.TraceError(ex.ToString())
+            ScriptManager.RegisterStartupScript(Me, Me.GetType(), "loadError", "alert('An error occurred while loading the page.');", True)
         Finally
             If Session("pid") IsNot Nothing Then
                 hdnproject_id.Value = Session("pid").ToString()
@@ -197,6 +200,8 @@ Partial Public Class ProjectGeneral
                 fp_FillProjectPhotoGrid(ViewState("ProectPhotoId"))
             End If
         Catch ex As Exception
+            System.Diagnostics.Trace.TraceError(ex.ToString())
+            ScriptManager.RegisterStartupScript(Me, Me.GetType(), "deleteError", "alert('The document could not be deleted.');", True)
         End Try
     End Sub
 
