@@ -338,7 +338,7 @@ Partial Public Class ProjectGeneral
                 oEventAttendee1.Event_id_Attendee = events
                 oEventAttendee1.ol_client_id_Attendee = 1
                 oEventAttendee1.clc_user_name_Attendee = dttable.Rows(0)("contact_name").ToString
-                oEventAttendee1.user_id_Attendee = Session("gs_user_id")
+                oEventAttendee1.contact_id_Attendee = dttable.Rows(0)("contact_id").ToString
                 oEventAttendee1.Insert_AssignProjectContactstoAsAttendee("")
 
             End If
@@ -535,7 +535,7 @@ Partial Public Class ProjectGeneral
             If (isDivideByZero = False) Then
                 ProfileBillAccruedNetandTaxPlusOOP = 1 - ProfileTCE / InvoiceAmount
 
-                If (Not CLng(ProfileBillAccruedNetandTaxPlusOOP)) <> 0 Then
+                If ProfileBillAccruedNetandTaxPlusOOP <> 0 Then
                     sign = 1
 
                 Else
