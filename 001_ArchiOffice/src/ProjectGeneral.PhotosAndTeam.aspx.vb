@@ -119,6 +119,7 @@ Partial Public Class ProjectGeneral
 
             End If
         Catch ex As Exception
+            Throw
 
         End Try
     End Sub
@@ -218,6 +219,7 @@ Partial Public Class ProjectGeneral
             fp_FillProjectPhotoGrid(nodePath)
 
         Catch ex As Exception
+            Throw
 
         End Try
 
@@ -382,6 +384,7 @@ Partial Public Class ProjectGeneral
             fb_bindGridContact()
 
         Catch ex As Exception
+            Throw
 
         End Try
 
