@@ -178,11 +178,11 @@ Partial Class ProjectInvoiceBase
                                   " FROM invoice I LEFT JOIN (SELECT invoice_id, SUM(amount) AS Payments FROM transaction_items GROUP BY invoice_id) T ON I.invoice_id = T.invoice_id" &
                                   " WHERE I.project_id = '" + projectId.ToString() + "' AND  I.ol_client_id = " + "1" + " AND  (I.flag_draft IS NULL OR I.flag_draft = 0) "
                 If _invoiceFromDate IsNot Nothing Then
-                    strQueryRev = strQueryRev + "AND I.invoice_date >= '" & _invoiceFromDate.ToString() & "' "
+                    strQueryRev = strQueryRev + "AND I.invoice_date >= '" & _invoiceFromDate.Value.ToString("yyyy-MM-ddTHH:mm:ss", System.Globalization.CultureInfo.InvariantCulture) & "' "
                 End If
 
                 If _invoiceToDate IsNot Nothing Then
-                    strQueryRev = strQueryRev + "AND I.invoice_date <= '" & _invoiceToDate.ToString() & "' "
+                    strQueryRev = strQueryRev + "AND I.invoice_date <= '" & _invoiceToDate.Value.ToString("yyyy-MM-ddTHH:mm:ss", System.Globalization.CultureInfo.InvariantCulture) & "' "
                 End If
                 If Me.ViewState("sortBy") IsNot Nothing Then
                     strQueryRev += "ORDER By " & Me.ViewState("sortBy") & ""
@@ -530,7 +530,9 @@ Partial Class ProjectInvoiceBase
                 hdnPermitted.Value = "False"
             End If
 
-        Catch
+        Catch ex As Exception
+            Trace.Warn(ex.Message)
+            Alert.Show("The invoice could not be generated. Please check the dates and try again.")
         End Try
     End Sub
 
