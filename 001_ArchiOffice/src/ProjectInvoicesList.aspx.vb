@@ -41,11 +41,14 @@ Public Class projectInvoicesList
             projectId = New Guid(Session("Pid").ToString())
             If projectId IsNot Nothing Then
 
-                ' A failed TryParse sets fdate to Date.MinValue. The session value is read only
+                ' fdate keeps its default unless a date parses. The session value is read only
                 ' when the "fromdate" query value does not parse.
-                If Not Date.TryParse(Page.Request.QueryString("fromdate"), fdate) AndAlso
-                    Session("invoicefromdate") IsNot Nothing Then
-                    Date.TryParse(Session("invoicefromdate").ToString, fdate)
+                Dim parsedFrom As Date
+                If Date.TryParse(Page.Request.QueryString("fromdate"), parsedFrom) Then
+                    fdate = parsedFrom
+                ElseIf Session("invoicefromdate") IsNot Nothing AndAlso
+                    Date.TryParse(Session("invoicefromdate").ToString, parsedFrom) Then
+                    fdate = parsedFrom
                 End If
                 ' The to-date is read by position, from the second query-string value. It is used
                 ' only when at least two keys are present, and otherwise falls back to the
