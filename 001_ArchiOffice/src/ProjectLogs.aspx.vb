@@ -106,7 +106,7 @@ Public Class ProjectLogs
             End If
 
         Catch ex As Exception
-
+            fp_ShowError("The logs could not be loaded.")
         End Try
     End Sub
     Private Sub _showHidePanels()
@@ -390,8 +390,10 @@ Public Class ProjectLogs
             gridsubmitals.DataSource = dt
             gridsubmitals.DataBind()
         Catch ex As Exception
-            gridsubmitals.CurrentPageIndex = gridsubmitals.CurrentPageIndex - 1
-            gridsubmitals.DataBind()
+            If (gridsubmitals.CurrentPageIndex > 0) Then
+                gridsubmitals.CurrentPageIndex = gridsubmitals.CurrentPageIndex - 1
+                gridsubmitals.DataBind()
+            End If
         End Try
     End Sub
 
@@ -434,8 +436,10 @@ Public Class ProjectLogs
             gridDrawing.DataSource = dt
             gridDrawing.DataBind()
         Catch ex As Exception
-            gridDrawing.CurrentPageIndex -= 1
-            gridDrawing.DataBind()
+            If (gridDrawing.CurrentPageIndex > 0) Then
+                gridDrawing.CurrentPageIndex -= 1
+                gridDrawing.DataBind()
+            End If
         End Try
     End Sub
 
@@ -481,8 +485,10 @@ Public Class ProjectLogs
             dt.Dispose()
 
         Catch ex As Exception
-            gridRFI.CurrentPageIndex -= 1
-            gridRFI.DataBind()
+            If (gridRFI.CurrentPageIndex > 0) Then
+                gridRFI.CurrentPageIndex -= 1
+                gridRFI.DataBind()
+            End If
         End Try
     End Sub
 
@@ -494,6 +500,7 @@ Public Class ProjectLogs
         Try
             Dim pid As Guid = Guid.Parse(Session("pid"))
             Dim nid As Guid = Guid.Parse(e.Item.Cells(0).Text)
+            If Not fp_CanDelete("SELECT created_by_id FROM note WHERE note_id='" & nid.ToString & "'", 36, 37) Then Exit Sub
             Dim objNote As New note
             Dim objNoteCnt As New note_contact
             Dim objNoteProj As New note_project
@@ -582,7 +589,7 @@ Public Class ProjectLogs
             clear_ctrls_notes()
             fp_fillCombo("Notes")
         Catch ex As Exception
-
+            fp_ShowError("The note could not be saved.")
         End Try
 
     End Sub
@@ -741,6 +748,7 @@ Public Class ProjectLogs
         Try
             Dim _Project_Id As Guid = Guid.Parse(Session("pid"))
             Dim _SubmittalID As Guid = Guid.Parse(e.Item.Cells(0).Text)
+            If Not fp_CanDelete("SELECT created_by_id FROM submittal WHERE submittal_id='" & _SubmittalID.ToString & "'", 48, 49) Then Exit Sub
             Dim sqlText As String
 
             Dim objSubmittal As New submittal
@@ -820,6 +828,7 @@ Public Class ProjectLogs
         Try
             Dim _Project_Id As Guid = Guid.Parse(Session("pid"))
             Dim _drawingID As Guid = Guid.Parse(e.Item.Cells(0).Text)
+            If Not fp_CanDelete("SELECT created_by_id FROM drawing WHERE drawing_id='" & _drawingID.ToString & "'", 42, 43) Then Exit Sub
             Dim sqlText As String
             Dim objdrawing As New drawing
             Dim objdrawproj As New drawing_project
@@ -867,10 +876,10 @@ Public Class ProjectLogs
 
             If (Session("ProjectSec")(42) = "0" And Session("gs_user_id") = (DirectCast(e.Item.FindControl("hdndrawinguserid"), HiddenField).Value)) Or _
                 (Session("ProjectSec")(43) = "0" And Not Session("gs_user_id") = (DirectCast(e.Item.FindControl("hdndrawinguserid"), HiddenField).Value)) Then
-                If Session("ProjectSec")(43) = "0" Then
-                    createUserID = "Delete Drawings (Others)"
-                ElseIf Session("ProjectSec")(42) = "0" Then
+                If Session("ProjectSec")(42) = "0" And Session("gs_user_id") = (DirectCast(e.Item.FindControl("hdndrawinguserid"), HiddenField).Value) Then
                     createUserID = "Delete Drawings (Personal)"
+                Else
+                    createUserID = "Delete Drawings (Others)"
                 End If
                 DirectCast(e.Item.FindControl("cmd_deleteSlip"), Image).Attributes.Add("onclick", "javascript: ShowSecurityMessage('" + createUserID + "','Drawings');return false;")
 
@@ -940,6 +949,7 @@ Public Class ProjectLogs
             fp_fillCombo("Drawings")
 
         Catch ex As Exception
+            fp_ShowError("The drawing could not be saved.")
         End Try
     End Sub
 
@@ -962,6 +972,7 @@ Public Class ProjectLogs
         Try
             Dim _Project_Id As Guid = Guid.Parse(Session("pid"))
             Dim _RFIID As Guid = Guid.Parse(e.Item.Cells(0).Text)
+            If Not fp_CanDelete("SELECT created_by_id FROM rfi WHERE rfi_id='" & _RFIID.ToString & "'", 54, 55) Then Exit Sub
             Dim objRF As New rfi
             Dim objeve As New clsEvents
             Dim objCnt As New rfi_contact
@@ -1034,6 +1045,16 @@ Public Class ProjectLogs
         txtstatus.Text = ""
     End Sub
 
+    Private Sub fp_ShowError(ByVal msg As String)
+        ClientScript.RegisterStartupScript(Me.GetType(), "fp_ShowError", "alert('" & msg & "');", True)
+    End Sub
+
+    Private Function fp_CanDelete(ByVal sqlOwner As String, ByVal personalIdx As Integer, ByVal othersIdx As Integer) As Boolean
+        Dim ownerId As String = Convert.ToString(gf_ExecuteQueryScalar(sqlOwner, System.Web.HttpContext.Current.Session("cnGlobal")))
+        Dim isOwn As Boolean = String.Equals(ownerId, Session("gs_user_id").ToString(), StringComparison.OrdinalIgnoreCase)
+        Return Not ((Session("ProjectSec")(personalIdx) = "0" And isOwn) Or (Session("ProjectSec")(othersIdx) = "0" And Not isOwn))
+    End Function
+
 
     Private Sub txtFilterRFITo_TextChanged(ByVal sender As Object, ByVal e As System.EventArgs) Handles txtFilterRFITo.TextChanged
         Try
@@ -1091,6 +1112,7 @@ Public Class ProjectLogs
         s1 = sortString + "|" & ViewState("sortBySubmittal")
         gf_WriteSettings("", s, s1)
 
+        ViewState("sortSubmittalsBy") = ViewState("sortBySubmittal")
         Dim _dt As DataTable = TryCast(gridsubmitals.DataSource, DataTable)
         If _dt IsNot Nothing Then
             Dim dv As New DataView(_dt)
@@ -1153,6 +1175,7 @@ Public Class ProjectLogs
         s1 = sortString + "|" & ViewState("sortByRfi")
         gf_WriteSettings("", s, s1)
 
+        ViewState("sortRFIBy") = ViewState("sortByRfi")
         Dim _dt As DataTable = TryCast(gridRFI.DataSource, DataTable)
         If _dt IsNot Nothing Then
             Dim dv As New DataView(_dt)
@@ -1210,6 +1233,7 @@ Public Class ProjectLogs
         s1 = sortString + "|" & ViewState("sortByDrawing")
         gf_WriteSettings("", s, s1)
 
+        ViewState("sortDrawingsBy") = ViewState("sortByDrawing")
         Dim _dt As DataTable = TryCast(gridDrawing.DataSource, DataTable)
         If _dt IsNot Nothing Then
             Dim dv As New DataView(_dt)
