@@ -30,6 +30,7 @@ Partial Public Class ProjectOptions
                 lvTaxRate = CDbl(txtapplyPST.Text.Trim) / 100
             End If
             obj.tax_rate1 = lvTaxRate
+            lvTaxRate = 0
             If IsNumeric(txtapplyGST.Text.Trim()) = True Then
                 lvTaxRate = CDbl(txtapplyGST.Text.Trim) / 100
             End If
@@ -43,6 +44,7 @@ Partial Public Class ProjectOptions
             End If
             lvTaxRate = lvTaxRate / 100
             obj.tax_rate_time = lvTaxRate
+            lvTaxRate = 0
             If IsNumeric(txtExpTxt.Text.Trim()) = True Then
                 lvTaxRate = CDbl(txtExpTxt.Text.Trim)
             End If
@@ -74,7 +76,7 @@ Partial Public Class ProjectOptions
         Dim lvTextValue As String
         Do While lvCounter < 5
             If lvCounter > 1 Then
-                lvGridName = lvGridName & lvCounter
+                lvGridName = "gridDetails" & lvCounter
             End If
             If FindControl(lvGridName) IsNot Nothing Then
                 lvGridView = DirectCast(FindControl(lvGridName), GridView)
