@@ -143,7 +143,8 @@ Partial Public Class ProjectOptions
         Dim oReturnValue As String = ""
         strInvoiceId = mdlData.gf_ExecuteQueryScalar(strSQL, HttpContext.Current.Session("cnGlobal"))
         Dim strSingleQuoteProjId As String = Guid.Parse(Session("pid")).ToString
-        If Invoice.finalizeInvoice(strSingleQuoteProjId, oReturnValue) = True Then
+        Dim blnFinalized As Boolean = Invoice.finalizeInvoice(strSingleQuoteProjId, oReturnValue)
+        If blnFinalized Then
             Dim DtProjects As New DataTable
             DtProjects = ArchiOffice.Project.gf_GetClientProjects(Guid.Parse(Session("clientid").ToString()), 1, Session("pid").ToString)
             If DtProjects IsNot Nothing AndAlso DtProjects.Rows.Count > 0 Then
@@ -189,6 +190,7 @@ Partial Public Class ProjectOptions
         ' Grids and dates are refilled whether or not finalizing succeeded.
         lf_fillprojectPhase()
         fp_fillDates()
+        Return blnFinalized
     End Function
 
 
@@ -271,7 +273,7 @@ Partial Public Class ProjectOptions
         Dim DtInvoices As DataTable
         ' The retainer is applied after finalizing, to the invoice id that was read while the
         ' invoice was still the draft.
-        fp_FinalizeDraft()
+        If Not fp_FinalizeDraft() Then Exit Sub
 
         ' Currency formatting is removed so IsNumeric and TryParse see plain numbers.
         ' Page_PreRender formats these boxes again.
@@ -490,7 +492,7 @@ Partial Public Class ProjectOptions
         strInvoiceid = gf_ExecuteQueryScalar("SELECT invoice_id FROM invoice WHERE project_id = '" &
                                              Replace(Session("pid").ToString, "'", "''") & "' AND flag_draft=1", Context.Session("cnGlobal"))
         'First finalize the invoice
-        fp_FinalizeDraft()
+        If Not fp_FinalizeDraft() Then Exit Sub
         ' The number is read after finalizing and before the retainer is applied.
         strInvoiceNumber = gf_ExecuteQueryScalar("SELECT invoice_number FROM invoice " &
                                                  "WHERE invoice_id = '" & Replace(strInvoiceid, "'", "''") & "'", Context.Session("cnGlobal"))
