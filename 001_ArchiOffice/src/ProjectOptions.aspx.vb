@@ -132,7 +132,7 @@ Partial Public Class ProjectOptions
                 ProjectPhaseGrd.DataBind()
             End If
         Catch ex As Exception
-            ''Do nothing
+            Throw
         End Try
     End Sub
     Private Sub fp_FillDetailGrid()
