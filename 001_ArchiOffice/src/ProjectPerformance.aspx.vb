@@ -122,8 +122,8 @@ Public Class ProjectPerformance
         lf_fillBasicServices(dtBasic, True)
         Dim drTEParent() As DataRow = dtBasic.Select("node_has_children=1")
         For i As Integer = 0 To drTEParent.Length - 1
-            drTEParent(i)("clc_qv_cost") = Val(dtTE.Compute("SUM(clc_qv_cost)", "parent_id='" & drTEParent(i)("project_phase_id").ToString() & "'") & "")
-            drTEParent(i)("clc_qv_billed") = Val(dtTE.Compute("SUM(clc_qv_billed)", "parent_id='" & drTEParent(i)("project_phase_id").ToString() & "'") & "")
+            drTEParent(i)("clc_qv_cost") = Val(dtTE.Compute("SUM(clc_qv_cost)", "parent_id='" & drTEParent(i)("project_phase_id").ToString() & "' AND node_has_children=0") & "")
+            drTEParent(i)("clc_qv_billed") = Val(dtTE.Compute("SUM(clc_qv_billed)", "parent_id='" & drTEParent(i)("project_phase_id").ToString() & "' AND node_has_children=0") & "")
             ' The node_has_children=0 filter limits the sum to leaf phases, so a parent's own
             ' figures, which also reappear under its ancestors, are not added a second time. Val
             ' with "" turns the DBNull of an empty SUM into 0.
@@ -157,7 +157,7 @@ Public Class ProjectPerformance
                 " CASE WHEN ISNULL(MAX(budget_fees),0)=0 THEN 0 Else ISNULL(MAX(budget_fees),0)-ISNULL(MAX(I.Amount),0) END AS clc_qv_remaining " +
                 "  FROM Project_Job_Code P LEFT JOIN  Time_Expense TE ON TE.Job_Code_ID = P.Project_Job_Code_ID LEFT JOIN (Select Project_JobCode_ID,SUM(Amount) as Amount " +
                 " FROM Invoice_lineitems  Group By Project_jobcode_id) I  ON I.Project_JobCode_ID=P.Project_Job_Code_ID  WHERE P.Flag_Cap = 0 AND "
-        sqlStr += "  P.project_id = '" & lf_SqlText(Session.Item("pid")) & "' GROUP BY P.Project_ID, P.Project_Job_Code_ID) Q"
+        sqlStr += "  P.project_id = '" & lf_SqlText(Session.Item("pid")) & "' AND (TE.Slip_type_ID=1  or TE.time_Expense_id is null) GROUP BY P.Project_ID, P.Project_Job_Code_ID) Q"
         sqlStr = sqlStr + "  ON Q.project_job_code_id=FindParent.pid  WHERE FindParent.parent_id is not null"
 
         Dim dtTE As DataTable = gf_GetDataTable2(CType(System.Web.HttpContext.Current.Session("cnGlobal"), SqlClient.SqlConnection), sqlStr)
@@ -408,8 +408,9 @@ Public Class ProjectPerformance
 
         ds = gf_GetDataTable2(CType(System.Web.HttpContext.Current.Session("cnGlobal"), SqlClient.SqlConnection), strSQL)
         strSQL = "SELECT  SUM(ISNULL(tax_amount1, 0))+ SUM(ISNULL(tax_amount2, 0)) As NetAccurued from invoice WHERE project_id = '" & lf_SqlText(Session.Item("pid")) & "'"
-        ' This value is the invoices' total tax; Val with "" makes a null result 0.
-        totPayment = CDec(Val(gf_ExecuteQueryScalar(strSQL, CType(System.Web.HttpContext.Current.Session("cnGlobal"), SqlClient.SqlConnection)) & ""))
+        ' This value is the invoices' total tax; appending "" makes a null result empty, which
+        ' converts to 0.
+        totPayment = lf_convertoDecimal(gf_ExecuteQueryScalar(strSQL, CType(System.Web.HttpContext.Current.Session("cnGlobal"), SqlClient.SqlConnection)) & "")
 
         If ds.Rows.Count > 0 AndAlso Not ds.Rows(0)(0) Is DBNull.Value Then
             BillinPlusMarkup = ds.Rows(0)(0)
