@@ -156,6 +156,7 @@ Public Class ProjectRFIDetail
 			'---------------------------------------------------------------------------------------
 		Catch ex As Exception
 
+			Alert.Show("The RFI could not be loaded completely.")
 		End Try
         : AOCulture.gf_AddDateFormatInfo(Me)
     End Sub
@@ -201,7 +202,7 @@ Public Class ProjectRFIDetail
 		: txtDueDate.Enabled = True
 		: txtDateReturned.Enabled = True
 		: lnkbtnAssignDocs.Enabled = True
-		: ScriptManager.RegisterStartupScript(Me, Me.GetType, "RestoreNew", "javascript:fp_RestoreNewState(); return false;", True)
+		: ScriptManager.RegisterStartupScript(Me, Me.GetType, "RestoreNew", "javascript:fp_RestoreNewState();", True)
 	End Sub
 
 
@@ -345,6 +346,7 @@ Public Class ProjectRFIDetail
 			If LogPage = "" Then
 				LogPage = "Project"
 			End If
+			LogPage = HttpUtility.JavaScriptStringEncode(HttpUtility.UrlEncode(LogPage))
 			ScriptManager.RegisterStartupScript(Me, Me.GetType, "keyp3", "parent.window.location='../Project/ProjectRFIDetailView.aspx?Page=" & LogPage & "&LogPage=" & LogPage & "&RFI_ID=" & oRfi.rfi_id.ToString & "','newwin','toolbar=no,menubar=no,scrollbars=no,statusbar=no,resizable:no,height=705,width=1120,left=80,top=18'", True)
 			Session("Recall") = ViewState("RFI_ID")
 		Catch ex As Exception
@@ -458,15 +460,15 @@ Public Class ProjectRFIDetail
 				.modified_by_id = [Guid].Parse(Session("gs_user_id"))
 				'--------------------------------------------------------------
 				If Session("pnum") <> Nothing AndAlso Session("pname") <> Nothing Then
-					: .clc_project_name = Session("pnum")
-					: .clc_project_number = Session("pname")
+					: .clc_project_name = Session("pname")
+					: .clc_project_number = Session("pnum")
 
 				ElseIf txtclcprojectnamefull.Text.Trim <> "" Then
 					Dim pNameSplitted() As String
 					pNameSplitted = txtclcprojectnamefull.Text.Split(":")
 
-					: .clc_project_name = pNameSplitted(0)
-					: .clc_project_number = pNameSplitted(1)
+					: .clc_project_name = pNameSplitted(1)
+					: .clc_project_number = pNameSplitted(0)
 				End If
 
 				If .clc_project_number IsNot Nothing Then
@@ -533,6 +535,7 @@ Public Class ProjectRFIDetail
 				ScriptManager.RegisterStartupScript(Me, Me.GetType, "callProcedures", procName, True)
 			End If
 		Catch ex As Exception
+			Throw
 		End Try
 	End Sub
 	'--------------------------------------------------------------
@@ -676,7 +679,7 @@ Public Class ProjectRFIDetail
     Protected Sub lnkViewProject_Click(sender As Object, e As EventArgs) Handles lnkViewProject.Click
 		If (ViewState("Project_ID").ToString() <> "") Then
 			Dim url As String = "window.parent.close(); window.parent.opener.parent.parent.location = '../Project/ProjectDetailView.aspx?"
-			url += "pid=" + ViewState("Project_ID").ToString() + "&Page=Project';"
+			url += "pid=" + HttpUtility.JavaScriptStringEncode(HttpUtility.UrlEncode(ViewState("Project_ID").ToString())) + "&Page=Project';"
 			ScriptManager.RegisterStartupScript(Me, Me.GetType, "cls", url, True)
 		End If
     End Sub
@@ -807,9 +810,9 @@ Public Class ProjectRFIDetail
 			Dim DocumentID As String = e.Item.Cells(0).Text
 			Dim DocumentURL As String = e.Item.Cells(2).Text
 			If (e.Item.Cells(7).Text.ToUpper = "EMAIL") Then
-				CType(e.Item.FindControl("lnkEditDoc"), System.Web.UI.WebControls.Image).Attributes.Add("onclick", "parent.window.location='../DocumentManagement/EmailInfo.aspx?Id=" & DocumentID & "&Page=" & Request.QueryString("LogPage") & Session("CancelTo") & "','EmailInfo','toolbar=no,menubar=no,scrollbars=no,statusbar=no,resizable:no,height=640,width=920,left=80,top=109.5';")
+				CType(e.Item.FindControl("lnkEditDoc"), System.Web.UI.WebControls.Image).Attributes.Add("onclick", "parent.window.location='../DocumentManagement/EmailInfo.aspx?Id=" & DocumentID & "&Page=" & HttpUtility.JavaScriptStringEncode(HttpUtility.UrlEncode(Request.QueryString("LogPage"))) & Session("CancelTo") & "','EmailInfo','toolbar=no,menubar=no,scrollbars=no,statusbar=no,resizable:no,height=640,width=920,left=80,top=109.5';")
 			Else
-				CType(e.Item.FindControl("lnkEditDoc"), System.Web.UI.WebControls.Image).Attributes.Add("onclick", "parent.window.location='../Project/ProjectDocumentInfoView.aspx?docId=" & DocumentID & "&Page=" & Request.QueryString("LogPage") & Session("CancelTo") & "&docPath=" & HttpUtility.UrlEncode(DocumentURL) & "','newwin','toolbar=no,menubar=no,scrollbars=no,statusbar=no,resizable:no,height=600,width=1080,left=80,top=50';")
+				CType(e.Item.FindControl("lnkEditDoc"), System.Web.UI.WebControls.Image).Attributes.Add("onclick", "parent.window.location='../Project/ProjectDocumentInfoView.aspx?docId=" & DocumentID & "&Page=" & HttpUtility.JavaScriptStringEncode(HttpUtility.UrlEncode(Request.QueryString("LogPage"))) & Session("CancelTo") & "&docPath=" & HttpUtility.UrlEncode(DocumentURL) & "','newwin','toolbar=no,menubar=no,scrollbars=no,statusbar=no,resizable:no,height=600,width=1080,left=80,top=50';")
 			End If
 
 			If Session("RFISec")(6) = 0 Then
@@ -955,7 +958,7 @@ Public Class ProjectRFIDetail
                 'Getting Document Type based Upon Extension
                 Dim strDocType As String
                 Dim fi As FileInfo = New FileInfo(.file_name)
-                strDocType = pref_document_type.gf_GetDocType(fi.Extension.Split(".")(1), False)
+                strDocType = pref_document_type.gf_GetDocType(fi.Extension.TrimStart("."c), False)
 
                 '-----------------------------------------------------------------------
                 If strDocType <> "" Then
