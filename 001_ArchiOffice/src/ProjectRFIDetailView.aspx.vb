@@ -77,6 +77,7 @@ Public Class ProjectRFIDetailView
             End If
             Call AOCulture.gf_AddDateFormatInfo(Me)
         Catch ex As Exception
+            Throw
         End Try
 
         Call AOCulture.gf_AddDateFormatInfo(Me)
@@ -87,6 +88,12 @@ Public Class ProjectRFIDetailView
         Dim rfi_project As New rfi_project
         Dim rfi_contact As New rfi_contact
         Dim RFI_ID_DEL = hdn_RFIID.Value
+        Dim cnOwner As SqlClient.SqlConnection = HttpContext.Current.Session("cnGlobal")
+        Dim dt_owner As DataTable = gf_GetDataTable2(cnOwner, "SELECT created_by_id FROM rfi WHERE rfi_id = '" & System.Guid.Parse(RFI_ID_DEL).ToString() & "'")
+        If dt_owner.Rows.Count = 0 Then Exit Sub
+        Dim isCreator As Boolean = String.Equals(Convert.ToString(dt_owner.Rows(0)(0)), Convert.ToString(Session("gs_user_id")), StringComparison.OrdinalIgnoreCase)
+        dt_owner.Dispose()
+        If (isCreator And Session("RFISec")(3) = 0) Or (Not isCreator And Session("RFISec")(4) = 0) Then Exit Sub
         objevent.DeleteEntry(Session("event_ID"))
         rfi.Delete_rfi(System.Guid.Parse(RFI_ID_DEL))
         rfi_project.Delete_rfi_project(System.Guid.Parse(RFI_ID_DEL))
@@ -128,7 +135,7 @@ Public Class ProjectRFIDetailView
             Else
                 ToDate = gf_GetMeDate(DateAdd(DateInterval.Day, 1, DateTime.Today).ToString())
             End If
-            ls_SQL = ls_SQL & " AND r.create_date BETWEEN '" & FromDate & "' AND '" & ToDate & "'"
+            ls_SQL = ls_SQL & " AND r.create_date >= '" & FromDate.ToString("yyyyMMdd", System.Globalization.CultureInfo.InvariantCulture) & "' AND r.create_date < '" & ToDate.Date.AddDays(1).ToString("yyyyMMdd", System.Globalization.CultureInfo.InvariantCulture) & "'"
 
             If ddlfilterStatus.SelectedItem.Text <> "" Then
                 ls_SQL = ls_SQL & " AND R.status_id = '" & ddlfilterStatus.SelectedItem.Value.Replace("'", "''") & "' "
@@ -145,6 +152,7 @@ Public Class ProjectRFIDetailView
             gridRFI.DataBind()
             ds_RFI.Dispose()
         Catch ex As Exception
+            Throw
         End Try
     End Sub
     Private Sub ProjectRFIDetailView_PreRender(ByVal sender As Object, ByVal e As System.EventArgs) Handles Me.PreRender
@@ -222,6 +230,7 @@ Public Class ProjectRFIDetailView
             ddlfilterStatus.DataBind()
             ds_Status.Dispose()
         Catch ex As Exception
+            Throw
         End Try
     End Sub
     Protected Sub ddlfilterCreatedBy_SelectedIndexChanged(ByVal sender As Object, ByVal e As System.EventArgs) Handles ddlfilterCreatedBy.SelectedIndexChanged
