@@ -49,6 +49,7 @@ Partial Public Class ProjectSlips
                 hdnviewslipvalue.Value = "false"
             End If
         Catch ex As Exception
+            Throw
 
         End Try
     End Sub
@@ -144,6 +145,7 @@ Partial Public Class ProjectSlips
                     dr("clc_budget_fees_total") = PhaseTable.Compute("SUM(clc_budget_fees_total)", "parent_id='" + dr("project_phase_id").ToString + "'")
                     dr("clc_expenses") = PhaseTable.Compute("SUM(clc_expenses)", "parent_id='" + dr("project_phase_id").ToString + "'")
                     dr("clc_actual_hours") = PhaseTable.Compute("SUM(clc_actual_hours)", "parent_id='" + dr("project_phase_id").ToString + "'")
+                    dr("clc_variance_hours") = PhaseTable.Compute("SUM(clc_variance_hours)", "parent_id='" + dr("project_phase_id").ToString + "'")
                     dr("clc_actual_fees_total") = PhaseTable.Compute("SUM(clc_actual_fees_total)", "parent_id='" + dr("project_phase_id").ToString + "'")
                     dr("clc_variance_fees_total") = PhaseTable.Compute("SUM(clc_variance_fees_total)", "parent_id='" + dr("project_phase_id").ToString + "'")
                 End If
@@ -169,6 +171,7 @@ Partial Public Class ProjectSlips
                 chkSlipRequireApproval.Checked = True
             End If
         Catch ex As Exception
+            Throw
 
 
         End Try
@@ -251,13 +254,13 @@ Partial Public Class ProjectSlips
         End If
 
     End Sub
-    Private Sub gridEmployee_PageIndexChanged(ByVal source As Object, ByVal e As System.Web.UI.WebControls.DataGridPageChangedEventArgs) Handles gridEmployee.PageIndexChanged
+    Private Sub gridEmployee_PageIndexChanged(ByVal source As Object, ByVal e As System.Web.UI.WebControls.GridViewPageEventArgs) Handles gridEmployee.PageIndexChanging
         gridEmployee.PageIndex = e.NewPageIndex
         bindGridEmployee()
         ' Registrations under the same type and key "go" are added once per request.
         System.Web.UI.ScriptManager.RegisterStartupScript(Me, Me.GetType, "go", "RefreshbottomGrid()", True)
     End Sub
-    Private Sub gridHours_PageIndexChanged(ByVal source As Object, ByVal e As System.Web.UI.WebControls.DataGridPageChangedEventArgs) Handles gridHours.PageIndexChanged
+    Private Sub gridHours_PageIndexChanged(ByVal source As Object, ByVal e As System.Web.UI.WebControls.GridViewPageEventArgs) Handles gridHours.PageIndexChanging
         gridHours.PageIndex = e.NewPageIndex
         bindGridHours()
         System.Web.UI.ScriptManager.RegisterStartupScript(Me, Me.GetType, "go", "RefreshbottomGrid()", True)
@@ -294,7 +297,7 @@ Partial Public Class ProjectSlips
 
 
 
-    Private Sub gridphaseexpense_PageIndexChanged(ByVal source As Object, ByVal e As System.Web.UI.WebControls.DataGridPageChangedEventArgs) Handles gridphaseexpense.PageIndexChanged
+    Private Sub gridphaseexpense_PageIndexChanged(ByVal source As Object, ByVal e As System.Web.UI.WebControls.GridViewPageEventArgs) Handles gridphaseexpense.PageIndexChanging
         gridphaseexpense.PageIndex = e.NewPageIndex
         bindGridHours()
     End Sub
@@ -304,7 +307,7 @@ Partial Public Class ProjectSlips
         System.Web.UI.ScriptManager.RegisterStartupScript(Me, Me.GetType, "go", "RefreshbottomGrid()", True)
     End Sub
 #End Region
-    Protected Sub gridexpense_PageIndexChanged(ByVal source As Object, ByVal e As System.Web.UI.WebControls.DataGridPageChangedEventArgs) Handles gridexpense.PageIndexChanged
+    Protected Sub gridexpense_PageIndexChanged(ByVal source As Object, ByVal e As System.Web.UI.WebControls.GridViewPageEventArgs) Handles gridexpense.PageIndexChanging
         gridexpense.PageIndex = e.NewPageIndex
         bindGridExpense()
     End Sub
@@ -399,7 +402,7 @@ Partial Public Class ProjectSlips
     Private Sub Page_PreRender(sender As Object, e As EventArgs) Handles Me.PreRender
 
         ' Navigates the parent window; return false stops the link from posting back.
-        lnknew.Attributes.Add("onclick", "javascript:parent.window.location = '../TimeExpense/TimeAndExpense.aspx?Page=Time&destinationpage=TEDetail&ProjectId=" & Session("pid") & "&slipType=TESLIP&pName=" & Session("pname") & "'; " & _
+        lnknew.Attributes.Add("onclick", "javascript:parent.window.location = '../TimeExpense/TimeAndExpense.aspx?Page=Time&destinationpage=TEDetail&ProjectId=" & Session("pid") & "&slipType=TESLIP&pName=" & System.Web.HttpUtility.JavaScriptStringEncode(System.Web.HttpUtility.UrlEncode(Convert.ToString(Session("pname")))) & "'; " & _
         "return false;")
 
     End Sub
