@@ -253,11 +253,11 @@ Public Class ProjectSlipsFilters
                 ''-- Query Uses SmartDateTime Function, so convert to Fixed format before passing on the string
                 cn = Session("cnGlobal")
                 Dim dt2 As DataTable = gf_GetDataTable2(cn, sSql)
+                dt = dt2
                 Me.ViewState("TotalExp") = If(dt2 IsNot Nothing, dt2.Rows.Count, 0)
                 Me.gridExpense.DataSource = dt2
                 Try
                     Me.gridExpense.DataBind()
-                    dt = dt2
                 Catch ex As Exception
                     If ex.Message.StartsWith("Invalid CurrentPageIndex value") Then
                         If gridExpense.PageCount > 0 Then
@@ -272,6 +272,8 @@ Public Class ProjectSlipsFilters
             Dim result = String.Join(",", filterslip)
             If Not String.IsNullOrEmpty(result) Then
                 Session("slipsid") = result
+            Else
+                Session("slipsid") = "'" & Guid.Empty.ToString() & "'"
             End If
 
         Catch ex As Exception
