@@ -279,6 +279,7 @@ Public Class ProjectSubmittals
 
         lo_preferences.gp_LoadSystemDefaults("value_lists_values", "WHERE vl_id=" & li_SelectedIndex & "")
 
+        bindGrid()
     End Sub
 
     Private Sub lnkSave_Click(sender As Object, e As EventArgs, Optional pFromCode As Boolean = False) Handles lnkSave.Click
