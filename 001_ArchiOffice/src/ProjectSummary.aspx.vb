@@ -178,7 +178,7 @@ Public Class ProjectSummary
                  "budget_hours,clc_budget_hours,budget_rate,clc_budget_fees," &
                  "AddHours,FeeExp,InvFee,sort_order, " _
                   & " ISNULL(FeeExp, 0) As FeeExp, AddHours, CASE WHEN ISNULL(budget_fees,0) > 0 THEN ISNULL(te.FeeExp,0)/budget_fees ELSE 0 END As ActPerc, " _
-                       & "ISNULL(te.FeeExp,0)/AddHours As ActRate, InvFee, " _
+                       & "CASE WHEN ISNULL(AddHours, 0) > 0 THEN ISNULL(te.FeeExp,0)/AddHours ELSE 0 END As ActRate, InvFee, " _
                        & "CASE WHEN ISNULL(budget_fees,0) > 0 THEN ISNULL(InvFee, 0)/budget_fees ELSE 0 END As InvPct, " _
                        & "CASE WHEN ISNULL(budget_fees,0) <> 0 THEN ISNULL(budget_fees, 0) - ISNULL(InvFee, 0) ELSE 0 END As InvRem " _
                        & "FROM project_job_code PJC LEFT JOIN (SELECT job_code_id, SUM(ISNULL(total, 0)) As FeeExp, SUM(hours) As AddHours " _
@@ -459,8 +459,9 @@ Public Class ProjectSummary
             Next
             For Each _row As DataRow In _tbl.Rows
                 If _row("node_has_children").ToString = "1" Then
-                    If IsNumeric(_row("BudFeeExp").ToString) And IsNumeric(_row("ActFeeExp").ToString) Then
-                        If CDbl(_row("BudFeeExp").ToString) <> 0 Then _row("ActPerc") = _row("ActFeeExp") / _row("BudFeeExp")
+                    Dim budCol As String = If(_row("flag_hourly_fee").ToString = "1", "BudHourlyFee", "BudFeeExp")
+                    If IsNumeric(_row(budCol).ToString) And IsNumeric(_row("ActFeeExp").ToString) Then
+                        If CDbl(_row(budCol).ToString) <> 0 Then _row("ActPerc") = _row("ActFeeExp") / _row(budCol)
                     End If
                 End If
                 'fee calcs
@@ -541,7 +542,7 @@ Public Class ProjectSummary
                 Else
                     curTier = _tbl.Select("project_phase_id = '" & pParents(_i) & "'")
                 End If
-                If curTier.Length > 0 Then parentTier = _tbl.Select("parent_id = '" & curTier(0)("parent_id").ToString & "'")
+                parentTier = If(curTier.Length > 0, _tbl.Select("parent_id = '" & curTier(0)("parent_id").ToString & "'"), New DataRow() {})
                 If parentTier.Length > 0 Then
                     parentRow = parentTier(0)
                     If Not aParents.Contains(parentRow("parent_id").ToString) Then
@@ -646,6 +647,8 @@ Public Class ProjectSummary
 
             Call fp_fillDates()
         Catch ex As Exception
+            Me.Trace.Write(ex.ToString)
+            Page.ClientScript.RegisterClientScriptBlock(Me.GetType(), "InvErr", "alert('The invoice could not be created.');", True)
         End Try
     End Sub 'btnGenerateInvoice_Click
     Private Function fp_FinalizeDraft() As Boolean
