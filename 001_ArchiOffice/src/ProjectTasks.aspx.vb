@@ -293,11 +293,8 @@ Partial Public Class ProjectTasks
 
     Dim iTask As New pref_task()
 
-    If tvTask.SelectedNode.Parent Is Nothing Then 'might have child nodes.. so delete them first.
-      For Each node As TreeNode In tvTask.SelectedNode.ChildNodes
-        iTask.Delete_pref_task(Guid.Parse(node.Value))
-      Next
-    End If
+    'might have child nodes.. so delete them first.
+    fp_DeleteSubTasks(tvTask.SelectedNode.Value, iTask)
 
     iTask.Delete_pref_task(Guid.Parse(tvTask.SelectedNode.Value))
 
@@ -309,6 +306,15 @@ Partial Public Class ProjectTasks
     End If
 
     fp_ClearControls()
+  End Sub
+
+  Private Sub fp_DeleteSubTasks(ByVal pParent_id As String, ByVal pTask As pref_task)
+    Dim strSQLString As String = "SELECT pref_task_id FROM pref_task WHERE parent_id='" & Replace(pParent_id, "'", "''") & "'"
+    Dim dt As DataTable = gf_GetDataTable2(CType(HttpContext.Current.Session("cnGlobal"), SqlConnection), strSQLString)
+    For Each dr As DataRow In dt.Rows
+      fp_DeleteSubTasks(dr("pref_task_id").ToString, pTask)
+      pTask.Delete_pref_task(Guid.Parse(dr("pref_task_id").ToString))
+    Next
   End Sub
 
   Private Sub lnkDeleteTask_Click(sender As Object, e As EventArgs) Handles lnkDeleteTask.Click
