@@ -103,7 +103,8 @@ Public Class ProjectTransaction
             hdnclientid.Value = Session("clientid").ToString()
 
         Catch ex As Exception
-
+            Trace.Warn(ex.Message)
+            ScriptManager.RegisterStartupScript(Me, Me.GetType(), "loadError", "alert('Unable to load project transactions.');", True)
         Finally
             gf_AddDateFormatInfo(Me)
         End Try
@@ -387,7 +388,7 @@ Public Class ProjectTransaction
 
             Dim trans As New Transaction(Guid.Parse(Session("Pid").ToString), Guid.Parse(Session("clientid").ToString), CType(Session("gs_ol_client"), Byte))
             trans.trans_id = System.Guid.NewGuid
-            trans.amount = CType(If(totalexp - amntToapply <> 0, CDec(totalexp - amntToapply) * -1, amntToapply * -1), Double)
+            trans.amount = CType(amntToapply * -1, Double)
             trans.clc_retainer = 0
             trans.clc_credit = 0
             trans.clc_payment = 0
@@ -509,7 +510,8 @@ Public Class ProjectTransaction
 
 
         Catch ex As Exception
-
+            Trace.Warn(ex.Message)
+            ScriptManager.RegisterStartupScript(Me, Me.GetType(), "invoiceError", "alert('Unable to generate the invoice.');", True)
         End Try
 
     End Sub
@@ -566,7 +568,8 @@ Public Class ProjectTransaction
             End If
 
         Catch ex As Exception
-
+            Trace.Warn(ex.Message)
+            ScriptManager.RegisterStartupScript(Me, Me.GetType(), "draftError", "alert('Unable to delete the draft invoice.');", True)
         Finally
             If dr IsNot Nothing Then dr.Close()
 
