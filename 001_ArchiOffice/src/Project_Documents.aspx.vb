@@ -99,7 +99,7 @@ Public Class Project_Documents
                         CreateTemplateDirectory("One")
 
                     End If
-                    If Request.Form(postEventSourceID).Trim = "Link" Or Request.Form(postEventSourceID).Trim = "Both" Then
+                    If (Request.Form(postEventSourceID).Trim = "Link" Or Request.Form(postEventSourceID).Trim = "Both") AndAlso Session("DocSec")(0) <> "0" Then
                         fp_DeleteDocumentFromGrid(Request.Form(postEventSourceID).Trim)
 
 
@@ -151,6 +151,9 @@ Public Class Project_Documents
     Private Sub downLoadFile()
         Try
             Dim path As String = hdnStoreDocPath.Value
+            If Not fp_IsProjectOrSavedPath(path) Then
+                Exit Sub
+            End If
             Document.gf_DownloadFile(Me, path, "")
         Catch ex As Exception
 
@@ -330,7 +333,11 @@ Public Class Project_Documents
 
             For Each dir As DirectoryInfo In preDocDir.GetDirectories()
 
-                Dim dRow As DataRow = dtTemp.Select("file_unc_path = '" & dir.FullName & "'")(0)
+                Dim dRows As DataRow() = dtTemp.Select("file_unc_path = '" & dir.FullName.Replace("'", "''") & "'")
+                If dRows.Length = 0 Then
+                    Continue For
+                End If
+                Dim dRow As DataRow = dRows(0)
 
                 currentPrefDocPath = Document.getdocFileUNCPath(parentId, False, Session("pid").ToString) & "\" & dir.Name
 
@@ -1372,7 +1379,8 @@ Public Class Project_Documents
                 childDir.Text = dir.Name
                 childDir.Value = dir.FullName
 
-                Dim fileUncPath As String = CType(CType(node.ValuePath.Split("^")(12), String).Replace("/", "\"), String)
+                Dim valuePathParts As String() = node.ValuePath.Split("^")
+                Dim fileUncPath As String = If(valuePathParts.Length > 12, valuePathParts(12).Replace("/", "\"), "")
                 fp_SaveLinkeddocs(dir.Name, dir.CreationTime, dir.FullName.Replace("/", "\"), dir.FullName.Replace("\" + dir.Name, ""), "File")
             Next
 
@@ -1427,6 +1435,9 @@ Public Class Project_Documents
             Dim strSql As String
             Dim ls_cust As String
             Dim ls_FolderPath As String = Me.ViewState("StoragePathWin") & hdnNewFolder.Value.Trim
+            If Not fp_IsInProjectFolder(ls_FolderPath) Then
+                Exit Sub
+            End If
             If IO.Directory.Exists(ls_FolderPath) Then
 
                 Exit Sub
@@ -1763,7 +1774,7 @@ Public Class Project_Documents
                 If tvDocuments.SelectedNode.Text = "Project Documents" Then
                     Exit Sub
                 End If
-                If CheckNodeIsSaved(tvDocuments.SelectedNode) = False Then
+                If CheckNodeIsSaved(tvDocuments.SelectedNode, CType(CType(tvDocuments.SelectedNode.Value, String).Split("^")(2), String).Replace("/", "\"), dtDocumentIds) = False Then
                     InsertUnsavedNode()
                     tvDocuments.SelectedNode.Text = tvDocuments.SelectedNode.Text.Replace("<FONT COLOR='green'>", "")
                     tvDocuments.SelectedNode.Text = tvDocuments.SelectedNode.Text.Replace("</FONT>", "")
@@ -2489,7 +2500,10 @@ Public Class Project_Documents
                     End If
                     docId = s.Split("*")(1)
                     Dim fdoc As IO.FileInfo = New IO.FileInfo(s.Split("*")(0))
-                    Dim newfilePath As String
+                    If Not fp_IsProjectOrSavedPath(s.Split("*")(0)) OrElse Not (fp_IsProjectOrSavedPath(hdnNodePath.Value & "\" & fdoc.Name) OrElse fp_IsProjectOrSavedPath(hdnNodePath.Value)) Then
+                        Continue For
+                    End If
+                    Dim newfilePath As String = hdnNodePath.Value & "\" & fdoc.Name
                     If fdoc.Exists Then
                         fdoc.MoveTo(hdnNodePath.Value & "\" & fdoc.Name)
                         newfilePath = hdnNodePath.Value & "\" & fdoc.Name
@@ -2705,9 +2719,15 @@ Public Class Project_Documents
         If String.IsNullOrEmpty(basePath) Then
             Return False
         End If
-        Dim baseFull As String = Path.GetFullPath(basePath.Replace("/", "\")).TrimEnd("\"c) & "\"
-        Dim fileFull As String = Path.GetFullPath(filePath.Replace("/", "\"))
+        Dim baseFull As String = Path.GetFullPath(basePath.Replace("/", "\")).Replace("/", "\").TrimEnd("\"c) & "\"
+        Dim fileFull As String = Path.GetFullPath(filePath.Replace("/", "\")).Replace("/", "\")
         Return fileFull.StartsWith(baseFull, StringComparison.OrdinalIgnoreCase)
+    End Function
+    Private Function fp_IsProjectOrSavedPath(ByVal filePath As String) As Boolean
+        If fp_IsInProjectFolder(filePath) Then
+            Return True
+        End If
+        Return (dtDocumentIds IsNot Nothing AndAlso dtDocumentIds.Select("file_unc_path = '" & filePath.Replace("'", "''") & "'").Length > 0) OrElse Document.gf_GetIdFromPath(filePath, CStr(Session("pid"))) <> ""
     End Function
     Private Sub fp_setGridtotalRecords(ByVal totalrec As Single)
         Try
