@@ -453,7 +453,7 @@ Public Class Project_member
             _da_project_member.Update(_ds_project_member)
             Return True
         Catch ex As Exception
-            Return True
+            Return False
         End Try
         
     End Function
@@ -509,7 +509,7 @@ Public Class Project_member
             Next
             Return True
         Catch ex As Exception
-            Return True
+            Return False
         End Try
     End Function
 
