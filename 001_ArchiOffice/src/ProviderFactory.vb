@@ -26,7 +26,7 @@ Public Class ProviderFactory
             Case EnumProviders.SQLClient
                 Return New SqlConnection()
             Case EnumProviders.OLEDB
-                Return New SqlConnection()
+                Return New Data.OleDb.OleDbConnection()
             Case Else
                 Return Nothing
         End Select
