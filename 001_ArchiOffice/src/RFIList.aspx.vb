@@ -89,7 +89,7 @@ Public Class RFIList
     End Sub
     Private Sub grid_RFIList_PageIndexChanging(ByVal sender As Object, ByVal e As System.Web.UI.WebControls.GridViewPageEventArgs) Handles grid_RFIList.PageIndexChanging
         grid_RFIList.PageIndex = e.NewPageIndex
-        lf_BindGrid(False)
+        lf_BindGrid(ViewState("FindAll") = True, ViewState("QuickFind") = True)
     End Sub
     Private Sub grid_RFIList_RowDataBound(ByVal sender As Object, ByVal e As System.Web.UI.WebControls.GridViewRowEventArgs) Handles grid_RFIList.RowDataBound
         If e.Row.RowType = DataControlRowType.DataRow Then
@@ -133,7 +133,7 @@ Public Class RFIList
         If ViewState("FindAll") = True Then
             lf_BindGrid(True)
         Else
-            lf_BindGrid(False)
+            lf_BindGrid(False, ViewState("QuickFind") = True)
         End If
 
         If Not ViewState("sSortDir") Is Nothing Then
@@ -234,7 +234,8 @@ Public Class RFIList
 
     Private Sub cmdFind_Click(ByVal sender As Object, ByVal e As System.Web.UI.ImageClickEventArgs) Handles cmdFind.Click
         lf_BindGrid(False, True)
-        ViewState("FindAll") = True
+        ViewState("FindAll") = False
+        ViewState("QuickFind") = True
     End Sub
 
     Private Sub lnkPrintRFIlist_Click(ByVal sender As Object, ByVal e As System.EventArgs) Handles lnkPrintRFIlist.Click
@@ -260,7 +261,7 @@ Public Class RFIList
             End If
 
         Catch ex As Exception
-
+            ScriptManager.RegisterStartupScript(Me, Me.GetType, "PrintErr", "alert('Unable to print the RFI log.');", True)
         End Try
 
     End Sub
