@@ -340,8 +340,8 @@ Public Class Search
                         fromdate &= "FromDate:" & datetimerange.FromDate.Value.ToShortDateString
                         fromdate &= ";ToDate:" & datetimerange.ToDate.Value.ToShortDateString
 
-                        fldid &= " >= '" & datetimerange.FromDate.Value.Date & "' And "
-                        todate &= " <= '" & datetimerange.ToDate.Value.Date & "' "
+                        fldid &= " >= '" & gf_GetMeDate(datetimerange.FromDate.Value.Date) & "' And "
+                        todate &= " <= '" & gf_GetMeDate(datetimerange.ToDate.Value.Date) & "' "
                         fldid &= todate
                         Both = True
                     Else
@@ -353,7 +353,7 @@ Public Class Search
                 ElseIf datetimerange.ToDate.HasValue Then
                     HttpContext.Current.Session(datetimerange.ID) = "To^" & CType(datetimerange.FindControl("ddlrange"), DropDownList).SelectedItem.Text & "^" & datetimerange.ToDate.Value.ToShortDateString
                     fromdate &= "ToDate:" & datetimerange.ToDate.Value.ToShortDateString
-                    fldid &= " <= '" & datetimerange.ToDate.Value.Date & "' "
+                    fldid &= " <= '" & gf_GetMeDate(datetimerange.ToDate.Value.Date) & "' "
                     Both = True
                 Else
                     special = False
@@ -703,7 +703,8 @@ LoopFinish:
         Dim pnls As List(Of Object) = (From ct As Object In pnl.Controls Where TypeOf ct Is Web.UI.WebControls.Panel Select ct).ToList()
         If pnls.Count = 0 Then
             pnls.Add(pnl)
-            Return Nothing
+            searchcontrols.AddRange((From ct As Object In pnl.Controls Where TypeOf ct IsNot Web.UI.LiteralControl AndAlso TypeOf ct IsNot Web.UI.WebControls.Label AndAlso Not searchcontrols.Contains(ct) Select ct).ToList())
+            Return searchcontrols
         Else
             Dim PanelControls As New List(Of Object)
             For Each objpnl As Object In pnls
@@ -788,6 +789,7 @@ LoopFinish:
             grid.PagerStyle.CssClass = "BQGridNewPager AOSimpleGridPager"
             grid.DataBind()
         Catch ex As Exception
+            Throw
         End Try
     End Sub
 
@@ -863,7 +865,8 @@ LoopFinish:
                     Dim DTSControl As DateTimeRangeSelector = pnlMain.FindControl(strControlId)
                     If Not HttpContext.Current.Session(DTSControl.ID) Is Nothing Then
                         Dim dtsArray() As String = HttpContext.Current.Session(DTSControl.ID).ToString.Split("^")
-                        CType(DTSControl.FindControl("ddlrange"), DropDownList).SelectedItem.Text = dtsArray(1)
+                        Dim ddlRange As DropDownList = CType(DTSControl.FindControl("ddlrange"), DropDownList)
+                        ddlRange.SelectedIndex = ddlRange.Items.IndexOf(ddlRange.Items.FindByText(dtsArray(1)))
                         If HttpContext.Current.Session(DTSControl.ID).ToString.Contains("Both") Then
                             CType(DTSControl.FindControl("txtfromdate"), TextBox).Text = AOCulture.gf_ApplyDateFormat(dtsArray(2))
                             CType(DTSControl.FindControl("txttodate"), TextBox).Text = AOCulture.gf_ApplyDateFormat(dtsArray(3))
@@ -1000,9 +1003,11 @@ LoopFinish:
     End Sub
 
     Private Shared Sub lf_AddCaption(ByVal keyName As String, ByVal value As String)
-        If Not PageControlsCaptions.Keys.Contains(keyName) Then
-            PageControlsCaptions.Add(keyName, value)
-        End If
+        SyncLock PageControlsCaptions
+            If Not PageControlsCaptions.Keys.Contains(keyName) Then
+                PageControlsCaptions.Add(keyName, value)
+            End If
+        End SyncLock
 
     End Sub
 
@@ -1041,7 +1046,7 @@ LoopFinish:
             If RS = "" Then RS = "0"
             Return RS
         Catch ex As Exception
-            Return 0
+            Throw
         End Try
     End Function
 
