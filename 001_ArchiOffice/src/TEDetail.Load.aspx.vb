@@ -111,6 +111,7 @@ Partial Public Class TEDetail
             _timeexpenseObj = DirectCast(Session("_timeExpObj"), Time_Expense)
             Me.Page.MaintainScrollPositionOnPostBack = True
         Catch ex As Exception
+            Throw
         Finally
             gf_AddDateFormatAndCurrencyInfo(Me)
             JS.RegisterHiddenField("hdnFlavour", gs_ProdFlavorFullName)
@@ -300,6 +301,7 @@ Partial Public Class TEDetail
             End If
 
         Catch ex As Exception
+            Throw
         End Try
     End Sub
 
