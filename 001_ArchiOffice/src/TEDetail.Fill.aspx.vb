@@ -119,7 +119,7 @@ Partial Public Class TEDetail
             If Not Security.gf_GetOneSecurity(Security.SecModules.TimeExpense, "view_all") OrElse _
                     Not Security.gf_GetOneSecurity(Security.SecModules.TimeExpense, "view_hours_all") Then
                 ddlteemployee.SelectedIndex = -1
-                ddlteemployee.SelectedIndex = 1
+                ddlteemployee.SelectedIndex = 0
             Else
                 ddlteemployee.SelectedIndex = -1
                 ' The blank item carries Guid.Empty, the value fp_FillTEGrid and fp_FillProjectDD
@@ -131,7 +131,7 @@ Partial Public Class TEDetail
             ' An absent Emp parameter is Nothing, which VB compares equal to "", so it takes this
             ' branch.
             If Request.QueryString("Emp") = "" Then
-                ddlteemployee.SelectedIndex = 1
+                ddlteemployee.SelectedIndex = Math.Min(1, ddlteemployee.Items.Count - 1)
             Else
                 ddlteemployee.SelectedValue = Request.QueryString("Emp")
             End If
@@ -155,7 +155,7 @@ Partial Public Class TEDetail
             If Not Security.gf_GetOneSecurity(Security.SecModules.TimeExpense, "view_all") OrElse _
                       Not Security.gf_GetOneSecurity(Security.SecModules.TimeExpense, "view_hours_all") Then
                 ddEmployee.SelectedIndex = -1
-                ddEmployee.SelectedIndex = 1
+                ddEmployee.SelectedIndex = 0
             Else
                 ddEmployee.SelectedIndex = -1
                 ddEmployee.Items.Insert(0, New ListItem("", Guid.Empty.ToString))
