@@ -34,6 +34,7 @@ Partial Public Class TEDetail
             End If
         Catch dg As Exception
             Dim ex As Exception = dg
+            Throw
         End Try
     End Sub
 
@@ -95,6 +96,7 @@ Partial Public Class TEDetail
                                     End If
                                 End If
                             Catch ex As Exception
+                                Throw
                             End Try
                         End If
                         ' The cost rate is copied onto the object whenever the hidden flag is 1.
@@ -144,6 +146,7 @@ Partial Public Class TEDetail
                 fp_InitilizeControl()
             End If
         Catch ex As Exception
+            Throw
         Finally
             ' This runs whether the save succeeded or failed.
             hdnBufferState.Value = "0"
@@ -174,7 +177,7 @@ Partial Public Class TEDetail
         Me.txtHours.Text = ""
         Me.txtRate.Text = ""
         Me.lblAmount.Text = "0.000"
-        Me.ddRateType.SelectedItem.Text = ""
+        Me.ddRateType.SelectedIndex = -1
         Me.lblTotalWithTax.Text = ""
         Me.ddChargeStatus.SelectedIndex = -1
         Me.lblStatus.Text = "Current"
