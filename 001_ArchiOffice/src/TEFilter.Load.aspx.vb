@@ -129,6 +129,7 @@ Partial Public Class TEFilter
                 End If
             End If
         Catch ex As Exception
+            Throw
         Finally
             ' Finally runs even after Response.End or a swallowed error, so security settings are
             ' always applied to the controls.
