@@ -61,11 +61,11 @@ Partial Public Class TEFilter
         End If
 
         If intSplitType = 1 Then
-            kDraftHold = Convert.ToDecimal(arrParams(2))
+            kDraftHold = kQuote
         ElseIf intSplitType = 0 Then
-            kDraftHold = Convert.ToDecimal(arrParams(3))
+            kDraftHold = k
         ElseIf intSplitType = -1 Then
-            kDraftHold = Convert.ToDecimal(arrParams(4))
+            kDraftHold = kDraft
         End If
 
         Try
@@ -82,6 +82,9 @@ Partial Public Class TEFilter
 
             sSql = "select invoice_id from time_expense where time_expense_id = '" & strTimeExpenseId & "'"
             kInvoiceId = gf_ExecuteQueryScalar(sSql, Session("cnGlobal"))
+
+            sSql = "select slip_type_id from time_expense where time_expense_id = '" & strTimeExpenseId & "'"
+            intSlipType = gf_ExecuteQueryScalar(sSql, Session("cnGlobal"))
 
             sSql = "select isnull(invoice_amount,0) from invoice where invoice_id = '" & kInvoiceId & "'"
             dblInvoice = gf_ExecuteQueryScalar(sSql, Session("cnGlobal"))
@@ -219,6 +222,7 @@ Partial Public Class TEFilter
             sSql = "update invoice set invoice_amount = invoice_amount -  " & oldAmount & "  where invoice_id = '" & kInvoiceId & "'"
             gf_ExecuteQuery(System.Web.HttpContext.Current.Session("cnGlobal"), sSql)
 
+            sSql = "select 0"
             If intSplitType = 1 Then
                 sSql = "select isnull(invoiced_amount,0) from time_expense where time_expense_id = '" & strTimeExpenseId & "'"
             ElseIf intSplitType = 0 Then
@@ -227,14 +231,14 @@ Partial Public Class TEFilter
                 ElseIf kDraft > 0 Then
                     sSql = "select isnull(invoiced_amount,0) from time_expense where time_expense_id = '" & objInvoiceDetailsHold.time_expense_id.ToString & "'"
                 End If
+            ElseIf intSplitType = -1 AndAlso kQuote > 0 Then
+                sSql = "select isnull(invoiced_amount,0) from time_expense where time_expense_id = '" & objInvoiceDetailsBill.time_expense_id.ToString & "'"
             End If
             newAmmount = gf_ExecuteQueryScalar(sSql, Session("cnGlobal"))
             sSql = "update invoice set invoice_amount = invoice_amount +  " & newAmmount & "  where invoice_id = '" & kInvoiceId & "'"
             gf_ExecuteQuery(System.Web.HttpContext.Current.Session("cnGlobal"), sSql)
 
             '**Update invoice amount and also Expense Markup Amount
-            sSql = "select slip_type_id from time_expense where time_expense_id = '" & strTimeExpenseId & "'"
-            intSlipType = gf_ExecuteQueryScalar(sSql, Session("cnGlobal"))
             If intSlipType = 2 Then
                 If intSplitType = 0 Then
                     strTimeExpenseId = objInvoiceDetailsBill.time_expense_id.ToString
@@ -364,14 +368,14 @@ Partial Public Class TEFilter
 
             If intFlagTax1 = 1 Or intFlagTax2 = 1 Then
 
-                sSql = "update invoice set tax_amount1 =  (select SUM(CASE isnull(flag_tax1,0) WHEN 1 THEN (isnull(invoiced_amount,0) + " & IIf(intAdjustmentType = 2, adjustedVal, 0) & " ) * isnull(tax1,0) else 0 " & _
-                         " END) as 'TotalTax1' from time_expense "
+                sSql = "update invoice set tax_amount1 =  (select SUM(CASE isnull(flag_tax1,0) WHEN 1 THEN isnull(invoiced_amount,0) * isnull(tax1,0) else 0 " & _
+                         " END) + " & IIf(intAdjustmentType = 2, adjustedVal, 0) & " * MAX(CASE isnull(flag_tax1,0) WHEN 1 THEN isnull(tax1,0) else 0 END) as 'TotalTax1' from time_expense "
                 sSql = sSql & "where charge_status_id = '1' and completion_image like '%slip_draft%' and invoice_id = '" & kInvoiceId & _
                                                     "') where invoice_id = '" & kInvoiceId & "'"
                 gf_ExecuteQuery(System.Web.HttpContext.Current.Session("cnGlobal"), sSql)
 
-                sSql = "update invoice set tax_amount2 =  (select SUM(CASE isnull(flag_tax2,0) WHEN 1 THEN (isnull(invoiced_amount,0) + " & IIf(intAdjustmentType = 2, adjustedVal, 0) & " ) * isnull(tax2,0) else 0 " & _
-                         " END) as 'TotalTax2' from time_expense "
+                sSql = "update invoice set tax_amount2 =  (select SUM(CASE isnull(flag_tax2,0) WHEN 1 THEN isnull(invoiced_amount,0) * isnull(tax2,0) else 0 " & _
+                         " END) + " & IIf(intAdjustmentType = 2, adjustedVal, 0) & " * MAX(CASE isnull(flag_tax2,0) WHEN 1 THEN isnull(tax2,0) else 0 END) as 'TotalTax2' from time_expense "
                 sSql = sSql & "where charge_status_id = '1' and completion_image like '%slip_draft%' and invoice_id = '" & kInvoiceId & _
                                                     "') where invoice_id = '" & kInvoiceId & "'"
                 gf_ExecuteQuery(System.Web.HttpContext.Current.Session("cnGlobal"), sSql)
@@ -482,13 +486,14 @@ Partial Public Class TEFilter
 
             fp_FillGrid(0)
 
+            Dim strSplitInvoiceId As String = kInvoiceId
             'adding summay total charges of previous invoice to summary total charges of current invoice
             For iRow = 0 To gridTimeExpense.Rows.Count - 1
                 adjustedVal = 0
                 strTimeExpenseId = DirectCast(gridTimeExpense.Rows(iRow).FindControl("slipid"), HiddenField).Value.Replace("'", "''")
                 kInvoiceId = DirectCast(gridTimeExpense.Rows(iRow).FindControl("hdnInvoiceID"), HiddenField).Value
 
-                If Not String.IsNullOrEmpty(kInvoiceId) AndAlso Guid.Parse(kInvoiceId) <> Guid.Empty Then
+                If Not String.IsNullOrEmpty(kInvoiceId) AndAlso Guid.Parse(kInvoiceId) <> Guid.Empty AndAlso kInvoiceId.Equals(strSplitInvoiceId, StringComparison.OrdinalIgnoreCase) Then
                     Dim intChargeStatusID As Integer
                     sSql = "select isnull(charge_status_id,-1) as charge_status_id , isnull(slip_type_id,-1) as slip_type_id , isnull(total,0) as total  from time_expense  where time_expense_id = '" & strTimeExpenseId & "'"
                     dt = gf_GetDataTable2(Session("cnGlobal"), sSql)
@@ -548,13 +553,13 @@ Partial Public Class TEFilter
                 End If
             Next
             ' added code as TotalAdjustment should be added to summary total charges call to summary total charges
-            sSql = "update invoice set adjust_total_charges = " & dblTotalPreviousInvAdjust & "  where invoice_id = '" & kInvoiceId & "'"
+            sSql = "update invoice set adjust_total_charges = " & dblTotalPreviousInvAdjust & "  where invoice_id = '" & strSplitInvoiceId & "'"
             gf_ExecuteQuery(System.Web.HttpContext.Current.Session("cnGlobal"), sSql)
 
-            sSql = "update invoice set clc_total_adjustment = " & dblTotalPreviousInvAdjust & "  where invoice_id = '" & kInvoiceId & "'"
+            sSql = "update invoice set clc_total_adjustment = " & dblTotalPreviousInvAdjust & "  where invoice_id = '" & strSplitInvoiceId & "'"
             gf_ExecuteQuery(System.Web.HttpContext.Current.Session("cnGlobal"), sSql)
         Catch ex As Exception
-            Exit Sub
+            Throw
         Finally
             fp_FillGrid(0)
         End Try
