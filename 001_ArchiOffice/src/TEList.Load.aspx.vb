@@ -60,6 +60,7 @@ Partial Public Class TEList
                 BindGrid(False, False, False)
             End If
         Catch exp As Exception
+            Throw
         End Try
 
         'if you selected a checkbox and confirmed a message dialog
