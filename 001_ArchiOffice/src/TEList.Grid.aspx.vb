@@ -174,7 +174,7 @@ Partial Public Class TEList
 
             fp_SetGridTotalRecords()
         Catch ex As Exception
-
+            ClientScript.RegisterStartupScript(Me.GetType(), "BindGridError", "alert('Unable to load the time and expense slips. Please try again.');", True)
         Finally
             ViewState.Item("TotalRecordsFromDataTable") = Nothing
         End Try
@@ -311,7 +311,7 @@ Partial Public Class TEList
                    " LEFT JOIN project p ON p.project_id = time_expense.project_id "
 
         If CType(hdnButtonFindAllValue.Value, Boolean) Then
-            whereSQL = " WHERE SLIP_TYPE_ID = 1 "
+            whereSQL = " WHERE SLIP_TYPE_ID = 1 " & lf_OwnSlipsFilter()
         Else
             whereSQL = Session("TeFilerBY")
         End If
@@ -327,7 +327,7 @@ Partial Public Class TEList
 
 
         If CType(hdnButtonFindAllValue.Value, Boolean) Then
-            whereSQL = " WHERE SLIP_TYPE_ID = 2 "
+            whereSQL = " WHERE SLIP_TYPE_ID = 2 " & lf_OwnSlipsFilter()
         Else
             whereSQL = Session("TeFilerBY")
         End If
@@ -371,6 +371,13 @@ Partial Public Class TEList
         End If
 
     End Sub
+
+    Private Function lf_OwnSlipsFilter() As String
+        If Not security.gf_GetOneSecurity(security.SecModules.TimeExpense, "view_all") OrElse Not security.gf_GetOneSecurity(security.SecModules.TimeExpense, "view_hours_all") Then
+            Return " AND Time_Expense.user_id='" & Session("gs_user_id").ToString() & "' "
+        End If
+        Return ""
+    End Function
 
 #End Region
 
