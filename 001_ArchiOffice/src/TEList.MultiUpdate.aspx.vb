@@ -1,3 +1,4 @@
+Imports System.Collections.Generic
 Imports System.Web.UI
 Imports System.Web.UI.WebControls
 Imports System.Web.HttpContext
@@ -22,6 +23,7 @@ Partial Public Class TEList
         Dim Description As String
         Dim DescriptionChanged As Boolean
         Dim dt As New DataTable
+        Dim AdjustmentByInvoice As New Dictionary(Of String, Double)
 
 
 
@@ -101,8 +103,7 @@ Partial Public Class TEList
                     JobCode = CType(gridTE.Rows(row).FindControl("Job_Code"), TextBox).Text
 
                     If TotalHours = 0 Then
-                        BindGrid(hdnButtonFindAllValue.Value, hdnSortingValue.Value, hdnButtonFindValue.Value)
-                        Exit Sub
+                        Continue For
                     End If
 
                     If Not String.IsNullOrEmpty(JobCode) Then
@@ -134,7 +135,7 @@ Partial Public Class TEList
                     OldInvoiceTotal = gf_ExecuteQueryScalar(StrQuery, Session("cnGlobal"))
 
 
-                    StrQuery = "update time_expense set " & IIf(DescriptionChanged = True, " description = " & "'" & Description & "',", " ") & "hours = " & "'" & TotalHours & "'" & " , " & TEJobcodeDisplayname & " where time_expense_id = " & "'" & SlipID & "' and completion_image not like " & "'%slip_billed%' "
+                    StrQuery = "update time_expense set " & IIf(DescriptionChanged = True, " description = " & "'" & Description & "',", " ") & "hours = " & "'" & TotalHours & "'" & IIf(TEJobcodeDisplayname = "", " ", " , ") & TEJobcodeDisplayname & " where time_expense_id = " & "'" & SlipID & "' and completion_image not like " & "'%slip_billed%' "
                     gf_ExecuteQuery(Current.Session("cnGlobal"), StrQuery)
 
                     If Jobcodeid <> ModifiedJobcodeid Then
@@ -304,10 +305,10 @@ Partial Public Class TEList
                     End If
 
                     If Flagtax1 = 1 Or Flagtax2 = 1 Then
-                        StrQuery = "update invoice set tax_amount1 =  (select SUM(CASE isnull(flag_tax1,0) WHEN 1 THEN (isnull(invoiced_amount,0) + " & IIf(AdjustTypeID = 2, Additionalamount, 0) & " ) * isnull(tax1,0) else 0  END) as 'TotalTax1' from time_expense " & "where charge_status_id = '1' and completion_image like '%slip_draft%' and invoice_id = " & "'" & InvoiceId & "') where invoice_id = " & "'" & InvoiceId & "'"
+                        StrQuery = "update invoice set tax_amount1 =  (select SUM(CASE isnull(flag_tax1,0) WHEN 1 THEN isnull(invoiced_amount,0) * isnull(tax1,0) else 0  END) + " & IIf(AdjustTypeID = 2, Additionalamount, 0) & " * MAX(CASE isnull(flag_tax1,0) WHEN 1 THEN isnull(tax1,0) else 0 END) as 'TotalTax1' from time_expense " & "where charge_status_id = '1' and completion_image like '%slip_draft%' and invoice_id = " & "'" & InvoiceId & "') where invoice_id = " & "'" & InvoiceId & "'"
                         gf_ExecuteQuery(Current.Session("cnGlobal"), StrQuery)
 
-                        StrQuery = "update invoice set tax_amount2 =  (select SUM(CASE isnull(flag_tax2,0) WHEN 1 THEN (isnull(invoiced_amount,0) + " & IIf(AdjustTypeID = 2, Additionalamount, 0) & " ) * isnull(tax2,0) else 0  END) as 'TotalTax2' from time_expense " & "where charge_status_id = '1' and completion_image like '%slip_draft%' and invoice_id = " & "'" & InvoiceId & "') where invoice_id = " & "'" & InvoiceId & "'"
+                        StrQuery = "update invoice set tax_amount2 =  (select SUM(CASE isnull(flag_tax2,0) WHEN 1 THEN isnull(invoiced_amount,0) * isnull(tax2,0) else 0  END) + " & IIf(AdjustTypeID = 2, Additionalamount, 0) & " * MAX(CASE isnull(flag_tax2,0) WHEN 1 THEN isnull(tax2,0) else 0 END) as 'TotalTax2' from time_expense " & "where charge_status_id = '1' and completion_image like '%slip_draft%' and invoice_id = " & "'" & InvoiceId & "') where invoice_id = " & "'" & InvoiceId & "'"
                         gf_ExecuteQuery(Current.Session("cnGlobal"), StrQuery)
 
                         StrQuery = "update invoice set invoice_amount = (select SUM(invoiced_amount) + " & IIf(AdjustTypeID = 2, Additionalamount, 0) & " from time_expense  where invoice_id = " & "'" & InvoiceId & "' and charge_status_id = '1' and completion_image like '%slip_draft%') + tax_amount1 + tax_amount2 where invoice_id = '" & InvoiceId & "'"
@@ -411,6 +412,7 @@ Partial Public Class TEList
                 InvoiceId = CType(gridTE.Rows(row).FindControl("hdnInvoiceID"), HiddenField).Value
                 If String.IsNullOrEmpty(InvoiceId) Then Continue For
                 If Guid.Parse(InvoiceId) = Guid.Empty Then Continue For
+                If Not AdjustmentByInvoice.ContainsKey(InvoiceId) Then AdjustmentByInvoice(InvoiceId) = 0
 
                 'Fetching Charge status id , slip_type_id, and total from time_expense
                 StrQuery = "select isnull(charge_status_id,-1) as charge_status_id , isnull(slip_type_id,-1) as slip_type_id , isnull(total,0) as total  from time_expense  where time_expense_id = " & "'" & SlipID & "'"
@@ -464,25 +466,30 @@ Partial Public Class TEList
                             ElseIf Adjustmentby = 1 Then
                                 Additionalamount = Adjustmentamount
                             End If
-                            AdjustmentWithAmt = Additionalamount
-                            Exit For
+                            AdjustmentByInvoice(InvoiceId) = Additionalamount
+                            Continue For
                         End If
 
 
                     End If
 
-                    AdjustmentWithAmt = AdjustmentWithAmt + Additionalamount
+                    AdjustmentByInvoice(InvoiceId) = AdjustmentByInvoice(InvoiceId) + Additionalamount
 
                 End If
 
             Next
 
             'Updating with the  final adjusted amount 
-            StrQuery = "update invoice set adjust_total_charges = " & AdjustmentWithAmt & "  where invoice_id = " & "'" & InvoiceId & "'"
-            gf_ExecuteQuery(Current.Session("cnGlobal"), StrQuery)
+            For Each InvoiceAdjustment As KeyValuePair(Of String, Double) In AdjustmentByInvoice
+                InvoiceId = InvoiceAdjustment.Key
+                AdjustmentWithAmt = InvoiceAdjustment.Value
 
-            StrQuery = "update invoice set clc_total_adjustment = " & AdjustmentWithAmt & "  where invoice_id = " & "'" & InvoiceId & "'"
-            gf_ExecuteQuery(Current.Session("cnGlobal"), StrQuery)
+                StrQuery = "update invoice set adjust_total_charges = " & AdjustmentWithAmt & "  where invoice_id = " & "'" & InvoiceId & "'"
+                gf_ExecuteQuery(Current.Session("cnGlobal"), StrQuery)
+
+                StrQuery = "update invoice set clc_total_adjustment = " & AdjustmentWithAmt & "  where invoice_id = " & "'" & InvoiceId & "'"
+                gf_ExecuteQuery(Current.Session("cnGlobal"), StrQuery)
+            Next
 
             Session("IsUpdateSplitSlip") = True
             Page.ClientScript.RegisterClientScriptBlock(GetType(ContactEdit), "Alert Message", "<script language=Javascript>gf_DisplayUpdateAddMessage('Time/Expense(s) updated successfully.','TOP');</script>")
@@ -493,6 +500,8 @@ Partial Public Class TEList
 
 
         Catch ex As Exception
+            Page.ClientScript.RegisterClientScriptBlock(GetType(ContactEdit), "Alert Message", "<script language=Javascript>gf_DisplayUpdateAddMessage('Time/Expense(s) could not be updated.','TOP');</script>")
+            BindGrid(hdnButtonFindAllValue.Value, hdnSortingValue.Value, hdnButtonFindValue.Value)
         Finally
             Session("IsUpdateSplitSlip") = Nothing
         End Try
