@@ -70,15 +70,14 @@ Partial Public Class TEList
         If Not String.IsNullOrEmpty(arrParams(3)) Then lcInvalue2 = Convert.ToDecimal(arrParams(3))
         If Not String.IsNullOrEmpty(arrParams(4)) Then lcInvalue3 = Convert.ToDecimal(arrParams(4))
 
-        ' The original slip is rewritten with the hours of the part named by the action. This
-        ' conversion runs before the Try, so a blank value for that part raises out of the method
-        ' without the Finally rebind. Any other action leaves the hours at 0.
+        ' The original slip is rewritten with the hours of the part named by the action. A blank
+        ' value for that part gives 0 hours, as above. Any other action leaves the hours at 0.
         If lnAction = 1 Then
-            lcTotalHours = Convert.ToDecimal(arrParams(2)) '  txtInreview.Value 
+            lcTotalHours = lcInvalue1 '  txtInreview.Value 
         ElseIf lnAction = 0 Then
-            lcTotalHours = Convert.ToDecimal(arrParams(3)) 'txtIndraft.Value 
+            lcTotalHours = lcInvalue2 'txtIndraft.Value 
         ElseIf lnAction = -1 Then
-            lcTotalHours = Convert.ToDecimal(arrParams(4))  ' txtHold.Value
+            lcTotalHours = lcInvalue3  ' txtHold.Value
         End If
 
         Try
@@ -239,6 +238,7 @@ Partial Public Class TEList
             lsSql = "update invoice set invoice_amount = invoice_amount -  " & lcSlipAmount & "  where invoice_id = '" & lsInvoiceID & "'"
             gf_ExecuteQuery(HttpContext.Current.Session("cnGlobal"), lsSql)
 
+            lsSql = "select 0"
             If lnAction = 1 Then
                 lsSql = "select  isnull(invoiced_amount,0) from time_expense where time_expense_id = '" & lsTEID & "'"
             ElseIf lnAction = 0 Then
@@ -247,6 +247,8 @@ Partial Public Class TEList
                 ElseIf lcInvalue3 > 0 Then
                     lsSql = "select isnull(invoiced_amount,0) from time_expense where time_expense_id = '" & loTE_ToAdd.time_expense_id.ToString & "'"
                 End If
+            ElseIf lnAction = -1 AndAlso lcInvalue1 > 0 Then
+                lsSql = "select isnull(invoiced_amount,0) from time_expense where time_expense_id = '" & loTE_Original.time_expense_id.ToString & "'"
             End If
 
             lcSlipInvoicedAmount = gf_ExecuteQueryScalar(lsSql, Session("cnGlobal"))
@@ -254,7 +256,7 @@ Partial Public Class TEList
             lsSql = "update invoice set invoice_amount = invoice_amount +  " & lcSlipInvoicedAmount & "  where invoice_id = '" & lsInvoiceID & "'"
             gf_ExecuteQuery(HttpContext.Current.Session("cnGlobal"), lsSql)
 
-            lsSql = "select slip_type_id from time_expense where time_expense_id = '" & lsTEID & "'"
+            lsSql = "select top 1 slip_type_id from time_expense where time_expense_id in ('" & lsTEID & "', '" & loTE_Original.time_expense_id.ToString & "', '" & loTE_ToAdd.time_expense_id.ToString & "')"
             llSourceType = gf_ExecuteQueryScalar(lsSql, Session("cnGlobal"))
 
             ' Expense markup runs only for slip_type_id 2. For action 0 it is applied to
@@ -427,13 +429,13 @@ Partial Public Class TEList
             ' Taxes are rebuilt only when this slip has a tax flag; otherwise the invoice keeps
             ' the totals left by the steps above.
             If llFlagTax1 = 1 Or llFlagTax2 = 1 Then
-                lsSql = "update invoice set tax_amount1 =  (select SUM(CASE isnull(flag_tax1,0) WHEN 1 THEN (isnull(invoiced_amount,0) + " & IIf(llAdjustmentType = 2, lcAdjustmentAmount, 0) & " ) * isnull(tax1,0) else 0  END) as 'TotalTax1' from time_expense "
+                lsSql = "update invoice set tax_amount1 =  (select SUM(CASE isnull(flag_tax1,0) WHEN 1 THEN isnull(invoiced_amount,0) * isnull(tax1,0) else 0  END) + " & IIf(llAdjustmentType = 2, lcAdjustmentAmount, 0) & " * MAX(CASE isnull(flag_tax1,0) WHEN 1 THEN isnull(tax1,0) else 0 END) as 'TotalTax1' from time_expense "
                 lsSql = lsSql & "where charge_status_id = '1' and completion_image like '%slip_draft%' and invoice_id = '" & lsInvoiceID & "') where invoice_id = '" & lsInvoiceID & "'"
                 gf_ExecuteQuery(HttpContext.Current.Session("cnGlobal"), lsSql)
 
                 'End Code with TAX 1 code 
                 'Start code with TAX 2 code 
-                lsSql = "update invoice set tax_amount2 =  (select SUM(CASE isnull(flag_tax2,0) WHEN 1 THEN (isnull(invoiced_amount,0) + " & IIf(llAdjustmentType = 2, lcAdjustmentAmount, 0) & " ) * isnull(tax2,0) else 0  END) as 'TotalTax2' from time_expense "
+                lsSql = "update invoice set tax_amount2 =  (select SUM(CASE isnull(flag_tax2,0) WHEN 1 THEN isnull(invoiced_amount,0) * isnull(tax2,0) else 0  END) + " & IIf(llAdjustmentType = 2, lcAdjustmentAmount, 0) & " * MAX(CASE isnull(flag_tax2,0) WHEN 1 THEN isnull(tax2,0) else 0 END) as 'TotalTax2' from time_expense "
                 lsSql = lsSql & "where charge_status_id = '1' and completion_image like '%slip_draft%' and invoice_id = '" & lsInvoiceID & "') where invoice_id = '" & lsInvoiceID & "'"
                 gf_ExecuteQuery(HttpContext.Current.Session("cnGlobal"), lsSql)
 
@@ -558,13 +560,15 @@ Partial Public Class TEList
                 Session("slipsid") = Session("slipsid").ToString().Substring(0, Session("slipsid").ToString().Length - 1)
             End If
 
-            ' Rebuilds the total adjustment from the grid rows. Per-slip adjustments from approved
+            ' Rebuilds the total adjustment from the grid rows of the split slip's invoice. Per-slip adjustments from approved
             ' rows are summed, using total as the base. An invoice-wide adjustment from the first
             ' approved row that has one replaces the sum and ends the loop, since Exit For skips
             ' the addition below.
+            Dim lsSplitInvoiceID As String = lsInvoiceID
             For llRowNum As Integer = 0 To gridTE.Rows.Count - 1
                 Dim hiddenTEid As HiddenField = gridTE.Rows(llRowNum).FindControl("hiddenTEid")
                 lcTotalApplicableFees = 0
+                llChargeStatus = -1
                 lsTEID = hiddenTEid.Value
                 Dim lgParsedID As Guid
                 ' A non-GUID hidden id becomes the empty Guid, so the query finds no row.
@@ -574,7 +578,7 @@ Partial Public Class TEList
                 If Not String.IsNullOrEmpty(lsInvoiceID) Then
                     ' Guid.Parse throws on a non-GUID invoice id, which ends the whole update
                     ' through the handler.
-                    If Not Guid.Parse(lsInvoiceID) = Guid.Empty Then
+                    If Not Guid.Parse(lsInvoiceID) = Guid.Empty AndAlso Guid.Parse(lsInvoiceID).ToString().Equals(lsSplitInvoiceID, StringComparison.OrdinalIgnoreCase) Then
 
                         lsSql = "select isnull(charge_status_id,-1) as charge_status_id , isnull(slip_type_id,-1) as slip_type_id , isnull(total,0) as total  from time_expense  where time_expense_id = '" & lsTEID & "'"
                         dt = gf_GetDataTable2(Session("cnGlobal"), lsSql)
@@ -640,10 +644,10 @@ Partial Public Class TEList
 
             ' Both adjustment columns get the same value, overwriting the adjust_total_charges set
             ' earlier.
-            lsSql = "update invoice set adjust_total_charges = " & lcAdjustAmountChanged & "  where invoice_id = '" & lsInvoiceID & "'"
+            lsSql = "update invoice set adjust_total_charges = " & lcAdjustAmountChanged & "  where invoice_id = '" & lsSplitInvoiceID & "'"
             gf_ExecuteQuery(HttpContext.Current.Session("cnGlobal"), lsSql)
 
-            lsSql = "update invoice set clc_total_adjustment = " & lcAdjustAmountChanged & "  where invoice_id = '" & lsInvoiceID & "'"
+            lsSql = "update invoice set clc_total_adjustment = " & lcAdjustAmountChanged & "  where invoice_id = '" & lsSplitInvoiceID & "'"
             gf_ExecuteQuery(HttpContext.Current.Session("cnGlobal"), lsSql)
 
         Catch ex As Exception
