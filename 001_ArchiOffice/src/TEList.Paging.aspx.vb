@@ -55,7 +55,7 @@ Partial Public Class TEList
 
         If (sortingExpression <> Nothing) Then
             If sortingExpression.Contains("PROJECT_NUMBER") Then
-                sortingExpression = "CLC_PROJECT_NUMBER ASC"
+                sortingExpression = "CLC_PROJECT_NUMBER " & If(sortingExpression.ToUpper().Contains("DESC"), "DESC", "ASC")
             End If
         End If
 
