@@ -134,7 +134,7 @@ Partial Public Class Time1
                 txtSlipDateheader.Text = gf_ApplyDateFormat(Split(HiddenContextDayDate.Value, "*", -1, CompareMethod.Binary)(0))
             End If
 
-            If LdtGrid Is Nothing OrElse LdtGrid.Rows.Count = 0 Then
+            If LdtGrid Is Nothing OrElse LdtGrid.Rows.Count = 0 OrElse isNewRow Then
                 Session("slipsid") = "'1'"
             ElseIf LdtGrid.Rows.Count > 0 Then
                 Time_Expense.gf_SetSessionSlipsID(Me, LdtGrid, "time_expense_id", False, Nothing, Nothing)
@@ -147,7 +147,7 @@ Partial Public Class Time1
             ' Finally also runs after a failed load, so the total comes from whatever rows were
             ' filled.
             If Not LdtGrid Is Nothing Then
-                txttotaltime.Text = LdtGrid.Compute("sum(Hours)", String.Empty).ToString
+                txttotaltime.Text = If(isNewRow, "0.00", LdtGrid.Compute("sum(Hours)", String.Empty).ToString)
                 LdtGrid.Dispose()
             Else
                 txttotaltime.Text = "0.00"
@@ -194,6 +194,7 @@ Partial Public Class Time1
                 gf_SaveUserPageView(Me, SecModules.TimeExpense, "Time", "")
             End If
         Catch ex As Exception
+            Throw
         Finally
             JS.RegisterHiddenField("hdnFlavour", TimeLockRegLic.gs_ProdFlavorFullName)
             JS.RegisterHiddenField("hdnMode", gs_ProductMode)
@@ -214,12 +215,11 @@ Partial Public Class Time1
             ddEmployee.DataValueField = "User_ID"
             ddEmployee.DataBind()
 
-            ' Users lacking either right get the second item. That needs at least two items, or
-            ' the setter throws, the Catch swallows it and cmdMe_Click is skipped.
+            ' Users lacking either right get the first item.
             If Not gf_GetOneSecurity(SecModules.TimeExpense, "view_all") _
                OrElse Not gf_GetOneSecurity(SecModules.TimeExpense, "view_hours_all") Then
                 ddEmployee.SelectedIndex = -1
-                ddEmployee.SelectedIndex = 1
+                ddEmployee.SelectedIndex = 0
             Else
 
                 ddEmployee.SelectedIndex = -1
@@ -294,7 +294,7 @@ Partial Public Class Time1
 
 
                     If Ldt_Memberdt IsNot Nothing AndAlso Ldt_Memberdt.Rows.Count > 0 Then
-                        If Decimal.TryParse(Ldt_Memberdt(0)("bill_rate"), tmpdecimal) Then
+                        If Decimal.TryParse(Ldt_Memberdt(0)("bill_rate").ToString(), tmpdecimal) Then
                             obj.bill_rate = tmpdecimal
                         Else
                             obj.bill_rate = 0
@@ -321,10 +321,10 @@ Partial Public Class Time1
                     If Ldt_Memberdt IsNot Nothing AndAlso Ldt_Memberdt.Rows.Count > 0 Then
                         ' default_cost_rate is used only when cost_rate does not parse as a
                         ' number. A cost_rate of 0 parses, so it is taken as is.
-                        If Decimal.TryParse(Ldt_Memberdt(0)("cost_rate"), tmpdecimal) Then
+                        If Decimal.TryParse(Ldt_Memberdt(0)("cost_rate").ToString(), tmpdecimal) Then
                             obj.bill_rate = tmpdecimal
                         Else
-                            If Decimal.TryParse(Ldt_Memberdt(0)("default_cost_rate"), tmpdecimal) Then
+                            If Decimal.TryParse(Ldt_Memberdt(0)("default_cost_rate").ToString(), tmpdecimal) Then
                                 obj.bill_rate = tmpdecimal
                             Else
                                 obj.bill_rate = 0
