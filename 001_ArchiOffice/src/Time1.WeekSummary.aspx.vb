@@ -281,7 +281,7 @@ Partial Public Class Time1
                 Hrs_Entered_SAT.Text = If(dt.Rows(0)("Sat_Hours_Entered") IsNot DBNull.Value, IIf(dt.Rows(0)("Sat_Hours_Entered") <> 0, "<a href'><b><Font Color='Black'>" + String.Format("{0:0.##}", dt.Rows(0)("Sat_Hours_Entered")) + "</Font></b></a>", "-"), "-")
                 Hrs_Req_SAT.Text = If(dt.Rows(0)("Sat_Hours_Required") IsNot DBNull.Value, IIf(dt.Rows(0)("Sat_Hours_Required") <> 0, "<a href'><Font Color='Black'>" + String.Format("{0:0.##}", dt.Rows(0)("Sat_Hours_Required")) + "</Font></a>", "-"), "-")
                 Hrs_Rem_SAT.Text = If(dt.Rows(0)("Sat_Hours_Remaining") IsNot DBNull.Value, IIf(dt.Rows(0)("Sat_Hours_Remaining") <> 0, IIf(dt.Rows(0)("Sat_Hours_Remaining") > 0, "<a href'><b><Font Color='Brown'>" + String.Format("{0:0.##}", dt.Rows(0)("Sat_Hours_Remaining")) + "</Font></b></a>", "<a href'><b><Font Color='Green'>(" + String.Format("{0:0.##}", dt.Rows(0)("Sat_Hours_Remaining")).ToString.Replace("-", "") + ")</Font></b></a>"), "-"), "-")
-                Slip_Eff_SAT.Text = If(dt.Rows(0)("Mon_Slip_Eff") IsNot DBNull.Value, IIf(dt.Rows(0)("Sat_Slip_Eff") <> 0, "<a href'><b><Font Color='Black'>" + String.Format("{0:0.##}", dt.Rows(0)("Sat_Slip_Eff")) + "%</Font></b></a>", "0.00%"), "0.00%")
+                Slip_Eff_SAT.Text = If(dt.Rows(0)("Sat_Slip_Eff") IsNot DBNull.Value, IIf(dt.Rows(0)("Sat_Slip_Eff") <> 0, "<a href'><b><Font Color='Black'>" + String.Format("{0:0.##}", dt.Rows(0)("Sat_Slip_Eff")) + "%</Font></b></a>", "0.00%"), "0.00%")
 
 
             End If
