@@ -133,7 +133,8 @@ Partial Public Class Time1
             lf_InitializeControls(False)
 
         Catch ex As Exception
-
+            Page.ClientScript.RegisterClientScriptBlock(GetType(ContactEdit), "Error Message", _
+                       "<script language=Javascript> gf_DisplayUpdateAddMessage('Time Slip could not be deleted.','MID'); </script>")
 
         End Try
 
@@ -343,11 +344,14 @@ Partial Public Class Time1
             '********************************************************
             '*** Create Update Date Stamps
             '********************************************************
-            te.create_date = DateTime.Now()
-            mList.Add("create_date")
+            If te.State = BoState.New Then
+                te.create_date = DateTime.Now()
+                mList.Add("create_date")
+            End If
 
             te.modify_date = DateTime.Now()
             mList.Add("modify_date")
+            te.modified_by_id = Guid.Parse(Session("gs_user_id").ToString())
 
             '********************************************************
             '*** If we don't have the W-2 code, then we need to store it
@@ -410,6 +414,8 @@ Partial Public Class Time1
             TEDetail.SetTotals(te)
             mList.Add("total")
             mList.Add("total_with_tax")
+            te.clc_total = te.total
+            te.clc_time_total = te.total
             If te.total <= 0 Then
                 invaliddata = True
             End If
@@ -447,7 +453,8 @@ Partial Public Class Time1
             fp_FillTE_grid(mDate)
 
         Catch ex As Exception
-
+            Page.ClientScript.RegisterClientScriptBlock(GetType(ContactEdit), "Error Message", _
+                       "<script language=Javascript> gf_DisplayUpdateAddMessage('Time Slip could not be saved.','MID'); </script>")
         End Try
 
     End Sub
@@ -543,7 +550,7 @@ Partial Public Class Time1
         Dim mquery As Object
         mquery = "SELECT start_of_week_day_number FROM invoice_defaults WHERE ol_client_id = '" & Replace(CStr(Session("gs_ol_client")), "'", "''") & "'" & ";"
         mquery = mdlData.gf_ExecuteQueryScalar(mquery.ToString(), CType(Current.Session("cnGlobal"), Data.SqlClient.SqlConnection))
-        If mquery = "" Then
+        If mquery Is Nothing OrElse mquery.ToString() = "" Then
             fp_getStartOfWeek = 1
         Else
             fp_getStartOfWeek = mquery
