@@ -160,7 +160,7 @@ Public Class TimeExpense
                     Else
                         ' With no saved filters and no save-button postback, only the last year up
                         ' to today is shown.
-                        cond = "WHERE TE.Slip_Date BETWEEN '" & DateAdd(DateInterval.Year, -1, Today()) & "' AND '" & Today & "' AND "
+                        cond = "WHERE TE.Slip_Date BETWEEN '" & DateAdd(DateInterval.Year, -1, Today()).ToString("yyyyMMdd", Globalization.CultureInfo.InvariantCulture) & "' AND '" & Today.ToString("yyyyMMdd", Globalization.CultureInfo.InvariantCulture) & "' AND "
                         unionQuery = unionQuery.Replace("WHERE", cond)
                         charge_Query = charge_Query.Replace("WHERE", cond)
                         noncharge_Query = noncharge_Query.Replace("WHERE", cond)
