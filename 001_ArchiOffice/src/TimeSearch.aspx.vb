@@ -89,7 +89,7 @@ Public Class TimeSearch
             EditSearch.ListOfRelation.Add("project")
             Dim sSearchQuery As String = String.Empty   'replacment for lastcommand in the original code
             Dim dt As DataTable = Nothing
-            Dim sAddWhere As String = "WHERE time_expense.ol_client_id = 1 "
+            Dim sAddWhere As String = "WHERE time_expense.ol_client_id = " & Session("gs_ol_client") & " "
             ' Unless the user has both view_all and view_hours_all, results are limited to their
             ' own entries.
             If Not Security.gf_GetOneSecurity(Security.SecModules.TimeExpense, "view_all") OrElse Not Security.gf_GetOneSecurity(Security.SecModules.TimeExpense, "view_hours_all") Then
@@ -137,13 +137,15 @@ Public Class TimeSearch
                     ' every column value, so a row is dropped only when all its values equal a row
                     ' in dt.
                     Dim query = dtPrev.AsEnumerable().Except(dt.AsEnumerable(), DataRowComparer.Default)
-                    ' CopyToDataTable throws on an empty sequence, so an empty difference leaves
-                    ' dtNew as Nothing.
+                    ' CopyToDataTable throws on an empty sequence, so an empty difference gives
+                    ' an empty copy of the previous table.
                     If query IsNot Nothing AndAlso query.Count > 0 Then
                         dtNew = query.CopyToDataTable
+                    Else
+                        dtNew = dtPrev.Clone()
                     End If
-                    ' An empty reduction stores Nothing, so the next EXTEND or REDUCE rebuilds the
-                    ' previous rows from the stored query.
+                    ' An empty reduction stores an empty table, so the next EXTEND or REDUCE starts
+                    ' from no rows.
                     Session("dtPreviousSearchTableTime") = dtNew
                     If dtNew IsNot Nothing Then 'fill searched result set with reduce result of this search
                         Search.SearchedDataTable = dtNew
@@ -151,6 +153,7 @@ Public Class TimeSearch
                         Search.SearchedDataTable = dtPrev
                     End If
                     SearchedResultSet.FillSearchedResultSet(Me, "time_expense", Search.SearchedDataTable)
+                    dt = Search.SearchedDataTable
                 End If
             ElseIf pSearchType = "NEW" Then
                 Session("PreviousSearchQueryTime") = Nothing
@@ -175,7 +178,7 @@ Public Class TimeSearch
                 End If
             End If
         Catch ex As Exception
-
+            Throw
         End Try
     End Sub
 
