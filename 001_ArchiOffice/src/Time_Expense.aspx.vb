@@ -115,7 +115,7 @@ Public Class TimeAndExpense
             End If
 
         Catch ex As Exception
-
+            Throw
         End Try
 
     End Sub
@@ -358,7 +358,9 @@ Public Class TimeAndExpense
                 If _timeexpobj IsNot Nothing Then
                     _timeexpobj.time_expense_id = Guid.NewGuid
                     _timeexpobj.flag_approved = 0
-                    _timeexpobj.completion_image = _timeexpobj.completion_image.Replace("slip_approved.png", "slip_complete.png")
+                    If _timeexpobj.completion_image IsNot Nothing Then
+                        _timeexpobj.completion_image = _timeexpobj.completion_image.Replace("slip_approved.png", "slip_complete.png")
+                    End If
                     _timeexpobj.modify_date = DateTime.Now
                     _timeexpobj.create_date = DateTime.Now
                     _timeexpobj.qblinkid = ""
@@ -368,14 +370,14 @@ Public Class TimeAndExpense
                     End If
                     ' A billed or draft source slip also loses its invoice link and invoiced
                     ' amount, so the copy starts as complete and unbilled.
-                    If _timeexpobj.completion_image.Contains("slip_billed.png") OrElse _timeexpobj.completion_image.Contains("slip_draft.png") Then
+                    If _timeexpobj.completion_image IsNot Nothing AndAlso (_timeexpobj.completion_image.Contains("slip_billed.png") OrElse _timeexpobj.completion_image.Contains("slip_draft.png")) Then
                         _timeexpobj.completion_image = _timeexpobj.completion_image.Replace("slip_billed.png", "slip_complete.png").Replace("slip_draft.png", "slip_complete.png")
                         _timeexpobj.invoiced_amount = 0
                         _timeexpobj.clc_invoice_number = ""
                         _timeexpobj.invoice_id = Nothing
 
                     End If
-                    _timeexpobj.CreateUpdateTimeExpense(False, True)
+                    If _timeexpobj.CreateUpdateTimeExpense(False, True) = 0 Then Throw New ApplicationException("The slip could not be duplicated.")
                 End If
                 ' The session slip and TEID now point to the new copy, so later Delete or
                 ' Duplicate actions apply to the copy.
@@ -383,6 +385,8 @@ Public Class TimeAndExpense
                 TEID.Value = _timeexpobj.time_expense_id.ToString()
             End If
         Catch ex As Exception
+            Session("_timeExpObj") = Nothing
+            Throw
         End Try
 
     End Sub
