@@ -880,6 +880,7 @@ Public Class Time_Expense
         Dim teDrop = New List(Of Guid)
         Dim jobcodeDrop As New List(Of Guid)
         Dim taskUpdate As Boolean = False
+        Dim anyTaskUpdate As Boolean = False
         Dim updateTimeRate As Boolean = Security.gf_GetOneSecurity(Security.SecModules.TimeExpense, "edit_time_rate")
         Dim updateExpRate As Boolean = Security.gf_GetOneSecurity(Security.SecModules.TimeExpense, "edit_expense_rate")
         Dim tasktypeID As Guid
@@ -893,6 +894,7 @@ Public Class Time_Expense
 
                 If (Not (updatType = UpdateType.UNBILL OrElse updatType = UpdateType.BILL OrElse updatType = UpdateType.Role)) AndAlso (r.Item("completion_image").ToString().ToUpper().Contains("slip_billed.png".ToUpper()) OrElse r.Item("completion_image").ToString.ToUpper.Contains("slip_Draft.png".ToUpper)) Then Continue For
 
+                taskUpdate = False
                 If r.Item("completion_image").ToString.Contains("slip_complete.png") OrElse r.Item("completion_image").ToString.Contains("slip_approved.png") OrElse r.Item("completion_image").ToString.Contains("slip_nocharge.png") OrElse r.Item("completion_image").ToString.Contains("slip_hold.png") Then
                     taskUpdate = True
                 End If
@@ -950,6 +952,7 @@ Public Class Time_Expense
                                 If tetphID <> Guid.Empty Then
                                     taskID = checkForTask(sender, tetphID, param.NewProjectID, tephID, tasktypeID)
                                     taskUpdate = True
+                                    anyTaskUpdate = True
                                 End If
                                 If tephID <> Guid.Empty AndAlso tasktypeID <> Guid.Empty Then
                                     tetphID = checkForTaskType(sender, tephID, tasktypeID)
@@ -974,7 +977,7 @@ Public Class Time_Expense
                                                                     "					END " & _
                                                                     "				END " & _
                                                                     "			END " & _
-                                                                    "		END	 END, Te.[hours], te.bill_rate FROM time_expense TE INNER JOIN project P ON TE.project_id = P.project_id WHERE TE.project_id = '" & projectID.ToString() & "'  ", sender.Session("cnGlobal"))
+                                                                    "		END	 END, Te.[hours], te.bill_rate FROM time_expense TE INNER JOIN project P ON TE.project_id = P.project_id WHERE TE.time_expense_id = '" & r.Item("time_expense_id").ToString() & "'  ", sender.Session("cnGlobal"))
                                 If r.Item("completion_image") = "../AO_Images/slip_approved.png" Or
                                     (r.Item("completion_image") = "../AO_Images/slip_Incomplete.png" And teUpdateOne = "1") Then
                                     r.Item("completion_image") = "../AO_Images/slip_complete.png"
@@ -1185,12 +1188,13 @@ Public Class Time_Expense
                 r.EndEdit()
 
             Catch ex As Exception
+                r.CancelEdit()
             End Try
         Next
         cmdSeletTE.Update(dsTE)
-        If taskUpdate Then
-            taskUpdate = False
-            gf_ExecuteQuery(sender.Session("cnGlobal"), "update project set flag_use_tasks_for_time=1 where project_id='" & param.NewPhaseID.ToString() & "'")
+        If anyTaskUpdate Then
+            anyTaskUpdate = False
+            gf_ExecuteQuery(sender.Session("cnGlobal"), "update project set flag_use_tasks_for_time=1 where project_id='" & param.NewProjectID.ToString() & "'")
         End If
         For Each grdroptphID As Guid In teDrop
             project_phase.gf_SetPhaseActualHours(grdroptphID)
@@ -1291,7 +1295,7 @@ Public Class Time_Expense
 
             Dim NewGuid As Guid
             If oTimeExpense.Item("slip_type_id").ToString() = "2" Then
-                If Guid.TryParse(oTimeExpense.Item("account_id").ToString(), NewGuid) Then
+                If Guid.TryParse(oTimeExpense.Item("account_code_id").ToString(), NewGuid) Then
 
                     If Not Guid.TryParse(param.NewValue, NewGuid) OrElse param.NewValue = Guid.Empty.ToString() Then
                         Return
@@ -1302,7 +1306,8 @@ Public Class Time_Expense
                         Dim acBillRate = dtAccountCode.Rows(0).Item("default_amount").ToString()
                         billRateAmount = 0
                         If Decimal.TryParse(acBillRate, billRateAmount) Then
-                            oTimeExpense.Item("bill_rate") = dtUserMember.Rows(0).Item("default_amount")
+                            oTimeExpense.Item("bill_rate") = dtAccountCode.Rows(0).Item("default_amount")
+                            SetTotals(oTimeExpense)
                             Return
                         End If
                     End If
@@ -1336,12 +1341,12 @@ Public Class Time_Expense
                                                                   "  AND preferences_user_defaults.ol_client_id = 1")
 
                         If Not dtUserMember Is Nothing AndAlso dtUserMember.Rows.Count > 0 Then
-                            Dim hr_cost_rate As String = dtUserMember.Rows(0).Item("cost_rate")
+                            Dim hr_cost_rate As String = dtUserMember.Rows(0).Item("cost_rate").ToString()
                             billRateAmount = 0
                             If Decimal.TryParse(hr_cost_rate, billRateAmount) Then
                                 oTimeExpense.Item("bill_rate") = dtUserMember.Rows(0).Item("cost_rate")
                             Else
-                                Dim default_cost_rate As String = dtUserMember.Rows(0).Item("default_cost_rate")
+                                Dim default_cost_rate As String = dtUserMember.Rows(0).Item("default_cost_rate").ToString()
                                 billRateAmount = 0
                                 If Decimal.TryParse(default_cost_rate, billRateAmount) Then
                                     oTimeExpense.Item("bill_rate") = dtUserMember.Rows(0).Item("default_cost_rate")
@@ -1751,7 +1756,7 @@ Public Class Time_Expense
                     nTaskType.project_phase_id = project_phase_id
                     nTaskType.project_task_type_id = Guid.NewGuid
                     nTaskType.Insert_project_task_type()
-                    Return nTaskType.pref_task_type_id
+                    Return nTaskType.project_task_type_id
                 Next
             Else
                 Return Guid.Parse(queryScalar)
@@ -1996,7 +2001,7 @@ Public Class Time_Expense
         Try
             Dim strSecurityArray() As String = Security.gf_getSecurity(Security.SecModules.TimeExpense)
             'Checks given authority is present in "dcp_security table" or not 
-            Dim sSecValue As String = strSecurityArray(iSecurityBit)
+            Dim sSecValue As String = If(strSecurityArray.Length > iSecurityBit, strSecurityArray(iSecurityBit), "0")
             If strSecurityArray.Length > iSecurityBit AndAlso strSecurityArray(iSecurityBit) IsNot Nothing Then
                 sSecValue = strSecurityArray(iSecurityBit)
                 If sSecValue.Contains(";") AndAlso sSecValue.Split(";").Length >= 2 Then
@@ -2048,8 +2053,10 @@ Public Class Time_Expense
                             Dim pInfo As System.Reflection.PropertyInfo = ptprops.GetProperty(strfieldname.Trim)
                             If Not pInfo Is Nothing Then
 
+                                psqlDbType = SqlDbType.Variant
+                                pValue = If(pInfo.GetValue(Me, Nothing), DBNull.Value)
                                 TypeHelper.gf_SetPrmSQlTypeAndValue(Me, pInfo, psqlDbType, pValue)
-                                If pValue.ToString() = "1/1/0001 12:00:00 AM" Then pValue = DBNull.Value
+                                If TypeOf pValue Is DateTime AndAlso CDate(pValue) = DateTime.MinValue Then pValue = DBNull.Value
                                 prm = New System.Data.SqlClient.SqlParameter
                                 prm.SqlDbType = psqlDbType
                                 prm.ParameterName = "@" & strfieldname.Trim
@@ -2447,7 +2454,7 @@ Public Class Time_Expense
 					End If
 				End If
 				If Me.ParamList.Contains("clc_total") Then
-					objDB.AddParameter("@clc_total", SqlDbType.Int, Me.clc_total)
+					objDB.AddParameter("@clc_total", SqlDbType.Float, Me.clc_total)
 					If Not pIsUpdate Then
 						sFields.Append(", @clc_total")
 					Else
@@ -2701,7 +2708,7 @@ Public Class Time_Expense
             Next
             objDB.ExecuteSql("Delete time_expense Where time_expense_id = @time_expense_id", True)
         Catch ex As Exception
-
+            Throw
         Finally
             project_phase.gf_SetPhaseActualHours(phID)
         End Try
