@@ -91,6 +91,7 @@ Public Class Transaction
                     TransactionDAL.gf_UpdateTransaction(Me, _con, _trn)
                 End If
 
+                Dim amountSignFlipped As Boolean = False
                 For Each p As TransactionItem In Me.TransactionItems
                     ' An item whose project differs from the transaction's, on a transaction with
                     ' flag_payment_from_retainer = 3, is a retainer transfer to another project.
@@ -140,10 +141,13 @@ Public Class Transaction
                         p.flag_retainer_payment_to = 0
                         TransactionItemDALC.gf_CreateNewTransactionItem(p, _con, _trn)
 
-                        ' Runs once per transfer item. Each time it flips the sign of this
-                        ' transaction's amount and rewrites it inside the same database
-                        ' transaction.
-                        Me.amount = (Me.amount * -1)
+                        ' Runs once per transfer item. The sign of this transaction's amount is
+                        ' flipped only for the first one, and the row is rewritten inside the same
+                        ' database transaction.
+                        If Not amountSignFlipped Then
+                            Me.amount = (Me.amount * -1)
+                            amountSignFlipped = True
+                        End If
                         TransactionDAL.gf_UpdateTransaction(Me, _con, _trn)
                     Else
 
@@ -174,9 +178,10 @@ Public Class Transaction
                 ' uses a separate connection and must see the committed rows.
                 If Not _trn Is Nothing Then
                     _trn.Commit()
-                    ' contact_id is narrowed to Guid here, so a transaction without a contact
-                    ' throws after the commit has already succeeded.
-                    lf_UpdateClientProjectBalance(Me.contact_id)
+                    ' Balances are rebuilt only for a transaction that has a contact.
+                    If Me.contact_id.HasValue Then
+                        lf_UpdateClientProjectBalance(Me.contact_id.Value)
+                    End If
                     Return 1
                 Else
                     Return 0
@@ -473,7 +478,9 @@ Public Class Transaction
 
                 If Not _trn Is Nothing Then
                     _trn.Commit()
-                    lf_UpdateClientProjectBalance(Me.contact_id)
+                    If Me.contact_id.HasValue Then
+                        lf_UpdateClientProjectBalance(Me.contact_id.Value)
+                    End If
                     Return 1
                 Else
                     Return 0
@@ -562,9 +569,9 @@ Public Class Transaction
         comm.Connection = _con
         comm.Transaction = _trn
         If invoice_id_ON.HasValue AndAlso invoice_id_ON.Value = invoice_id Then
-            comm.CommandText = "update invoice set  " & columnName & "=" & columnName & "-" & tAmount & " where  project_id='" & project_id.ToString & "' and invoice_id='" & invoice_id.ToString & "'  "
+            comm.CommandText = "update invoice set  " & columnName & "=" & columnName & "-(" & tAmount & ") where  project_id='" & project_id.ToString & "' and invoice_id='" & invoice_id.ToString & "'  "
         Else
-            comm.CommandText = "update invoice set  " & columnName & "=" & columnName & "-" & tAmount & " where  invoice_id=( select top 1 invoice_id from invoice where project_id='" & project_id.ToString & "' and create_date>'" & gf_GetMeDate(create_date) & "'and invoice_id<>'" & invoice_id.ToString & "' order by create_date asc ) "
+            comm.CommandText = "update invoice set  " & columnName & "=" & columnName & "-(" & tAmount & ") where  invoice_id=( select top 1 invoice_id from invoice where project_id='" & project_id.ToString & "' and create_date>'" & gf_GetMeDate(create_date) & "'and invoice_id<>'" & invoice_id.ToString & "' order by create_date asc ) "
 
         End If
         Return comm.ExecuteNonQuery
@@ -659,14 +666,13 @@ Public Class Transaction
 
     ''' <summary>
     ''' Wraps an existing stored transaction. State Old makes gf_save update it. Only the retainer
-    ''' balance, amount and clc_amount_remaining are loaded.
+    ''' balance, trans_no, amount and clc_amount_remaining are loaded.
     ''' </summary>
     Public Sub New(ByVal transid As Guid, ByVal projectid As Guid, ByVal contactid As Guid, ByVal olclient As Byte)
         Me.State = BoState.Old
         Me.trans_id = transid
         Try
             Using cn As New SqlConnection(New SQLNative().ConnectionString)
-                Me.trans_no = TransactionDAL.gf_GetNewTransactionNumber(cn, Nothing)
                 If (cn.State <> ConnectionState.Open) Then
                     cn.Open()
                 End If
@@ -687,6 +693,7 @@ Public Class Transaction
                 If dt Is Nothing OrElse dt.Rows.Count <= 0 Then
 
                 Else
+                    If Not dt(0)("trans_no") Is DBNull.Value Then Me.trans_no = CInt(dt(0)("trans_no"))
                     Me.amount = gettablefieldval(dt(0)("amount"), SqlDbType.Decimal)
 
                     Me.clc_amount_remaining = gettablefieldval(dt(0)("clc_amount_remaining"), SqlDbType.Decimal)
