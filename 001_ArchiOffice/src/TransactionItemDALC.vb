@@ -1,7 +1,7 @@
 Imports System.Data.SqlClient
 Public Class TransactionItemDALC
     ''' <summary>
-    ''' Each public method replaces this with a new command built from the connection it is given.
+    ''' Not used by the methods below; each builds its own local command from the connection it is given.
     ''' </summary>
     Private Shared _cmd As SqlCommand
     Private Sub New()
@@ -10,7 +10,7 @@ Public Class TransactionItemDALC
     Public Shared Function gf_CreateNewTransactionItem(ByVal _transItem As TransactionItem, _
          ByVal _con As SqlConnection, _
          ByVal _trn As SqlTransaction) As Integer
-        _cmd = _con.CreateCommand()
+        Dim _cmd As SqlCommand = _con.CreateCommand()
         With _cmd
             ' The column list here, the list in gf_UpdateTransactionItem and the list in
             ' lf_AddParameters must name the same columns, because each @name is supplied only by
@@ -52,7 +52,7 @@ Public Class TransactionItemDALC
     Public Shared Function gf_UpdateTransactionItem(ByVal _transItem As TransactionItem, _
          ByVal _con As SqlConnection, _
          ByVal _trn As SqlTransaction) As Integer
-        _cmd = _con.CreateCommand()
+        Dim _cmd As SqlCommand = _con.CreateCommand()
         _cmd.Transaction = _trn
         ' Includes the key column transaction_item_id. This list must stay in step with the insert
         ' statement and with lf_AddParameters.
@@ -69,7 +69,7 @@ Public Class TransactionItemDALC
     Public Shared Function gf_DeleteTransactionItem(ByVal transactionitemid As System.Guid, _
          ByVal _con As SqlConnection, _
          ByVal _trn As SqlTransaction) As Integer
-        _cmd = _con.CreateCommand()
+        Dim _cmd As SqlCommand = _con.CreateCommand()
         _cmd.Transaction = _trn
         ' Returns 0 when no row has this id.
         _cmd.CommandText = " delete from transaction_items  where transaction_item_id=@transaction_item_id"
@@ -86,7 +86,7 @@ Public Class TransactionItemDALC
     Public Shared Function gf_GetTransactionItemsByTransID(ByVal transid As System.Guid, _
         ByVal _con As SqlConnection, _
         ByVal _trn As SqlTransaction) As DataTable
-        _cmd = _con.CreateCommand()
+        Dim _cmd As SqlCommand = _con.CreateCommand()
         With _cmd
             ' Left joins keep items that have no project or invoice, with null project and invoice
             ' columns. tInvoice_id_on is null when invoice_id_on is set and
@@ -137,6 +137,8 @@ Public Class TransactionItemDALC
             _info = _type.GetProperty(_item.Trim())
             If Not _info Is Nothing Then
 
+                _prmDbtype = SqlDbType.Variant
+                _prmvalue = If(_info.GetValue(_trnItem, Nothing), DBNull.Value)
                 TypeHelper.gf_SetPrmSQlTypeAndValue(_trnItem, _info, _prmDbtype, _prmvalue)
                 _prm = New SqlParameter
                 _prm.SqlDbType = _prmDbtype
