@@ -56,7 +56,7 @@ Public Class TransactionList
                 If DateTime.TryParse(Page.Request.QueryString("fromdate"), fdate) Then
 
                     fromDate = AOCulture.gf_ConvertToSystemDate(fdate.ToString())
-                ElseIf Session("transactionfromdate") IsNot Nothing AndAlso DateTime.TryParse(Session("invoicefromdate").ToString(), fdate) Then
+                ElseIf Session("transactionfromdate") IsNot Nothing AndAlso DateTime.TryParse(Session("transactionfromdate").ToString(), fdate) Then
 
                     fromDate = AOCulture.gf_ConvertToSystemDate(fdate.ToString())
                 End If
@@ -65,7 +65,7 @@ Public Class TransactionList
                 ' so parameter order matters.
                 If Page.Request.QueryString.Count > 1 AndAlso DateTime.TryParse(Page.Request.QueryString(1), tdate) Then
                     toDate = AOCulture.gf_ConvertToSystemDate(tdate.ToString())
-                ElseIf Session("transactiontodate") IsNot Nothing AndAlso DateTime.TryParse(Session("invoicetodate").ToString(), tdate) Then
+                ElseIf Session("transactiontodate") IsNot Nothing AndAlso DateTime.TryParse(Session("transactiontodate").ToString(), tdate) Then
                     toDate = AOCulture.gf_ConvertToSystemDate(tdate.ToString())
                 End If
                 projecttransactionGrd.DataSource = Transaction.gf_GetProjectTransactions(projectId.Value, 1,
