@@ -84,6 +84,8 @@ Public Class TypeHelper
         For Each FieldX As String In Fields_Array
             Dim PI As PropertyInfo = cls_type.GetProperty(FieldX.Trim)
             If PI IsNot Nothing Then
+                prmsqltype = SqlDbType.Variant
+                _objvalue = If(PI.GetValue(classObject, Nothing), DBNull.Value)
                 sqlcmd_str.Append(FieldX.Trim & "=@" & FieldX.Trim & " ,")
                 gf_SetPrmSQlTypeAndValue(classObject, PI, prmsqltype, _objvalue)
                 Dim _prm As New SqlParameter
