@@ -38,11 +38,12 @@ Public Class WorkGroupReports
 
     Protected Sub bindGridGroup()
         Dim lsSql As String
+        Dim lsOrderBy As String = If(ViewState("OrderBy") Is Nothing, "name ASC", ViewState("OrderBy").ToString)
         ' The LEFT JOIN keeps every group. USG_ID is non-null only if a non-deleted user of this
         ' client belongs to it, which ItemDataBound uses to block deletion.
         lsSql = "SELECT security_group.[security_group_id], [name], [is_default], UT.[security_group_id] AS USG_ID FROM security_group LEFT JOIN " &
                 "(SELECT DISTINCT security_group_id FROM [user_table] WHERE (is_deleted IS NULL OR is_deleted = 0) AND ol_client_id = " & CInt(Session("gs_ol_client")).ToString() & ") UT ON UT.security_group_id = security_group.security_group_id " &
-                "ORDER BY name ASC;"
+                "ORDER BY " & lsOrderBy & ";"
         gridGroup.DataSource = gf_GetDataTable2(HttpContext.Current.Session("cnGlobal"), lsSql)
         gridGroup.DataBind()
 
