@@ -44,7 +44,11 @@ Public Class WorkGroupSecurity
             "WHERE (is_deleted IS NULL OR is_deleted = 0) " & _
             "AND ol_client_id = " & Session("gs_ol_client") & ") " & _
             "UT ON UT.security_group_id = security_group.security_group_id ORDER BY name ASC;"
-        gridGroup.DataSource = gf_GetDataTable2(CType(System.Web.HttpContext.Current.Session("cnGlobal"), SqlConnection), lsSQL)
+        Dim ldtGroup As DataTable = gf_GetDataTable2(CType(System.Web.HttpContext.Current.Session("cnGlobal"), SqlConnection), lsSQL)
+        If ViewState("OrderBy") IsNot Nothing Then
+            ldtGroup.DefaultView.Sort = ViewState("OrderBy").ToString()
+        End If
+        gridGroup.DataSource = ldtGroup.DefaultView
         gridGroup.DataBind()
     End Sub
 #End Region
