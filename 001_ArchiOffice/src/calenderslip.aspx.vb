@@ -198,6 +198,8 @@ Partial Public Class calenderslip
                 lo_newslip.SetTotals()
                 al_newslip.Add("total")
                 al_newslip.Add("total_with_tax")
+                lo_newslip.clc_total = lo_newslip.total
+                lo_newslip.clc_time_total = lo_newslip.total
                 Session("IMAGE_PATH") = "../AO_Images/"
                 If lb_incomplete = True Then
                     lo_newslip.completion_image = Session("IMAGE_PATH") & "slip_incomplete.png"
@@ -207,11 +209,12 @@ Partial Public Class calenderslip
                     al_newslip.Add("completion_image")
                 End If
                 lo_newslip.ParamList = al_newslip
-                lo_newslip.CreateUpdateTimeExpense(False, False)
+                If lo_newslip.CreateUpdateTimeExpense(False, False) = 0 Then Throw New ApplicationException("The time slip could not be saved.")
             Next
 
         Catch ex As Exception
             Trace.Write(ex.ToString)
+            Throw
         End Try
 
 
