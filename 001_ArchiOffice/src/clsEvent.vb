@@ -145,6 +145,7 @@ Public Class clsEvent_Attendees
             Insert_AssignProjectContactstoAsAttendee = True
 
         Catch ex As Exception
+            _dt_AssignProjectConatctsAsEventAttendee.RejectChanges()
             Insert_AssignProjectContactstoAsAttendee = False
         End Try
     End Function
