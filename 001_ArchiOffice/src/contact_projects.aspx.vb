@@ -82,7 +82,7 @@ Public Class contact_projects
             If Session("ContactId") IsNot Nothing OrElse Session("ContactId") & "" <> "" Then
                 ls_SQL = " SELECT DISTINCT PJ.project_id,PJ.project_number,PJ.project_name,pj.status," &
                  "PJ.project_type_display as clc_category,PJ.project_leader_id,PJ.principle_id,PJ.clc_project_type_name" &
-                 "   from project PJ inner join project_contact pc on pc.contact_id = PJ.contact_id AND PJ.project_id IN (SELECT DISTINCT(pc.project_id) FROM project_contact pc " & _
+                 "   from project PJ inner join project_contact pc on pc.project_id = PJ.project_id AND PJ.project_id IN (SELECT DISTINCT(pc.project_id) FROM project_contact pc " & _
                  " WHERE pc.contact_id = '" & Session("ContactId").ToString & "' " & _
                  " AND PJ.ol_client_id =" & Session("gs_ol_client").ToString & ")"
 
@@ -103,7 +103,7 @@ Public Class contact_projects
                 gridproject.DataBind()
             End If
 
-        Catch ex As Exception
+        Catch ex As HttpException When gridproject.CurrentPageIndex > 0
             ' DataBind throws when CurrentPageIndex is past the last page, for example after a
             ' filter or delete leaves fewer rows. Stepping back one page and rebinding the source
             ' already assigned covers the case where the last page emptied: index 2 with two pages
