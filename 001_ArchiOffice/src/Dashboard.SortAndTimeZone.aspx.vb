@@ -122,8 +122,8 @@ Partial Public Class Dashboard
                 ' gives 300 and UTC+02:00 gives -120. It is taken for the current moment, so every
                 ' event gets the same shift.
                 offsetMins = CInt(CType(HttpContext.Current.Session("TimeZone"), System.TimeZoneInfo).GetUtcOffset(DateTime.Now).TotalMinutes * -1)
-                ' Copies the whole event table into Event_SP2 before any row is changed.
-                strQuery = " SELECT * INTO [Event_SP2] FROM [event];"
+                ' Copies the whole event table into Event_SP2 the first time, before any row is changed.
+                strQuery = " IF OBJECT_ID('[Event_SP2]') IS NULL SELECT * INTO [Event_SP2] FROM [event];"
                 gf_ExecuteQuery(CType(HttpContext.Current.Session("cnGlobal"), SqlClient.SqlConnection), strQuery)
 
 
@@ -131,42 +131,38 @@ Partial Public Class Dashboard
                 strQuery = " UPDATE event SET event_date = start_datetime WHERE event_date IS NULL AND start_datetime IS NOT NULL AND ISNULl(IsUTC,0) = 0;"
                 gf_ExecuteQuery(CType(HttpContext.Current.Session("cnGlobal"), SqlClient.SqlConnection), strQuery)
 
-                strQuery = " UPDATE event SET event_date = DATEADD(MI,  " & offsetMins & ", event_date) WHERE created_by_id='" & HttpContext.Current.Session("gs_user_id").ToString().Replace("'", "''") & "' AND " &
+                strQuery = " SET XACT_ABORT ON; BEGIN TRAN; UPDATE event SET event_date = DATEADD(MI,  " & offsetMins & ", event_date) WHERE created_by_id='" & HttpContext.Current.Session("gs_user_id").ToString().Replace("'", "''") & "' AND " &
                           " event_date IS NOT NULL " &
                           " AND ISNULl(IsUTC,0) = 0;"
-                gf_ExecuteQuery(CType(HttpContext.Current.Session("cnGlobal"), SqlClient.SqlConnection), strQuery)
 
-                strQuery = " UPDATE event SET start_datetime = DATEADD(MI, " & offsetMins & ", start_datetime) WHERE created_by_id='" & HttpContext.Current.Session("gs_user_id").ToString().Replace("'", "''") & "' AND  " &
+                strQuery &= " UPDATE event SET start_datetime = DATEADD(MI, " & offsetMins & ", start_datetime) WHERE created_by_id='" & HttpContext.Current.Session("gs_user_id").ToString().Replace("'", "''") & "' AND  " &
                           " start_datetime IS NOT NULL " &
                           " AND ISNULl(IsUTC,0) = 0;"
-                gf_ExecuteQuery(CType(HttpContext.Current.Session("cnGlobal"), SqlClient.SqlConnection), strQuery)
 
-                strQuery = " UPDATE event SET end_datetime = DATEADD(MI, " & offsetMins & ", end_datetime) WHERE created_by_id='" & HttpContext.Current.Session("gs_user_id").ToString().Replace("'", "''") & "' AND " &
+                strQuery &= " UPDATE event SET end_datetime = DATEADD(MI, " & offsetMins & ", end_datetime) WHERE created_by_id='" & HttpContext.Current.Session("gs_user_id").ToString().Replace("'", "''") & "' AND " &
                           "end_datetime IS NOT NULL AND " &
                           " ISNULl(IsUTC,0) = 0;"
-                gf_ExecuteQuery(CType(HttpContext.Current.Session("cnGlobal"), SqlClient.SqlConnection), strQuery)
 
                 ' Rebuilds the time text from the already shifted datetimes, for example "02:30
                 ' PM", so it must run after the shifts.
-                strQuery = " UPDATE event SET start_time = FORMAT(CAST(start_datetime AS DATETIME),'hh:mm tt') WHERE created_by_id='" & HttpContext.Current.Session("gs_user_id").ToString().Replace("'", "''") & "' AND " &
+                strQuery &= " UPDATE event SET start_time = FORMAT(CAST(start_datetime AS DATETIME),'hh:mm tt') WHERE created_by_id='" & HttpContext.Current.Session("gs_user_id").ToString().Replace("'", "''") & "' AND " &
                           "start_datetime  IS NOT NULL " &
                           "AND ISNULl(IsUTC,0) = 0;"
-                gf_ExecuteQuery(CType(HttpContext.Current.Session("cnGlobal"), SqlClient.SqlConnection), strQuery)
 
-                strQuery = " UPDATE event SET end_time = FORMAT(CAST(end_datetime AS DATETIME),'hh:mm tt') WHERE created_by_id='" & HttpContext.Current.Session("gs_user_id").ToString().Replace("'", "''") & "' AND " &
+                strQuery &= " UPDATE event SET end_time = FORMAT(CAST(end_datetime AS DATETIME),'hh:mm tt') WHERE created_by_id='" & HttpContext.Current.Session("gs_user_id").ToString().Replace("'", "''") & "' AND " &
                           " end_datetime IS NOT NULL AND " &
                           " ISNULl(IsUTC,0) = 0;"
-                gf_ExecuteQuery(CType(HttpContext.Current.Session("cnGlobal"), SqlClient.SqlConnection), strQuery)
 
                 ' Must run last, because every step above filters on IsUTC = 0. Once rows are
                 ' flagged, later saves skip them.
-                strQuery = " UPDATE event SET IsUTC = -1 WHERE created_by_id = '" & HttpContext.Current.Session("gs_user_id").ToString().Replace("'", "''") & "' AND " &
+                strQuery &= " UPDATE event SET IsUTC = -1 WHERE created_by_id = '" & HttpContext.Current.Session("gs_user_id").ToString().Replace("'", "''") & "' AND " &
                          " event_date IS NOT NULL " &
-                         " AND ISNULl(IsUTC,0) = 0 ;"
+                         " AND ISNULl(IsUTC,0) = 0 ; COMMIT TRAN;"
                 gf_ExecuteQuery(CType(HttpContext.Current.Session("cnGlobal"), SqlClient.SqlConnection), strQuery)
+                gf_ExecuteQuery(CType(HttpContext.Current.Session("cnGlobal"), SqlClient.SqlConnection), " SET XACT_ABORT OFF;")
             End If
         Catch ex As Exception
-
+            Throw
         End Try
     End Sub
 
