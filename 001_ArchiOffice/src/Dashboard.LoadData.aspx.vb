@@ -301,7 +301,7 @@ Partial Public Class Dashboard
                     If Not IsDBNull(objDT.Rows(i)("event_date")) Then objDT.Rows(i)("event_date") = TimeZoneInfo.ConvertTimeFromUtc(objDT.Rows(i)("event_date"), Session("TimeZone")).ToShortDateString
                 Next
             End If
-            Dim rows() As DataRow = objDT.Select("event_date <= #" & endate.Date & "#")
+            Dim rows() As DataRow = objDT.Select("event_date <= #" & endate.Date.ToString("MM/dd/yyyy", System.Globalization.CultureInfo.InvariantCulture) & "#")
             Dim todoList As Data.DataTable = objDT.Clone
 
             For Each dr As DataRow In rows
@@ -313,7 +313,7 @@ Partial Public Class Dashboard
 
             lblTotalsToDoDisplay.Text = grid_ToDo_Dashboard.Rows.Count & " To Do(s)"
 
-            If objDT.Rows.Count > 0 Then
+            If todoList.Rows.Count > 0 Then
                 divInfoToDo.Style.Add("display", "none")
             Else
                 divInfoToDo.Style.Add("display", "block")
@@ -403,9 +403,13 @@ Partial Public Class Dashboard
                     If Not IsDBNull(objDT.Rows(i)("start_datetime")) Then objDT.Rows(i)("start_datetime") = TimeZoneInfo.ConvertTimeFromUtc(objDT.Rows(i)("start_datetime"), Session("TimeZone"))
                     If Not IsDBNull(objDT.Rows(i)("SDateTime")) Then objDT.Rows(i)("SDateTime") = TimeZoneInfo.ConvertTimeFromUtc(objDT.Rows(i)("SDateTime"), Session("TimeZone")).ToShortDateString
                 Next
+            Else
+                For i = 0 To objDT.Rows.Count - 1
+                    If Not IsDBNull(objDT.Rows(i)("SDateTime")) Then objDT.Rows(i)("SDateTime") = CDate(objDT.Rows(i)("SDateTime")).Date
+                Next
             End If
 
-            Dim rows() As DataRow = objDT.Select("SDateTime = #" & ReportDate & "#")
+            Dim rows() As DataRow = objDT.Select("SDateTime = #" & ReportDate.ToString("MM/dd/yyyy", System.Globalization.CultureInfo.InvariantCulture) & "#")
             objNewDT = objDT.Clone
 
             For Each dr As DataRow In rows
@@ -417,7 +421,7 @@ Partial Public Class Dashboard
 
             lblTotalEventsDisplay.Text = grid_Appointments_Dashboard.Rows.Count & " Events"
 
-            If objDT.Rows.Count > 0 Then
+            If objNewDT.Rows.Count > 0 Then
                 divInfoAppointments.Style.Add("display", "none")
             Else
                 divInfoAppointments.Style.Add("display", "block")
