@@ -112,7 +112,7 @@ Public Class document_contact
         If Me.document_contact_id <> Nothing Then row("document_contact_id") = Me.document_contact_id
         ' Uses the string parameter, not the document_id property. An empty string counts as
         ' Nothing here, so an update by link id leaves the column unchanged.
-        If document_id <> Nothing Then row("document_id") = document_id
+        If document_id <> Nothing Then row("document_id") = New Guid(document_id)
         If Me.contact_id <> Nothing Then row("contact_id") = Me.contact_id
         If Me.ol_client_id IsNot Nothing Then row("ol_client_id") = Me.ol_client_id
         If Me.is_default_contact IsNot Nothing Then row("is_default_contact") = Me.is_default_contact
