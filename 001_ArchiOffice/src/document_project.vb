@@ -102,7 +102,7 @@ Public Class document_project
         If Me.document_project_id <> Nothing Then row("document_project_id") = Me.document_project_id
         ' This is the string parameter, not the property. An empty string equals Nothing, so a
         ' lookup by link id leaves document_id as it is.
-        If document_id <> Nothing Then row("document_id") = document_id
+        If document_id <> Nothing Then row("document_id") = New Guid(document_id)
         If Me.project_id <> Nothing Then row("project_id") = Me.project_id
         If Me.ol_client_id IsNot Nothing Then row("ol_client_id") = Me.ol_client_id
         row.EndEdit()
