@@ -281,6 +281,10 @@ Public Class drawing
             drNewRow("status_id") = status_id
         End If
 
+        If notes <> Nothing Then
+            drNewRow("notes") = notes
+        End If
+
         drNewRow.EndEdit()
 
         _ds_drawing.Tables(0).Rows.Add(drNewRow)
@@ -366,6 +370,9 @@ Public Class drawing
         End If
         If status_id <> Nothing Then
             drNewRow("status_id") = status_id
+        End If
+        If notes <> Nothing Then
+            drNewRow("notes") = notes
         End If
         drNewRow.EndEdit()
 
