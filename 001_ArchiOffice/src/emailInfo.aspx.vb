@@ -79,9 +79,9 @@ Public Class EmailInfo
 
                 End If
             End If
+            ClientScript.RegisterStartupScript(Page.GetType(), "closeme", "<script> window.close();parent.window.opener.document.location.reload();</script>")
         Catch ex As Exception
         End Try
-        ClientScript.RegisterStartupScript(Page.GetType(), "closeme", "<script> window.close();parent.window.opener.document.location.reload();</script>")
     End Sub
     Private Sub fp_Fillcontacts()
         Try
@@ -133,11 +133,11 @@ Public Class EmailInfo
 
     Protected Sub grd_Contacts_RowDeleting(sender As Object, e As GridViewDeleteEventArgs) Handles grd_Contacts.RowDeleting
         Try
-            Dim lnkDelete As ImageButton = CType(sender, ImageButton)
-            Dim contact_id As Guid = Guid.Parse(lnkDelete.CommandArgument)
-            If Not String.IsNullOrEmpty(lnkDelete.CommandArgument) Then
+            Dim deleteKey As String = grd_Contacts.DataKeys(e.RowIndex).Value.ToString()
+            Dim contact_id As Guid = Guid.Parse(deleteKey)
+            If Not String.IsNullOrEmpty(deleteKey) Then
                 Dim DocCo As New document_contact
-                DocCo.Delete_document_contact(Guid.Parse(lnkDelete.CommandArgument), "")
+                DocCo.Delete_document_contact(Guid.Parse(deleteKey), "")
                 fp_Fillcontacts()
             End If
         Catch ex As Exception
@@ -286,7 +286,9 @@ Public Class EmailInfo
         Try
             Dim obj As New EmailInfo()
             obj.gf_GetAttachment(attachment_id, True)
+            Return True
         Catch ex As Exception
+            Return False
         End Try
 
     End Function
