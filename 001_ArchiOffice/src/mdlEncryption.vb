@@ -157,14 +157,14 @@ Public Module mdlEncryption
         End If
     End Function
     Public Function EncryptWithoutDataLength(ByVal strData As String) As String
-        If strData.Length > 90 * 1024 Then
+        If strData.Length > 90 * 1024 + 5 Then
             Return "Error. Data String too large. Keep within 90Kb."
         Else
             Dim sDataIn() As Byte
 
             sDataIn = New Byte(strData.Length - 1) {}
-            Dim objUTF8 As New System.Text.ASCIIEncoding()
-            objUTF8.GetBytes(strData, 0, strData.Length, sDataIn, 0)
+            Dim objUTF8 As New System.Text.UTF8Encoding()
+            sDataIn = objUTF8.GetBytes(strData)
 
 
             Dim bDataMemoryIn As MemoryStream
@@ -258,7 +258,7 @@ Public Module mdlEncryption
             cryptStreamDecrypt.Write(bDataIn, F, bDataIn.Length - F)
             F = bDataMemoryStream.Length
         End While
-        Return New System.Text.ASCIIEncoding().GetString(bDataMemoryStream.GetBuffer(), 0, bDataMemoryStream.Length)
+        Return New System.Text.UTF8Encoding().GetString(bDataMemoryStream.GetBuffer(), 0, bDataMemoryStream.Length)
     End Function
 
 
