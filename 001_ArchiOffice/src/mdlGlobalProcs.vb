@@ -80,7 +80,7 @@ Public Module mdlGlobalProcs
 
     Public Sub gp_ExceptionHandler(ByVal ex As Exception)
         If Current.Session("DisplayExceptions") = True Then 'Only displays exception to admin
-            Dim ls_em As String = ex.Message.ToString & vbCr & ex.TargetSite.ToString
+            Dim ls_em As String = ex.Message.ToString & "\n" & ex.TargetSite.ToString
 
             ls_em = ls_em.Replace("'", "")
             Dim arr As String() = ex.StackTrace.ToString().Split("\")
@@ -120,7 +120,7 @@ Public Module mdlGlobalProcs
         End If
         pDayDD.DataBind()
         Li = Nothing
-        For i As Integer = 1970 To 2020
+        For i As Integer = 1970 To Today.Year + 10
             Li = New ListItem
             Li.Text = i
             Li.Value = i
@@ -321,7 +321,7 @@ Public Module mdlGlobalProcs
         Try
             Dim FileACL As FileSecurity = IO.File.GetAccessControl(pstrFilePathAndName)
             Environment.MachineName.ToString()
-            Dim IUSR As New FileSystemAccessRule(Environment.MachineName.ToString() & "\IUSR", FileSystemRights.FullControl, AccessControlType.Allow)
+            Dim IUSR As New FileSystemAccessRule(Environment.MachineName.ToString() & "\IUSR", FileSystemRights.ReadAndExecute, AccessControlType.Allow)
             FileACL.AddAccessRule(IUSR)
             IO.File.SetAccessControl(pstrFilePathAndName, FileACL)
         Catch ex As Exception
@@ -355,9 +355,9 @@ Public Module mdlGlobalProcs
         Catch ex As Exception
         End Try
         Try
-            Dim ASAccount As New FileSystemAccessRule("IUSR", System.Security.AccessControl.FileSystemRights.FullControl, System.Security.AccessControl.AccessControlType.Allow)
+            Dim ASAccount As New FileSystemAccessRule("IUSR", System.Security.AccessControl.FileSystemRights.ReadAndExecute, System.Security.AccessControl.AccessControlType.Allow)
             dSecurity.AddAccessRule(ASAccount)
-            dSecurity.AddAccessRule(New FileSystemAccessRule("IUSR", FileSystemRights.FullControl, InheritanceFlags.ContainerInherit Or InheritanceFlags.ObjectInherit, PropagationFlags.InheritOnly, AccessControlType.Allow))
+            dSecurity.AddAccessRule(New FileSystemAccessRule("IUSR", FileSystemRights.ReadAndExecute, InheritanceFlags.ContainerInherit Or InheritanceFlags.ObjectInherit, PropagationFlags.InheritOnly, AccessControlType.Allow))
             pdInfo.SetAccessControl(dSecurity)
         Catch ex As Exception
         End Try
@@ -409,7 +409,7 @@ Public Module mdlGlobalProcs
         Dim ls_Year As String
 
         If Ps_Freq = "" Then
-            Ps_Freq = "Today's Date"
+            Ps_Freq = "Today Date"
         End If
         Select Case Trim(UCase(Ps_Freq))
             Case "THIS WEEK TO DATE" 'Displays 1 week date range 
@@ -491,7 +491,7 @@ Public Module mdlGlobalProcs
             Case "AS OF LAST MONTH" ' Date range start and end with todate otherwise this would use different start and end date than all other dates
                 ld_StaticStartDate = CDate(HttpContext.Current.Session("gd_FromDate"))
                 ld_StaticEndDate = DateAdd(DateInterval.Month, -1, Today)
-                ld_StaticEndDate = DateAdd(DateInterval.Day, -Today.Day + 1, ld_StaticEndDate)
+                ld_StaticEndDate = DateAdd(DateInterval.Day, -ld_StaticEndDate.Day + 1, ld_StaticEndDate)
                 ld_StaticEndDate = DateAdd(DateInterval.Month, 1, ld_StaticEndDate)
                 ld_StaticEndDate = DateAdd(DateInterval.Day, -1, ld_StaticEndDate)
             Case "AS OF LAST YEAR" ' Date range start and end with todate otherwise this would use different start and end date than all other dates
@@ -606,7 +606,7 @@ Public Module mdlGlobalProcs
     ' Modification :
     '-----------------------------------------------------------------------------------------------------
     Public Function gf_AutoIncrement(ByVal Session As HttpSessionState, Optional ByVal moduleName As String = "DRAFT") As String
-        On Error Resume Next
+        On Error GoTo 0
         If moduleName = "DRAFT" Then
             Dim strRetNextInvNum As String
             Dim LastInvNum As String = "1000"
@@ -645,7 +645,7 @@ Public Module mdlGlobalProcs
             pResetDays = CInt(gf_GetSettings("", "GENERAL_PWD_RESET_DAYS", "30", "String"))
             Dim lobj_PasswordChangedDate As Object = gf_ExecuteQueryScalar("SELECT modify_date FROM user_table " & _
                                                                            "WHERE user_id='" & Replace(CStr(HttpContext.Current.Session("gs_UserID")), "'", "''") & "'", HttpContext.Current.Session("cnGlobal"))
-            If lobj_PasswordChangedDate Is DBNull.Value OrElse lobj_PasswordChangedDate = "" Then
+            If lobj_PasswordChangedDate Is DBNull.Value OrElse CStr(lobj_PasswordChangedDate) = "" Then
 
                 gf_ExecuteQueryScalar("UPDATE user_table SET modify_date='" & System.DateTime.Now & "' WHERE user_id = '" & Replace(CStr(HttpContext.Current.Session("gs_UserID")), "'", "''") & "'", HttpContext.Current.Session("cnGlobal"))
                 pEmpLastPwdChangeDate = System.DateTime.Now
@@ -825,7 +825,7 @@ Public Module mdlGlobalProcs
             If Not gf_LoginValidateCode(lstr_UserName1, lstr_UserPwd1, ls_User_Logon_1, ls_User_Pword_1) Then
                 If HttpContext.Current.Request("ID") <> "" Then
                     Dim lstr_RawUrl As String = HttpContext.Current.Request.RawUrl
-                    HttpContext.Current.Response.Redirect("../Default.aspx" & "?returnurl=" & lstr_RawUrl)
+                    HttpContext.Current.Response.Redirect("../Default.aspx" & "?returnurl=" & HttpUtility.UrlEncode(lstr_RawUrl))
                 Else
                     HttpContext.Current.Response.Redirect("../RedirectPage.aspx", True)
                 End If
