@@ -101,7 +101,7 @@ Public Module mdlPatchUpdate
                 End Try
 
                 ' Only display the message if the patch version is newer than the running version
-                If CInt(PUMajorVersion) >= CInt(UpdateMajorVersion) And CInt(PUMinorVersion) >= CInt(UpdateMinorVersion) And CInt(PUBuildNumber) > CInt(UpdateBuildVersion) Then
+                If CInt(PUMajorVersion) > CInt(UpdateMajorVersion) Or (CInt(PUMajorVersion) = CInt(UpdateMajorVersion) And (CInt(PUMinorVersion) > CInt(UpdateMinorVersion) Or (CInt(PUMinorVersion) = CInt(UpdateMinorVersion) And CInt(PUBuildNumber) > CInt(UpdateBuildVersion)))) Then
 
                     If UpdateDisabled <> "1" Then
                         ls_WebText = ""
@@ -169,7 +169,7 @@ Public Module mdlPatchUpdate
             objWebResponse = objWebRequest.GetResponse()
 
             If ShowProgress = False Then
-                objStreamReader = New StreamReader(objWebResponse.GetResponseStream, System.Text.Encoding.UTF7)
+                objStreamReader = New StreamReader(objWebResponse.GetResponseStream, System.Text.Encoding.UTF8)
                 sWebData = objStreamReader.ReadToEnd
                 objStreamReader.Close()
             End If
@@ -227,7 +227,15 @@ Public Module mdlPatchUpdate
                     lo_WebRequest = Nothing
                     lo_WebRequest = gf_CreateRequestObject(URL, pDataIn, pContentType, pMethod, UseProxy, ProxyAddress, ProxyPort, Domain, UserName, PassWord, pTimeOut)
                     lo_WebRequest.Proxy = Nothing
+                    If pMethod = "POST" Then
+                        lo_resmo = New System.IO.StreamWriter(lo_WebRequest.GetRequestStream())
+                        lo_resmo.Write(pDataIn)
+                        lo_resmo.Flush()
+                        lo_resmo.Close()
+                    End If
                     objWebReponse = lo_WebRequest.GetResponse
+                Else
+                    Throw
                 End If
             End Try
 
@@ -319,7 +327,7 @@ Public Module mdlPatchUpdate
             lo_WebRequest.Timeout = pTimeOut
 
             lo_WebRequest.ContentType = pContentType
-            lo_WebRequest.ContentLength = pDataIn.Length
+            lo_WebRequest.ContentLength = System.Text.Encoding.UTF8.GetByteCount(pDataIn)
 
             Return lo_WebRequest
         Catch ex As Exception
@@ -349,25 +357,32 @@ End Module
 
 Public Class NewsList
     Private Shared m_newslst As List(Of News)
+    Private Shared ReadOnly m_lock As New Object()
     Public Shared gs_News As String = String.Empty
 
     Private Sub New()
     End Sub
     Public Shared Sub Add_News(ByVal pNews As String, ByVal pURL As String)
-        GetNewsList.Add(New News() With {.pw = pNews, .NewsUrl = pURL})
+        SyncLock m_lock
+            GetNewsList.Add(New News() With {.pw = pNews, .NewsUrl = pURL})
+        End SyncLock
     End Sub
     Public Shared Function GetNewsList()
-        If m_newslst Is Nothing Then
-            m_newslst = New List(Of News)()
-        End If
-        Return m_newslst
+        SyncLock m_lock
+            If m_newslst Is Nothing Then
+                m_newslst = New List(Of News)()
+            End If
+            Return m_newslst
+        End SyncLock
     End Function
     Public Shared Property GetNews As List(Of News)
         Get
-            If GetNewsList.Count() = 0 Then
-                FillNews()
-            End If
-            Return m_newslst
+            SyncLock m_lock
+                If GetNewsList.Count() = 0 Then
+                    FillNews()
+                End If
+                Return m_newslst
+            End SyncLock
         End Get
         Set(ByVal value As List(Of News))
             m_newslst = value
