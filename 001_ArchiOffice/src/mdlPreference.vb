@@ -56,7 +56,8 @@ Module mdlPreference
 
         End If
         Dim _filePath As String = ""
-        Dim _myImage As System.Drawing.Image
+        Dim _myImage As System.Drawing.Image = Nothing
+        Dim _resizedImage As System.Drawing.Image = Nothing
         Dim _cmd As SqlDataAdapter = Nothing
         Dim _dt As DataTable = Nothing
         Dim _cb As SqlCommandBuilder = Nothing
@@ -87,12 +88,14 @@ Module mdlPreference
                     _File1.SaveAs(_filePath1)
                     _filePath = _filePath1
                 Catch ex As Exception
+                    Return "Selected file does not have proper permissions or file has been removed."
                 End Try
 
             End If
         End If
 
         If _filePath <> "" Then
+            Dim _tempFile As String = _filePath
             Try
                 Dim _newFile1 As String = Mid(_filePath, _filePath.LastIndexOf(".") + 2)
                 _myImage = System.Drawing.Image.FromFile(_filePath)
@@ -120,6 +123,10 @@ Module mdlPreference
                     _fileHeight = _height
                 End If
 
+                If _fileWidth <> _myImage.Width OrElse _fileHeight <> _myImage.Height Then
+                    _resizedImage = ff_ShrinkLogoImage(_myImage, _fileWidth, _fileHeight, CInt(_myImage.HorizontalResolution), CInt(_myImage.VerticalResolution))
+                End If
+
                 Dim stream As New System.IO.MemoryStream
 
                 imgLogo.ImageUrl = "~/Preference/frmDisplayImage.aspx?pField=" & pField
@@ -131,11 +138,16 @@ Module mdlPreference
                 Dim _Destination As String = System.Web.HttpContext.Current.Server.MapPath("~/AOPhotos\Logos\")
                 Try
                     If System.IO.File.Exists(_filePath) Then System.IO.File.Delete(_filePath)
-                    _myImage.Save(_filePath)
+                    If _resizedImage Is Nothing Then
+                        _myImage.Save(_filePath, System.Drawing.Imaging.ImageFormat.Bmp)
+                    Else
+                        _resizedImage.Save(_filePath, System.Drawing.Imaging.ImageFormat.Bmp)
+                    End If
                     If System.IO.File.Exists(_Destination & System.IO.Path.GetFileName(_filePath)) Then IO.File.Delete(_Destination & System.IO.Path.GetFileName(_filePath))
                     System.IO.File.Copy(_filePath, IO.Path.Combine(_Destination, System.IO.Path.GetFileName(_filePath)))
                     _Destination = _Destination & System.IO.Path.GetFileName(_filePath)
                 Catch ex As Exception
+                    Return "Selected file does not have proper permissions or file has been removed."
                 End Try
 
                 Dim strPath As String = _filePath
@@ -158,7 +170,7 @@ Module mdlPreference
                     End With
                     _cmd.Update(_dt)
                 Catch ex As Exception
-
+                    Return ex.Message
                 End Try
                 Return Nothing
             Catch ex As Exception
@@ -169,6 +181,13 @@ Module mdlPreference
                 End If
 
             Finally
+                If Not _resizedImage Is Nothing Then _resizedImage.Dispose()
+                If Not _myImage Is Nothing Then _myImage.Dispose()
+                Try
+                    If System.IO.File.Exists(_tempFile) Then System.IO.File.Delete(_tempFile)
+                    If System.IO.File.Exists(_filePath) Then System.IO.File.Delete(_filePath)
+                Catch ex As Exception
+                End Try
 
                 If Not _cmd Is Nothing Then
                     _cmd.Dispose()
@@ -356,6 +375,7 @@ Module mdlPreference
             End If
         End If
 
+        If gridUser.Items.Count = 0 Then Exit Sub
         If lint_match_index = -1 Then
             lint_match_index = 0
         End If
