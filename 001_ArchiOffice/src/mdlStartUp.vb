@@ -84,10 +84,7 @@ Module mdlStartUp
                                 CType(Current.Session("cnGlobal"), System.Data.SqlClient.SqlConnection).Open()
                             Catch ex As Exception
                                 ls_msg = Current.Session("gs_MyProductName") + " encountered problem when trying to open your database.<BR><BR>"
-                                ls_msg += "Database Connection String : " & Current.Session("gs_ConnectStringWithoutPassword") & "<BR>"
-                                ls_msg &= "Error Message:-  " & ex.Message & "<BR>"
-                                ls_msg &= "Error Stack Trace :-  " & ex.StackTrace & "<BR>"
-                                ls_msg &= "Error Source :-  " & ex.Source & "<BR><BR><BR>"
+                                System.Diagnostics.Trace.TraceError("Database Connection String : " & Current.Session("gs_ConnectStringWithoutPassword") & " - Error Source : " & ex.Source & " - " & ex.ToString())
                                 ls_suggest = ""
                                 Current.Response.Write(gf_BuildHTMLErrMsg(ls_msg, ls_suggest, Current.Session("strAdminPage")))
                                 Current.Response.End()
@@ -98,13 +95,11 @@ Module mdlStartUp
                         Dim dtGlobal As New System.Data.SqlClient.SqlConnection(Current.Session("gs_ConnectString"))
                         Try
                             dtGlobal.Open()
+                            CType(Current.Session("cnGlobal"), System.Data.SqlClient.SqlConnection).Close()
                             Current.Session("cnGlobal") = dtGlobal
                         Catch ex As SqlException
                             ls_msg = Current.Session("gs_MyProductName") + " encountered problem when trying to open your database.<BR><BR>"
-                            ls_msg += "Database Connection String : " & Current.Session("gs_ConnectStringWithoutPassword") & "<BR>"
-                            ls_msg &= "Error Message:-  " & ex.Message & "<BR>"
-                            ls_msg &= "Error Stack Trace :-  " & ex.StackTrace & "<BR>"
-                            ls_msg &= "Error Source :-  " & ex.Source & "<BR><BR><BR>"
+                            System.Diagnostics.Trace.TraceError("Database Connection String : " & Current.Session("gs_ConnectStringWithoutPassword") & " - Error Source : " & ex.Source & " - " & ex.ToString())
                             ls_suggest = ""
                             Current.Response.Write(gf_BuildHTMLErrMsg(ls_msg, ls_suggest, Current.Session("strAdminPage")))
                             Current.Response.End()
@@ -120,7 +115,7 @@ Module mdlStartUp
                     Catch ex As SqlException
                         If ex.Message.ToLower.Contains("login failed for user") Then
                             ls_msg = Current.Session("gs_MyProductName") + " encountered problem when trying to open your database.<BR><BR>"
-                            ls_msg += "Database Connection String : " & Current.Session("gs_ConnectStringWithoutPassword") & "<BR>"
+                            System.Diagnostics.Trace.TraceError("Database Connection String : " & Current.Session("gs_ConnectStringWithoutPassword") & " - Error Source : " & ex.Source & " - " & ex.ToString())
                             ls_msg &= "Your database password is incorrect. "
                             ls_suggest = "If you are administrator, please click on below link and open your existing data file."""
                             ls_suggest += "To open database screen, you will be prompted with Windows Authentication Logon Dialog.<BR>"
@@ -128,19 +123,13 @@ Module mdlStartUp
                             Current.Response.End()
                         End If
                         ls_msg = Current.Session("gs_MyProductName") + " encountered problem when trying to open your database.<BR><BR>"
-                        ls_msg += "Database Connection String : " & Current.Session("gs_ConnectStringWithoutPassword") & "<BR>"
-                        ls_msg &= "Error Message:-  " & ex.Message & "<BR>"
-                        ls_msg &= "Error Stack Trace :-  " & ex.StackTrace & "<BR>"
-                        ls_msg &= "Error Source :-  " & ex.Source & "<BR><BR><BR>"
+                        System.Diagnostics.Trace.TraceError("Database Connection String : " & Current.Session("gs_ConnectStringWithoutPassword") & " - Error Source : " & ex.Source & " - " & ex.ToString())
                         ls_suggest = ""
                         Current.Response.Write(gf_BuildHTMLErrMsg(ls_msg, ls_suggest, Current.Session("strAdminPage")))
                         Current.Response.End()
                     Catch ex As Exception
                         ls_msg = Current.Session("gs_MyProductName") + " encountered problem when trying to open your database.<BR><BR>"
-                        ls_msg += "Database Connection String : " & Current.Session("gs_ConnectStringWithoutPassword") & "<BR>"
-                        ls_msg &= "Error Message:-  " & ex.Message & "<BR>"
-                        ls_msg &= "Error Stack Trace :-  " & ex.StackTrace & "<BR>"
-                        ls_msg &= "Error Source :-  " & ex.Source & "<BR><BR><BR>"
+                        System.Diagnostics.Trace.TraceError("Database Connection String : " & Current.Session("gs_ConnectStringWithoutPassword") & " - Error Source : " & ex.Source & " - " & ex.ToString())
                         ls_suggest = ""
                         Current.Response.Write(gf_BuildHTMLErrMsg(ls_msg, ls_suggest, Current.Session("strAdminPage")))
                         Current.Response.End()
@@ -210,10 +199,11 @@ Module mdlStartUp
             End If
 
             Dim urlRef As String
-            urlRef = Current.Request.Url.OriginalString.Substring(0, Current.Request.Url.OriginalString.LastIndexOf("/"))
+            Dim ls_RawUrl As String = Current.Request.Url.OriginalString.Split("?"c)(0)
+            urlRef = ls_RawUrl.Substring(0, ls_RawUrl.LastIndexOf("/"))
 
             Dim ls_LoginPage = urlRef + "/Default.aspx"
-            Dim ParamStr As String = "ReturnURL=" & ls_LoginPage & "&ReturnPath=" & Current.Server.MapPath(".").Replace("\", "/")
+            Dim ParamStr As String = "ReturnURL=" & Uri.EscapeDataString(ls_LoginPage) & "&ReturnPath=" & Uri.EscapeDataString(Current.Server.MapPath(".").Replace("\", "/"))
             Dim ls_AdminPage As String = urlRef + "/Admin/frmStartupOptions.aspx?" & ParamStr
             Current.Session("strAdminPage") = ls_AdminPage
 
