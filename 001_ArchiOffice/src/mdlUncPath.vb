@@ -156,11 +156,17 @@ Public Module mdlUncPath
             Dim inParams As ManagementBaseObject
             Dim outParams As ManagementBaseObject
 
-            ' If a share with this name already exists, nothing is created, even if it points at a
-            ' different folder.
-            If SharedFolderExists(ShareName).ToUpper = ShareName.ToUpper Then
-                Return
-            End If
+            ' If a share with this name already exists for this folder, nothing is created. If it
+            ' points at a different folder, a numbered name is tried instead.
+            Dim baseShareName As String = ShareName
+            Dim shareSuffix As Integer = 1
+            While SharedFolderExists(ShareName).ToUpper = ShareName.ToUpper
+                If New ManagementObjectSearcher("SELECT Name FROM Win32_share WHERE path ='" & FolderPath.Replace("\", "\\").Replace("'", "\'") & "'").Get.Count <> 0 Then
+                    Return
+                End If
+                shareSuffix += 1
+                ShareName = baseShareName & "_" & shareSuffix.ToString
+            End While
             Dim shareClass As New ManagementClass("Win32_Share")
             inParams = shareClass.GetMethodParameters("Create")
 
