@@ -266,10 +266,9 @@ Public Class note
                 If Me.clc_project_name IsNot Nothing Then
                     .Item("clc_project_name") = Me.clc_project_name
                 End If
-                ' <> Nothing on a String treats an empty string as equal to Nothing. Unlike
-                ' the other string columns, an empty clc_contact_name is therefore skipped and
-                ' the stored value kept.
-                If Me.clc_contact_name <> Nothing Then
+                ' As with the other string columns, IsNot Nothing lets an empty
+                ' clc_contact_name be written and skips only Nothing.
+                If Me.clc_contact_name IsNot Nothing Then
                     .Item("clc_contact_name") = Me.clc_contact_name
                 End If
                 If Me.clc_project_number IsNot Nothing Then
