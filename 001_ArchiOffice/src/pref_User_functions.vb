@@ -395,7 +395,7 @@ Public Class pref_User_functions
             objC.first_name = sUserName
         End If
         If sUserName.Contains(" ") Then
-            objC.last_name = sUserName.Split(" ")(1)
+            objC.last_name = If(sUserName.Trim().Contains(" "), sUserName.Trim().Substring(sUserName.Trim().LastIndexOf(" ") + 1), "")
         Else
             objC.last_name = ""
         End If
@@ -1065,6 +1065,7 @@ Public Class pref_User_functions
         s = ""
         s1 = ""
         If pFileName <> "" Then
+            Try
             If pFileName.ToLower.EndsWith(".htm") Or pFileName.ToLower.EndsWith(".html") Then
                 UseHTMLBody = True
             End If
@@ -1177,9 +1178,12 @@ Public Class pref_User_functions
 
             ioStream.Close()
             mailMessage.Subject = s1
+            Finally
+                If ioStream IsNot Nothing Then ioStream.Close()
+            End Try
         Else
             s = Body
-            mailMessage.From = CType(HttpContext.Current.Session("EmailFrom"), MailAddress)
+            mailMessage.From = New MailAddress(HttpContext.Current.Session("EmailFrom").ToString())
             mailMessage.Subject = Subject
 
         End If
@@ -1194,7 +1198,7 @@ Public Class pref_User_functions
             mailMessage.CC.Add(recAddress(1))
         End If
         Try
-            Dim smtpClient As SmtpClient = New SmtpClient(WebConfigurationManager.AppSettings.[Get]("SMTPServer").ToString(), CInt(WebConfigurationManager.AppSettings.[Get]("SMTPPort").ToString()))
+            Using smtpClient As SmtpClient = New SmtpClient(WebConfigurationManager.AppSettings.[Get]("SMTPServer").ToString(), CInt(WebConfigurationManager.AppSettings.[Get]("SMTPPort").ToString()))
             '
             ' Specify your credentials.
             '
@@ -1212,10 +1216,12 @@ Public Class pref_User_functions
                 Throw ex
             End Try
 
+            End Using
             sendEmailMessages = 0
         Catch e As Exception
             sendEmailMessages = 1
         End Try
+        mailMessage.Dispose()
         mailMessage = Nothing
     End Function
 #End Region
