@@ -139,12 +139,13 @@ Public Class pref_task_type
         ' ExecuteSql calls.
         strSQL = "DELETE FROM pref_task_type WHERE pref_task_type_id = '" & p_id.ToString & "';"
         Dim SqlN As New SQLNative()
-        ' The value returned by this call is discarded.
-        SqlN.ExecuteSql(strSQL, False)
+        ' The value returned by this call gives the result.
+        Dim typeDeleted As Boolean = (SqlN.ExecuteSql(strSQL, False) <> 0)
 
         strSQL = "DELETE FROM pref_task WHERE pref_task_type_id = '" & p_id.ToString & "';"
-        ' The result comes only from the pref_task delete, so the type delete plays no part in it.
-        return (SqlN.ExecuteSql(strSQL, False) <> 0)
+        ' The result comes only from the pref_task_type delete, so the pref_task delete plays no part in it.
+        SqlN.ExecuteSql(strSQL, False)
+        return typeDeleted
 	End Function
 #End Region
 
