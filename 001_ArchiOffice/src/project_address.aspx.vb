@@ -12,6 +12,7 @@ Imports System.Security.Cryptography
 Imports System.Web.UI.ScriptManager
 Imports System.Math
 Imports System.Reflection.MethodBase
+Imports System.Globalization
 
 Partial Public Class ProjectAddress
     Inherits System.Web.UI.Page
@@ -114,8 +115,8 @@ Partial Public Class ProjectAddress
                 ' A sub-level row's neighbours are its siblings under the same parent_id. Root
                 ' rows are matched by parent_id IS NULL instead.
                 If _node.ChildNodes.Count > 0 Then
-                    sqlcmdsort = "SELECT max(sort_order) FROM project_job_code WHERE ol_client_id = 1 AND project_id='" + prjIdSql + "' AND parent_id IS NULL;"
-                    maxSortOrder = sqlcmdsort
+                    sqlcmdsort = "SELECT max(sort_order) FROM project_job_code WHERE ol_client_id = 1 AND project_id='" + prjIdSql + "' AND parent_id='" + parentIdSql + "';"
+                    maxSortOrder = mdlData.gf_ExecuteQueryScalar(sqlcmdsort, cnGlobal)
                 Else
                     sqlcmdsort = "SELECT max(sort_order) FROM project_job_code WHERE ol_client_id = 1 AND project_id='" + prjIdSql + "' AND parent_id='" + parentIdSql + "';"
                     maxSortOrder = mdlData.gf_ExecuteQueryScalar(sqlcmdsort, cnGlobal)
@@ -193,8 +194,8 @@ Partial Public Class ProjectAddress
                 End If
             Else ' Sub Level
                 If _node.ChildNodes.Count > 0 Then
-                    sqlcmdsort = "SELECT max(invoice_sort_order) FROM project_job_code WHERE ol_client_id = 1 AND project_id='" + prjIdSql + "' AND parent_id IS NULL;"
-                    maxSortOrder = sqlcmdsort
+                    sqlcmdsort = "SELECT max(invoice_sort_order) FROM project_job_code WHERE ol_client_id = 1 AND project_id = '" + prjIdSql + "' AND parent_id = '" + parentIdSql + "';"
+                    maxSortOrder = mdlData.gf_ExecuteQueryScalar(sqlcmdsort, cnGlobal)
                 Else
                     sqlcmdsort = "SELECT max(invoice_sort_order) FROM project_job_code WHERE ol_client_id = 1 AND project_id = '" + prjIdSql + "' AND parent_id = '" + parentIdSql + "';"
                     maxSortOrder = mdlData.gf_ExecuteQueryScalar(sqlcmdsort, cnGlobal)
@@ -230,14 +231,14 @@ Partial Public Class ProjectAddress
                 selectNodeParentLvl = treeviewJobCodes.FindNode(_node.Parent.Value)
                 If Not IsNothing(selectNodeParentLvl) Then
                     selectNodeParentLvl.Expand()
+                    ' Reselects the moved child by value among its parent's reloaded children.
+                    For Each item As TreeNode In selectNodeParentLvl.ChildNodes
+                        If item.Value = _node.Value Then
+                            item.Selected = True
+                            Exit For
+                        End If
+                    Next
                 End If
-                ' Reselects the moved child by value among its parent's reloaded children.
-                For Each item As TreeNode In selectNodeParentLvl.ChildNodes
-                    If item.Value = _node.Value Then
-                        item.Selected = True
-                        Exit For
-                    End If
-                Next
             Else
                 selectNodeSubLvl = treeviewJobCodes.FindNode(_node.Value)
                 If selectNodeSubLvl IsNot Nothing Then
@@ -318,6 +319,7 @@ Partial Public Class ProjectAddress
             dtPhJobCID.Dispose()
             dtPrjJobCID.Dispose()
         Catch ex As System.Exception
+            Throw
         End Try
     End Sub
 
@@ -385,7 +387,7 @@ Partial Public Class ProjectAddress
             ' Only time slips (slip_type_id 1) not marked billed or draft in completion_image are
             ' repriced. Rate type 1 gives rate times hours, and rate type 2 gives the flat rate.
             ' Any other rate type gets a NULL total, since the CASE has no ELSE.
-            sql = "update time_expense set bill_rate ='" & user_rate & "',total = Case rate_type_id When 1 then  " & user_rate & " * hours When 2 then  " & user_rate & " End where slip_type_id = 1 and (completion_image not like '%slip_billed%' and completion_image not like '%slip_draft%')   and project_id = '" & projId & "' and user_id = '" & userid.Replace("'", "''") & "'"
+            sql = "update time_expense set bill_rate ='" & user_rate.ToString(CultureInfo.InvariantCulture) & "',total = Case rate_type_id When 1 then  " & user_rate.ToString(CultureInfo.InvariantCulture) & " * hours When 2 then  " & user_rate.ToString(CultureInfo.InvariantCulture) & " End where slip_type_id = 1 and (completion_image not like '%slip_billed%' and completion_image not like '%slip_draft%')   and project_id = '" & projId & "' and user_id = '" & userid.Replace("'", "''") & "'"
             mdlData.gf_ExecuteQuery(cnGlobal, sql)
             ' Must run after the total update because it reads the new total. A NULL tax_method
             ' counts as NO_TAX. For example, a total of 100 with tax1 0.05 gives 105. With
