@@ -177,7 +177,7 @@ Public Class project_address
 
             Return True
         Catch ex As Exception
-            Return True
+            Return False
         End Try
     End Function
     Public Function Update_project_address(ByVal p_id As Guid) As Boolean
