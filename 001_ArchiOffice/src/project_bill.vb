@@ -689,7 +689,7 @@ Public Class project_bill
             _da_project_bill.Update(_ds_project_bill)
             Insert_project_bill = True
         Catch ex As Exception
-            Insert_project_bill = True
+            Insert_project_bill = False
         End Try
     End Function
     ''' <summary>
