@@ -499,11 +499,11 @@ Public Class project_job_code
             ' Runs on the connection stored in the session under "cnGlobal", so a session must be
             ' active with that connection set.
             lReturn = gf_ExecuteQueryScalar(lSQL, CType(HttpContext.Current.Session("cnGlobal"), SqlConnection))
-            ' An empty scalar result is treated as a count of zero. On any error the result is
-            ' also zero, which means False.
+            ' An empty scalar result is treated as a count of zero. On any error the code is
+            ' reported as in use, which means True.
             If lReturn = "" Then lReturn = 0
         Catch ex As Exception
-            lReturn = 0
+            lReturn = 1
         End Try
         Return lReturn
     End Function
@@ -658,7 +658,7 @@ Public Class project_job_code
             fp_UpdateJobCodeSortOrder(project_id.ToString)
             Return True
         Catch ex As Exception
-            Return True
+            Return False
         End Try
     End Function
     ''' <summary>
@@ -730,7 +730,7 @@ Public Class project_job_code
 
             Return True
         Catch ex As Exception
-            Return True
+            Return False
         End Try
     End Function
     ''' <summary>
@@ -763,7 +763,7 @@ Public Class project_job_code
             Return lReturn
 
         Catch ex As Exception
-            Return True
+            Return False
         End Try
     End Function
 
