@@ -184,9 +184,9 @@ Public Class project_misc
                         For Each col As DataColumn In p_data.Columns
                             If col.ColumnName = info.Name Then
                                 If Not p_data.Rows(0).Item(col.ColumnName) Is DBNull.Value Then
-                                    ' The column value's type must match the property type, e.g. a
-                                    ' float column into Double?.
-                                    info.SetValue(Me, p_data.Rows(0).Item(col.ColumnName), Nothing)
+                                    ' The value is converted to the property type, e.g. the text
+                                    ' of a measure column into Double?.
+                                    info.SetValue(Me, Convert.ChangeType(p_data.Rows(0).Item(col.ColumnName), If(Nullable.GetUnderlyingType(info.PropertyType), info.PropertyType)), Nothing)
                                 End If
                             End If
 
@@ -196,6 +196,7 @@ Public Class project_misc
                 End If
             End If
         Catch ex As Exception
+            Throw
 
         End Try
     End Sub
