@@ -27,8 +27,8 @@ Public Class project_phase
             gf_ExecuteQuery(HttpContext.Current.Session.Item("cnGlobal"), sSql)
 
             If Not pGoUp Then
-                sSql = "UPDATE project_phase SET clc_display_phasename = REPLACE(clc_display_phasename, '" & pOldName & "', '" & _
-                        pNewName & "') WHERE project_phase_id IN " & _
+                sSql = "UPDATE project_phase SET clc_display_phasename = (SELECT P0.clc_display_phasename FROM project_phase P0 WHERE P0.project_phase_id ='" & pPhaseId & "') + " & _
+                        "SUBSTRING(clc_display_phasename, LEN((SELECT P0.clc_display_phasename FROM project_phase P0 WHERE P0.project_phase_id ='" & pPhaseId & "')) - LEN('" & pNewName & "') + LEN('" & pOldName & "') + 1, LEN(clc_display_phasename)) WHERE project_phase_id IN " & _
                     "(SELECT project_phase_id from project_phase WHERE parent_id IN " & _
                         "( SELECT project_phase_id from project_phase WHERE " & _
                         "parent_id IN( SELECT project_phase_id from project_phase WHERE parent_id ='" & pPhaseId & "') " & _
@@ -87,7 +87,7 @@ Public Class project_phase
             " PP.clc_budget_percent as clc_budget_percent, " & _
             " COALESCE(PP.clc_budget_fees_fixed,0) AS clc_budget_fees_fixed, " & _
             " Case " & _
-            " WHEN clc_budget_fees_fixed > 0 THEN PP.clc_invoiced_fees_fixed " & _
+            " WHEN clc_budget_fees_fixed > 0 THEN PP.clc_invoiced_fees_fixed / " & _
             " PP.clc_budget_fees_fixed  " & _
             " ELSE 0 " & _
         " END " & _
@@ -341,7 +341,7 @@ Public Class project_phase
                 Next
             End If
         Catch ex As Exception
-
+            Throw
         End Try
     End Sub
     Private Shared Sub fp_UpdateChildSortOrder(ByRef dtTemp As DataTable, dChildRows() As DataRow, pPhaseId As String, ByRef k As Integer, pNodeLevel As Integer)
@@ -364,7 +364,7 @@ Public Class project_phase
                 'do nothing
             End If
         Catch ex As Exception
-
+            Throw
         End Try
     End Sub
 
@@ -426,7 +426,7 @@ Public Class project_phase
             End If
 
         Catch ex As Exception
-            Return False
+            Throw
         End Try
     End Function
     Private Shared Function updateParentProgress(ByVal pPhaseId As String)
@@ -459,7 +459,7 @@ Public Class project_phase
                 updateParentProgress(pPhaseId)
             End If
         Catch ex As Exception
-            If Not dr.IsClosed Then dr.Close()
+            If dr IsNot Nothing AndAlso Not dr.IsClosed Then dr.Close()
         End Try
     End Function
 
@@ -1234,6 +1234,8 @@ Public Class project_phase
         If Me.clc_expenses_reimb IsNot Nothing Then _myRow("clc_expenses_reimb") = Me.clc_expenses_reimb
         If Me.clc_invoiced_fees_add IsNot Nothing Then _myRow("clc_invoiced_fees_add") = Me.clc_invoiced_fees_add
         _myRow("modify_date") = DateTime.Now
+        If Me.start_date IsNot Nothing Then _myRow("start_date") = Me.start_date
+        If Me.end_date IsNot Nothing Then _myRow("end_date") = Me.end_date
         _myRow.EndEdit()
         _ds_project_phase.Tables(0).Rows.Add(_myRow)
         _da_project_phase.Update(_ds_project_phase)
@@ -1366,7 +1368,7 @@ Public Class project_phase
             If Not IsNumeric(Me.budget_fees_hourly) Then Me.budget_fees_hourly = 0
             If Not IsNumeric(Me.budget_fees_fixed) Then Me.budget_fees_fixed = 0
 
-            If Me.flag_hourly_fee = True Then
+            If Me.flag_hourly_fee = 1 Then
                 _myRow("clc_invoiced_fees_remaining") = Me.budget_fees_hourly - CDbl(dInvoicedAmount)
             Else
                 _myRow("clc_invoiced_fees_remaining") = Me.budget_fees_fixed - CDbl(dInvoicedAmount)
