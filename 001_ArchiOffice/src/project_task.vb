@@ -172,7 +172,7 @@ Public Class project_task
     ''' <summary>
     ''' id is a phase id; non-GUID input does nothing. Rollups are done in memory, then each parent
     ''' row is written on its own, so an error part way leaves earlier parents updated; exceptions
-    ''' are swallowed.
+    ''' are passed on to the caller.
     ''' </summary>
     Public Shared Sub fp_RecalcTasks(ByVal id As String)
         Try
@@ -216,11 +216,17 @@ Public Class project_task
                     Else
                         projectTask.budget_amount = 0
                     End If
+                    If Not IsDBNull(dr("budget_start_date")) Then
+                        projectTask.budget_start_date = CDate(dr("budget_start_date"))
+                    End If
+                    If IsNumeric(dr("node_expanded").ToString) Then
+                        projectTask.node_expanded = CShort(dr("node_expanded"))
+                    End If
                     projectTask.Update_project_task(dr("project_task_id"))
                 End If
             Next
         Catch ex As Exception
-
+            Throw
         End Try
     End Sub
 
@@ -291,7 +297,7 @@ Public Class project_task
                 Next
             End If
         Catch ex As Exception
-
+            Throw
         End Try
     End Sub
 
@@ -554,19 +560,20 @@ Public Class project_task
 
         Dim MySqlNative As New SQLNative
         myQuery = "SELECT project_task.task, project_task.budget_hours from project_task where project_task.parent_id='" & parentTaskId.ToString & "';"
-        Dim taskReader As SqlDataReader = MySqlNative.ExecuteSqlReader(myQuery)
+        Using taskReader As SqlDataReader = MySqlNative.ExecuteSqlReader(myQuery)
 
-        If (taskReader.HasRows()) Then
-            While (taskReader.Read())
-                If IsNumeric(taskReader("budget_hours")) Then
-                    budgetHoursParent += Double.Parse(taskReader("budget_hours"))
-                End If
-                If IsNumeric(taskReader("budget_hours")) Then
-                    taskHours += Double.Parse(taskReader("budget_hours"))
-                End If
+            If (taskReader.HasRows()) Then
+                While (taskReader.Read())
+                    If IsNumeric(taskReader("budget_hours")) Then
+                        budgetHoursParent += Double.Parse(taskReader("budget_hours"))
+                    End If
+                    If IsNumeric(taskReader("budget_hours")) Then
+                        taskHours += Double.Parse(taskReader("budget_hours"))
+                    End If
 
-            End While
-        End If
+                End While
+            End If
+        End Using
 
         Dim myResult(1) As Double
         myResult(0) = budgetHoursParent
@@ -672,7 +679,7 @@ Public Class project_task
             lSqlNative.ExecuteSql(sSQL, False)
             UpdateTaskStatus(lParentId)
         Catch ex As Exception
-            If Not dr.IsClosed Then dr.Close()
+            If dr IsNot Nothing AndAlso Not dr.IsClosed Then dr.Close()
         End Try
     End Sub
 
