@@ -61,7 +61,7 @@ Public Class report_file
     End Property
     Public Property is_caller() As Integer
         Get
-            Return _is_caller
+            Return _is_caller.GetValueOrDefault()
         End Get
         Set(value As Integer)
             _is_caller = value
