@@ -70,6 +70,8 @@ Public Class rfi
         If Me.clc_project_number IsNot Nothing Then drNew("clc_project_number") = Me.clc_project_number
         If Me.clc_contact_name IsNot Nothing Then drNew("clc_contact_name") = Me.clc_contact_name
         If Me.clc_project_name_full IsNot Nothing Then drNew("clc_project_name_full") = Me.clc_project_name_full
+        If Me.rfi_number IsNot Nothing Then drNew("rfi_number") = Me.rfi_number
+        If Me.notes IsNot Nothing Then drNew("notes") = Me.notes
         ' status_id always receives a value: an unset status is stored as Guid.Empty, never as
         ' NULL.
         If Me.status_id <> Nothing Then drNew("status_id") = Me.status_id Else drNew("status_id") = Guid.Empty
