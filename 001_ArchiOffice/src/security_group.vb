@@ -226,7 +226,7 @@ Public Class security_group
 		Return _utils.ExecuteSql(strSql, False) <> 0
 	End Function
 	''' <summary>
-	''' Clears the is_default flag across the table when this instance has is_default set to a
+	''' Clears the is_default flag for this instance's client when this instance has is_default set to a
 	''' nonzero value. When is_default is zero, it returns False without touching the table.
 	''' </summary>
 	Public Function Reset_Default_Field_security_group() As Boolean
@@ -234,10 +234,14 @@ Public Class security_group
 		' is_default must be assigned first, because reading it unset throws
 		' InvalidOperationException.
 		If is_default <> 0 Then
-			' There is no WHERE clause, so every row is reset whatever its ol_client_id,
+			' When ol_client_id is set, only that client's rows are reset, otherwise every row,
 			' including this group if it is already saved. Call this before the insert or
 			' update that sets the new default, or that flag is cleared too.
-			Dim strSql As String = "UPDATE security_group SET is_default= 0;"
+			Dim strSql As String = "UPDATE security_group SET is_default= 0"
+			If _ol_client_id.HasValue Then
+				strSql &= " WHERE ol_client_id = " & _ol_client_id.Value.ToString
+			End If
+			strSql &= ";"
 			Dim _utils As New SQLNative
 			ReturnValue = _utils.ExecuteSql(strSql, False) <> 0
 		Else
