@@ -222,7 +222,7 @@ Public Class submittal_status_history
         ' any other is_system value are kept.
         Dim sSQL As String = "DELETE FROM submittal_status_history WHERE submittal_status_history_id = '" + p_id.ToString + "' AND is_system=0;"
         Dim oSQL As New SQLNative
-        oSQL.ExecuteSql(sSQL, False)
+        Return oSQL.ExecuteSql(sSQL, False)
     End Function
 
 End Class
