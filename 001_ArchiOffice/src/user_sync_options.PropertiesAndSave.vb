@@ -560,14 +560,14 @@ Partial Public Class user_sync_options
         If _sync_folder IsNot Nothing Then
             objRow("sync_folder") = _sync_folder
         End If
-        If Not _last_sync_contacts.HasValue Then
-            objRow("last_sync_contacts") = DBNull.Value
+        If _last_sync_contacts.HasValue Then
+            objRow("last_sync_contacts") = _last_sync_contacts
         End If
-        If Not _last_sync_events.HasValue Then
-            objRow("last_sync_events") = DBNull.Value
+        If _last_sync_events.HasValue Then
+            objRow("last_sync_events") = _last_sync_events
         End If
-        If Not _last_sync_emails.HasValue Then
-            objRow("last_sync_emails") = DBNull.Value
+        If _last_sync_emails.HasValue Then
+            objRow("last_sync_emails") = _last_sync_emails
         End If
         If _flag_attachments_orig.HasValue Then
             objRow("flag_attachments_orig") = _flag_attachments_orig
