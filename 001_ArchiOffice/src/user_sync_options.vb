@@ -32,7 +32,7 @@ Partial Public Class user_sync_options
                 Dim listidname As String = If(lTable = "user_sync_contact", "contact_id", If(lTable = "user_sync_event", "event_id", "email_id"))
 
                 With cmd
-                    .CommandText = "delete from " & lTable & " where " & listidname & "=@" & listidname
+                    .CommandText = "delete from " & lTable & " where " & listidname & "=@" & listidname & " and user_id=@userid"
                     .CommandType = CommandType.Text
                     .Transaction = Nothing
                 End With
@@ -43,6 +43,7 @@ Partial Public Class user_sync_options
                 Else
                     cmd.Parameters.Add(New SqlParameter("@" & listidname, SqlDbType.UniqueIdentifier)).Value = Guid.Parse(recordid)
                 End If
+                cmd.Parameters.Add(New SqlParameter("@userid", SqlDbType.UniqueIdentifier)).Value = userid
                 Return cmd.ExecuteNonQuery()
             End Using
         Catch ex As Exception
