@@ -219,6 +219,24 @@ Public Class ProjectTests
     End Sub
 
     <Fact>
+    Public Sub ChoosingThePhotoFolderKeepsTheSavedMiscData()
+        Dim id = NewProject(Unique("GK"))
+        Dim user = OpenProject(id)
+        Dim root = Find(user.Get("/Project/ProjectDocuments.aspx"), "id=""hdnDocPath""[^>]*value=""([^^""]*)\^")
+        Directory.CreateDirectory(root & "Photos")
+        Dim folder = Guid.NewGuid(), folderPath = (root & "Photos").Replace("/", "\")
+        Exec("INSERT INTO document (document_id, title, file_unc_path, is_folder, clc_project_id, document_status, ol_client_id) VALUES (@p0, 'Photos', @p1, 1, @p2, 'Active', 1)", folder, folderPath, id)
+        user.Get("/Project/ProjectGeneral.aspx")
+        user.Post(Fields("txtDiscShort", "Short text", "txtSiteArea", "1200"), imageButton:="imgbtnSaveData")
+
+        user.Post(Fields("__EVENTTARGET", "tvProjectStructure", "__EVENTARGUMENT", "sel|0_0"))
+        user.Post(Fields("hdnNodePath", folderPath.Replace("\", "*|*")), button:="btnOk")
+
+        Assert.Equal(folder, Exec("SELECT photo_folder_id FROM project_misc WHERE project_id=@p0", id))
+        Assert.Equal("Short text", Exec("SELECT description_short FROM project_misc WHERE project_id=@p0", id))
+    End Sub
+
+    <Fact>
     Public Sub GeneralTabShowsCashAndAccruedProfit()
         Dim id = NewProject(Unique("GP"))
         Exec("INSERT INTO invoice (invoice_id, project_id, invoice_amount, tax_amount1, tax_amount2) VALUES (@p0, @p1, 1000, 0, 0)", Guid.NewGuid(), id)
