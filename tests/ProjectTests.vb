@@ -430,6 +430,22 @@ Public Class ProjectTests
     End Sub
 
     <Fact>
+    Public Sub SavingASubtaskKeepsItsParentsStartDate()
+        Dim id = NewProject(Unique("PS"))
+        Dim phase = Guid.NewGuid(), parent = Guid.NewGuid(), child = Guid.NewGuid()
+        Exec("INSERT INTO project_phase (project_phase_id, project_id, phase_name, ol_client_id, sort_order, flag_active) VALUES (@p0, @p1, 'Design development', 1, 1, 1)", phase, id)
+        Exec("INSERT INTO project_task (project_task_id, project_id, phase_id, task, node_has_children, node_expanded, budget_start_date, ol_client_id, sort_order) VALUES (@p0, @p1, @p2, 'Drawings', 1, 1, '2026-03-02', 1, 1)", parent, id, phase)
+        Exec("INSERT INTO project_task (project_task_id, project_id, phase_id, parent_id, task, node_has_children, ol_client_id, sort_order) VALUES (@p0, @p1, @p2, @p3, 'Doors', 0, 1, 1)", child, id, phase, parent)
+        Dim user = OpenProject(id)
+
+        user.Get("/Project/ProjectCheckListTaskview.aspx?Task_Id=" & child.ToString() & "&PhaseId=" & phase.ToString())
+        user.Post(Fields("txthrs", "12"), button:="btdone")
+
+        Assert.Equal(12D, CDec(Exec("SELECT budget_hours FROM project_task WHERE project_task_id=@p0", parent)))
+        Assert.Equal(#3/2/2026#, CDate(Exec("SELECT budget_start_date FROM project_task WHERE project_task_id=@p0", parent)))
+    End Sub
+
+    <Fact>
     Public Sub BudgetsTabStoresTheBudgetsOfSubPhasesAndTheirChildren()
         Dim id = NewProject(Unique("BS"))
         Dim phases = {Guid.NewGuid(), Guid.NewGuid(), Guid.NewGuid()}
