@@ -446,6 +446,26 @@ Public Class ProjectTests
     End Sub
 
     <Fact>
+    Public Sub MovingAChecklistTaskDownSwapsItsInvoiceOrder()
+        Dim id = NewProject(Unique("PM"))
+        Dim phase = Guid.NewGuid(), taskType = Guid.NewGuid(), first = Guid.NewGuid(), second = Guid.NewGuid()
+        Exec("INSERT INTO project_phase (project_phase_id, project_id, phase_name, ol_client_id, sort_order, flag_active) VALUES (@p0, @p1, 'Design development', 1, 1, 1)", phase, id)
+        Exec("INSERT INTO project_task_type (project_task_type_id, description, project_phase_id, ol_client_id) VALUES (@p0, 'Drawings', @p1, 1)", taskType, phase)
+        For Each t In {first, second}
+            Dim order = If(t = first, 1, 2)
+            Exec("INSERT INTO project_task (project_task_id, project_id, phase_id, project_task_type_id, task, node_has_children, ol_client_id, sort_order, invoice_sort_order) VALUES (@p0, @p1, @p2, @p3, @p4, 0, 1, @p5, @p5)", t, id, phase, taskType, "Task " & order, order)
+        Next
+        Dim user = OpenProject(id)
+        Dim link = System.Net.WebUtility.HtmlDecode(Find(user.Get("/Project/ProjectCheckLists.aspx"), "href='(ProjectCheckListsFilters\.aspx[^']*)'"))
+        user.Get("/Project/" & link)
+
+        user.Post(Fields("__EVENTTARGET", "lnkMoveDown", "hdnSelectedTaskId", first.ToString(), "hdnSortOrder", "1", "hdnParentId", ""))
+
+        Assert.Equal(2, CInt(Exec("SELECT invoice_sort_order FROM project_task WHERE project_task_id=@p0", first)))
+        Assert.Equal(1, CInt(Exec("SELECT invoice_sort_order FROM project_task WHERE project_task_id=@p0", second)))
+    End Sub
+
+    <Fact>
     Public Sub BudgetsTabStoresTheBudgetsOfSubPhasesAndTheirChildren()
         Dim id = NewProject(Unique("BS"))
         Dim phases = {Guid.NewGuid(), Guid.NewGuid(), Guid.NewGuid()}
