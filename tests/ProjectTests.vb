@@ -658,6 +658,17 @@ Public Class ProjectTests
     End Sub
 
     <Fact>
+    Public Sub SummaryTabListsAJobCodeWithOnlyReimbursableExpenses()
+        Dim id = NewProject(Unique("SJ"))
+        Dim jobCode = Guid.NewGuid()
+        Exec("INSERT INTO project_job_code (project_job_code_id, project_id, job_code_name, flag_cap, ol_client_id, sort_order) VALUES (@p0, @p1, 'Printing', 0, 1, 1)", jobCode, id)
+        Exec("INSERT INTO time_expense (time_expense_id, project_id, job_code_id, hours, total, slip_type_id, flag_reimbursable, completion_image, ol_client_id) VALUES (@p0, @p1, @p2, 0, 50, 2, 1, 'Complete', 1)", Guid.NewGuid(), id, jobCode)
+        Dim user = OpenProject(id)
+
+        Assert.Contains("Printing", user.Get("/Billing/ProjectSummary.aspx"))
+    End Sub
+
+    <Fact>
     Public Sub EachTabOpensForTheProject()
         Dim number = Unique("PE")
         Dim user = OpenProject(NewProject(number))
