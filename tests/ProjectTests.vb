@@ -446,6 +446,21 @@ Public Class ProjectTests
     End Sub
 
     <Fact>
+    Public Sub UntickingAChecklistTasksToDoRemovesIt()
+        Dim id = NewProject(Unique("PU"))
+        Dim phase = Guid.NewGuid(), task = Guid.NewGuid()
+        Exec("INSERT INTO project_phase (project_phase_id, project_id, phase_name, ol_client_id, sort_order, flag_active) VALUES (@p0, @p1, 'Design development', 1, 1, 1)", phase, id)
+        Exec("INSERT INTO project_task (project_task_id, project_id, phase_id, task, node_has_children, ol_client_id, sort_order) VALUES (@p0, @p1, @p2, 'Doors', 0, 1, 1)", task, id, phase)
+        Exec("INSERT INTO event (name, event_type_id, start_datetime, event_date, project_id, task_id, ol_client_id, flag_progress_done) VALUES ('Doors', '00000002-0000-0000-0000-000000000000', @p0, @p0, @p1, @p2, 1, 0)", Date.Today, id, task)
+        Dim user = OpenProject(id)
+
+        user.Get("/Project/ProjectCheckListTaskview.aspx?Task_Id=" & task.ToString() & "&PhaseId=" & phase.ToString())
+        user.Post(Fields("__EVENTTARGET", "chkbox"))
+
+        Assert.Equal(0, CInt(Exec("SELECT COUNT(*) FROM event WHERE task_id=@p0", task)))
+    End Sub
+
+    <Fact>
     Public Sub MovingAChecklistTaskDownSwapsItsInvoiceOrder()
         Dim id = NewProject(Unique("PM"))
         Dim phase = Guid.NewGuid(), taskType = Guid.NewGuid(), first = Guid.NewGuid(), second = Guid.NewGuid()
