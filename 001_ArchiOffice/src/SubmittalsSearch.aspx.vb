@@ -150,11 +150,13 @@ Public Class SubmittalsSearch
                     Dim dtNewTable As DataTable = Nothing
                     ' REDUCE keeps the earlier rows that the new criteria do not match, comparing
                     ' every column value. For example, 10 earlier rows with 3 of them matched
-                    ' leaves 7. When none remain, the session stores Nothing, and the list shows an
-                    ' empty table with the earlier columns.
+                    ' leaves 7. When none remain, an empty table with the earlier columns is stored
+                    ' and shown.
                     Dim result As IEnumerable(Of DataRow) = dtPrevious.AsEnumerable().Except(dtCurrentTable.AsEnumerable(), DataRowComparer.Default)
                     If result IsNot Nothing AndAlso result.Count > 0 Then
                         dtNewTable = result.CopyToDataTable
+                    Else
+                        dtNewTable = dtPrevious.Clone()
                     End If
                     Session("dtPreviousSearchTableSubmittal") = dtNewTable
                     If dtNewTable IsNot Nothing Then
@@ -180,10 +182,9 @@ Public Class SubmittalsSearch
 
             If bRequestFromReport = True Then
                 Dim iRecordCount As Integer = 0
-                If Not IsNothing(dtCurrentTable) Then
-                    ' The count comes from this query's rows only, not from the merged or reduced
-                    ' table.
-                    iRecordCount = dtCurrentTable.Rows.Count
+                If Not IsNothing(Search.SearchedDataTable) Then
+                    ' The count comes from the rows shown, including merged or reduced results.
+                    iRecordCount = Search.SearchedDataTable.Rows.Count
                 End If
                 ClientScript.RegisterStartupScript(Page.GetType(), "close", "<script>fp_SetRecordCount(" & iRecordCount & ");</script>")
                 ' The flag is reset so the next search goes to the list page instead of reporting
@@ -193,7 +194,7 @@ Public Class SubmittalsSearch
                 Server.Transfer(sURL)
             End If
         Catch ex As Exception
-
+            Throw
         End Try
     End Sub
 End Class
