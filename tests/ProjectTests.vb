@@ -799,8 +799,8 @@ Public Class ProjectTests
     Public Sub DocumentsTabTitleOpensTheDocumentsFile()
         Dim id = NewProject(Unique("DO"))
         Dim user = OpenProject(id)
-        user.Get("/Project/ProjectDocuments.aspx")
-        Dim folder = CStr(Exec("SELECT doc_link_path_win FROM preferences")).Replace("\", "/")
+        Dim folder = Find(user.Get("/Project/ProjectDocuments.aspx"), "id=""hdnDocPath""[^>]*value=""([^^""]*)\^")
+        Directory.CreateDirectory(folder)
         Dim docPath = Path.Combine(folder, Unique("minutes") & ".txt")
         File.WriteAllText(docPath, "site meeting minutes")
 
