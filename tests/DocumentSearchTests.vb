@@ -123,6 +123,20 @@ Public Class DocumentSearchTests
     End Sub
 
     <Fact>
+    Public Sub SubmittalSearchExtendsFromAReduceThatLeftNone()
+        Dim tag As String = "S" & Guid.NewGuid().ToString("N").Substring(0, 8)
+        LogRows("Submittals", tag)
+        Dim user As New WebUser()
+        user.LogIn()
+
+        Search(user, "/Search/SubmittalsSearch.aspx?page=Project", "txtsubmittal_nr", tag & "1", "btnsearch")
+        Search(user, "/Search/SubmittalsSearch.aspx?page=Project", "txtsubmittal_nr", tag & "1", "btnreduce")
+        Dim html As String = Search(user, "/Search/SubmittalsSearch.aspx?page=Project", "txtsubmittal_nr", tag & "2", "btnextend")
+        Assert.Contains(tag & "2 C", html)
+        Assert.DoesNotContain(tag & "1 A", html)
+    End Sub
+
+    <Fact>
     Public Sub RfiListFindsTheMatchingRfis()
         Dim tag As String = "R" & Guid.NewGuid().ToString("N").Substring(0, 8)
         Dim ids As List(Of Guid) = LogRows("RFI", tag)
