@@ -154,6 +154,20 @@ Public Class DocumentSearchTests
         Assert.DoesNotContain(tag & "1 A", html)
     End Sub
 
+    <Fact>
+    Public Sub RfiListSortedAfterAFindKeepsTheRfisFound()
+        Dim tag As String = "R" & Guid.NewGuid().ToString("N").Substring(0, 8)
+        LogRows("RFI", tag)
+        Dim user As New WebUser()
+        user.LogIn()
+        user.Get("/ListForms/RFIList.aspx")
+        user.Post(New Dictionary(Of String, String) From {{"txtFind", tag & "1"}}, imageButton:="cmdFind")
+
+        Dim html As String = user.Post(New Dictionary(Of String, String) From {{"__EVENTTARGET", "grid_RFIList"}, {"__EVENTARGUMENT", "Sort$rfi_number"}})
+        Assert.Contains(tag & "1 B", html)
+        Assert.Contains("gf_SetGridTotalRecords('grid_RFIList', 2, 25)", html)
+    End Sub
+
     ''' <summary>
     ''' A drawing found by a search opens from the list: the drawing window that the detail view's
     ''' script loads with the project the view hands it shows the drawing's number and title.
