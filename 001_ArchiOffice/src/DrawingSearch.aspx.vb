@@ -210,10 +210,12 @@ Public Class DrawingSearch
                         Dim query As IEnumerable(Of DataRow) = ldtb_PreviousSearchTable.AsEnumerable().Except(lo_SearchedDataTable.AsEnumerable(), DataRowComparer.Default)
                         If Not query Is Nothing AndAlso query.Count > 0 Then
                             ResultTable = query.CopyToDataTable()
+                        Else
+                            ResultTable = ldtb_PreviousSearchTable.Clone()
                         End If
 
-                        ' When every previous row is matched, this stores Nothing, so the next
-                        ' Extend or Reduce rebuilds its base table from the stored condition.
+                        ' When every previous row is matched, this stores an empty table, so the
+                        ' next Extend or Reduce starts from no rows.
                         Session("dtPreviousSearchTableDrawing") = ResultTable
 
                         ' When no rows remain, the list is given an empty table with the previous columns.
