@@ -160,9 +160,11 @@ Public Class ChecklistTaskSearch
                     If Not result Is Nothing AndAlso result.Count > 0 Then
                         ' CopyToDataTable throws on an empty sequence, hence the count check.
                         dtResult = result.CopyToDataTable
+                    Else
+                        dtResult = dtPreviousSearchTableTask.Clone()
                     End If
-                    ' When every previous row matched, the cache becomes Nothing and an empty table
-                    ' with the previous columns is shown.
+                    ' When every previous row matched, an empty table with the previous columns is
+                    ' stored and shown.
                     Session("dtPreviousSearchTableTask") = dtResult
 
                     If Not dtResult Is Nothing Then
