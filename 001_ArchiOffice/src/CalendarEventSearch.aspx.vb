@@ -124,10 +124,12 @@ Public Class CalendarEventSearch
                     ' Keeps the previous rows that do not match this search, comparing rows by
                     ' column values rather than by reference.
                     Dim results = dtSearchedOnPrevResult.AsEnumerable.Except(dtSearchedResult.AsEnumerable, DataRowComparer.Default)
-                    ' CopyToDataTable throws on an empty sequence, so the reduced table stays
-                    ' Nothing when every row is removed.
+                    ' CopyToDataTable throws on an empty sequence, so the reduced table is an
+                    ' empty copy of the previous one when every row is removed.
                     If Not results Is Nothing AndAlso results.Count > 0 Then
                         dtReducedSearch = results.CopyToDataTable
+                    Else
+                        dtReducedSearch = dtSearchedOnPrevResult.Clone()
                     End If
                     Session("dtPreviousSearchTableCal") = dtReducedSearch
                     If Not dtReducedSearch Is Nothing Then
