@@ -236,12 +236,13 @@ Partial Public Class DocumentsSearch
                     If (Not deRemain Is Nothing) Then
                         If (deRemain.Count > 0) Then
                             dtRefine = deRemain.CopyToDataTable()
+                        Else
+                            dtRefine = dtPreviousSearchResult.Clone()
                         End If
                     End If
 
-                    ' An empty remainder stores Nothing here, so the next EXTEND or REDUCE
-                    ' rebuilds the table from the stored query. For display, an empty table with
-                    ' the previous columns is used.
+                    ' An empty remainder stores an empty table with the previous columns, which is
+                    ' shown, and the next EXTEND or REDUCE starts from it.
                     Session("dtPreviousSearchTableDoc") = dtRefine
                     If (Not dtRefine Is Nothing) Then
                         ' if there is no matching record then dt SearchedResultSet can not be filled
