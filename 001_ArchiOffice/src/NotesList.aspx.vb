@@ -58,7 +58,7 @@ Partial Public Class NotesList
     End Sub
     Private Sub GrdNotesList_PageIndexChanging(ByVal sender As Object, ByVal e As System.Web.UI.WebControls.GridViewPageEventArgs) Handles GrdNotesList.PageIndexChanging
         GrdNotesList.PageIndex = e.NewPageIndex
-        lf_BindGrid()
+        lf_BindGrid(Me.ViewState("FindAll") = True, Me.ViewState("QuickFind") = True)
     End Sub
     
     Private Sub GrdNotesList_RowDataBound(ByVal sender As Object, ByVal e As System.Web.UI.WebControls.GridViewRowEventArgs) Handles GrdNotesList.RowDataBound
@@ -83,7 +83,7 @@ Partial Public Class NotesList
         If Me.ViewState("FindAll") = True Then
             lf_BindGrid(True)
         Else
-            lf_BindGrid()
+            lf_BindGrid(False, Me.ViewState("QuickFind") = True)
         End If
         If Me.ViewState("sSortDir") IsNot Nothing AndAlso Me.ViewState("sSortDir").ToString() = "Asc" Then
             Me.ViewState("sSortDir") = "Desc"
@@ -208,7 +208,8 @@ Partial Public Class NotesList
 
     Private Sub cmdFind_Click(sender As Object, e As ImageClickEventArgs) Handles cmdFind.Click
         lf_BindGrid(, True)
-        Me.ViewState("FindAll") = True
+        Me.ViewState("FindAll") = False
+        Me.ViewState("QuickFind") = True
     End Sub
 
 #Region "Print Note list"
