@@ -93,7 +93,7 @@ Partial Public Class SubmittalsList
 
     Private Sub GridSubmittalsList_PageIndexChanging(ByVal sender As Object, ByVal e As System.Web.UI.WebControls.GridViewPageEventArgs) Handles GridSubmittalsList.PageIndexChanging
         GridSubmittalsList.PageIndex = e.NewPageIndex
-        lf_BindGrid()
+        lf_BindGrid(Me.ViewState("FindAll") = True, Me.ViewState("QuickFind") = True)
 
     End Sub
 
@@ -119,7 +119,7 @@ Partial Public Class SubmittalsList
             'Do it your self
             lf_BindGrid(True)
         Else
-            lf_BindGrid()
+            lf_BindGrid(False, Me.ViewState("QuickFind") = True)
         End If
 
         If Not Me.ViewState("sSortDir") Is Nothing Then
@@ -236,7 +236,8 @@ Partial Public Class SubmittalsList
         'Find searched data
         lf_BindGrid(False, True)
 
-        Me.ViewState("FindAll") = True
+        Me.ViewState("FindAll") = False
+        Me.ViewState("QuickFind") = True
     End Sub
 
     Private Sub lnkPrintSubmittallist_Click(sender As Object, e As EventArgs) Handles lnkPrintSubmittallist.Click
