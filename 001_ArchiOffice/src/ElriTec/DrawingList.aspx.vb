@@ -74,7 +74,7 @@ Partial Public Class DrawingList
 
     Private Sub grddring_PageIndexChanging(ByVal sender As Object, ByVal e As System.Web.UI.WebControls.GridViewPageEventArgs) Handles grddring.PageIndexChanging
         grddring.PageIndex = e.NewPageIndex
-        lf_BindGrid()
+        lf_BindGrid(Me.ViewState("FindAll") = True, Me.ViewState("QuickFind") = True)
     End Sub
 
     Private Sub grddring_RowDataBound(ByVal sender As Object, ByVal e As System.Web.UI.WebControls.GridViewRowEventArgs) Handles grddring.RowDataBound
@@ -100,7 +100,7 @@ Partial Public Class DrawingList
         If Me.ViewState("FindAll") = True Then
             lf_BindGrid(True)
         Else
-            lf_BindGrid()
+            lf_BindGrid(False, Me.ViewState("QuickFind") = True)
         End If
 
         If Not Me.ViewState("Sortgrid") Is Nothing Then
@@ -224,7 +224,8 @@ Partial Public Class DrawingList
 
     Private Sub cmdFind_Click(ByVal sender As Object, ByVal e As System.Web.UI.ImageClickEventArgs) Handles cmdFind.Click
         lf_BindGrid(False, True)
-        Me.ViewState("FindAll") = True
+        Me.ViewState("FindAll") = False
+        Me.ViewState("QuickFind") = True
     End Sub
 
     Private Sub lnkPrintDrawinglist_Click(ByVal sender As Object, ByVal e As System.EventArgs) Handles lnkPrintDrawinglist.Click
