@@ -1482,7 +1482,7 @@ Partial Public Class ProjectSubmittalDetailview
 
                 Dim fi As System.IO.FileInfo = New System.IO.FileInfo(.file_name)
                 Dim prefDocumentTypeId As String
-                prefDocumentTypeId = pref_document_type.gf_GetDocType(fi.Extension.Split(".")(1), False)
+                prefDocumentTypeId = pref_document_type.gf_GetDocType(fi.Extension.TrimStart("."c), False)
 
                 If prefDocumentTypeId <> "" Then 'this line makes built-in defaults or erroneous prefix choices not abort the entire function
                     .clc_file_type_id = Guid.Parse(prefDocumentTypeId)
