@@ -967,7 +967,7 @@ Public Class ProjectNotesDetailview_aspx
                     .is_link = False
 
                     Dim fInfo As IO.FileInfo = New IO.FileInfo(.file_name)
-                    Dim _docTypeId As String = pref_document_type.gf_GetDocType(fInfo.Extension.Split(".")(1), False)
+                    Dim _docTypeId As String = pref_document_type.gf_GetDocType(fInfo.Extension.TrimStart("."c), False)
 
                     If _docTypeId <> "" Then
                         .clc_file_type_id = Guid.Parse(_docTypeId)
