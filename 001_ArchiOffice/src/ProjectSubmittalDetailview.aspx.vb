@@ -1396,9 +1396,9 @@ Partial Public Class ProjectSubmittalDetailview
 
 
         If (e.Item.Cells(7).Text.ToUpper = "EMAIL") Then
-            CType(e.Item.FindControl("lnkEditDoc"), Image).Attributes.Add("onclick", "window.location='../DocumentManagement/EmailInfo.aspx?Id=" & varDocID & "&Page=" & Request.QueryString("LogPage") & "&cancel=" & Request.QueryString("cancel") & "','EmailInfo','toolbar=no,menubar=no,scrollbars=no,statusbar=no,resizable:no,height=550,width=820,left=80,top=109.5';")
+            CType(e.Item.FindControl("lnkEditDoc"), Image).Attributes.Add("onclick", "window.location='../DocumentManagement/EmailInfo.aspx?Id=" & varDocID & "&Page=" & HttpUtility.JavaScriptStringEncode(HttpUtility.UrlEncode(Request.QueryString("LogPage"))) & "&cancel=" & Request.QueryString("cancel") & "','EmailInfo','toolbar=no,menubar=no,scrollbars=no,statusbar=no,resizable:no,height=550,width=820,left=80,top=109.5';")
         Else
-            CType(e.Item.FindControl("lnkEditDoc"), Image).Attributes.Add("onclick", "window.location='../Project/ProjectDocumentInfoView.aspx?docId=" & varDocID & "&Page=" & Request.QueryString("LogPage") & "&cancel=" & Request.QueryString("cancel") & "&docPath=" & HttpUtility.UrlEncode(varPath) & "','newwin','toolbar=no,menubar=no,scrollbars=no,statusbar=no,resizable:no,height=600,width=1080,left=80,top=50';")
+            CType(e.Item.FindControl("lnkEditDoc"), Image).Attributes.Add("onclick", "window.location='../Project/ProjectDocumentInfoView.aspx?docId=" & varDocID & "&Page=" & HttpUtility.JavaScriptStringEncode(HttpUtility.UrlEncode(Request.QueryString("LogPage"))) & "&cancel=" & Request.QueryString("cancel") & "&docPath=" & HttpUtility.UrlEncode(varPath) & "','newwin','toolbar=no,menubar=no,scrollbars=no,statusbar=no,resizable:no,height=600,width=1080,left=80,top=50';")
         End If
 
     End Sub
