@@ -847,10 +847,10 @@ Public Class ProjectNotesDetailview_aspx
 
             If e.Item.Cells(7).Text.ToUpper = "EMAIL" Then
                 CType(e.Item.FindControl("lnkEditDoc"), Image).Attributes.Add("onclick", "window.location='../DocumentManagement/EmailInfo.aspx?Id=" & _
-                                                                              docID & "&Page=" & Request.QueryString("LogPage") & "&cancel=" & Request.QueryString("cancel") & "','EmailInfo','toolbar=no,menubar=no,scrollbars=no,statusbar=no,resizable:no,height=600,width=920,left=80,top=109.5';")
+                                                                              docID & "&Page=" & HttpUtility.JavaScriptStringEncode(HttpUtility.UrlEncode(Request.QueryString("LogPage"))) & "&cancel=" & Request.QueryString("cancel") & "','EmailInfo','toolbar=no,menubar=no,scrollbars=no,statusbar=no,resizable:no,height=600,width=920,left=80,top=109.5';")
             Else
                 CType(e.Item.FindControl("lnkEditDoc"), Image).Attributes.Add("onclick", "window.location='../Project/ProjectDocumentInfoView.aspx?docId=" & _
-                                                              docID & "&Page=" & Request.QueryString("LogPage") & "&cancel=" & Request.QueryString("cancel") & "&docPath=" & HttpUtility.UrlEncode(DocPath) & "','newwin','toolbar=no,menubar=no," & _
+                                                              docID & "&Page=" & HttpUtility.JavaScriptStringEncode(HttpUtility.UrlEncode(Request.QueryString("LogPage"))) & "&cancel=" & Request.QueryString("cancel") & "&docPath=" & HttpUtility.UrlEncode(DocPath) & "','newwin','toolbar=no,menubar=no," & _
                                                               "scrollbars=no,statusbar=no,resizable:no,height=600,width=1080,left=80,top=50';")
             End If
 
