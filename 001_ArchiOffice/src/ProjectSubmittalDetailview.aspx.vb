@@ -1175,6 +1175,7 @@ Partial Public Class ProjectSubmittalDetailview
         Dim sub1 As New submittal
         Dim subcontct As New submittal_contact
         Dim subprj As New submittal_project
+        If (Session("Submittal")(4) = "0" And Session("gs_user_id") = Me.ViewState("created_by_id")) Or (Session("Submittal")(5) = "0" And Not (Session("gs_user_id") = Me.ViewState("created_by_id"))) Then Exit Sub
 
         sub1.Delete_submittal(Guid.Parse(Me.ViewState("SubmittalID").ToString))
         subcontct.Delete_submittal_contact_By_SubmittalID(Guid.Parse(Me.ViewState("SubmittalID").ToString))
