@@ -761,6 +761,10 @@ Public Class ProjectNotesDetailview_aspx
             Dim _note_contact As New note_contact
             Dim args As New System.EventArgs
             Dim _noteID As Guid = Guid.Parse(ViewState("noteID").ToString())
+            Dim cmdOwner As New System.Data.SqlClient.SqlCommand("SELECT created_by_id FROM note WHERE note_id = @note_id", HttpContext.Current.Session("cnGlobal"))
+            cmdOwner.Parameters.AddWithValue("@note_id", _noteID)
+            Dim isOwn As Boolean = String.Equals(Convert.ToString(cmdOwner.ExecuteScalar()), Convert.ToString(Session("gs_user_id")), StringComparison.OrdinalIgnoreCase)
+            If (isOwn And Session("NotesSec")(Security.SecModules.DeleteNote) = 0) Or (Not isOwn And Session("NotesSec")(Security.SecModules.DeleteAllNote) = 0) Then Exit Sub
 
             'Delete records from notes table
             _note.Delete_note(_noteID)
