@@ -6,7 +6,7 @@ Imports System.Data.SqlClient
 ''' </summary>
 Public Class TransactionDAL
     ''' <summary>
-    ''' Each public method replaces this with a new command built from the connection it is given.
+    ''' Not used by the methods below; each builds its own local command from the connection it is given.
     ''' </summary>
     Private Shared _cmd As SqlCommand
 
@@ -20,7 +20,7 @@ Public Class TransactionDAL
     ''' Returns the number of rows inserted.
     ''' </summary>
     Public Shared Function gf_AddTransaction(ByVal _trans As Transaction, ByVal _con As SqlConnection, ByVal _trn As SqlTransaction) As Integer
-        _cmd = _con.CreateCommand()
+        Dim _cmd As SqlCommand = _con.CreateCommand()
         With _cmd
             .CommandText = "INSERT INTO transaction_table (" & ms_Columns & ") VALUES (@" & ms_Columns.Replace(", ", ", @") & ")"
             .CommandType = CommandType.Text
@@ -35,7 +35,7 @@ Public Class TransactionDAL
     ''' of rows updated.
     ''' </summary>
     Public Shared Function gf_UpdateTransaction(ByVal _trans As Transaction, ByVal _con As SqlConnection, ByVal _trn As SqlTransaction) As Integer
-        _cmd = _con.CreateCommand()
+        Dim _cmd As SqlCommand = _con.CreateCommand()
         Dim sb As New System.Text.StringBuilder("")
         For Each i As String In ms_Columns.Split(","c)
             If i.Trim <> "trans_id" Then sb.Append(If(sb.Length > 0, ", ", "") & i.Trim & " = @" & i.Trim)
@@ -54,7 +54,7 @@ Public Class TransactionDAL
     ''' has this id.
     ''' </summary>
     Public Shared Function gf_Delete(ByVal transid As Guid, ByVal _con As SqlConnection, ByVal _trn As SqlTransaction) As Integer
-        _cmd = _con.CreateCommand()
+        Dim _cmd As SqlCommand = _con.CreateCommand()
         With _cmd
             .CommandText = "DELETE FROM transaction_table WHERE trans_id = @trans_id"
             .CommandType = CommandType.Text
@@ -71,7 +71,7 @@ Public Class TransactionDAL
     ''' </summary>
     Public Shared Function gf_GetNewTransactionNumber(ByVal _con As SqlConnection, ByVal _trn As SqlTransaction) As Integer
         If _con.State <> ConnectionState.Open Then _con.Open()
-        _cmd = _con.CreateCommand()
+        Dim _cmd As SqlCommand = _con.CreateCommand()
         With _cmd
             .CommandText = "SELECT COALESCE(MAX(trans_no), 0) + 1 FROM transaction_table"
             .CommandType = CommandType.Text
@@ -86,7 +86,7 @@ Public Class TransactionDAL
     ''' clc_project_name. The table has no rows when no transaction has this id.
     ''' </summary>
     Public Shared Function gf_GetTransactionByID(ByVal transid As Guid, ByVal _con As SqlConnection, ByVal _trn As SqlTransaction) As DataTable
-        _cmd = _con.CreateCommand()
+        Dim _cmd As SqlCommand = _con.CreateCommand()
         With _cmd
             .CommandText = "SELECT t.*, p.project_number AS clc_project_number, p.project_name AS clc_project_name " & _
                 " FROM transaction_table t LEFT JOIN project p ON p.project_id = t.project_id WHERE t.trans_id = @trans_id"
@@ -107,7 +107,7 @@ Public Class TransactionDAL
     ''' Contact_Transaction sums them, and 'Lock Icon' '1' when an item was exported for accounting.
     ''' </summary>
     Public Shared Function gf_GetProjectTransactions(ByVal projectId As Guid, ByVal olclientID As Integer, ByVal fromDate As Date, ByVal toDate As Date, ByVal _con As SqlConnection, ByVal _trn As SqlTransaction) As DataTable
-        _cmd = _con.CreateCommand()
+        Dim _cmd As SqlCommand = _con.CreateCommand()
         With _cmd
             .CommandText = "SELECT T.trans_id, T.trans_no, T.transaction_date, T.reference_no, T.amount, " & _
                 " SUM(COALESCE(CASE WHEN upper(TI.trans_type) = 'RETAINER' AND T.flag_payment_from_retainer = 1 AND (TI.flag_retainer_refund IS NULL OR TI.flag_retainer_refund = 0) THEN TI.amount " & _
