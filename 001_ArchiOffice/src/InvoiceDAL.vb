@@ -13,7 +13,7 @@ Imports System.Reflection
 ''' </summary>
 Public Class InvoiceDAL
     ''' <summary>
-    ''' Each method that uses _cmd assigns a new command to it first.
+    ''' Not used by the methods below; each builds its own local command from the connection it is given.
     ''' </summary>
     Private Shared _cmd As SqlCommand
     Private Sub New()
@@ -24,7 +24,7 @@ Public Class InvoiceDAL
     ''' expense markup. 'Lock Icon' is '1' for exported invoices and NULL otherwise.
     ''' </summary>
     Public Shared Function gf_GetInvoicesByProjectID(ByVal projectId As Guid, ByVal olclientID As Integer, ByVal invoiceFromDate As Date, ByVal invoiceToDate As Date, ByVal _con As SqlConnection, ByVal _trn As SqlTransaction) As DataTable
-        _cmd = _con.CreateCommand
+        Dim _cmd As SqlCommand = _con.CreateCommand
         With _cmd
             .CommandText = "SELECT I.invoice_id, CAST(COALESCE (flag_fully_paid, 0) AS bit) AS FLAG, I.invoice_date, I.invoice_number, I.invoice_method, " & _
                            " COALESCE(I.cap_amount,0) AS CAP, COALESCE(I.no_cap_amount,0) AS NOCAP, COALESCE(I.expense_amount,0) + COALESCE(I.expense_markup_amount,0) AS EXP, COALESCE(I.clc_total_adjustment,0) AS ADJUST, COALESCE(I.interest,0) AS INTEREST, COALESCE(I.clc_total_tax,0) AS TAX, COALESCE(I.invoice_amount,0) AS TOTAL, CASE " & _
@@ -56,7 +56,7 @@ Public Class InvoiceDAL
     ''' invoices without payment terms, with TermDays NULL. An unknown id gives an empty table.
     ''' </summary>
     Public Shared Function gf_GetInvoiceDetail(ByVal _invoiceid As Guid, ByVal _con As SqlConnection, ByVal _trn As SqlTransaction) As DataTable
-        _cmd = _con.CreateCommand
+        Dim _cmd As SqlCommand = _con.CreateCommand
         With _cmd
             .CommandText = "SELECT *, description As TermDays " & _
                            " FROM invoice I LEFT JOIN value_lists_values VLV ON I.payment_terms = VLV.vl_values_id " & _
@@ -76,7 +76,7 @@ Public Class InvoiceDAL
     ''' Counts a contact's invoices whose fully-paid flag is NULL or 0, drafts included.
     ''' </summary>
     Public Shared Function gf_CheckForUnpaidInvoicesForContact(ByVal contact_id As Guid, ByVal _con As SqlConnection, ByVal _trn As SqlTransaction) As Short
-        _cmd = _con.CreateCommand
+        Dim _cmd As SqlCommand = _con.CreateCommand
         With _cmd
             .CommandText = "SELECT count( i.invoice_id ) " & _
                            "	FROM " & _
@@ -111,7 +111,7 @@ Public Class InvoiceDAL
         For idx As Integer = 0 To idValues.Count - 1
             idNames.Add("@id" & idx)
         Next
-        _cmd = _con.CreateCommand
+        Dim _cmd As SqlCommand = _con.CreateCommand
         With _cmd
             .CommandText = "SELECT *" & _
                            " " & _
@@ -138,7 +138,7 @@ Public Class InvoiceDAL
     ''' pIncludeDrafts False, only finalized invoices are returned.
     ''' </summary>
     Public Shared Function gf_GetInvoicesByProjectID(ByVal projectId As Guid, ByVal olclientID As Integer, ByVal _con As SqlConnection, ByVal _trn As SqlTransaction, Optional ByVal pIncludeDrafts As Boolean = False) As DataTable
-        _cmd = _con.CreateCommand
+        Dim _cmd As SqlCommand = _con.CreateCommand
         With _cmd
             ' invoice_remaining is rounded to cents before the test. 0.004 rounds to 0.00 and is
             ' left out, while 0.005 rounds to 0.01 and is kept.
@@ -174,7 +174,7 @@ Public Class InvoiceDAL
     ''' </summary>
     Public Shared Function gf_GetDraftInvoices(ByVal _projectID As Guid?, ByVal _fromdate As Date, ByVal _todate As Date, ByVal clientid As Guid?, ByVal _principlaid As Guid?, ByVal _invmethod As String, ByVal _department As String, ByVal _clientCompany As String, ByVal _con As SqlConnection, ByVal _trn As SqlTransaction, ByVal _leaderID As Guid?) As DataTable
 
-        _cmd = _con.CreateCommand
+        Dim _cmd As SqlCommand = _con.CreateCommand
         With _cmd
             .CommandText = "SELECT P.project_id as PID, " & _
                                 " I.invoice_id, I.invoice_date, I.invoice_number, I.invoice_method, " & _
@@ -240,7 +240,7 @@ Public Class InvoiceDAL
     ''' newest first, with paid, remaining and age in days.
     ''' </summary>
     Public Shared Function gf_GetBillingOutstandings(ByVal _projectID As Guid?, ByVal _fromdate As Date, ByVal _todate As Date, ByVal clientid As Guid?, ByVal _principlaid As Guid?, ByVal _invmethod As String, ByVal _aging As Short, ByVal _leaderId As Guid?, ByVal _department As String, ByVal _clientCompany As String, ByVal _con As SqlConnection, ByVal _trn As SqlTransaction) As DataTable
-        _cmd = _con.CreateCommand
+        Dim _cmd As SqlCommand = _con.CreateCommand
         With _cmd
             ' PAID counts only a positive invoice_paid; NULL, zero or negative reads as 0.
             ' REMAINING is amount minus PAID. Amount 1000 with paid 250 gives 750, and with paid
@@ -323,7 +323,7 @@ Public Class InvoiceDAL
         ' incomplete by suffix match. Hold means charge_status_id = -1. Unapproved slips are
         ' counted only on projects with flag_slip_approval = 1. Renaming those image files changes
         ' all these counts.
-        _cmd = _con.CreateCommand
+        Dim _cmd As SqlCommand = _con.CreateCommand
         With _cmd
             ' Returns one row per project whose project_type_display is 'Billable'. Every joined
             ' subquery yields at most one row per project except the last join on invoice, which
@@ -375,7 +375,7 @@ Public Class InvoiceDAL
     End Function
 
     Public Shared Function gf_GetInvoicesByID(ByVal _invoiceID As Guid, ByVal _con As SqlConnection, ByVal _trn As SqlTransaction) As DataTable
-        _cmd = _con.CreateCommand
+        Dim _cmd As SqlCommand = _con.CreateCommand
         With _cmd
             .CommandText = "SELECT 	* from invoice" & _
                             " where invoice_id=@invoice_id"
@@ -396,7 +396,7 @@ Public Class InvoiceDAL
     ''' BY, it always returns exactly one row. When no invoice matches, every column is NULL.
     ''' </summary>
     Public Shared Function gf_GetProjectInvoicesTotalDetail(ByVal projectId As Guid, ByVal olclientID As Integer, ByVal fromDate As Date, ByVal toDate As Date, ByVal _con As SqlConnection, ByVal _trn As SqlTransaction) As DataTable
-        _cmd = _con.CreateCommand
+        Dim _cmd As SqlCommand = _con.CreateCommand
         With _cmd
             ' Payments are summed per invoice in T before the join, so each invoice contributes
             ' one row and the outer SUM counts it once. Example: an invoice of 1000 with items of
@@ -451,7 +451,7 @@ Public Class InvoiceDAL
     ''' saved.
     ''' </summary>
     Public Shared Function gf_CreateNewInvoice(ByVal newInvoice As Invoice, ByVal _con As SqlConnection, ByVal _trn As SqlTransaction) As Integer
-        _cmd = _con.CreateCommand
+        Dim _cmd As SqlCommand = _con.CreateCommand
         With _cmd
             ' The column list and VALUES list are matched by position, and every @name needs a
             ' parameter below. Add or remove a column in all three places together.
@@ -572,7 +572,7 @@ Public Class InvoiceDAL
     ''' command is built by TypeHelper from that list.
     ''' </summary>
     Public Shared Function gf_UpdateInvoice(ByVal _inv As Invoice, ByVal _con As SqlConnection, ByVal _trn As SqlTransaction, Optional ByVal updatefields As String = "") As Integer
-        _cmd = _con.CreateCommand
+        Dim _cmd As SqlCommand = _con.CreateCommand
         _cmd.Parameters.Clear()
         _cmd.CommandType = CommandType.Text
         _cmd.Transaction = _trn
@@ -707,7 +707,7 @@ Public Class InvoiceDAL
     ''' negative or NULL invoice_remaining as 0.
     ''' </summary>
     Public Shared Function gf_GetBillingHistory(ByVal projectID As Guid?, ByVal fromdate As Date, ByVal todate As Date, ByVal clientid As Guid?, ByVal principleid As Guid?, ByVal invmethod As String, ByVal exported As Int16, ByVal paymentType As Int16, ByVal valueFrom As Int64, ByVal valueTo As Int64, ByVal leaderId As Guid?, ByVal department As String, ByVal _invoiceNumber As String, ByVal _clientCompany As String, ByVal _con As SqlConnection, ByVal _trn As SqlTransaction) As DataTable
-        _cmd = _con.CreateCommand
+        Dim _cmd As SqlCommand = _con.CreateCommand
         With _cmd
             .CommandText = "SELECT " & _
                                 " I.invoice_id, I.invoice_date, I.invoice_number, I.invoice_method, " & _
