@@ -85,6 +85,16 @@ Public Class ContactTests
         Assert.Equal(2, CInt(Stack.Exec("SELECT COUNT(*) FROM project_contact WHERE contact_id = @p0", contactId)))
     End Sub
 
+    ''' <summary>The projects tab lists a project the contact is linked to whose client is another contact.</summary>
+    <Fact>
+    Public Sub ProjectsTabListsALinkedProjectOfAnotherClient()
+        Dim tag = Unique("CO")
+        Dim contactId = NewContact(tag), projectId = Guid.NewGuid()
+        Stack.Exec("INSERT INTO project (project_id, project_number, project_name, contact_id, status, ol_client_id) VALUES (@p0, @p1, @p1, @p2, 'Active', 1)", projectId, tag, NewContact(tag & " client"))
+        Stack.Exec("INSERT INTO project_contact (project_contact_id, project_id, contact_id, ol_client_id) VALUES (@p0, @p1, @p2, 1)", Guid.NewGuid(), projectId, contactId)
+        Assert.Contains("<td>" & projectId.ToString() & "</td>", OpenContact(contactId).Get("/Contact/contact_projects.aspx"))
+    End Sub
+
     ''' <summary>A new contact of that name opened on its tab (Contact/name.aspx).</summary>
     Private Shared Function OnContactTab(tab As String, name As String) As WebUser
         Dim user = OpenContact(NewContact(name))
