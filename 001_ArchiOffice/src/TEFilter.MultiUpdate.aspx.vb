@@ -416,12 +416,12 @@ Partial Public Class TEFilter
                     If iChecktax1 = 1 Or iChecktax2 = 1 Then
                         '--Multiple taxes cases
                         '-- Update TAX amount
-                        strSQL = "update invoice set tax_amount1 =  (select SUM(CASE isnull(flag_tax1,0) WHEN 1 THEN (isnull(invoiced_amount,0) + " & IIf(iAdjustmentType = 2, dbAdjustHours, 0) & " ) * isnull(tax1,0) else 0  END) as 'TotalTax1' from time_expense "
+                        strSQL = "update invoice set tax_amount1 =  (select SUM(CASE isnull(flag_tax1,0) WHEN 1 THEN isnull(invoiced_amount,0) * isnull(tax1,0) else 0  END) + " & IIf(iAdjustmentType = 2, dbAdjustHours, 0) & " * MAX(CASE isnull(flag_tax1,0) WHEN 1 THEN isnull(tax1,0) else 0 END) as 'TotalTax1' from time_expense "
                         strSQL = strSQL & "where charge_status_id = '1' and completion_image like '%slip_draft%' and invoice_id = '" & strInvoiceID & "')" & _
                         " where invoice_id = '" & strInvoiceID & "'"
                         gf_ExecuteQuery(System.Web.HttpContext.Current.Session("cnGlobal"), strSQL)
 
-                        strSQL = "update invoice set tax_amount2 =  (select SUM(CASE isnull(flag_tax2,0) WHEN 1 THEN (isnull(invoiced_amount,0) + " & IIf(iAdjustmentType = 2, dbAdjustHours, 0) & " ) * isnull(tax2,0) else 0  END) as 'TotalTax2' from time_expense "
+                        strSQL = "update invoice set tax_amount2 =  (select SUM(CASE isnull(flag_tax2,0) WHEN 1 THEN isnull(invoiced_amount,0) * isnull(tax2,0) else 0  END) + " & IIf(iAdjustmentType = 2, dbAdjustHours, 0) & " * MAX(CASE isnull(flag_tax2,0) WHEN 1 THEN isnull(tax2,0) else 0 END) as 'TotalTax2' from time_expense "
                         strSQL = strSQL & "where charge_status_id = '1' and completion_image like '%slip_draft%' and invoice_id = '" & strInvoiceID & "')" & _
                         " where invoice_id = '" & strInvoiceID & "'"
                         gf_ExecuteQuery(System.Web.HttpContext.Current.Session("cnGlobal"), strSQL)
@@ -530,6 +530,7 @@ Partial Public Class TEFilter
         '---Recalculate total_adjustment for Invoice table
 
         Try
+            Dim dicAdjTotalChrg As New Dictionary(Of String, Double)
             For iCount As Integer = 0 To gridTimeExpense.Rows.Count - 1
                 dbAdjustHours = 0
                 strSlipID = CType(gridTimeExpense.Rows(iCount).FindControl("slipid"), HiddenField).Value.Replace("'", "''")
@@ -546,6 +547,7 @@ Partial Public Class TEFilter
                 If bDraft = True Then
                     strInvoiceID = CType(gridTimeExpense.Rows(iCount).FindControl("hdnInvoiceID"), HiddenField).Value
                     If Not String.IsNullOrEmpty(strInvoiceID) AndAlso Not Guid.Parse(strInvoiceID) = Guid.Empty Then
+                        If Not dicAdjTotalChrg.ContainsKey(strInvoiceID) Then dicAdjTotalChrg(strInvoiceID) = 0
 
                         strSQL = "select isnull(charge_status_id,-1) as charge_status_id , isnull(slip_type_id,-1) as slip_type_id , isnull(total,0) as total " & _
                                     " from time_expense " & _
@@ -605,24 +607,27 @@ Partial Public Class TEFilter
                                         dbAdjustHours = dbAdjustAmt
                                     End If
 
-                                    dbAdjTotalChrg = dbAdjustHours
-                                    Exit For
+                                    dicAdjTotalChrg(strInvoiceID) = dbAdjustHours
+                                    Continue For
 
                                 End If
                             End If
-                            dbAdjTotalChrg = dbAdjTotalChrg + dbAdjustHours
+                            dicAdjTotalChrg(strInvoiceID) = dicAdjTotalChrg(strInvoiceID) + dbAdjustHours
                         End If
                     End If
                 End If
             Next
 
-            strSQL = "update invoice set adjust_total_charges = " & dbAdjTotalChrg & _
-                   "  where invoice_id = '" & strInvoiceID & "'"
-            gf_ExecuteQuery(System.Web.HttpContext.Current.Session("cnGlobal"), strSQL)
+            For Each strInvoiceID In dicAdjTotalChrg.Keys
+                dbAdjTotalChrg = dicAdjTotalChrg(strInvoiceID)
+                strSQL = "update invoice set adjust_total_charges = " & dbAdjTotalChrg & _
+                       "  where invoice_id = '" & strInvoiceID & "'"
+                gf_ExecuteQuery(System.Web.HttpContext.Current.Session("cnGlobal"), strSQL)
 
-            strSQL = "update invoice set clc_total_adjustment = " & dbAdjTotalChrg & _
-                   "  where invoice_id = '" & strInvoiceID & "'"
-            gf_ExecuteQuery(System.Web.HttpContext.Current.Session("cnGlobal"), strSQL)
+                strSQL = "update invoice set clc_total_adjustment = " & dbAdjTotalChrg & _
+                       "  where invoice_id = '" & strInvoiceID & "'"
+                gf_ExecuteQuery(System.Web.HttpContext.Current.Session("cnGlobal"), strSQL)
+            Next
         Catch ex As Exception
 
         End Try
