@@ -781,4 +781,52 @@ Public Class TimeExpenseTests
         Assert.Equal(1.5, (CDate(Slip(timer, "end_time")) - CDate(Slip(timer, "start_time"))).TotalHours, 2)
     End Sub
 
+    ''' <summary>A user made on the users page whose Time &amp; Expense rights (Preferences &gt; Users &gt;
+    ''' Security) show him his own slips only (no view_all); logged in. Returns the user and his id.</summary>
+    Private Shared Function OwnSlipsUser(ByRef id As Guid) As WebUser
+        Dim logon = "own" & Guid.NewGuid().ToString("N").Substring(0, 8)
+        Dim admin = NewUser()
+        admin.Get("/Preference/Preference.aspx")
+        admin.Get("/Preference/UsersDetails.aspx")
+        admin.Post(New Dictionary(Of String, String) From {{"hdnUserDetails", "User " & logon & "^US^" & logon & "^pw"}}, "btnDone")
+        Exec("UPDATE user_table SET is_licensed = 1 WHERE user_logon = @p0", logon)
+        id = CType(Exec("SELECT user_id FROM user_table WHERE user_logon = @p0", logon), Guid)
+        Exec("UPDATE user_security_privilege SET is_allowed = 0 WHERE user_id = @p0 AND security_privilege_id IN " &
+             "(SELECT p.security_privilege_id FROM security_privilege p JOIN security_privilege_category c ON c.security_privilege_category_id = p.security_privilege_category_id WHERE c.name = 'Time & Expense' AND p.code = 'view_all')", id)
+        Dim user As New WebUser()
+        user.LogIn(logon, "pw")
+        Return user
+    End Function
+
+    <Fact>
+    Public Sub FindAllOnTheListTotalsOnlyTheSlipsOfAUserWhoSeesHisOwn()
+        Dim t = MakeTeam()
+        EnterSlip(NewUser(), SlipFields(t, "2", "100", t.Tag & " time"))
+        Dim id As Guid
+        Dim user = OwnSlipsUser(id)
+        Exec("INSERT INTO time_expense (time_expense_id, user_id, project_id, slip_type_id, slip_date, hours, bill_rate, total, rate_type_id, charge_status_id, description, ol_client_id) VALUES (@p0, @p1, @p2, 1, '12/14/2026', 1, 50, 50, 1, 1, @p3, 1)", Guid.NewGuid(), id, t.Project, t.Tag & " own")
+
+        user.Get("/TimeExpense/TEList.aspx?Page=Time")
+        user.Post(New Dictionary(Of String, String) From {{"__EVENTTARGET", "btnfindall"}})
+
+        Assert.Equal("1.00", Shown(user.Html, "txthours"))
+        Assert.Equal("$50.00", Shown(user.Html, "txttime"))
+    End Sub
+
+    <Fact>
+    Public Sub SplittingADraftSlipOnTheListPutsTheApprovedPartOnItsInvoice()
+        Dim t = MakeTeam()
+        Dim invoice = Guid.NewGuid()
+        Exec("INSERT INTO invoice (invoice_id, project_id, invoice_number, invoice_date, invoice_amount, invoice_remaining, account_balance, ol_client_id) VALUES (@p0, @p1, @p2, '12/01/2026', 200, 200, 200, 1)", invoice, t.Project, "INV-" & t.Tag)
+        Dim user = EnterTimeAndExpense(t)
+        Exec("UPDATE time_expense SET invoice_id = @p0, invoiced_amount = 200, completion_image = '../AO_Images/slip_draft.png' WHERE description = @p1", invoice, t.Tag & " time")
+        FindSlips(user, t.Tag)
+
+        ' the split dialog: the original keeps the hold part (none), 1 h approved and 1 h draft
+        user.Post(New Dictionary(Of String, String) From {{"__EVENTTARGET", "btnUpdateSlips"}, {"__EVENTARGUMENT", Slip(t.Tag & " time", "time_expense_id").ToString() & ",-1,1,1,0"}})
+
+        Assert.Equal(100.0, CDbl(Exec("SELECT invoice_amount FROM invoice WHERE invoice_id = @p0", invoice)))
+        Assert.Equal(2, CInt(Exec("SELECT COUNT(*) FROM time_expense WHERE description = @p0", t.Tag & " time")))
+    End Sub
+
 End Class
