@@ -813,20 +813,40 @@ Public Class TimeExpenseTests
         Assert.Equal("$50.00", Shown(user.Html, "txttime"))
     End Sub
 
-    <Fact>
-    Public Sub SplittingADraftSlipOnTheListPutsTheApprovedPartOnItsInvoice()
-        Dim t = MakeTeam()
-        Dim invoice = Guid.NewGuid()
+    ''' <summary>Logs in, enters the team's slips and puts the time slip (2 h x 100) as a draft on an invoice of 200.</summary>
+    Private Shared Function DraftOnInvoice(t As Team, invoice As Guid) As WebUser
         Exec("INSERT INTO invoice (invoice_id, project_id, invoice_number, invoice_date, invoice_amount, invoice_remaining, account_balance, ol_client_id) VALUES (@p0, @p1, @p2, '12/01/2026', 200, 200, 200, 1)", invoice, t.Project, "INV-" & t.Tag)
         Dim user = EnterTimeAndExpense(t)
         Exec("UPDATE time_expense SET invoice_id = @p0, invoiced_amount = 200, completion_image = '../AO_Images/slip_draft.png' WHERE description = @p1", invoice, t.Tag & " time")
+        Return user
+    End Function
+
+    ''' <summary>What the split dialog posts: the original keeps the hold part (none), 1 h approved and 1 h draft.</summary>
+    Private Shared Function SplitHoldKept(t As Team) As Dictionary(Of String, String)
+        Return New Dictionary(Of String, String) From {{"__EVENTTARGET", "btnUpdateSlips"}, {"__EVENTARGUMENT", Slip(t.Tag & " time", "time_expense_id").ToString() & ",-1,1,1,0"}}
+    End Function
+
+    <Fact>
+    Public Sub SplittingADraftSlipOnTheListPutsTheApprovedPartOnItsInvoice()
+        Dim t = MakeTeam(), invoice = Guid.NewGuid()
+        Dim user = DraftOnInvoice(t, invoice)
         FindSlips(user, t.Tag)
 
-        ' the split dialog: the original keeps the hold part (none), 1 h approved and 1 h draft
-        user.Post(New Dictionary(Of String, String) From {{"__EVENTTARGET", "btnUpdateSlips"}, {"__EVENTARGUMENT", Slip(t.Tag & " time", "time_expense_id").ToString() & ",-1,1,1,0"}})
+        user.Post(SplitHoldKept(t))
 
         Assert.Equal(100.0, CDbl(Exec("SELECT invoice_amount FROM invoice WHERE invoice_id = @p0", invoice)))
         Assert.Equal(2, CInt(Exec("SELECT COUNT(*) FROM time_expense WHERE description = @p0", t.Tag & " time")))
+    End Sub
+
+    <Fact>
+    Public Sub SplittingADraftSlipOnTheFilterPagePutsTheApprovedPartOnItsInvoice()
+        Dim t = MakeTeam(), invoice = Guid.NewGuid()
+        Dim user = DraftOnInvoice(t, invoice)
+        FilterOnProject(user, t)
+
+        user.Post(SplitHoldKept(t))
+
+        Assert.Equal(100.0, CDbl(Exec("SELECT invoice_amount FROM invoice WHERE invoice_id = @p0", invoice)))
     End Sub
 
 End Class
