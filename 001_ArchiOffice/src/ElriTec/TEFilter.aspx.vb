@@ -266,7 +266,7 @@ Partial Public Class TEFilter
 
             If Not gf_GetOneSecurity(SecModules.TimeExpense, "view_all") OrElse Not gf_GetOneSecurity(SecModules.TimeExpense, "view_hours_all") Then
                 ddEmployee.SelectedIndex = -1
-                ddEmployee.SelectedIndex = 1
+                ddEmployee.SelectedIndex = 0
 
             Else
 
