@@ -849,4 +849,20 @@ Public Class TimeExpenseTests
         Assert.Equal(100.0, CDbl(Exec("SELECT invoice_amount FROM invoice WHERE invoice_id = @p0", invoice)))
     End Sub
 
+    <Fact>
+    Public Sub AFeeBudgetAdjustmentIsTaxedOnceWhenASlipOfItsInvoiceIsSplit()
+        Dim t = MakeTeam(), invoice = Guid.NewGuid()
+        Dim user = DraftOnInvoice(t, invoice)
+        ' a fixed adjustment of 10 on the whole invoice; the time and the expense slip (50) are drafts on it, taxed at 5 %
+        Exec("INSERT INTO invoice_options (invoice_options_id, invoice_id, adjustment_type, adjustment_amount, adjustment_by, adjustment_apply_to) VALUES (@p0, @p1, 2, 10, 1, 2)", Guid.NewGuid(), invoice)
+        Exec("UPDATE time_expense SET invoice_id = @p0, invoiced_amount = total, completion_image = '../AO_Images/slip_draft.png' WHERE description = @p1", invoice, t.Tag & " expense")
+        Exec("UPDATE time_expense SET flag_tax1 = 1, tax1 = 0.05 WHERE project_id = @p0", t.Project)
+        FilterOnProject(user, t)
+
+        ' the original keeps 1 h approved, 1 h goes to draft
+        user.Post(New Dictionary(Of String, String) From {{"__EVENTTARGET", "btnUpdateSlips"}, {"__EVENTARGUMENT", Slip(t.Tag & " time", "time_expense_id").ToString() & ",1,1,1,0"}})
+
+        Assert.Equal(8.0, CDbl(Exec("SELECT tax_amount1 FROM invoice WHERE invoice_id = @p0", invoice)), 3)
+    End Sub
+
 End Class
