@@ -865,4 +865,22 @@ Public Class TimeExpenseTests
         Assert.Equal(8.0, CDbl(Exec("SELECT tax_amount1 FROM invoice WHERE invoice_id = @p0", invoice)), 3)
     End Sub
 
+    <Fact>
+    Public Sub ATimeCardRowStoresItsTotalWithCentsForTheReports()
+        Dim t = MakeTeam()
+        Exec("UPDATE project_member SET bill_rate = 100.5 WHERE project_id = @p0 AND user_id = @p1", t.Project, t.Member)
+        Dim user = NewUser()
+        user.Get("/TimeExpense/Time.aspx")
+        user.Post(New Dictionary(Of String, String) From {{"ddEmployee", t.Member.ToString()}, {"__EVENTTARGET", "ddEmployee"}})
+        user.Post(New Dictionary(Of String, String) From {
+            {"txtProjectHeader", t.Tag & " project"}, {"gridTE_HiddenProjectHeader", t.Project.ToString()},
+            {"txtPhaseHeader", "Design"}, {"gridTE_HiddenPhaseHeader", t.Phase.ToString()},
+            {"txtJobCodeHeader", "Drafting"}, {"gridTE_HiddenJobCodeHeader", t.JobCode.ToString()},
+            {"txtDescriptionHeader", t.Tag & " card"}, {"txtHoursHeader", "1.5"}, {"chkChargeHeader", "on"}}, imageButton:="btnNew")
+
+        Assert.Equal(150.75, CDbl(Slip(t.Tag & " card", "total")))
+        Assert.Equal(150.75, CDbl(Slip(t.Tag & " card", "clc_total")))
+        Assert.Equal(150.75, CDbl(Slip(t.Tag & " card", "clc_time_total")))
+    End Sub
+
 End Class
