@@ -883,4 +883,29 @@ Public Class TimeExpenseTests
         Assert.Equal(150.75, CDbl(Slip(t.Tag & " card", "clc_time_total")))
     End Sub
 
+    <Fact>
+    Public Sub ANewJobCodeForTheTickedSlipsCompletesTheOneItWasMissingAfterACompleteOne()
+        Dim t = MakeTeam()
+        Dim code = NewCode(t, "Detailing", 120)
+        Dim user = NewUser()
+        EnterSlip(user, SlipFields(t, "2", "100", t.Tag & " complete"))
+        Dim noCode = SlipFields(t, "3", "100", t.Tag & " no code")
+        noCode.Remove("HiddenJobCodeName") : noCode.Remove("txtJobCodeName")
+        EnterSlip(user, noCode)
+        Assert.Contains("slip_incomplete", Slip(t.Tag & " no code", "completion_image").ToString().ToLower())
+
+        FindSlips(user, t.Tag)
+        Dim found = Rows(user.Html, "gridTE", "hiddenTEid")
+        Dim both As New Dictionary(Of String, String) From {
+            {found(Slip(t.Tag & " complete", "time_expense_id").ToString()) & "$chkSelect", "on"},
+            {found(Slip(t.Tag & " no code", "time_expense_id").ToString()) & "$chkSelect", "on"}}
+        both("__EVENTTARGET") = "lnkJobCode"
+        user.Post(both)
+        both.Remove("__EVENTTARGET") : both("txtjobCode") = "Detailing" : both("newJobCode") = code.ToString()
+        user.Post(both, "btnUpdatePhJb")
+
+        Assert.Equal(code, CType(Slip(t.Tag & " no code", "job_code_id"), Guid))
+        Assert.Contains("slip_complete", Slip(t.Tag & " no code", "completion_image").ToString().ToLower())
+    End Sub
+
 End Class
