@@ -467,7 +467,7 @@ Public Class UsersDetails
     End Sub
 
     Private Sub ddType_SelectedIndexChanged(ByVal sender As Object, ByVal e As System.EventArgs) Handles ddType.SelectedIndexChanged
-        fp_GetAddressDetails(ViewState("Contact_id"), ddType.SelectedIndex + 1)
+        fp_GetAddressDetails(ViewState("Contact_id"), ddType.SelectedValue)
         fp_GetCommunicationDetails(ViewState("Contact_id"))
         getUserAddType(ViewState("Contact_id"))
         ScriptManager.RegisterStartupScript(Me.Page, Me.GetType(), "ReAssign", "javascript: ReassignAjaxList();", True)
@@ -568,7 +568,7 @@ Public Class UsersDetails
             End If
 
         Catch ex As Exception
-
+            ScriptManager.RegisterStartupScript(Me, Me.GetType, "msg", "alert('This Team Member could not be deleted.');", True)
         End Try
 
     End Sub
