@@ -243,6 +243,9 @@ Public Class UsersHR
         Dim objBirthDate As Date
         If IsDate(txtBDate.Text) Then
             objBirthDate = txtBDate.Text
+        Else
+            txtAge.Text = ""
+            Exit Sub
         End If
         txtAge.Text = Math.Floor(Date.Today.Subtract(objBirthDate).TotalDays / 365.25).ToString()
     End Sub
@@ -395,7 +398,7 @@ Public Class UsersHR
 
             If IsDate(ldt.Rows(0)("birth_date")) Then
                 If (CDate(ldt.Rows(0)("birth_date")).Year < Now.Year AndAlso CDate(ldt.Rows(0)("birth_date")).Month > Now.Month) OrElse _
-                (CDate(ldt.Rows(0)("birth_date")).Month = Now.Month And CDate(ldt.Rows(0)("birth_date")).Day >= Now.Day) Then
+                (CDate(ldt.Rows(0)("birth_date")).Month = Now.Month And CDate(ldt.Rows(0)("birth_date")).Day > Now.Day) Then
                     txtAge.Text = DateDiff(DateInterval.Year, CDate(ldt.Rows(0)("birth_date")), DateAdd(DateInterval.Year, -1, Now))
                 Else
                     txtAge.Text = DateDiff(DateInterval.Year, CDate(ldt.Rows(0)("birth_date")), Now)
@@ -667,6 +670,7 @@ Public Class UsersHR
             objUserHR.Update_user_hr(Guid.Parse(txtUserHRID.Value))
 
         Catch ex As Exception
+            Alert.Show(ex.Message)
         End Try
     End Sub
 
