@@ -35,7 +35,7 @@ Public Class UsersOtherOptions
                 txtStart.Text = CStr(Session("gridUser_Filter_txtStartText"))
             End If
             If Session("gridUser_Filter_ddOrAnd") & "" <> "" Then
-                ddOrAnd.SelectedItem.Value = CStr(Session("gridUser_Filter_ddOrAnd"))
+                ddOrAnd.SelectedValue = CStr(Session("gridUser_Filter_ddOrAnd"))
             End If
             If Session("gridUser_Filter_txtContains") & "" <> "" Then
                 txtContains.Text = CStr(Session("gridUser_Filter_txtContains"))
