@@ -191,6 +191,18 @@ Public Class DashboardTests
     End Sub
 
     <Fact>
+    Public Sub AnAppointmentLaterInTheDayIsListedOnItsDay()
+        Dim tag = "h09-" & Guid.NewGuid().ToString("N").Substring(0, 8)
+        NewEvent("Meeting " & tag, AppointmentType, Date.Today.AddHours(10), NewProject(tag))
+        Dim user As New WebUser()
+        user.LogIn()
+
+        user.Post(DateFields(Date.Today))
+
+        Assert.Contains("Meeting " & tag, Regex.Match(user.Html, "id=""grid_Appointments_Dashboard"".*?</table>", RegexOptions.Singleline).Value)
+    End Sub
+
+    <Fact>
     Public Sub AfterLoginActionDestroyTheDashboardSendsBackToTheLogin()
         Dim user As New WebUser()
         user.LogIn()
