@@ -524,6 +524,12 @@ Public Class PreferencesTests
         Assert.Equal(contact, Exec("SELECT c.contact_name FROM user_table u JOIN contact c ON c.contact_id = u.contact_id WHERE u.user_id = @p0", Guid.Parse(id)))
     End Sub
 
+    <Fact>
+    Public Sub ANewUsersContactTakesTheNamesLastPartAsLastName()
+        Dim id = NewUser("Anna " & Unique() & " Berg", "n" & Unique(), "pw")
+        Assert.Equal("Berg", Exec("SELECT c.last_name FROM user_table u JOIN contact c ON c.contact_id = u.contact_id WHERE u.user_id = @p0", Guid.Parse(id)))
+    End Sub
+
     ' ---- helpers ----
 
     Private Shared Function Unique() As String
