@@ -530,6 +530,16 @@ Public Class PreferencesTests
         Assert.Equal("Berg", Exec("SELECT c.last_name FROM user_table u JOIN contact c ON c.contact_id = u.contact_id WHERE u.user_id = @p0", Guid.Parse(id)))
     End Sub
 
+    <Fact>
+    Public Sub AUserWhoseBirthdayIsTodayIsShownTheNewAge()
+        Dim name = "Birthday " & Unique()
+        Exec("UPDATE user_hr SET birth_date = @p0 WHERE user_id = @p1", Date.Today.AddYears(-30), Guid.Parse(NewUser(name, "b" & Unique(), "pw")))
+
+        Dim user = OnUserRow("/Preference/UsersHR.aspx", name)
+
+        Assert.Equal("30", Regex.Match(Regex.Match(user.Html, "<input[^>]*name=""txtAge""[^>]*>").Value, "value=""([^""]*)""").Groups(1).Value)
+    End Sub
+
     ' ---- helpers ----
 
     Private Shared Function Unique() As String
