@@ -540,6 +540,20 @@ Public Class PreferencesTests
         Assert.Equal("30", Regex.Match(Regex.Match(user.Html, "<input[^>]*name=""txtAge""[^>]*>").Value, "value=""([^""]*)""").Groups(1).Value)
     End Sub
 
+    <Fact>
+    Public Sub AnAddressTabChosenAfterADeletedTabShowsItsOwnAddress()
+        Dim name = "Tabs " & Unique()
+        Dim contact = Exec("SELECT contact_id FROM user_table WHERE user_id = @p0", Guid.Parse(NewUser(name, "t" & Unique(), "pw")))
+        ' the contact page deleted the Home tab (2), then added a Studio tab (3)
+        Exec("DELETE FROM address WHERE contact_id = @p0 AND tab_number = 2", contact)
+        Exec("INSERT INTO address (address_id, contact_id, tab_number, tab_name, address1, ol_client_id) VALUES (@p0, @p1, 3, 'Studio', 'Studio Street 3', 1)", Guid.NewGuid(), contact)
+        Dim user = OnUserRow("/Preference/UsersDetails.aspx", name)
+
+        user.Post(New Dictionary(Of String, String) From {{"ddType", "3"}, {"__EVENTTARGET", "ddType"}})
+
+        Assert.Equal("Studio Street 3", Regex.Match(Regex.Match(user.Html, "<input[^>]*name=""txt_address1""[^>]*>").Value, "value=""([^""]*)""").Groups(1).Value)
+    End Sub
+
     ' ---- helpers ----
 
     Private Shared Function Unique() As String
