@@ -14,6 +14,14 @@ Public Class LoginTests
         Assert.Equal("/Main/Dashboard.aspx", user.Url.AbsolutePath)
     End Sub
 
+    ''' <summary>A query that holds a path (a return address) leaves the start-up options link on the admin pages.</summary>
+    <Fact>
+    Public Sub StartupOptionsLeadToTheAdminPagesWhenTheLoginQueryHoldsAPath()
+        Dim html = New WebUser().Get("/Default.aspx?returnurl=/Main/Dashboard.aspx")
+
+        Assert.Contains("OpenCustomizedPage(&#39;" & Stack.WebBase & "/Admin/frmStartupOptions.aspx?ReturnURL=", html)
+    End Sub
+
     ''' <summary>The company name run/env.sh gives the database run/start.sh makes (AO_COMPANY_NAME).</summary>
     Public Shared ReadOnly CompanyName As String = If(Environment.GetEnvironmentVariable("AO_COMPANY_NAME"), "Example Design Office")
 
