@@ -167,11 +167,17 @@ Public Module mdlUncPath
         Try
 
 
-            ' Existence is checked by share name only, ignoring case. The folder behind an
-            ' existing share is not compared.
-            If SharedFolderExists(ShareName).ToUpper = ShareName.ToUpper Then
-                Exit Sub
-            End If
+            ' If a share with this name already exists for this folder, nothing is created. If it
+            ' points at a different folder, a numbered name is tried instead.
+            Dim baseShareName As String = ShareName
+            Dim shareSuffix As Integer = 1
+            While SharedFolderExists(ShareName).ToUpper = ShareName.ToUpper
+                If New ManagementObjectSearcher("SELECT Name FROM Win32_share WHERE path ='" + FolderPath.Replace("\", "\\").Replace("'", "\'") + "'").Get().Count <> 0 Then
+                    Exit Sub
+                End If
+                shareSuffix += 1
+                ShareName = baseShareName & "_" & shareSuffix.ToString
+            End While
 
             Dim objNewShare As New ManagementClass("Win32_Share")
 
