@@ -639,7 +639,7 @@ Public Module mdlGProc
       System.Environment.MachineName.ToString()
 
       Dim accessRule3 As New System.Security.AccessControl.FileSystemAccessRule(System.Environment.MachineName.ToString() + "\IUSR", _
-              System.Security.AccessControl.FileSystemRights.FullControl, _
+              System.Security.AccessControl.FileSystemRights.ReadAndExecute, _
               System.Security.AccessControl.AccessControlType.Allow)
 
 
@@ -720,13 +720,13 @@ Public Module mdlGProc
     Try
       dSecurity.AddAccessRule(New FileSystemAccessRule( _
                "IUSR", _
-               FileSystemRights.FullControl, _
+               FileSystemRights.ReadAndExecute, _
                AccessControlType.Allow))
 
       '// Add to all subdirectories.
       dSecurity.AddAccessRule(New FileSystemAccessRule( _
               "IUSR", _
-              FileSystemRights.FullControl, _
+              FileSystemRights.ReadAndExecute, _
               InheritanceFlags.ContainerInherit Or InheritanceFlags.ObjectInherit, _
               PropagationFlags.InheritOnly, _
               AccessControlType.Allow))
