@@ -1417,8 +1417,8 @@ namespace AOConvert
             }
             try
             {
-                dSecurity.AddAccessRule(new FileSystemAccessRule("IUSR", FileSystemRights.FullControl, AccessControlType.Allow));
-                dSecurity.AddAccessRule(new FileSystemAccessRule("IUSR", FileSystemRights.FullControl, InheritanceFlags.ObjectInherit | InheritanceFlags.ContainerInherit, PropagationFlags.InheritOnly, AccessControlType.Allow));
+                dSecurity.AddAccessRule(new FileSystemAccessRule("IUSR", FileSystemRights.ReadAndExecute, AccessControlType.Allow));
+                dSecurity.AddAccessRule(new FileSystemAccessRule("IUSR", FileSystemRights.ReadAndExecute, InheritanceFlags.ObjectInherit | InheritanceFlags.ContainerInherit, PropagationFlags.InheritOnly, AccessControlType.Allow));
                 pdInfo.SetAccessControl(dSecurity);
             }
             catch (Exception ex)
@@ -1465,7 +1465,7 @@ namespace AOConvert
             {
                 FileSecurity fSecurity = null;
                 fSecurity = File.GetAccessControl(pstrFilePathAndName);
-                FileSystemAccessRule fsrfUser = new FileSystemAccessRule(Environment.MachineName.ToString() + "\\IUSR", FileSystemRights.FullControl, AccessControlType.Allow);
+                FileSystemAccessRule fsrfUser = new FileSystemAccessRule(Environment.MachineName.ToString() + "\\IUSR", FileSystemRights.ReadAndExecute, AccessControlType.Allow);
                 fSecurity.AddAccessRule(fsrfUser);
                 File.SetAccessControl(pstrFilePathAndName, fSecurity);
             }
