@@ -853,7 +853,7 @@ Partial Public Class DocumentsTemplate
                 Dim lsFileName As String = tvTemplate.SelectedNode.Parent.Value.Split("^"c)(2) & "\" _
                     & Path.GetFileName(dlgFileUpload.FileName)
                 Dim objFileInfo As New FileInfo(dlgFileUpload.FileName)
-                Dim strTypeId As String = pref_document_type.gf_GetDocType(objFileInfo.Extension.Split(".")(1), False)
+                Dim strTypeId As String = pref_document_type.gf_GetDocType(objFileInfo.Extension.TrimStart("."c), False)
                 Dim lsSQL As String
                 lsSQL = "UPDATE pref_document_template SET file_unc_path='" & lsFileName.Replace("'", "''") & "',file_name='" & dlgFileUpload.FileName.Replace("'", "''") & "' " _
                     & " ,pref_document_type_id='" & strTypeId & "',clc_file_type_id='" & strTypeId & "' " _
