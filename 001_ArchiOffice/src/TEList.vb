@@ -110,7 +110,7 @@ Partial Class TEList
                             lobjTEtype.modified_by_id = lobjTEtype.created_by_id
                         End If
 
-                        If lobjTEtype.completion_image.Contains("slip_billed.png") OrElse lobjTEtype.completion_image.Contains("slip_draft.png") Then
+                        If lobjTEtype.completion_image IsNot Nothing AndAlso (lobjTEtype.completion_image.Contains("slip_billed.png") OrElse lobjTEtype.completion_image.Contains("slip_draft.png")) Then
                             If lobjTEtype.clc_project_requires_approval = 1 Then
                                 lobjTEtype.completion_image = lobjTEtype.completion_image.Replace("slip_billed.png", "slip_approved.png").Replace("slip_draft.png", "slip_approved.png")
                             Else
@@ -121,7 +121,7 @@ Partial Class TEList
                         End If
                         If lobjTEtype.clc_project_requires_approval = 1 Then
                             lobjTEtype.flag_approved = 0
-                            lobjTEtype.completion_image = lobjTEtype.completion_image.Replace("slip_approved.png", "slip_complete.png")
+                            If lobjTEtype.completion_image IsNot Nothing Then lobjTEtype.completion_image = lobjTEtype.completion_image.Replace("slip_approved.png", "slip_complete.png")
                         End If
                         lobjTEtype.CreateUpdateTimeExpense(False, True)
                         Session("slipsid") = "'" & lobjTEtype.time_expense_id.ToString & "'"
