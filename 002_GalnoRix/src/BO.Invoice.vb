@@ -120,7 +120,7 @@ Partial Public Class Invoice
 
                     ' Runs after the fee update, so it uses the new invoiced fees. A null budget
                     ' divides by 1. Example: 2500 invoiced on a 10000 budget gives 0.25.
-                    sql = "UPDATE project_phase SET clc_invoiced_percent = clc_invoiced_fees_fixed / ISNULL(budget_fees_fixed, 1) WHERE project_phase_id = '" & dr("project_phase_id").ToString & "'"
+                    sql = "UPDATE project_phase SET clc_invoiced_percent = clc_invoiced_fees_fixed / ISNULL(budget_fees_fixed, 1) WHERE project_phase_id = '" & dr("project_phase_id").ToString & "' AND ISNULL(budget_fees_fixed, 1) <> 0"
                     gf_ExecuteQuery(CType(HttpContext.Current.Session("cnGlobal"), SqlClient.SqlConnection), sql)
                 End If
             Next
@@ -253,7 +253,7 @@ Partial Public Class Invoice
             End If
             transBeforeAmount = transPrevPays + transBeforeAmount
         End If
-        Dim cn As New SqlClient.SqlConnection(New SQLNative().ConnectionString)
+        Using cn As New SqlClient.SqlConnection(New SQLNative().ConnectionString)
         If cn.State <> ConnectionState.Open Then cn.Open()   'get the inv data
         sql = "SELECT * FROM invoice where invoice_id = '" & pInvID & "'"
         rsInv = gf_GetDataTable2(CType(HttpContext.Current.Session("cnGlobal"), SqlClient.SqlConnection), sql)
@@ -266,9 +266,9 @@ Partial Public Class Invoice
                 ' Each row gets its own transaction, committed after the invoice update. The
                 ' transaction item is saved after that commit.
                 paidAmount = rsTrans.Rows(r).Item("amount")
-                ' A row bigger than the available total plus what has already been applied is cut
+                ' A row bigger than what is still unapplied of the available total is cut
                 ' to the unapplied remainder.
-                If paidAmount > transBeforeAmount + pTotPaid Then
+                If paidAmount > transBeforeAmount - pTotPaid Then
                     paidAmount = transBeforeAmount - pTotPaid
                 End If
                 TypeHelper.gf_FillObjectProperties(pTrans, rsTrans.Rows(r))
@@ -288,8 +288,8 @@ Partial Public Class Invoice
                         pInv.flag_fully_paid = 1
                     End If
                     pInv.invoice_id = Guid.Parse(pInvID)
-                    pInv.invoice_paid = paidAmount
-                    pInv.invoice_remaining = rsInv.Rows(0).Item("invoice_amount") - paidAmount
+                    pInv.invoice_paid = pTotPaid + paidAmount
+                    pInv.invoice_remaining = pRem
                     InvoiceDAL.gf_UpdateInvoice(pInv, cn, tr, "flag_fully_paid,invoice_paid,invoice_remaining,invoice_id")
 
                     If Not tr Is Nothing Then
@@ -320,8 +320,8 @@ Partial Public Class Invoice
                     pInv = New Invoice
                     pInv.invoice_id = Guid.Parse(pInvID)
                     pInv.flag_fully_paid = 1
-                    pInv.invoice_paid = pRem
-                    pInv.invoice_remaining = rsInv.Rows(0).Item("invoice_amount") - paidAmount
+                    pInv.invoice_paid = pTotPaid + pRem
+                    pInv.invoice_remaining = 0
                     InvoiceDAL.gf_UpdateInvoice(pInv, cn, tr, "flag_fully_paid,invoice_paid,invoice_remaining,invoice_id")
 
                     If tr IsNot Nothing Then
@@ -339,6 +339,7 @@ Partial Public Class Invoice
                 End If
             Next
         End If
+        End Using
     End Function
     '-----	check for credits and applied to Invoice 
     Private Shared Function checkCredits(pProjID As String, pInvID As String) As Boolean
@@ -381,7 +382,7 @@ Partial Public Class Invoice
             End If
             transBeforeAmount = transPrevPays + transBeforeAmount
         End If
-        Dim cn As New SqlClient.SqlConnection(New SQLNative().ConnectionString)
+        Using cn As New SqlClient.SqlConnection(New SQLNative().ConnectionString)
         If cn.State <> ConnectionState.Open Then cn.Open()   'get the inv data
         sql = "SELECT * FROM invoice where invoice_id = '" & pInvID & "'"
         rsInv = gf_GetDataTable2(CType(HttpContext.Current.Session("cnGlobal"), SqlClient.SqlConnection), sql)
@@ -389,10 +390,11 @@ Partial Public Class Invoice
         If rsInv IsNot Nothing AndAlso rsInv.Rows.Count > 0 Then           'process
             pRem = rsInv.Rows(0).Item("invoice_amount")
             For r As Integer = 0 To rsTrans.Rows.Count - 1
+                If Not IsDBNull(rsTrans.Rows(r).Item("invoice_id")) Then Continue For
                 'Save current trans state
                 Dim tr As SqlClient.SqlTransaction = cn.BeginTransaction
                 paidAmount = rsTrans.Rows(r).Item("amount")
-                If paidAmount > transBeforeAmount + pTotPaid Then
+                If paidAmount > transBeforeAmount - pTotPaid Then
                     paidAmount = transBeforeAmount - pTotPaid
                 End If
                 TypeHelper.gf_FillObjectProperties(pTrans, rsTrans.Rows(r))
@@ -411,8 +413,8 @@ Partial Public Class Invoice
                         pInv.flag_fully_paid = 1
                     End If
                     pInv.invoice_id = Guid.Parse(pInvID)
-                    pInv.invoice_paid = paidAmount
-                    pInv.invoice_remaining = rsInv.Rows(0).Item("invoice_amount") - paidAmount
+                    pInv.invoice_paid = pTotPaid + paidAmount
+                    pInv.invoice_remaining = pRem
                     InvoiceDAL.gf_UpdateInvoice(pInv, cn, tr, "flag_fully_paid,invoice_paid,invoice_remaining,invoice_id,invoice_id_on")
 
                     If Not tr Is Nothing Then
@@ -441,8 +443,8 @@ Partial Public Class Invoice
                     pInv = New Invoice
                     pInv.invoice_id = Guid.Parse(pInvID)
                     pInv.flag_fully_paid = 1
-                    pInv.invoice_paid = pRem
-                    pInv.invoice_remaining = rsInv.Rows(0).Item("invoice_amount") - paidAmount
+                    pInv.invoice_paid = pTotPaid + pRem
+                    pInv.invoice_remaining = 0
                     InvoiceDAL.gf_UpdateInvoice(pInv, cn, tr, "flag_fully_paid,invoice_paid,invoice_remaining,invoice_id")
 
                     If tr IsNot Nothing Then
@@ -458,6 +460,7 @@ Partial Public Class Invoice
                 End If
             Next
         End If
+        End Using
     End Function
 
 
