@@ -155,7 +155,7 @@ Public Class GlobalSQL
             End If
             Case enModule.RFI
             If pJoinClause = False Then
-                strSQL = "select rfi_project.project_id,rfi.created_by_id,rfi.rfi_id,rfi.clc_due_date,project.project_number,project.project_name,rfi.description from "
+                strSQL = "select distinct rfi_project.project_id,rfi.created_by_id,rfi.rfi_id,rfi.clc_due_date,project.project_number,project.project_name,rfi.description from "
             Else
                 strSQL = " left outer join rfi_project on rfi_project.rfi_id=rfi.rfi_id " &
                 "left outer join rfi_contact rc on rc.rfi_id=rfi.rfi_id " &
