@@ -104,7 +104,7 @@ Partial Public Class Invoice
         Try
             getLastInvoiceDate = gf_ExecuteQueryScalar("SELECT MAX(invoice_date) " & _
                                                     "FROM invoice " & _
-                                                    "WHERE ol_client_id = 1 AND project_id = '{" & objinv.project_id.ToString & "}' AND invoice_id <> '{" & objinv.invoice_id.ToString & "}'", _
+                                                    "WHERE ol_client_id = " & HttpContext.Current.Session("gs_ol_client") & " AND project_id = '{" & objinv.project_id.ToString & "}' AND invoice_id <> '{" & objinv.invoice_id.ToString & "}'", _
                                                     CType(HttpContext.Current.Session("cnGlobal"), SqlConnection))
         Catch ex As Exception
             'Return today's date (if there are no invoice)
@@ -142,7 +142,7 @@ Partial Public Class Invoice
             'Get project billing information
             vDataTable = gf_GetDataTable2(CType(HttpContext.Current.Session("cnGlobal"), SqlConnection), "SELECT * FROM project_bill WHERE project_id = '" & Replace(pProjId, "'", "''") & "'")
 
-            If Not vDataTable Is Nothing And vDataTable.Rows.Count > 0 Then
+            If Not vDataTable Is Nothing AndAlso vDataTable.Rows.Count > 0 Then
                 'Fill invoice record with project and global information
                 If vDataTable.Rows(0).Item("invoice_balance_due") & "" <> "0" Then
 
@@ -274,7 +274,7 @@ Partial Public Class Invoice
         'Construct query string 
         vSQLStmt1 = "SELECT TE.time_expense_id " & _
                         "FROM time_expense TE, [user_table] U, contact C " & _
-                        "WHERE TE.ol_client_id = 1 AND TE.project_id = '" & objInv.project_id.ToString & "' AND (TE.completion_image LIKE '%slip_complete%' OR TE.completion_image LIKE '%slip_approved%' OR TE.completion_image LIKE '%slip_nocharge%') AND (TE.charge_status_id <>-1 AND TE.charge_status_id IS NOT NULL) AND U.contact_id = C.contact_id AND TE.user_id = U.user_id AND TE.slip_type_id = 2 "
+                        "WHERE TE.ol_client_id = " & HttpContext.Current.Session("gs_ol_client") & " AND TE.project_id = '" & objInv.project_id.ToString & "' AND (TE.completion_image LIKE '%slip_complete%' OR TE.completion_image LIKE '%slip_approved%' OR TE.completion_image LIKE '%slip_nocharge%') AND (TE.charge_status_id <>-1 AND TE.charge_status_id IS NOT NULL) AND U.contact_id = C.contact_id AND TE.user_id = U.user_id AND TE.slip_type_id = 2 "
 
         'Check approval requirement for this PROJECT
         If CShort(gf_ExecuteQueryScalar("SELECT ISNULL(flag_slip_approval,0) From project WHERE project_id='" & objInv.project_id.ToString & "'", CType(HttpContext.Current.Session("cnGlobal"), SqlConnection))) = 1 Then
