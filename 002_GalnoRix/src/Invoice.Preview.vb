@@ -59,14 +59,15 @@ Partial Public Class Invoice
 
             If Not l_ds_View_temp Is Nothing AndAlso l_ds_View_temp.Rows.Count > 0 Then
                 'let's check the pc path first
-                draftDir = l_ds_View_temp.Rows(0)("invoices_path_pc").ToString & draftDir & linvoice_filename
+                Dim subDir As String = draftDir
+                draftDir = l_ds_View_temp.Rows(0)("invoices_path_pc").ToString & subDir & linvoice_filename
 
                 If draftDir <> "" Then
                     If New FileInfo(draftDir).Exists Then
                         linvoice_filename = draftDir
                     Else
                         'file not choosing pc path, look for mac path instead
-                        draftDir = l_ds_View_temp.Rows(0)("invoices_path_mac").ToString.Replace("/", "\") & "\" & linvoice_filename
+                        draftDir = l_ds_View_temp.Rows(0)("invoices_path_mac").ToString.Replace("/", "\") & If(String.IsNullOrEmpty(subDir), "\", subDir) & linvoice_filename
                         If New FileInfo(draftDir).Exists Then
                             linvoice_filename = draftDir
                         Else
@@ -88,9 +89,10 @@ Partial Public Class Invoice
         'To resolve the issue charges are getting added in the draft when end client files an additional invoice for a project.
 
         l_string_sql = "select PB.invoice_output, file_name, is_invoice, flag_include_statement, P.project_number, P.project_id, " &
-                   "(SELECT TOP 1 [file_name] FROM pref_document_template WHERE ol_client_id = " & HttpContext.Current.Session("gs_ol_client") & " AND (is_invoice = 1 OR is_invoice = 2) AND ISNULL([is_system_folder],0) <> 1) As alt_file_name from " &
+                   "ALT.alt_file_name, ALT.alt_is_invoice from " &
                    "invoice_options PB LEFT JOIN pref_document_template PDT " &
                    "ON PB.invoice_report=PDT.pref_document_template_id INNER JOIN project P ON PB.project_id=P.project_id " &
+                   "LEFT JOIN (SELECT TOP 1 [file_name] As alt_file_name, is_invoice As alt_is_invoice FROM pref_document_template WHERE ol_client_id = " & HttpContext.Current.Session("gs_ol_client") & " AND (is_invoice = 1 OR is_invoice = 2) AND ISNULL([is_system_folder],0) <> 1) ALT ON 1 = 1 " &
                    "where PB.project_id=(select top(1) project_id from invoice where invoice_number='" & Replace(pInvNo, "'", "''") & "') AND PB.invoice_id = " &
                    "(SELECT invoice_id FROM invoice WHERE invoice_number = '" & Replace(pInvNo, "'", "''") & "')"
 
@@ -223,9 +225,10 @@ Partial Public Class Invoice
 
             ' l_string_temp still holds is_invoice from the line "l_string_temp = ...is_invoice"
             ' above. An empty file_name means the LEFT JOIN found no template, so the first
-            ' non-system invoice template (alt_file_name) is used instead.
+            ' non-system invoice template (alt_file_name) is used instead, from the folder of its
+            ' own type (alt_is_invoice).
             If l_ds_View_temp.Rows(0)("file_name").ToString = String.Empty Then
-                If l_string_temp = "2" Then
+                If l_ds_View_temp.Rows(0)("alt_is_invoice").ToString = "2" Then
                     rpt.ReportPath = HttpContext.Current.Session("UPLOADPATH") + HttpContext.Current.Session("DBID") + "\" + "Custom Reports\" & l_ds_View_temp.Rows(0)("alt_file_name").ToString & ".rpc"
                 Else
                     rpt.ReportPath = "..\ReportCenter\Reports\" & l_ds_View_temp.Rows(0)("alt_file_name").ToString & ".rpc"
@@ -240,7 +243,7 @@ Partial Public Class Invoice
         Else
 
             If l_ds_View_temp.Rows(0)("file_name").ToString = String.Empty Then
-                If l_string_temp = "2" Then
+                If l_ds_View_temp.Rows(0)("alt_is_invoice").ToString = "2" Then
                     rpt.ReportPath = "..\ReportCenter\Reports\Custom\" & l_ds_View_temp.Rows(0)("alt_file_name").ToString & ".rpc"
                 Else
                     rpt.ReportPath = "..\ReportCenter\Reports\" & l_ds_View_temp.Rows(0)("alt_file_name").ToString & ".rpc"
