@@ -298,9 +298,14 @@ Partial Public Class Invoice
                     Dim prop As System.Reflection.PropertyInfo = objectType.GetProperty(columnName)
 
                     If Not prop Is Nothing Then
-                        ' A value that cannot be assigned to the property's type, such as a String
-                        ' into a Double property, throws and ends the whole conversion.
-                        prop.SetValue(invoice, _row(column), Nothing)
+                        ' A value that cannot be converted to the property's type, such as a
+                        ' non-numeric String into a Double property, throws and ends the whole conversion.
+                        Dim targetType As Type = If(Nullable.GetUnderlyingType(prop.PropertyType), prop.PropertyType)
+                        Dim value As Object = _row(column)
+                        If TypeOf value Is IConvertible AndAlso Not targetType.IsEnum Then
+                            value = Convert.ChangeType(value, targetType)
+                        End If
+                        prop.SetValue(invoice, value, Nothing)
                     End If
                 End If
             Next
