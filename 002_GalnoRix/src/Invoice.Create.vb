@@ -242,16 +242,18 @@ Partial Public Class Invoice
             'Parent Function of elapsed time. Sets stat to draft for invoice time slips
             setDraftStatus_time_expense(objInv, "Time", "Time")
         Else
-            objInv.hourlyBasicSvcSQLQuery = "NULL"
-            objInv.hourlyBasicSvcTax1 = 0
-            objInv.hourlyBasicSvcTax2 = 0
-            objInv.hourlyBasicSvcTaxTotal = 0
-            objInv.hourlyBasicSvcTotal = 0
-            objInv.hourlyBasicSvcTotal_withTax = 0
+            If Not (objInv.invoice_method = "Stipulated Sum" Or objInv.invoice_method = "Percent of Construction" Or objInv.invoice_method = "Unit Cost") Then
+                objInv.hourlyBasicSvcSQLQuery = "NULL"
+                objInv.hourlyBasicSvcTax1 = 0
+                objInv.hourlyBasicSvcTax2 = 0
+                objInv.hourlyBasicSvcTaxTotal = 0
+                objInv.hourlyBasicSvcTotal = 0
+                objInv.hourlyBasicSvcTotal_withTax = 0
+                objInv.timeTotal = 0
+            End If
             objInv.timeTax1 = 0
             objInv.timeTax2 = 0
             objInv.timeTaxTotal = 0
-            objInv.timeTotal = 0
             objInv.timeTaxTotal = 0
         End If
 
