@@ -47,7 +47,7 @@ Partial Public Class Invoice
 
       If dt_futurefees IsNot Nothing Then
 
-         If dt_futurefees.Rows.Count > 0 Then
+         If dt_futurefees.Rows.Count > 0 AndAlso Not IsDBNull(dt_futurefees.Rows(0)("BudPer")) Then
             objinv.fixedFeeTotalBudgetPer = dt_futurefees.Rows(0)("BudPer")
             objinv.fixedFeeTotalPreviousPer = dt_futurefees.Rows(0)("PrevInvdAmt")
             objinv.fixedFeeTotalBillPer = dt_futurefees.Rows(0)("InvBillPer")
@@ -423,7 +423,7 @@ Partial Public Class Invoice
    ''' <summary>
    ''' Both retainer totals are zeroed first. Rows with an invoice_id add to retainerFrom. Rows
    ''' without one add to retainerFromForInvoice and also raise payments, using
-   ''' retainerFromForInvoice when showRetainer is "hide" and retainerFrom otherwise.
+   ''' the row's amount when showRetainer is "hide" and retainerFrom otherwise.
    ''' </summary>
    Private Shared Function calculateRetainer_from(ByRef objinv As Invoice)
       Dim lo_sql As String
@@ -448,7 +448,7 @@ Partial Public Class Invoice
                'Then the invoice itself is the retainer fee. Move the amount to payments
                'If RBhideRetainer was checked.
                If objinv.showRetainer = "hide" Then
-                  objinv.payments += objinv.retainerFromForInvoice
+                  objinv.payments += dt_payFromRetainer.Rows(lo_ind)("amount") * -1
                Else
                   objinv.payments += objinv.retainerFrom
                End If
