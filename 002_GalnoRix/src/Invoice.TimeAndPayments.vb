@@ -138,7 +138,7 @@ Partial Public Class Invoice
         If Not dtSlips Is Nothing Then
 
             For i = 0 To dtSlips.Rows.Count - 1
-                total += dtSlips.Rows(i).Item("invoiced_amount")
+                If Not IsDBNull(dtSlips.Rows(i).Item("invoiced_amount")) Then total += dtSlips.Rows(i).Item("invoiced_amount")
             Next
         End If
 
@@ -193,6 +193,8 @@ Partial Public Class Invoice
                     Else
                         strSQL = strSQL & 0
                     End If
+                Else
+                    strSQL = strSQL & 0
                 End If
 
             End If
@@ -348,6 +350,7 @@ Partial Public Class Invoice
         objinv.timeTax1 = ttax1
         objinv.timeTax2 = ttax2
         objinv.timeTaxTotal += objinv.timeTax1 + objinv.timeTax2
+        Return True
     End Function
 
     Private Shared Function calculateHourlyBasicSvcTotal(ByRef objinv As Invoice) As Boolean
@@ -394,7 +397,7 @@ Partial Public Class Invoice
             Dim tbl As New SQLNative
             Dim strValue As String
 
-            strSQL = "SELECT adjustment_amount FROM project_bill pb WHERE TI.ol_client_id = 1 AND TI.project_id = '{" & Replace(pProjectID, "'", "''") & "}' "
+            strSQL = "SELECT adjustment_amount FROM project_bill pb WHERE pb.ol_client_id = " & objinv.ol_client_id & " AND pb.project_id = '{" & Replace(pProjectID, "'", "''") & "}' "
 
             strValue = tbl.ExecuteScalar(strSQL)
 
