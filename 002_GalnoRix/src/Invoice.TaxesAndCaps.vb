@@ -30,7 +30,7 @@ Partial Public Class Invoice
 
             Return ld_duedate
         Catch ex As Exception
-            Return Nothing
+            Throw
         End Try
 
     End Function
@@ -40,8 +40,8 @@ Partial Public Class Invoice
     Private Shared Function ff_AllTaxCalcs(ByRef objinv As Invoice) As Boolean
 
         Try
-            objinv.tax_amount1 = objinv.timeTax1 + objinv.expenseTax1 + objinv.fixedFeeTax1 + objinv.timeTaxTotal
-            objinv.tax_amount2 = objinv.timeTax2 + objinv.expenseTax2 + objinv.fixedFeeTax2 + objinv.timeTaxTotal
+            objinv.tax_amount1 = objinv.timeTax1 + objinv.expenseTax1 + objinv.fixedFeeTax1
+            objinv.tax_amount2 = objinv.timeTax2 + objinv.expenseTax2 + objinv.fixedFeeTax2
             objinv.taxTotal = objinv.tax_amount1 + objinv.tax_amount2
 
         Catch ex As Exception
@@ -196,7 +196,7 @@ Partial Public Class Invoice
             '* update all entries flagged nocharge en expense_id
             strSQL = "UPDATE time_expense SET invoiced_amount = 0 "
             strSQL += "WHERE project_id = '" & "{" & pProjectID & "}" & "'  AND completion_image = '" & System.Web.HttpContext.Current.Session("IMAGE_PATH") & "slip_draft.png' AND "
-            strSQL += "flag_reimbursable = 1 OR charge_status_id = 0"
+            strSQL += "(flag_reimbursable = 1 OR charge_status_id = 0)"
 
             l_SQL.ExecuteSql(strSQL, False)
             Return True
@@ -208,12 +208,12 @@ Partial Public Class Invoice
 
 #Region "APPLY TAXES"
     Public Shared Sub fp_ApplyTax(ls_ProjectID As String, ByRef objInv As Invoice)
+        Dim ldata As SqlClient.SqlDataReader = Nothing
         Try
             Try
 
                 'Declaration
                 Dim l_SQL As New SQLNative
-                Dim ldata As SqlClient.SqlDataReader
                 ls_ProjectID = Replace(ls_ProjectID, "'", "''")
 
                 'GETTING TAXES FOR TIME
@@ -230,12 +230,15 @@ Partial Public Class Invoice
                 ldata = l_SQL.ExecuteSqlReader(strSQL)
 
                 If ldata.HasRows Then
-                    ldata.Read()
-
-                    objInv.timeTax1 = CDbl(ldata.Item("Tax1"))
-                    objInv.timeTax2 = CDbl(ldata.Item("Tax2"))
+                    objInv.timeTax1 = 0
+                    objInv.timeTax2 = 0
+                    objInv.hourlyBasicSvcTotal = 0
+                    While ldata.Read()
+                        objInv.timeTax1 += CDbl(ldata.Item("Tax1"))
+                        objInv.timeTax2 += CDbl(ldata.Item("Tax2"))
+                        objInv.hourlyBasicSvcTotal += CDbl(ldata.Item("Amt"))
+                    End While
                     objInv.timeTaxTotal = objInv.timeTax1 + objInv.timeTax2
-                    objInv.hourlyBasicSvcTotal = CDbl(ldata.Item("Amt"))
                     If (objInv.hourlyBasicSvcTotal > 0) Then
                         objInv.showTimeAdj = "1"
                         objInv.timeTotal += objInv.hourlyBasicSvcTotal
@@ -261,7 +264,7 @@ Partial Public Class Invoice
                     ldata.Read()
                     objInv.expenseTax1 = CDbl(ldata.Item("Tax1"))
                     objInv.expenseTax2 = CDbl(ldata.Item("Tax2"))
-                    objInv.expense_tax_percent = objInv.timeTax1 + objInv.timeTax2
+                    objInv.expense_tax_percent = objInv.expenseTax1 + objInv.expenseTax2
                     objInv.expenseTotal = CDbl(ldata.Item("Amt"))
                     If (objInv.expense_amount > 0) Then
                         objInv.expenseTotal += objInv.expense_amount
@@ -271,11 +274,12 @@ Partial Public Class Invoice
 
 
             Catch ex As Exception
-
+                If ldata IsNot Nothing AndAlso Not ldata.IsClosed Then ldata.Close()
+                Throw
             End Try
 
         Catch ex As Exception
-
+            Throw
         End Try
     End Sub
 #End Region
@@ -467,7 +471,7 @@ Partial Public Class Invoice
                 Next
             End If
         Catch ex As Exception
-
+            Throw
         End Try
     End Sub
 
@@ -497,6 +501,7 @@ Partial Public Class Invoice
             Sql.ExecuteSql(strSQL, False)
 
         Catch ex As Exception
+            Throw
         End Try
 
     End Sub
