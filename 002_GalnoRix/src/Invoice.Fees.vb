@@ -130,13 +130,14 @@ Partial Public Class Invoice
             Else
                 objInv.fixedFeeTax1 = CStr(0)
                 objInv.fixedFeeTax2 = CStr(0)
-                objInv.fixedFeeTotal_withTax = objInv.fixedFeeTotal + _
-                    objInv.fixedFeeTax1 + objInv.fixedFeeTax2
             End If
+            objInv.fixedFeeTotal_withTax = objInv.fixedFeeTotal + _
+                objInv.fixedFeeTax1 + objInv.fixedFeeTax2
 
             dr.Close()
             Return True
         Catch ex As Exception
+            If dr IsNot Nothing AndAlso Not dr.IsClosed Then dr.Close()
             Return False
         End Try
     End Function
