@@ -373,7 +373,7 @@ Partial Public Class Reports
             ' The node's value path is saved as the user's page view for the Reports module.
             AOCulture.gf_SaveUserPageView(Me, ArchiOffice.Security.SecModules.Reports, tvStandardReports.SelectedNode.ValuePath, "")
         Catch ex As Exception
-            'do nothing
+            Alert.Show(ex.Message)
         End Try
     End Sub
 
