@@ -35,6 +35,7 @@ Partial Public Class Reports
         Dim rep_filter As New report_filters
 
         readerReportTemplate = SQLNative.ExecuteSqlReader(strSQL)
+        Try
 
         'use the sortorder and code order from the original report
 
@@ -250,7 +251,7 @@ Partial Public Class Reports
         End If
 
         'Save the newly copied report to the database
-        If report.Insert_report Then
+        If readerReportTemplate.HasRows AndAlso report.Insert_report Then
             ' The filter row is linked to the new report and written only after the report insert
             ' succeeds, so no filter row exists without its report.
             rep_filter.report_id = report.report_id
@@ -270,7 +271,9 @@ Partial Public Class Reports
 
         ' The reader stays open until here because template columns are read throughout the
         ' method.
-        If Not readerReportTemplate.IsClosed Then readerReportTemplate.Close()
+        Finally
+            If Not readerReportTemplate.IsClosed Then readerReportTemplate.Close()
+        End Try
 
     End Sub
 End Class
