@@ -239,7 +239,7 @@ Partial Public Class Reports
             OrderBy = "CONCITY, CONLAST, CONFIRST, Company, ADDRNO"
           Case "CONSTATE"
             OrderBy = "CONSTATE, CONLAST, CONFIRST, COMPANY, ADDRNO"
-          Case "CONLAST"
+          Case "CONZIP"
             OrderBy = "CONZIP,  CONLAST, CONFIRST, COMPANY,  ADDRNO"
           Case Else
         End Select
