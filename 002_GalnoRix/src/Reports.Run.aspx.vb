@@ -52,7 +52,8 @@ Partial Public Class Reports
             If fp_IsSQLFliterReady() = "True" OrElse Session("Reports_report_id") = "00000028-0000-0000-0000-000000000000" OrElse Session("Reports_report_id") = "00000092-0000-0000-0000-000000000000" Then
                 sSearchCriteria = "SELECT SPExeCommand FROM report WHERE report_id = '" & Session("Reports_report_id").ToString.Replace("'", "''") & "'"
                 sSearchCriteria = gf_ExecuteQueryScalar(sSearchCriteria, System.Web.HttpContext.Current.Session("cnGlobal"))
-                sSearchCriteria = sSearchCriteria.TrimStart().Remove(0, sSearchCriteria.IndexOf("SELECT", StringComparison.OrdinalIgnoreCase))
+                sSearchCriteria = sSearchCriteria.TrimStart()
+                sSearchCriteria = sSearchCriteria.Remove(0, sSearchCriteria.IndexOf("SELECT", StringComparison.OrdinalIgnoreCase))
                 If fp_IsSQLFliterReady() = "True" Then
                     sSearchCriteria = "SELECT TOP 1 " & sSearchCriteria.TrimStart().Remove(0, 6)
                     Call fnCustomiseSPParameters(Nothing, sSearchCriteria)
@@ -61,7 +62,7 @@ Partial Public Class Reports
             ElseIf fp_IsSQLFliterReady().ToString.Contains("PARENTID") Then
                 sSearchCriteria = "SELECT SPExeCommand FROM report WHERE report_id = '" & Session("Reports_Parent_report_id").ToString.Replace("'", "''") & "'"
                 sSearchCriteria = gf_ExecuteQueryScalar(sSearchCriteria, System.Web.HttpContext.Current.Session("cnGlobal"))
-                sSearchCriteria = sSearchCriteria.TrimStart().Remove(0, sSearchCriteria.IndexOf("SELECT", StringComparison.OrdinalIgnoreCase))
+                sSearchCriteria = sSearchCriteria.TrimStart().Remove(0, sSearchCriteria.TrimStart().IndexOf("SELECT", StringComparison.OrdinalIgnoreCase))
                 If fp_IsSQLFliterReady() = "True" Then
                     sSearchCriteria = "SELECT TOP 1 " & sSearchCriteria.TrimStart().Remove(0, 6)
                     Call fnCustomiseSPParameters(Nothing, sSearchCriteria)
@@ -77,7 +78,7 @@ Partial Public Class Reports
                     sSearchCriteria = report.fp_ReplaceSQLParameters(sSearchCriteria, Session("Reports_report_id"), [paramarray])
                 Else
                     Dim startDate As String = "2004-01-01"
-                    Dim endDate As String = "2024-01-01"
+                    Dim endDate As String = Date.MaxValue.ToString("yyyy-MM-dd")
                     Dim [paramarray]() As String = {"", "", "", """" & startDate & """", """" & endDate & """"}
                     sSearchCriteria = report.fp_ReplaceSQLParameters(sSearchCriteria, Session("Reports_report_id"), [paramarray])
                 End If
@@ -107,6 +108,7 @@ Partial Public Class Reports
             dsReportData.Dispose()
         Catch ex As Exception
             Alert.Show(ex.Message)
+            Exit Sub
         End Try
 
         If Not Session("ReportDS") Is Nothing Then
@@ -300,12 +302,12 @@ Partial Public Class Reports
                             If fp_IsSQLFliterReady() = "True" OrElse Session("Reports_report_id") = "00000028-0000-0000-0000-000000000000" OrElse Session("Reports_report_id") = "00000092-0000-0000-0000-000000000000" Then
                                 sSearchCriteria = "SELECT SPExeCommand FROM report WHERE report_id = '" & Session("Reports_report_id").ToString.Replace("'", "''") & "'"
                                 sSearchCriteria = gf_ExecuteQueryScalar(sSearchCriteria, System.Web.HttpContext.Current.Session("cnGlobal"))
-                                sSearchCriteria = sSearchCriteria.TrimStart().Remove(0, sSearchCriteria.IndexOf("SELECT", StringComparison.OrdinalIgnoreCase))
+                                sSearchCriteria = sSearchCriteria.TrimStart().Remove(0, sSearchCriteria.TrimStart().IndexOf("SELECT", StringComparison.OrdinalIgnoreCase))
                             ElseIf fp_IsSQLFliterReady().ToString.Contains("PARENTID") Then
                                 Dim sParentFilter = fp_IsSQLFliterReady().ToString.Replace("PARENTID", "")
                                 sSearchCriteria = "SELECT SPExeCommand FROM report WHERE report_id = '" & sParentFilter.Replace("'", "''") & "'"
                                 sSearchCriteria = gf_ExecuteQueryScalar(sSearchCriteria, System.Web.HttpContext.Current.Session("cnGlobal"))
-                                sSearchCriteria = sSearchCriteria.TrimStart().Remove(0, sSearchCriteria.IndexOf("SELECT", StringComparison.OrdinalIgnoreCase))
+                                sSearchCriteria = sSearchCriteria.TrimStart().Remove(0, sSearchCriteria.TrimStart().IndexOf("SELECT", StringComparison.OrdinalIgnoreCase))
                             End If
 
                             If drsstart_date_ft.Visible = True Then
@@ -316,7 +318,7 @@ Partial Public Class Reports
                                     sSearchCriteria = report.fp_ReplaceSQLParameters(sSearchCriteria, Session("Reports_report_id"), [paramarray])
                                 Else
                                     Dim startDate As String = "2004-01-01"
-                                    Dim endDate As String = "2024-01-01"
+                                    Dim endDate As String = Date.MaxValue.ToString("yyyy-MM-dd")
                                     Dim [paramarray]() As String = {"", "", "", """" & startDate & """", """" & endDate & """"}
                                     sSearchCriteria = report.fp_ReplaceSQLParameters(sSearchCriteria, Session("Reports_report_id"), [paramarray])
                                 End If
@@ -381,6 +383,7 @@ Partial Public Class Reports
                             dsReportData.Dispose()
                         Catch ex As Exception
                             Alert.Show(ex.Message)
+                            Exit Sub
                         End Try
                     End If
 
