@@ -214,12 +214,14 @@ Partial Public Class Reports
                     sSQL = gf_ExecuteQueryScalar(sSQL, HttpContext.Current.Session("cnGlobal"))
                     ' Text before the first SELECT is dropped. If the command has no SELECT,
                     ' IndexOf gives -1 and Remove throws.
-                    sSQL = sSQL.TrimStart.Remove(0, sSQL.IndexOf("SELECT", StringComparison.OrdinalIgnoreCase))
+                    sSQL = sSQL.TrimStart
+                    sSQL = sSQL.Remove(0, sSQL.IndexOf("SELECT", StringComparison.OrdinalIgnoreCase))
                     Session("Report_sql_query") = sSQL
                 Else
                     sSQL = "SELECT SPExeCommand FROM report WHERE report_id = '" & Replace(pReportID.ToString, "'", "''") & "'"
                     sSQL = gf_ExecuteQueryScalar(sSQL, HttpContext.Current.Session("cnGlobal"))
-                    sSQL = sSQL.TrimStart.Remove(0, sSQL.IndexOf("SELECT", StringComparison.OrdinalIgnoreCase))
+                    sSQL = sSQL.TrimStart
+                    sSQL = sSQL.Remove(0, sSQL.IndexOf("SELECT", StringComparison.OrdinalIgnoreCase))
                     Session("Report_sql_query") = sSQL
                 End If
 
@@ -273,7 +275,7 @@ Partial Public Class Reports
 
             End If
         End If
-        dt.Dispose()
+        If dt IsNot Nothing Then dt.Dispose()
         dt_row = Nothing
     End Sub
     ''' <summary>
