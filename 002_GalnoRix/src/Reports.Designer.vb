@@ -8,7 +8,7 @@ Partial Public Class Reports
             Dim dicReportParams As New Dictionary(Of String, String)
             Dim strRepParent As String = gf_ExecuteQueryScalar("select parent_id from report where report_id = '" & Session("Reports_report_id") & "' and user_id = '" & Session("gs_user_id").ToString & "'", Session("cnGlobal"))
             Dim strSearchQuery As String = gf_ExecuteQueryScalar("select foundset_pks from report_filters where report_id = '" & Session("Reports_report_id") & "' and user_id = '" & Session("gs_user_id").ToString & "'", Session("cnGlobal"))
-            If Not String.IsNullOrEmpty(strSearchQuery) Then strSearchQuery = strSearchQuery.ToUpper
+            If String.IsNullOrEmpty(strSearchQuery) Then strSearchQuery = "" Else strSearchQuery = strSearchQuery.ToUpper
 
             If strSearchQuery.Contains(" WHERE ") Then strSearchQuery = strSearchQuery.Substring(strSearchQuery.IndexOf(" WHERE "))
 
@@ -219,6 +219,7 @@ Partial Public Class Reports
                     End If
             End Select
         Catch ex As Exception
+            Throw
         End Try
 
 
@@ -235,11 +236,12 @@ Partial Public Class Reports
             strCurParam = strSearchQuery.Substring(strSearchQuery.IndexOf(strParam))
 
             If intOccurences = 1 Then
-                strCurParam = strCurParam.Substring(0, IIf(strCurParam.IndexOf(" AND ") > 0, strCurParam.IndexOf(" AND ") + 1, strCurParam.Length - 1))
+                strCurParam = strCurParam.Substring(0, IIf(strCurParam.IndexOf(" AND ") > 0, strCurParam.IndexOf(" AND ") + 1, strCurParam.Length))
                 Call fnConstructParameters(strCurParam, dicParams, strParam)
             ElseIf intOccurences = 2 Then
                 strParam1 = strCurParam.Substring(strCurParam.IndexOf(strParam), IIf(strCurParam.IndexOf(" AND ") > 0, strCurParam.IndexOf(" AND ") + 1, strCurParam.Length - 1))
-                strParam2 = strCurParam.Substring(strCurParam.LastIndexOf(strParam), IIf(strCurParam.IndexOf(" AND ") > 0, strCurParam.IndexOf(" AND ") + 2, strCurParam.Length - 1))
+                strParam2 = strCurParam.Substring(strCurParam.LastIndexOf(strParam))
+                strParam2 = strParam2.Substring(0, IIf(strParam2.IndexOf(" AND ") > 0, strParam2.IndexOf(" AND ") + 1, strParam2.Length))
                 Call fnConstructParameters(strParam1, dicParams, strParam)
                 Call fnConstructParameters(strParam2, dicParams, strParam)
 
@@ -258,8 +260,12 @@ Partial Public Class Reports
             strWhereClause = IIf(CountCharacter(strWhereClause, "%"c) = 1, strWhereClause & "%", strWhereClause)
             strWhereClause = strWhereClause.Substring(strWhereClause.IndexOf("N'") + 2)
         ElseIf strWhereClause.IndexOf(">=") > 0 OrElse strWhereClause.IndexOf("<=") > 0 Then
-            strWhereClause = strWhereClause.Substring(strWhereClause.IndexOf("'") + 1).Trim
-            strWhereClause = strWhereClause.Substring(0, strWhereClause.IndexOf("'")).Trim
+            If strWhereClause.IndexOf("'") > -1 Then
+                strWhereClause = strWhereClause.Substring(strWhereClause.IndexOf("'") + 1).Trim
+                strWhereClause = strWhereClause.Substring(0, strWhereClause.IndexOf("'")).Trim
+            Else
+                strWhereClause = strWhereClause.Substring(strWhereClause.IndexOf("=") + 1).Trim
+            End If
         ElseIf strWhereClause.IndexOf("=") > 0 Then
             strWhereClause = strWhereClause.Substring(strWhereClause.IndexOf("=") + 1).Trim
         End If
