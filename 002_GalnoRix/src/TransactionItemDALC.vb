@@ -10,7 +10,7 @@ Imports System.Reflection
 ''' </summary>
 Public Class TransactionItemDALC
 
-    Private Shared _cmd As SqlCommand
+    <System.ThreadStatic()> Private Shared _cmd As SqlCommand
 
     ''' <summary>
     ''' Private, so the class is used only through its Shared members.
