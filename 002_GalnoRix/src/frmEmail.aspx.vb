@@ -48,7 +48,7 @@ Partial Public Class frmEmail
             If txtMessage.Text <> "" Then
                 txtMessage.Text = New project_doc_mergefield().CRTF2Text(txtMessage.Text)
             End If
-            txtMessage.Text = vbCr + gf_GetSettings("", "SMTP_DISCLAIMER", "", "String")
+            txtMessage.Text = txtMessage.Text + vbCr + gf_GetSettings("", "SMTP_DISCLAIMER", "", "String")
             lnkSend.Attributes.Add("onclick", "JavaScript:CheckBeforeSend();if (document.getElementById('txtTo').value=='' && document.getElementById('txtCC').value=='') return false")
             lnkCancel.Attributes.Add("onclick", "javascript:window.close();")
 
@@ -125,6 +125,7 @@ Partial Public Class frmEmail
             End Select
         End If
 
+        If Not IsPostBack AndAlso Session("gbAttachInvtoSingleEmail") = False Then fp_SetCustomSubjectAndAttachments(f_ReportObj)
         Dim lc_EmailCC As String = ""
         Dim lc_EmailBCC As String = ""
         If Request.Form("hid_f") Is Nothing OrElse Request.Form("hid_f") <> "1" Then
@@ -253,8 +254,8 @@ Partial Public Class frmEmail
             Catch ex As Exception
 
             End Try
-            lc_Attachment = New System.Net.Mail.Attachment(lc_NewAttachmentPath)
             Try
+                lc_Attachment = New System.Net.Mail.Attachment(lc_NewAttachmentPath)
                 message.Attachments.Add(lc_Attachment)
             Catch ex As Exception
 
@@ -353,7 +354,7 @@ Partial Public Class frmEmail
                         If lc_Host <> "" Then
                             credentials.Password = DoDecrypt(lc_Host)
                         End If
-                        smtp.Credentials.GetCredential(lc_From, CInt(lc_Port), "NTLM")
+                        smtp.Credentials = credentials
                     Case Else
                         smtp.UseDefaultCredentials = False
                         lc_Host = gf_GetSettings("", "smtpLoginID", "", "String")
@@ -370,7 +371,7 @@ Partial Public Class frmEmail
 
             End If
             lc_Host = gf_GetSettings("", "SMTPUSESSL", "", "String")
-            smtp.EnableSsl = CBool(lc_Host)
+            smtp.EnableSsl = (lc_Host <> "" AndAlso CBool(lc_Host))
             Try
                 If Session(Session.SessionID + "_USE_REPLY_TO") Is Nothing Then
                     smtp.Send(message)
