@@ -358,19 +358,19 @@ Partial Public Class Invoice
             Dim iDelimCount, iDelimIdx As Integer
             For iDelimIdx = 0 To Delimiters.Length - 1
                 SplitDelimiter = Delimiters(iDelimIdx)
-                Dim regX As New Regex(SplitDelimiter)
+                Dim regX As New Regex(Regex.Escape(SplitDelimiter))
                 iDelimCount = regX.Matches(sOldNum).Count
                 If iDelimCount > 0 Then
                     Exit For
                 End If
             Next
             If iDelimCount > 0 Then
-                maxIdx = sOldNum.IndexOf(SplitDelimiter, 0)
+                maxIdx = sOldNum.LastIndexOf(SplitDelimiter)
             Else
                 maxIdx = 0
             End If
 
-            Dim LastNumber2 As String = sOldNum.Substring(sOldNum.Length - maxIdx)
+            Dim LastNumber2 As String = sOldNum.Substring(maxIdx + 1)
             Dim iNewNumLength As Integer = sOldNum.Length - maxIdx
             Dim Prefix2 As String = sOldNum.Substring(0, sOldNum.Length - iNewNumLength + 1)
 
