@@ -181,7 +181,8 @@ Module mdlReportCenterConnector
             HttpContext.Current.Session("gs_ConnectString") = "Data Source=" & HttpContext.Current.Session("gs_ServerName") & _
                                                                             ";Initial Catalog=" & HttpContext.Current.Session("gs_InitialCatalog") & _
                                                                             ";User ID=" & HttpContext.Current.Session("gs_saUID") & _
-                                                                            ";Password=" & HttpContext.Current.Session("gs_saPWD")
+                                                                            ";Password=" & HttpContext.Current.Session("gs_saPWD") & _
+                                                                            ";Integrated Security=" & HttpContext.Current.Session("UseWinAuth")
 
             Dim ls_SettingPath = HttpContext.Current.Server.MapPath(".") & "\Setting\AO2016Setting.ini"
             HttpContext.Current.Session("gs_SettingPath") = ls_SettingPath
