@@ -237,8 +237,8 @@ Public Module mdlReports
         Dim NpEl As ParagraphElements 'Esto para que busque en los subreports
         Dim NpEl1 As ParagraphElement 'Esto para que busque en los subreports
 
-        ' Any exception ends the pass without notice. Objects already modified keep the new
-        ' format and the rest keep their old one.
+        ' Any exception ends the pass and is passed on to the caller. Objects already modified
+        ' keep the new format and the rest keep their old one.
         Try
             Dim prcd As ISCDReportClientDocument
             prcd = prpt.ReportClientDocument
@@ -365,7 +365,7 @@ Public Module mdlReports
                 End If
             Next
         Catch
-
+            Throw
         End Try
 
     End Sub
