@@ -1158,6 +1158,7 @@ Partial Public Class report
             sViewOption = "VIEWER"
         End If
 
+        Err.Clear()
         Select Case (sViewOption)
             Case "PDF"
                 fp_SantizeReportInvoicePath(ls_report_path, ls_ProjNo, ls_inv, li_ReportsIndex, ExportDirectory, ".PDF")
@@ -1179,6 +1180,7 @@ Partial Public Class report
                     InvCcEmail = sResult(1)
                 End If
 
+                If sResult.Length < 5 Then ReDim Preserve sResult(4)
                 sResult.SetValue(gf_GetSettings("", "EMAIL_CCMAILTO", "", "String"), 4)
                 Dim sEmailElements(3) As String
                 Dim sEmailSubjectDef As String = ""
@@ -1221,6 +1223,7 @@ Partial Public Class report
 
         End Select
         HttpContext.Current.Session("currentReport") = _rptDoc_view_report
+        If Err.Number <> 0 AndAlso sViewOption <> "EMAIL" Then Return (False)
         Return (String.Empty)
     End Function
 
@@ -1315,7 +1318,7 @@ Partial Public Class report
 
 
         Catch ex As Exception
-
+            Throw
         End Try
     End Sub
     Private Function fp_GetPrefCustomLabel(ByRef pDisplayLabel As String, Optional ByRef pSectionName As String = "") As String
@@ -1406,7 +1409,7 @@ Partial Public Class report
             OrElse rptID = "00000119-0000-0000-0000-000000000000" _
             OrElse rptID = "00000028-0000-0000-0000-000000000000" Then
             ' Drop everything before the first SELECT keyword of the stored command
-            rptDR("sql_query") = rptDR("SPExeCommand").TrimStart().Remove(0, rptDR("SPExeCommand").IndexOf("SELECT", StringComparison.OrdinalIgnoreCase))
+            rptDR("sql_query") = rptDR("SPExeCommand").TrimStart().Remove(0, rptDR("SPExeCommand").TrimStart().IndexOf("SELECT", StringComparison.OrdinalIgnoreCase))
         End If
 
         ' Mon to Sun reports need SET DATEFIRST before the query runs
@@ -1445,7 +1448,7 @@ Partial Public Class report
             If Not String.IsNullOrEmpty(strrptSQLQuery) Then
                 ls_WhereClause = " " & ls_WhereClause
 
-                strrptSQLQuery = strrptSQLQuery.ToString.ToUpper.Insert(strrptSQLQuery.LastIndexOf("WHERE") + 5, ls_WhereClause.ToUpper)
+                strrptSQLQuery = strrptSQLQuery.Insert(strrptSQLQuery.LastIndexOf("WHERE", StringComparison.OrdinalIgnoreCase) + 5, ls_WhereClause)
             End If
         End If
 
