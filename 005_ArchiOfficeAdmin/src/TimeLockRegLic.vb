@@ -370,7 +370,7 @@ Public Module TimeLockRegLic
             j = 1
             While Asc(Mid(inString, j, 1)) <= 32
                 j = j + 1
-                If j = i Then
+                If j > i Then
                     MyLTrim = String.Empty
                     Exit Function
                 End If
