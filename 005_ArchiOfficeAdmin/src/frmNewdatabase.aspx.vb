@@ -45,7 +45,7 @@ Partial Public Class frmNewdatabase
                     txtSQLServerName.Text = ff_GetSettings("APPSETTINGS", "ServerName", CStr(Session("gs_SettingPath")))
                     txtDatabaseName.Text = ff_GetSettings("APPSETTINGS", "InitialCatalog", CStr(Session("gs_SettingPath")))
                     txtSQLUserID.Text = ff_GetSettings("APPSETTINGS", "UID", CStr(Session("gs_SettingPath")))
-                    txtSQLPassword.Text = DoEncrypt(ff_GetSettings("APPSETTINGS", "PWD", CStr(Session("gs_SettingPath"))))
+                    txtSQLPassword.Text = DoDecrypt(ff_GetSettings("APPSETTINGS", "PWD", CStr(Session("gs_SettingPath"))))
                     Dim ls_Temp As String = ff_GetSettings("APPSETTINGS", "UseWinAuth", CStr(Session("gs_SettingPath")))
                     If ls_Temp = "0" OrElse ls_Temp = "" Then
                         chkAuthenticationMode.Items(0).Selected = True
@@ -231,6 +231,7 @@ Partial Public Class frmNewdatabase
                     If ErrMesg <> "" Then
                         txtMessage.Text = ErrMesg
                         lb_Ret = False
+                        cn.Close()
                         Exit Sub
                     End If
 
@@ -261,7 +262,7 @@ Partial Public Class frmNewdatabase
                 End If
 
             Case "OPENSAMPLE"
-                If ls_SQLServerName = "" Or ls_SQLUserID = "" Or ls_SQLPwd = "" Then
+                If ls_SQLServerName = "" Or (Not chkAuthenticationMode.Items(1).Selected And (ls_SQLUserID = "" Or ls_SQLPwd = "")) Then
                     txtMessage.Text = "You need to provide SQL Server Name,User ID and Password."
                     Exit Sub
                 End If
@@ -297,6 +298,7 @@ Partial Public Class frmNewdatabase
                             If ErrMesg <> "" Then
                                 txtMessage.Text = ErrMesg
                                 lb_Ret = False
+                                cn.Close()
                                 Exit Sub
                             End If
 
@@ -683,6 +685,7 @@ Partial Public Class frmNewdatabase
 
         Catch Excep As Exception
             f_ErrorMessage = Excep.Message & "<BR>" & Excep.StackTrace
+            pCreateDBErrorMsg = Excep.Message
             gf_CreateSQLDatabaseUsingScript = False
         End Try
     End Function
@@ -753,7 +756,8 @@ Partial Public Class frmNewdatabase
                         txtMessage.Text = sErrorMessage
                     End If
                 Catch ex As Exception
-
+                    txtMessage.Text = ex.Message
+                    blnIsSuccess = False
                 End Try
 
                 'Copy LDF file
@@ -766,7 +770,8 @@ Partial Public Class frmNewdatabase
                         txtMessage.Text = sErrorMessage
                     End If
                 Catch ex As Exception
-
+                    txtMessage.Text = ex.Message
+                    blnIsSuccess = False
                 End Try
 
             Else
