@@ -179,8 +179,6 @@ Public Class frmOtherSettings
 
     Private Sub cmdSave_Click(sender As Object, e As EventArgs) Handles cmdSave.Click
         Dim lSQl As String
-        lSQl = "UPDATE invoice_defaults SET invoices_path_pc = '" & txtLegacyInvoicesLoc.Text.Replace("'", "''") & "'"
-        gf_ExecuteQuery(CType(HttpContext.Current.Session("cnGlobal"), SqlConnection), lSQl)
 
         Dim lPathSql As String = ""
         Dim lMsg As String = String.Empty
@@ -188,6 +186,8 @@ Public Class frmOtherSettings
         If Session("cnGlobal") Is Nothing OrElse CType(HttpContext.Current.Session("cnGlobal"), SqlConnection).State <> ConnectionState.Open Then
             gp_cnGlobal(True)
         End If
+        lSQl = "UPDATE invoice_defaults SET invoices_path_pc = '" & txtLegacyInvoicesLoc.Text.Replace("'", "''") & "'"
+        gf_ExecuteQuery(CType(HttpContext.Current.Session("cnGlobal"), SqlConnection), lSQl)
 
         Dim lOldPaths As String
         Dim ls_ProjSample As String = ""
@@ -221,8 +221,8 @@ Public Class frmOtherSettings
             txtProjContactLocation.Text = txtProjContactLocation.Text.Substring(0, txtProjContactLocation.Text.Length - 1)
         End If
 
-        If txtProjContactLocation.Text.ToUpper.EndsWith("STORAGE") Then
-            txtProjContactLocation.Text = txtProjContactLocation.Text.Substring(0, txtProjContactLocation.Text.Length - 7)
+        If txtProjContactLocation.Text.ToUpper.EndsWith("\STORAGE") Then
+            txtProjContactLocation.Text = txtProjContactLocation.Text.Substring(0, txtProjContactLocation.Text.Length - 8)
         End If
 
         txtTemplateLocation.Text = GetUNCPath(txtTemplateLocation.Text.Trim())
@@ -247,8 +247,8 @@ Public Class frmOtherSettings
             txtProjContactLocation.Text = txtProjContactLocation.Text.Substring(0, txtProjContactLocation.Text.Length - 1)
         End If
 
-        If txtProjContactLocation.Text.ToUpper.EndsWith("STORAGE") Then
-            txtProjContactLocation.Text = txtProjContactLocation.Text.Substring(0, txtProjContactLocation.Text.Length - 7)
+        If txtProjContactLocation.Text.ToUpper.EndsWith("\STORAGE") Then
+            txtProjContactLocation.Text = txtProjContactLocation.Text.Substring(0, txtProjContactLocation.Text.Length - 8)
         End If
 
         If Not Directory.Exists(txtTemplateLocation.Text.Trim()) Then
@@ -323,6 +323,9 @@ Public Class frmOtherSettings
             End If
         End If
 
+        If Not lMsg = "" Then
+            ClientScript.RegisterStartupScript(Me.[GetType](), "Close-n-Refresh", "alert('" & lMsg & "');", True)
+        End If
         ClientScript.RegisterStartupScript(Me.[GetType](), "Close-n-Refresh", "window.close(); parent.window.opener.document.location.reload();", True)
 
     End Sub
