@@ -394,7 +394,7 @@ exitfunction:
                 If Not IsDBNull(DTOverpayments.Rows(I)("invoice_id")) Then Continue For
                 Dim lTrans As SqlClient.SqlTransaction = cnLocal.BeginTransaction()
                 dTransactionAmount = DTOverpayments.Rows(I)("amount")
-                If dTransactionAmount > dOverpayments_Total + dAppliedThisLoop Then
+                If dTransactionAmount > dOverpayments_Total - dAppliedThisLoop Then
                     dTransactionAmount = dOverpayments_Total - dAppliedThisLoop
                 End If
                 TypeHelper.gf_FillObjectProperties(bioverpayment_Tmp, DTOverpayments.Rows(I)) 'Fill same values
@@ -413,8 +413,8 @@ exitfunction:
                         boInvoice_Tmp.flag_fully_paid = 1
                     End If
                     boInvoice_Tmp.invoice_id = Guid.Parse(pInvID)
-                    boInvoice_Tmp.invoice_paid = dTransactionAmount
-                    boInvoice_Tmp.invoice_remaining = CType(DTInvoice.Rows(0)("invoice_amount") - dTransactionAmount, Nullable(Of Double))
+                    boInvoice_Tmp.invoice_paid = dAppliedThisLoop + dTransactionAmount
+                    boInvoice_Tmp.invoice_remaining = CType(DTInvoice.Rows(0)("invoice_amount") - dAppliedThisLoop - dTransactionAmount, Nullable(Of Double))
                     InvoiceDAL.gf_UpdateInvoice(boInvoice_Tmp, cnLocal, lTrans, "flag_fully_paid,invoice_paid,invoice_remaining,invoice_id,invoice_id_on")
 
 
@@ -444,7 +444,7 @@ exitfunction:
                     boInvoice_Tmp = New Invoice
                     boInvoice_Tmp.invoice_id = Guid.Parse(pInvID)
                     boInvoice_Tmp.flag_fully_paid = 1
-                    boInvoice_Tmp.invoice_paid = dInvoiceAmount
+                    boInvoice_Tmp.invoice_paid = dAppliedThisLoop + dInvoiceAmount
                     boInvoice_Tmp.invoice_remaining = 0
                     InvoiceDAL.gf_UpdateInvoice(boInvoice_Tmp, cnLocal, lTrans, "flag_fully_paid,invoice_paid,invoice_remaining,invoice_id")
                     If lTrans IsNot Nothing Then lTrans.Commit()
