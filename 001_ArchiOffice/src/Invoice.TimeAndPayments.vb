@@ -407,7 +407,7 @@ Partial Public Class Invoice
         objinv.timeTax1 = ld_total_tax1
         objinv.timeTax2 = ld_total_tax2
         objinv.timeTaxTotal += objinv.timeTax1 + objinv.timeTax2
-        Return False
+        Return True
     End Function
 
     Private Shared Function calculateHourlyBasicSvcTotal(ByRef objinv As Invoice) As Boolean
