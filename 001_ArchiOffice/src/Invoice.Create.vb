@@ -163,7 +163,7 @@ Partial Public Class Invoice
                 applyTax_time(objInv, "Basic")
                 calculateHourlyBasicSvcTotal(objInv)
                 calculateHourlyBasicSvcTax(objInv, objInv.adjustmentMethod, objInv.adjustmentApplyTo, objInv.adjustmentValue)
-            Else
+            ElseIf Not (objInv.invoice_method = "Stipulated Sum" Or objInv.invoice_method = "Percent of Construction" Or objInv.invoice_method = "Unit Cost") Then
                 objInv.hourlyBasicSvcSQLQuery = ""
                 objInv.hourlyBasicSvcTax1 = 0
                 objInv.hourlyBasicSvcTax2 = 0
@@ -196,17 +196,20 @@ Partial Public Class Invoice
 
             Else
                 ' This runs instead of the hourly basic else branch above, since both test
-                ' timeShow. When time is hidden, the list is left as NULL rather than empty.
-                objInv.hourlyBasicSvcSQLQuery = "NULL"
-                objInv.hourlyBasicSvcTax1 = 0
-                objInv.hourlyBasicSvcTax2 = 0
-                objInv.hourlyBasicSvcTaxTotal = 0
-                objInv.hourlyBasicSvcTotal = 0
-                objInv.hourlyBasicSvcTotal_withTax = 0
+                ' timeShow. When time is hidden, the list is left as NULL rather than empty; the
+                ' fixed-fee methods keep the basic services of their hourly phases, billed above.
+                If Not (objInv.invoice_method = "Stipulated Sum" Or objInv.invoice_method = "Percent of Construction" Or objInv.invoice_method = "Unit Cost") Then
+                    objInv.hourlyBasicSvcSQLQuery = "NULL"
+                    objInv.hourlyBasicSvcTax1 = 0
+                    objInv.hourlyBasicSvcTax2 = 0
+                    objInv.hourlyBasicSvcTaxTotal = 0
+                    objInv.hourlyBasicSvcTotal = 0
+                    objInv.hourlyBasicSvcTotal_withTax = 0
+                    objInv.timeTotal = 0
+                End If
                 objInv.timeTax1 = 0
                 objInv.timeTax2 = 0
                 objInv.timeTaxTotal = 0
-                objInv.timeTotal = 0
                 objInv.timeTaxTotal = 0
             End If
 
