@@ -120,6 +120,7 @@ Public Module mdlGProc
     Dim iCount As Integer
     ' Clean the string.
     gf_CleanString = String.Empty
+    sInput = Trim(sInput)
     For iCount = 1 To Len(Trim(sInput))
       If Mid$(sInput, iCount, 1) = "'" Then
         gf_CleanString = gf_CleanString & "''"
@@ -154,7 +155,7 @@ Public Module mdlGProc
     Dim sqlDA As New SqlDataAdapter(SQL, pcnGlobal)
     Dim dataSet_AO As New DataSet
     Dim dTable As New DataTable
-    Dim pstart_at_rec_no As Integer = pCurrentPage * pPageSize
+    Dim pstart_at_rec_no As Integer = CInt(pCurrentPage) * pPageSize
     Try
       dataSet_AO.EnforceConstraints = False
 
@@ -234,6 +235,7 @@ Public Module mdlGProc
     lCount = RS.ExecuteScalar
     RS.Cancel()
     Err.Clear()
+    On Error GoTo 0
 
     If lCount > 0 Then
       If value <> "" Then
@@ -328,6 +330,8 @@ Public Module mdlGProc
         lKeyValue = "{" & ls_KeyValue & "}"
       Case "Integer"
         ls_SQL = ls_SQL & "WHERE " & ls_KeyName & " = @KeyValue;"
+      Case Else
+        ls_SQL = ls_SQL & "WHERE " & ls_KeyName & " = @KeyValue;"
     End Select
 
     lCMD = New SqlCommand(ls_SQL, pCN)
@@ -369,23 +373,23 @@ Public Module mdlGProc
     sb.Append("</tr>")
     sb.Append("<tr>")
     sb.Append("<td width=""100"" align=""right"" bgcolor=""#eeeeee"" class=""header1"" nowrap>IP Address</td>")
-    sb.Append("<td bgcolor=""#FFFFFF"" class=""basix"">" & System.Web.HttpContext.Current.Request.ServerVariables("REMOTE_ADDR") & "</td>")
+    sb.Append("<td bgcolor=""#FFFFFF"" class=""basix"">" & HttpUtility.HtmlEncode(System.Web.HttpContext.Current.Request.ServerVariables("REMOTE_ADDR")) & "</td>")
     sb.Append("</tr>")
     sb.Append("<tr>")
     sb.Append("<td width=""100"" align=""right"" bgcolor=""#eeeeee"" class=""header1"" nowrap>User Agent</td>")
-    sb.Append("<td bgcolor=""#FFFFFF"" class=""basix"">" & System.Web.HttpContext.Current.Request.ServerVariables("HTTP_USER_AGENT") & "</td>")
+    sb.Append("<td bgcolor=""#FFFFFF"" class=""basix"">" & HttpUtility.HtmlEncode(System.Web.HttpContext.Current.Request.ServerVariables("HTTP_USER_AGENT")) & "</td>")
     sb.Append("</tr>")
     sb.Append("<tr>")
     sb.Append("<td width=""100"" align=""right"" bgcolor=""#eeeeee"" class=""header1"" nowrap>Page</td>")
-    sb.Append("<td bgcolor=""#FFFFFF"" class=""basix"">" & System.Web.HttpContext.Current.Request.Url.AbsoluteUri & "</td>")
+    sb.Append("<td bgcolor=""#FFFFFF"" class=""basix"">" & HttpUtility.HtmlEncode(System.Web.HttpContext.Current.Request.Url.AbsoluteUri) & "</td>")
     sb.Append("</tr>")
     sb.Append("<tr>")
     sb.Append("<td width=""100"" align=""right"" bgcolor=""#eeeeee"" class=""header1"" nowrap>Port</td>")
-    sb.Append("<td bgcolor=""#FFFFFF"" class=""basix"">" & System.Web.HttpContext.Current.Request.ServerVariables("SERVER_PORT") & "</td>")
+    sb.Append("<td bgcolor=""#FFFFFF"" class=""basix"">" & HttpUtility.HtmlEncode(System.Web.HttpContext.Current.Request.ServerVariables("SERVER_PORT")) & "</td>")
     sb.Append("</tr>")
     sb.Append("<tr>")
     sb.Append("<td width=""100"" align=""right"" bgcolor=""#eeeeee"" class=""header1"" nowrap>Query String</td>")
-    sb.Append("<td bgcolor=""#FFFFFF"" class=""basix"">" & System.Web.HttpContext.Current.Request.ServerVariables("QUERY_STRING") & "</td>")
+    sb.Append("<td bgcolor=""#FFFFFF"" class=""basix"">" & HttpUtility.HtmlEncode(System.Web.HttpContext.Current.Request.ServerVariables("QUERY_STRING")) & "</td>")
     sb.Append("</tr>")
     sb.Append("<tr>")
     sb.Append("<td width=""100"" align=""right"" bgcolor=""#eeeeee"" class=""header1"" nowrap>Time</td>")
@@ -888,6 +892,10 @@ Public Module mdlGProc
       If Not lOC Is Nothing Then lOC.Close()
       If Not dada Is Nothing Then dada.Dispose()
       If Not dcmd Is Nothing Then dcmd.Dispose()
+      If Not pCN_SQL Is Nothing Then
+        pCN_SQL.Close()
+        pCN_SQL.Dispose()
+      End If
     End Try
 
   End Sub
@@ -956,7 +964,7 @@ Public Module mdlGProc
       'Step 2.1 Create a SQL String
       pSQLString = "SELECT COUNT(*) FROM " & pTableName & ";"
       Dim strCheck As String = gf_ExecuteQueryScalar(pSQLString, pCN_SQL)
-      If strCheck.Trim = "" OrElse Int32.Parse(strCheck.Trim) = 0 Then
+      If strCheck.Trim <> "" AndAlso Int32.Parse(strCheck.Trim) = 0 Then
         LoadMasterDBSettings(sTableName)
       End If
 
@@ -1100,6 +1108,7 @@ Public Module mdlGProc
     End Try
 
     pstr_Result = gf_ExecuteQueryScalar("SELECT SERVERPROPERTY('edition');", pCN)
+    pCN.Close()
     pCN = Nothing
 
     If (pstr_Result <> "") Then
@@ -1133,6 +1142,7 @@ Public Module mdlGProc
     Catch ex As Exception
       Return False
     Finally
+      pSQLCN.Close()
       pSQLCN = Nothing
     End Try
 
