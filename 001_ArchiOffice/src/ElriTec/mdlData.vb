@@ -121,7 +121,7 @@ Imports System.Web.UI.WebControls
             Dim ln_StartRow As Integer
 
             gf_GetDataTable = Nothing
-            ln_StartRow = CShort(pCurrentPage * pPageSize)
+            ln_StartRow = CInt(pCurrentPage) * pPageSize
 
             adp = New SqlDataAdapter(SQL, pcnGlobal)
 
