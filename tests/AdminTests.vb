@@ -126,6 +126,26 @@ Public Class AdminTests
     End Sub
 
     <Fact>
+    Public Sub FolderSettingsKeepAContactsFolderWhoseNameEndsInStorage()
+        Dim kept = File.ReadAllText(SettingFile)
+        Dim before = {Exec("SELECT doc_storage_path_win FROM preferences"), Exec("SELECT doc_link_path_win FROM preferences"), Exec("SELECT invoices_path_pc FROM invoice_defaults WHERE ol_client_id = 1")}
+        Dim name = Guid.NewGuid().ToString("N")
+        Directory.CreateDirectory(Path.Combine(Path.GetTempPath(), name, "FileStorage"))
+        ' UNC-style folders: here \\tmp\x names //tmp/x, the same folder as /tmp/x
+        Dim folder = "\\" & Path.GetTempPath().Trim("/"c).Replace("/", "\") & "\" & name
+        Try
+            Submit("OPEN", "AO2016").Post(Fields("txtTemplateLocation", folder, "txtProjContactLocation", folder & "\FileStorage"), "cmdSave")
+
+            Assert.Equal(folder & "\FileStorage", Exec("SELECT doc_link_path_win FROM preferences"))
+        Finally
+            File.WriteAllText(SettingFile, kept)
+            Exec("UPDATE preferences SET doc_storage_path_win = @p0, doc_link_path_win = @p1", before(0), before(1))
+            Exec("UPDATE invoice_defaults SET invoices_path_pc = @p0 WHERE ol_client_id = 1", before(2))
+            Directory.Delete(Path.Combine(Path.GetTempPath(), name), True)
+        End Try
+    End Sub
+
+    <Fact>
     Public Sub NewWithoutACompanyNameAsksForIt()
         Dim name = "aotest_" & Guid.NewGuid().ToString("N").Substring(0, 8)
         Dim user = Submit("NEW", name)
