@@ -482,7 +482,6 @@ Public Class Contact_Invoice
                         GoTo Continue_For
                     End If
 
-                    '********************** Calling the procedure for Bug NO:572
                     ls_sql = "SELECT  p.contact_id AS ClientID, P.project_id AS ProjectID, I.Invoice_number FROM project P INNER JOIN invoice I ON P.project_id = I.project_id WHERE I.invoice_id = @invoice_id;"
                     mycmd.CommandText = ls_sql
                     ' The command object is reused for both queries, and each names a different
