@@ -525,8 +525,8 @@ Public Class Billing_Drafts
         Dim strSQL As String = ""
         Dim strRecipientEmailInvoice As String = ""
         Dim lstrEmailAddresses As String = ""
-        Dim strRecipientEmailArray(0) As String  ' 150918713 Added
-        Dim strSingleRecipientEmailArray(0) As String  ' 150918713 Added
+        Dim strRecipientEmailArray(0) As String
+        Dim strSingleRecipientEmailArray(0) As String
         Dim lstrInvoiceNumber As String = ""
         Dim strBillToClientEmail As String = ""
         Dim principal_id As String = ""
@@ -540,15 +540,15 @@ Public Class Billing_Drafts
 
         Dim gtAddressIDEmployeeIDs As New Hashtable
 
-        ' 150618343 - Email list limited to 10 as the performance is drastically reduced beyond that.
+        ' Email list limited to 10 as the performance is drastically reduced beyond that.
         If lintCount > 10 Then
             Alert.Show("You can email only 10 invoices at a time.")
-            Exit Sub  ' 150918713 Changed Return to Exit Sub
+            Exit Sub
         End If
 
         Session("UniqueKeyInvoice") = 0
 
-        ' 250718713 Added - Only if more than one invoice is being attached.
+        ' Only if more than one invoice is being attached.
         If (lintCount > 1) And (Not openMultiWindow) Then
             Session("gbAttachInvtoSingleEmail") = True
         Else
@@ -577,7 +577,6 @@ Public Class Billing_Drafts
                     lcmdEmail.Connection = Session("cnGlobal")
                     l_readerEmail = lcmdEmail.ExecuteReader
 
-                    ' 090918713 Added
                     lstrEmailAddresses = ""
 
                     If l_readerEmail.Read Then
