@@ -524,7 +524,7 @@ Public Class Billing_Projects
                 ' Hands the cached project set to the search page state, then sends the parent
                 ' window to the project list page, which shows that result. Nothing happens when
                 ' the set is empty.
-                Search.SearchedDataTable = TypeHelper.gf_GetDataTable(CStr(ProjectList.sSQLALL + " Project ") & " where project_id IN (" & String.Join(", ", proId) & ") ORDER BY project_number DESC")
+                Search.SearchedDataTable = TypeHelper.gf_GetDataTable(ProjectList.sSQLALL + " Project " & " where project_id IN (" & String.Join(", ", proId) & ") ORDER BY project_number DESC")
                 Search.currentTable = "Project"
                 ScriptManager.RegisterStartupScript(Me, Me.GetType(), "redirct", "javascript: parent.window.location = '../Project/ProjectList.aspx?Page=Project&requestFromSearch=true';", True)
             End If

@@ -190,7 +190,7 @@ Public Class Contact_Invoice
                             ' A link is built only when all three flags are "1"; otherwise the
                             ' message names the first missing right. Cells(0) must hold
                             ' invoice_id.
-                            CType(e.Item.FindControl("cmd_detail"), ImageButton).Attributes.Add("onclick", "window.open('../Billing/InvoiceDetail.aspx?sCaller=CONTACT&ReturnPage=Contact_Invoices&RQF=CONTACT&Contact_Id=" & Session("Contactid").ToString & "&InvoiceID=" & CType(e.Item.Cells(0).Text, String) & "', 'InvoiceDetail', 'toolbar=no,menubar=no,scrollbars=no,statusbar=no,resizable:no,height=650,width=1120,left=80,top=109.5');")
+                            CType(e.Item.FindControl("cmd_detail"), ImageButton).Attributes.Add("onclick", "window.open('../Billing/InvoiceDetail.aspx?sCaller=CONTACT&ReturnPage=Contact_Invoices&RQF=CONTACT&Contact_Id=" & Session("Contactid").ToString & "&InvoiceID=" & e.Item.Cells(0).Text & "', 'InvoiceDetail', 'toolbar=no,menubar=no,scrollbars=no,statusbar=no,resizable:no,height=650,width=1120,left=80,top=109.5');")
                         Else
                             CType(e.Item.FindControl("cmd_detail"), ImageButton).Attributes.Add("onclick", "javascript: ShowSecurityMessage('View Invoices','Billing & Payments');return false;")
                         End If
