@@ -538,8 +538,8 @@ Public Class Billing_Projects
         Dim BillIDCount As Integer
         Dim BillingIDArray() As String
         Try
-            Dim prOid As String
-            Dim BIlneded As Boolean = False
+            Dim strSelected As String
+            Dim InvoicesGenerated As Boolean = False
             ' An invoice date that does not parse falls back to today; the chosen date is saved as
             ' INVOICEDATE at the end.
             If Not IsDate(txtInvoiceDate.Text) Then
@@ -548,11 +548,11 @@ Public Class Billing_Projects
                 hdninvoicedate.Value = txtInvoiceDate.Text
             End If
             For i As Integer = 0 To projectsGrd.Rows.Count - 1
-                prOid = DirectCast(projectsGrd.Rows(i).FindControl("hdnSltd"), HiddenField).Value
+                strSelected = DirectCast(projectsGrd.Rows(i).FindControl("hdnSltd"), HiddenField).Value
                 ' The empty check must come first, because the next line converts the text to
                 ' Boolean.
-                If prOid <> "" Then
-                    If prOid Then
+                If strSelected <> "" Then
+                    If strSelected Then
                         Dim projId As String = DirectCast(projectsGrd.Rows(i).FindControl("hdnpid"), Label).Text
                         Dim dtStrtDate As String
                         Dim dtToDate As String
@@ -569,7 +569,7 @@ Public Class Billing_Projects
                             dtToDate = toTxt.Text
                         End If
                         strBillingID = Invoice.gf_GenerateInvoice(projId, Me, hdninvoicedate.Value, dtStrtDate, dtToDate, False, False, False, "")
-                        BIlneded = True
+                        InvoicesGenerated = True
                     End If
                     If strBillingID <> String.Empty Then
                         BillIDCount = BillIDCount + 1
@@ -585,7 +585,7 @@ Public Class Billing_Projects
                 Invoice.gf_BulkPreviewInvoice(BillingIDArray, "PROJECTS")
             End If
 
-            If BIlneded Then
+            If InvoicesGenerated Then
                 ' Generating invoices changes the billing figures, so the cache is dropped and
                 ' fillGrid queries again.
                 Session("Billing_Projects") = Nothing
