@@ -275,17 +275,17 @@ Partial Public Class AOAjax
                 pFilePath = "\" & pFilePath
             End If
             Dim oPath As String
-            Dim sorgsql As String
-            Dim ffsdt As New DataTable
-            Dim ffoSQL As String
-            ffoSQL = "select p.folder from email_attachment ea inner join email e on e.email_id=ea.email_id inner join document_project dp on dp.document_id=e.document_id inner join project p on p.project_id =dp.project_id where ea.email_attachment_id ='" & Replace(pAttachmentID, "'", "''") & "'"
-            ffsdt = TypeHelper.gf_GetDataTable(ffoSQL)
-            If ffsdt Is Nothing OrElse ffsdt.Rows.Count = 0 Then
+            Dim ls_ProjectIdSql As String
+            Dim lo_ProjectFolder As New DataTable
+            Dim ls_Sql As String
+            ls_Sql = "select p.folder from email_attachment ea inner join email e on e.email_id=ea.email_id inner join document_project dp on dp.document_id=e.document_id inner join project p on p.project_id =dp.project_id where ea.email_attachment_id ='" & Replace(pAttachmentID, "'", "''") & "'"
+            lo_ProjectFolder = TypeHelper.gf_GetDataTable(ls_Sql)
+            If lo_ProjectFolder Is Nothing OrElse lo_ProjectFolder.Rows.Count = 0 Then
                 ' No project link for the attachment; fall back to the email document's default
                 ' contact folder under the doc_link_path_win preference.
-                ffoSQL = "select dp.contact_id ,contact_id,dp.is_default_contact from email_attachment ea inner join email e on e.email_id=ea.email_id inner join document_contact dp on dp.document_id=e.document_id where ea.email_attachment_id ='" & Replace(pAttachmentID, "'", "''") & "'"
+                ls_Sql = "select dp.contact_id ,contact_id,dp.is_default_contact from email_attachment ea inner join email e on e.email_id=ea.email_id inner join document_contact dp on dp.document_id=e.document_id where ea.email_attachment_id ='" & Replace(pAttachmentID, "'", "''") & "'"
                 Try
-                    Dim ContactDT As DataTable = TypeHelper.gf_GetDataTable(ffoSQL)
+                    Dim ContactDT As DataTable = TypeHelper.gf_GetDataTable(ls_Sql)
                     oPath = gf_ExecuteQueryScalar("SELECT doc_link_path_win FROM Preferences", System.Web.HttpContext.Current.Session("cnGlobal"))
                     ' If no row has is_default_contact=1, indexing throws here; the error is
                     ' logged and nothing is copied.
@@ -296,10 +296,10 @@ Partial Public Class AOAjax
                     Exit Function
                 End Try
             Else
-                sorgsql = "SELECT clc_project_id from document WHERE document_id='" & Replace(pDocID, "'", "''") & "';"
+                ls_ProjectIdSql = "SELECT clc_project_id from document WHERE document_id='" & Replace(pDocID, "'", "''") & "';"
                 ' Only whether the project lookup returned rows is used; the path comes from the
                 ' document's clc_project_id.
-                oPath = Document.gf_GetProjectDocPath(gf_ExecuteQueryScalar(sorgsql, System.Web.HttpContext.Current.Session("cnGlobal")))
+                oPath = Document.gf_GetProjectDocPath(gf_ExecuteQueryScalar(ls_ProjectIdSql, System.Web.HttpContext.Current.Session("cnGlobal")))
                 oPath = oPath & pFilePath & "\" & pFileName
             End If
             ' Forward slashes become backslashes so the length cut and the containment checks
