@@ -236,9 +236,9 @@ Public Class CalendarFilter
             End If
             eventid = e.Row.Cells(1).Text
 
-            Dim imca As ImageButton
-            imca = CType(e.Row.FindControl("cmd_copyitem"), ImageButton)
-            imca.Attributes.Add("onclick", "javascript: parent.window.location = '../Cal/CalendarDetailView.aspx?SelectedTab=EventDetails&pEventID=" & eventid & "&Page=Calendar'; return false;")
+            Dim imgCopyItem As ImageButton
+            imgCopyItem = CType(e.Row.FindControl("cmd_copyitem"), ImageButton)
+            imgCopyItem.Attributes.Add("onclick", "javascript: parent.window.location = '../Cal/CalendarDetailView.aspx?SelectedTab=EventDetails&pEventID=" & eventid & "&Page=Calendar'; return false;")
         End If
 
     End Sub
