@@ -283,10 +283,10 @@ Public Class event_document
     Public Function Delete_event_document(ByVal p_id As Guid) As Boolean
         Try
             Dim l_str_query As String = "DELETE FROM event_document WHERE event_document_id = '" & p_id.ToString & "';"
-            Dim dbl_Junk As Double
+            Dim dbl_RowsDeleted As Double
             Dim l_SQL_Native As New SQLNative
-            dbl_Junk = l_SQL_Native.ExecuteSql(l_str_query, False)
-            Return dbl_Junk
+            dbl_RowsDeleted = l_SQL_Native.ExecuteSql(l_str_query, False)
+            Return dbl_RowsDeleted
         Catch ex As Exception
             Return False
         End Try
