@@ -529,13 +529,13 @@ Public Class AOCulture
                 Case "Hidden", "HiddenField"
                     CType(cntrl, HiddenField).Value = ApplyFormat(CType(cntrl, HiddenField).Value, AOformat)
                 Case "datetimerangeselector_ascx"
-                    Dim old As DateTimeRangeSelector = CType(cntrl, DateTimeRangeSelector)
-                    If old.ToDate IsNot Nothing Then
-                        old.lf_SetTextBoxDate(DateTimeRangeSelector.DateType.ToDate, ApplyFormat(CStr(old.ToDate.Value), AOformat))
+                    Dim rangeSelector As DateTimeRangeSelector = CType(cntrl, DateTimeRangeSelector)
+                    If rangeSelector.ToDate IsNot Nothing Then
+                        rangeSelector.lf_SetTextBoxDate(DateTimeRangeSelector.DateType.ToDate, ApplyFormat(CStr(rangeSelector.ToDate.Value), AOformat))
                     End If
 
-                    If old.FromDate IsNot Nothing Then
-                        old.lf_SetTextBoxDate(DateTimeRangeSelector.DateType.FromDate, ApplyFormat(CStr(old.FromDate.Value), AOformat))
+                    If rangeSelector.FromDate IsNot Nothing Then
+                        rangeSelector.lf_SetTextBoxDate(DateTimeRangeSelector.DateType.FromDate, ApplyFormat(CStr(rangeSelector.FromDate.Value), AOformat))
                     End If
 
 
