@@ -638,22 +638,22 @@ lbl_skip:
             ViewState("fs_LastSortField") = e.SortExpression.ToString()
             ViewState("fs_LastSortOrder") = "DESC" 'Contains Last column sorted order
         End If
-        Dim ss As String
-        Dim stExt As String
+        Dim strSortSetting As String
+        Dim strSettingKey As String
         For i = 1 To gridContacts.Columns.Count - 1
             If gridContacts.Columns(i).SortExpression <> "" Then
                 If e.SortExpression = gridContacts.Columns(i).SortExpression Then
                     If gridContacts.Columns(i).HeaderStyle.CssClass = "gridHeaderNoSort" Then
                         gridContacts.Columns(i).HeaderStyle.CssClass = "gridHeaderSortDESC"
-                        ss = i & "|gridHeaderSortDESC"
+                        strSortSetting = i & "|gridHeaderSortDESC"
                         ViewState("OrderBy") = e.SortExpression.ToString() + " DESC"
                     ElseIf gridContacts.Columns(i).HeaderStyle.CssClass = "gridHeaderSortASC" Then
                         gridContacts.Columns(i).HeaderStyle.CssClass = "gridHeaderSortDESC"
-                        ss = i & "|gridHeaderSortDESC"
+                        strSortSetting = i & "|gridHeaderSortDESC"
                         ViewState("OrderBy") = e.SortExpression.ToString() + " DESC"
                     ElseIf gridContacts.Columns(i).HeaderStyle.CssClass = "gridHeaderSortDESC" Then
                         gridContacts.Columns(i).HeaderStyle.CssClass = "gridHeaderSortASC"
-                        ss = i & "|gridHeaderSortASC"
+                        strSortSetting = i & "|gridHeaderSortASC"
                         ViewState("OrderBy") = e.SortExpression.ToString() + " ASC"
                     Else
                         gridContacts.Columns(i).HeaderStyle.CssClass = "gridHeaderNoSort"
@@ -664,8 +664,8 @@ lbl_skip:
             End If
         Next
 
-        stExt = "ContactListSortOrder|" & Session("gs_user_Id").ToString
-        gf_WriteSettings(String.Empty, stExt, ss & "|" & ViewState("OrderBy"))
+        strSettingKey = "ContactListSortOrder|" & Session("gs_user_Id").ToString
+        gf_WriteSettings(String.Empty, strSettingKey, strSortSetting & "|" & ViewState("OrderBy"))
 
         If ViewState("SearchedDatatable") IsNot Nothing Then
             fp_BindContactGrid(, , ViewState("SearchedDatatable"))
