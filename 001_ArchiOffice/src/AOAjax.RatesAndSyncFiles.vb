@@ -274,7 +274,7 @@ Partial Public Class AOAjax
     End Function
     Private Function fp_PrepDeletedItemsMERFileString(ByRef pType As String, ByRef pContactSyncID As String, ByRef pEventSyncID As String, ByRef pEmailSyncID As String, ByRef pContextSyncApp As String) As String
         Dim lstrSQL As String
-        Dim ledt As DataTable
+        Dim ldtDeletedItems As DataTable
         Dim llngX As Integer
         Dim lbolIsEntourage As Boolean              '*** Determines what table/field to use as the source
 
@@ -314,16 +314,16 @@ Partial Public Class AOAjax
                 lstrSQL = lstrSQL.Replace("%syncid%", pEmailSyncID)
             End If
 
-            ledt = TypeHelper.gf_GetDataTable(lstrSQL)
-            If Not ledt Is Nothing AndAlso ledt.Rows.Count > 0 Then
-                For llngX = 0 To ledt.Rows.Count - 1
-                    If Not ledt(llngX)(1) & "" = "Email" Then
-                        ledt(llngX)(4) = mdlGlobalDeclarations.gs_ProductMode
+            ldtDeletedItems = TypeHelper.gf_GetDataTable(lstrSQL)
+            If Not ldtDeletedItems Is Nothing AndAlso ldtDeletedItems.Rows.Count > 0 Then
+                For llngX = 0 To ldtDeletedItems.Rows.Count - 1
+                    If Not ldtDeletedItems(llngX)(1) & "" = "Email" Then
+                        ldtDeletedItems(llngX)(4) = mdlGlobalDeclarations.gs_ProductMode
                     End If
                 Next
             End If
 
-            Return fp_MakeMERFileString(ledt)
+            Return fp_MakeMERFileString(ldtDeletedItems)
 
         Catch ex As Exception
             Call fp_LogSyncError(ex, "fp_PrepDeletedItemsMERFileString", "", "", "")
