@@ -381,9 +381,9 @@ Public Class TransactionDetail
         Try
             _trnsobj.HelperTable = Project.gf_GetClientProjects(_clientid.Value, 1, "")
             For Each row As Object In _trnsobj.HelperTable.Rows
-                Dim tmpprojectr As String = row("Project_id").ToString
+                Dim strProjectId As String = row("Project_id").ToString
                 Dim id As Guid = New Guid
-                If Guid.TryParse(tmpprojectr, id) Then
+                If Guid.TryParse(strProjectId, id) Then
 
                     Dim projectTotalBilled As Decimal = Project.gf_ProjectTotalInvoiced(New Guid(row("Project_id").ToString), Session("gs_ol_client"), True)
                     Dim projectTotalPaid As Decimal = Project.gf_ProjectTotalPaid(New Guid(row("Project_id").ToString), Session("gs_ol_client"))
