@@ -664,15 +664,15 @@ Partial Public Class Billing_Outstanding
         Dim cntRow, cntInvoices As Integer
         Dim rdSQLDataReader As SqlDataReader = Nothing
         Dim SQLQuery As String = ""
-        Dim ToEmailStr As String = ""
+        Dim Client_ID As String = ""
         Dim EmailStr As String = ""
         Dim EmailList As String = ""
         Dim arrInvoiceIds(0) As String
         Dim aroBtnInvStatuses(0) As String
-        Dim Project_Number As String = ""
+        Dim Project_ID As String = ""
         Dim Invoice_ID As String = ""
         Dim mailBody As String = ""
-        Dim Client_Contact_Company As String = ""
+        Dim InvoiceNumberList As String = ""
         Dim Invoice_Number As String = ""
         Dim sqlComm As New SqlCommand
         Dim st_attach As String = ""
@@ -714,14 +714,14 @@ Partial Public Class Billing_Outstanding
                     EmailStr = ""
                     If rdSQLDataReader.Read() Then
                         Try
-                            ToEmailStr = rdSQLDataReader.Item("ClientID").ToString
+                            Client_ID = rdSQLDataReader.Item("ClientID").ToString
                             principle_ID = If(rdSQLDataReader.Item("principle_id").ToString, "")
                             projectLeader_ID = If(rdSQLDataReader.Item("project_leader_id").ToString, "")
-                            Project_Number = If(rdSQLDataReader.Item("ProjectID").ToString, "")
+                            Project_ID = If(rdSQLDataReader.Item("ProjectID").ToString, "")
                             Invoice_Number = If(rdSQLDataReader.Item("invoice_number").ToString, "")
                             ' This collects the invoice numbers with a trailing comma, for example
                             ' "1001,1002,". It is the first argument to gf_PreviewInvoice below.
-                            Client_Contact_Company = Client_Contact_Company + rdSQLDataReader.Item("invoice_number").ToString + ","
+                            InvoiceNumberList = InvoiceNumberList + rdSQLDataReader.Item("invoice_number").ToString + ","
                         Catch exp As Exception
                             'Ignore error if Data Extraction error occurs
                         Finally
@@ -741,7 +741,7 @@ Partial Public Class Billing_Outstanding
                             Try
                                 sqlComm.CommandText = SQLQuery
                                 sqlComm.Parameters.Clear()
-                                sqlComm.Parameters.AddWithValue("@ProjectID", Project_Number)
+                                sqlComm.Parameters.AddWithValue("@ProjectID", Project_ID)
                                 sqlComm.Parameters.AddWithValue("@PrincipleID", principle_ID)
                                 sqlComm.Connection = Session("cnGlobal")
                                 rdSQLDataReader = sqlComm.ExecuteReader()
@@ -770,7 +770,7 @@ Partial Public Class Billing_Outstanding
                             Try
                                 sqlComm.CommandText = SQLQuery
                                 sqlComm.Parameters.Clear()
-                                sqlComm.Parameters.AddWithValue("@ProjectID", Project_Number)
+                                sqlComm.Parameters.AddWithValue("@ProjectID", Project_ID)
                                 sqlComm.Parameters.AddWithValue("@ProjectLeaderID", projectLeader_ID)
                                 sqlComm.Connection = Session("cnGlobal")
                                 rdSQLDataReader = sqlComm.ExecuteReader()
@@ -794,7 +794,7 @@ Partial Public Class Billing_Outstanding
                             Try
                                 sqlComm.CommandText = SQLQuery
                                 sqlComm.Parameters.Clear()
-                                sqlComm.Parameters.AddWithValue("@ProjectID", Project_Number)
+                                sqlComm.Parameters.AddWithValue("@ProjectID", Project_ID)
                                 sqlComm.Connection = Session("cnGlobal")
                                 rdSQLDataReader = sqlComm.ExecuteReader()
 
@@ -829,7 +829,7 @@ Partial Public Class Billing_Outstanding
                     ' recipients, the subject text and the next invoice.
                     EmailStr += "|."
 
-                    SQLQuery = "SELECT Project_Name FROM Project WHERE Project_ID='" & Project_Number.Replace("'", "''") & "';"
+                    SQLQuery = "SELECT Project_Name FROM Project WHERE Project_ID='" & Project_ID.Replace("'", "''") & "';"
                     ' The project name is looked up by project ID for the subject text.
                     EmailStr += " Invoice No. " & Invoice_Number & " from " & strCompanyName & " for " & gf_ExecuteQueryScalar(SQLQuery, Session("cnGlobal"))
                     EmailList += EmailStr & ".|"
@@ -845,7 +845,7 @@ Partial Public Class Billing_Outstanding
 
         ' This runs even when no rows are checked; the invoice and e-mail lists are then empty
         ' strings.
-        Invoice.gf_PreviewInvoice(Client_Contact_Company, True, EmailList, Session("gbAttachInvtoSingleEmail"), openMultiWindow)
+        Invoice.gf_PreviewInvoice(InvoiceNumberList, True, EmailList, Session("gbAttachInvtoSingleEmail"), openMultiWindow)
 
     End Sub
 
