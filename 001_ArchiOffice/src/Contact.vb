@@ -689,7 +689,6 @@ Public Class Contact
     ''' </summary>
     Public Shared Function fg_UpdateModifyDate(ByVal contact_id As Guid, ByVal modify_date As DateTime) As Integer
         Try
-            Dim llResult As Integer
             Using oCon As New SqlConnection(New SQLNative().ConnectionString)
 
                 If Not oCon.State = ConnectionState.Open Then
@@ -703,8 +702,7 @@ Public Class Contact
                 oCmd.Parameters.Clear()
                 oCmd.Parameters.Add(New SqlClient.SqlParameter("@contact_id", SqlDbType.UniqueIdentifier)).Value = contact_id
                 oCmd.Parameters.Add(New SqlClient.SqlParameter("@modify_date", SqlDbType.DateTime)).Value = modify_date
-                llResult = oCmd.ExecuteNonQuery()
-                Return llResult
+                Return oCmd.ExecuteNonQuery()
             End Using
         Catch ox As SqlClient.SqlException
             Throw ox
