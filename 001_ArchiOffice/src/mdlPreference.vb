@@ -151,7 +151,7 @@ Module mdlPreference
                 End Try
 
                 Dim strPath As String = _filePath
-                Dim conVBVB As Byte() = System.IO.File.ReadAllBytes(strPath)
+                Dim _imageBytes As Byte() = System.IO.File.ReadAllBytes(strPath)
 
                 Try
                     _cmd = New SqlDataAdapter("SELECT id, " & pField & ", " & pField & "_Path FROM ol_client WHERE ol_client_id = @ol_client_id;", CType(HttpContext.Current.Session.Item("cnGlobal"), SqlConnection))
@@ -164,7 +164,7 @@ Module mdlPreference
                     _dr = _dt.Rows(0)
                     With _dr
                         .BeginEdit()
-                        _dr(pField) = conVBVB
+                        _dr(pField) = _imageBytes
                         _dr(pField & "_Path") = _Destination
                         .EndEdit()
                     End With
