@@ -204,17 +204,17 @@ Public Module mdlPatchUpdate
 
         Dim objWebReponse As System.Net.HttpWebResponse = Nothing
         Dim lo_WebRequest As System.Net.HttpWebRequest = Nothing
-        Dim lo_resmo As System.IO.StreamWriter = Nothing
+        Dim lo_RequestWriter As System.IO.StreamWriter = Nothing
         Dim ls_WebResult As String = Nothing
 
         Try
             lo_WebRequest = gf_CreateRequestObject(URL, pDataIn, pContentType, pMethod, UseProxy, ProxyAddress, ProxyPort, Domain, UserName, PassWord, pTimeOut)
 
             If pMethod = "POST" Then
-                lo_resmo = New System.IO.StreamWriter(lo_WebRequest.GetRequestStream())
-                lo_resmo.Write(pDataIn)
-                lo_resmo.Flush()
-                lo_resmo.Close()
+                lo_RequestWriter = New System.IO.StreamWriter(lo_WebRequest.GetRequestStream())
+                lo_RequestWriter.Write(pDataIn)
+                lo_RequestWriter.Flush()
+                lo_RequestWriter.Close()
             End If
 
             Try
@@ -228,10 +228,10 @@ Public Module mdlPatchUpdate
                     lo_WebRequest = gf_CreateRequestObject(URL, pDataIn, pContentType, pMethod, UseProxy, ProxyAddress, ProxyPort, Domain, UserName, PassWord, pTimeOut)
                     lo_WebRequest.Proxy = Nothing
                     If pMethod = "POST" Then
-                        lo_resmo = New System.IO.StreamWriter(lo_WebRequest.GetRequestStream())
-                        lo_resmo.Write(pDataIn)
-                        lo_resmo.Flush()
-                        lo_resmo.Close()
+                        lo_RequestWriter = New System.IO.StreamWriter(lo_WebRequest.GetRequestStream())
+                        lo_RequestWriter.Write(pDataIn)
+                        lo_RequestWriter.Flush()
+                        lo_RequestWriter.Close()
                     End If
                     objWebReponse = lo_WebRequest.GetResponse
                 Else
@@ -254,9 +254,9 @@ Public Module mdlPatchUpdate
                 ls_WebResult = "Error : " & ex.Message
             End If
         Finally
-            If lo_resmo IsNot Nothing Then
-                lo_resmo.Close()
-                lo_resmo = Nothing
+            If lo_RequestWriter IsNot Nothing Then
+                lo_RequestWriter.Close()
+                lo_RequestWriter = Nothing
             End If
 
             If lo_WebRequest IsNot Nothing Then
