@@ -54,7 +54,7 @@ Partial Public Class EventDetails
         AOCulture.gf_AddDateFormatInfo(Me)
         AOCulture.gf_RemoveFormat(AOCulture.Format.AODate, txtDate)
 
-        'Rev 4-4-2014 #35 Repeating event logic
+        'Rev 4-4-2014 Repeating event logic
         hdnRepeating.Value = gf_ExecuteQueryScalar("SELECT event_recurrence_id FROM event WHERE event_id = " & ff_SqlEventID(Request.Params("pEventID")) & ";", Session("cnGlobal"))
 
         If Not IsPostBack Then
@@ -317,7 +317,7 @@ Partial Public Class EventDetails
     End Sub
 
 
-    'Rev 3-23-2013 AOI-Tasks #14 Highlighting conflicting events
+    'Rev 3-23-2013 Highlighting conflicting events
     Private Sub fp_checkConflict(ByVal tbl As Object)
         Dim checkTable As DataTable
         Dim ltblEvent As DataTable
@@ -786,7 +786,6 @@ Partial Public Class EventDetails
                 'New Event window - Type is not updated
                 .EventType = Me.DDType.SelectedItem.Text
 
-                '2665
                 .flag_progress_done = If(chkstatus.Checked = True, 1, 0)
 
                 If chkstatus.Checked Then
@@ -921,7 +920,6 @@ Partial Public Class EventDetails
                     .clc_eventstatus = ""
 
                 End If
-                '2665
                 .flag_progress_done = If(chkstatus.Checked = True, 1, 0)
 
                 .ProjectName = ddProjectName.SelectedItem.Text
@@ -1665,10 +1663,10 @@ Partial Public Class EventDetails
             Else
                 CType(e.Item.FindControl("lnkDelete"), ImageButton).Attributes.Add("onclick", "javascript: skipWarning = true; return confirm('Are you sure you want to Delete the attendee?');")
             End If
-            '2630 - add datalink for dgAttendee
+            'add datalink for dgAttendee
             e.Item.Attributes.Add("ondblclick", "javascript:window.parent.location = '../Contact/ContactEdit.aspx?Page=Contact&ContactId=" & e.Item.Cells(6).Text & "'")
 
-            'Rev 3-27-2013 AOI-Tasks #14 Highlighting conflicting events
+            'Rev 3-27-2013 Highlighting conflicting events
             If CType(e.Item.FindControl("hndconflict"), HiddenField).Value = "1" Then
                 CType(e.Item.FindControl("imgconflictdate"), Image).Visible = True
             Else
