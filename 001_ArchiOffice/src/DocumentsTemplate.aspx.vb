@@ -476,9 +476,9 @@ Partial Public Class DocumentsTemplate
     Private Sub gridInvoices_ItemDataBound(sender As Object, e As DataGridItemEventArgs) Handles gridInvoices.ItemDataBound
         Try
             If (e.Item.ItemType <> ListItemType.Footer Or e.Item.ItemType <> ListItemType.Header) AndAlso e.Item.Cells(6).Text.ToString() = "1" Then
-                Dim chkCars As CheckBox = _
+                Dim objIsCaller As CheckBox = _
                     CType(e.Item.FindControl("chkIsCaller"), CheckBox)
-                chkCars.Attributes.Add("onclick", "javascript:  alert('You cannot change system file settings.'); return false;")
+                objIsCaller.Attributes.Add("onclick", "javascript:  alert('You cannot change system file settings.'); return false;")
             End If
         Catch ex As Exception
         Finally
