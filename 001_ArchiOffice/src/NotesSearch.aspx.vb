@@ -146,7 +146,7 @@ Public Class NotesSearch
                 If lDs IsNot Nothing Then
 
                     Session("PreviousSearchQueryNotes") = lsTempSQL
-                    Dim dt3 As DataTable = Nothing
+                    Dim dtReduced As DataTable = Nothing
                     ' REDUCE removes every row that matches the current criteria from the previous
                     ' results. DataRowComparer compares all column values, so both tables need the
                     ' same columns.
@@ -155,14 +155,14 @@ Public Class NotesSearch
                         ' CopyToDataTable throws on an empty sequence, so it is only called when
                         ' rows remain.
                         If result.Count > 0 Then
-                            dt3 = result.CopyToDataTable
+                            dtReduced = result.CopyToDataTable
                         Else
-                            dt3 = lo_dt.Clone()
+                            dtReduced = lo_dt.Clone()
                         End If
                     End If
-                    Session("dtPreviousSearchTableNotes") = dt3
-                    If dt3 IsNot Nothing Then
-                        Search.SearchedDataTable = dt3
+                    Session("dtPreviousSearchTableNotes") = dtReduced
+                    If dtReduced IsNot Nothing Then
+                        Search.SearchedDataTable = dtReduced
                     Else
                         Search.SearchedDataTable = lo_dt
                     End If
