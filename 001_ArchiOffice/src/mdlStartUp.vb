@@ -92,11 +92,11 @@ Module mdlStartUp
                         End If
                     Else
                         'Modified for passing user int end of connection string
-                        Dim dtGlobal As New System.Data.SqlClient.SqlConnection(Current.Session("gs_ConnectString"))
+                        Dim cnGlobal As New System.Data.SqlClient.SqlConnection(Current.Session("gs_ConnectString"))
                         Try
-                            dtGlobal.Open()
+                            cnGlobal.Open()
                             CType(Current.Session("cnGlobal"), System.Data.SqlClient.SqlConnection).Close()
-                            Current.Session("cnGlobal") = dtGlobal
+                            Current.Session("cnGlobal") = cnGlobal
                         Catch ex As SqlException
                             ls_msg = Current.Session("gs_MyProductName") + " encountered problem when trying to open your database.<BR><BR>"
                             System.Diagnostics.Trace.TraceError("Database Connection String : " & Current.Session("gs_ConnectStringWithoutPassword") & " - Error Source : " & ex.Source & " - " & ex.ToString())
