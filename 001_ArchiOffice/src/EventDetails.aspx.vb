@@ -1303,37 +1303,37 @@ Partial Public Class EventDetails
         Dim ll_NextValue As Short
         Dim ll_SourceValue As Short
         Dim ll_WeekOfMonth As Short
-        Dim ls_FirstDateOfMonth As Date
+        Dim ld_FirstDateOfMonth As Date
         Dim ll_TestValue As Short
 
 
-        ls_FirstDateOfMonth = DateAdd(DateInterval.Day, 0 - (Day(pDate) - 1), pDate)
-        ll_WeekOfMonth = DateDiff(DateInterval.WeekOfYear, ls_FirstDateOfMonth, pDate)
+        ld_FirstDateOfMonth = DateAdd(DateInterval.Day, 0 - (Day(pDate) - 1), pDate)
+        ll_WeekOfMonth = DateDiff(DateInterval.WeekOfYear, ld_FirstDateOfMonth, pDate)
         'Set Algo value
         Select Case ll_WeekOfMonth
 
             Case 5
                 ll_SourceValue = 50
             Case 4
-                If (Weekday(ls_FirstDateOfMonth)) > (Weekday(pDate)) Then
+                If (Weekday(ld_FirstDateOfMonth)) > (Weekday(pDate)) Then
                     ll_SourceValue = 40
                 Else
                     ll_SourceValue = 50
                 End If
             Case 3
-                If (Weekday(ls_FirstDateOfMonth)) > (Weekday(pDate)) Then
+                If (Weekday(ld_FirstDateOfMonth)) > (Weekday(pDate)) Then
                     ll_SourceValue = 30
                 Else
                     ll_SourceValue = 40
                 End If
             Case 2
-                If (Weekday(ls_FirstDateOfMonth)) > (Weekday(pDate)) Then
+                If (Weekday(ld_FirstDateOfMonth)) > (Weekday(pDate)) Then
                     ll_SourceValue = 20
                 Else
                     ll_SourceValue = 30
                 End If
             Case 1
-                If Weekday(ls_FirstDateOfMonth) > Weekday(pDate) Then
+                If Weekday(ld_FirstDateOfMonth) > Weekday(pDate) Then
                     ll_SourceValue = 10
                 Else
                     ll_SourceValue = 20
