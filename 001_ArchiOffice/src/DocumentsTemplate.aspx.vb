@@ -1113,45 +1113,45 @@ Partial Public Class DocumentsTemplate
             If CheckNodeIsSaved(objNode, fileUncPath, , dtUNCPath) Then
                 Exit Sub
             End If
-            Dim dt_template As New pref_document_template()
-            dt_template.pref_document_template_id = System.Guid.NewGuid()
-            dt_template.file_name = docName
-            dt_template.create_date = Date.Now
-            dt_template.modify_date = docDate
+            Dim doTemplate As New pref_document_template()
+            doTemplate.pref_document_template_id = System.Guid.NewGuid()
+            doTemplate.file_name = docName
+            doTemplate.create_date = Date.Now
+            doTemplate.modify_date = docDate
             If docType = "File" Then
-                dt_template.file_title = docName.Replace(docName.Substring(docName.LastIndexOf("."), docName.Length - docName.LastIndexOf(".")), "")
+                doTemplate.file_title = docName.Replace(docName.Substring(docName.LastIndexOf("."), docName.Length - docName.LastIndexOf(".")), "")
             Else
-                dt_template.file_title = docName
+                doTemplate.file_title = docName
             End If
 
-            dt_template.add_to_projects = 1
-            dt_template.ol_client_id = 1
+            doTemplate.add_to_projects = 1
+            doTemplate.ol_client_id = 1
             'Sort order needs to be set so record is not filtered out When drilling down populating tree nodes.
-            dt_template.created_by_id = System.Guid.Parse(Session("gs_user_id"))
-            dt_template.modified_by_id = System.Guid.Parse(Session("gs_user_id"))
-            dt_template.file_name = docName
+            doTemplate.created_by_id = System.Guid.Parse(Session("gs_user_id"))
+            doTemplate.modified_by_id = System.Guid.Parse(Session("gs_user_id"))
+            doTemplate.file_name = docName
 
-            dt_template.file_unc_path = savePath.Replace("/", "\")
-            dt_template.sort_order = 0
+            doTemplate.file_unc_path = savePath.Replace("/", "\")
+            doTemplate.sort_order = 0
             Dim lsParentId As String
             If docType = "Folder" Then
                 If isSystemFileFolder Then
-                    dt_template.is_system_folder = 1
+                    doTemplate.is_system_folder = 1
                 Else
-                    dt_template.is_system_folder = 0
+                    doTemplate.is_system_folder = 0
                 End If
-                dt_template.requires_project_data = 1
-                dt_template.requires_contact_data = 1
+                doTemplate.requires_project_data = 1
+                doTemplate.requires_contact_data = 1
                 lsParentId = pref_document_type.gf_GetDocType(docType, True)
             Else
                 If isSystemFileFolder Then
-                    dt_template.is_system_file = 1
+                    doTemplate.is_system_file = 1
                 Else
-                    dt_template.is_system_file = 0
+                    doTemplate.is_system_file = 0
                 End If
-                dt_template.requires_project_data = 0
-                dt_template.requires_contact_data = 1
-                Dim tInfo As New FileInfo(dt_template.file_name)
+                doTemplate.requires_project_data = 0
+                doTemplate.requires_contact_data = 1
+                Dim tInfo As New FileInfo(doTemplate.file_name)
                 Dim tExtension As String = tInfo.Extension
                 If tExtension <> "" Then
                     lsParentId = pref_document_type.gf_GetDocType(tExtension.Split(".")(1), False)
@@ -1159,22 +1159,22 @@ Partial Public Class DocumentsTemplate
                     lsParentId = pref_document_type.gf_GetDocType(docName, False)
                 End If
             End If
-            dt_template.clc_file_type_id = System.Guid.Parse(lsParentId)
-            dt_template.pref_document_type_id = System.Guid.Parse(lsParentId)
-            dt_template.restrict_users = 0
-            dt_template.macro_created_file = 0
-            dt_template.unique_for_project = 0
-            dt_template.is_quick_doc = 0
-            dt_template.file_path_pc = dt_template.file_unc_path
+            doTemplate.clc_file_type_id = System.Guid.Parse(lsParentId)
+            doTemplate.pref_document_type_id = System.Guid.Parse(lsParentId)
+            doTemplate.restrict_users = 0
+            doTemplate.macro_created_file = 0
+            doTemplate.unique_for_project = 0
+            doTemplate.is_quick_doc = 0
+            doTemplate.file_path_pc = doTemplate.file_unc_path
             Dim lsSQL As String
             lsSQL = "SELECT pref_document_template_id FROM pref_document_template WHERE file_unc_path='" & parentPath.Replace("/", "\").Replace("'", "''") & "';"
 
             lsParentId = gf_ExecuteQueryScalar(lsSQL, CType(Web.HttpContext.Current.Session.Item("cnGlobal"), Global.System.Data.SqlClient.SqlConnection))
             If lsParentId <> "" Then
-                dt_template.parent_id = System.Guid.Parse(lsParentId)
+                doTemplate.parent_id = System.Guid.Parse(lsParentId)
             End If
-            dt_template.Insert_pref_document_template()
-            dt_template = Nothing
+            doTemplate.Insert_pref_document_template()
+            doTemplate = Nothing
             lblMissingDoc.Visible = False
         Catch ex As Exception
         End Try
