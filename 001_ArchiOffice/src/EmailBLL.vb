@@ -577,10 +577,10 @@ Public Class EmailBLL
             If isOutlookMail = True Then
                 Try
 
-                    Dim dr As String()
+                    Dim files As String()
                     If (IO.Directory.Exists(HttpContext.Current.Server.MapPath("../Sync/Landings"))) Then
-                        dr = IO.Directory.GetFiles(HttpContext.Current.Server.MapPath("../Sync/Landings"))
-                        For Each filename In dr
+                        files = IO.Directory.GetFiles(HttpContext.Current.Server.MapPath("../Sync/Landings"))
+                        For Each filename In files
                             IO.File.Delete(filename)
                         Next
                     End If
