@@ -199,14 +199,14 @@ Public Class DataRepaireUtility
                 ' One count query runs per user and home_master pair, so round trips grow as users
                 ' times home_master rows. There is no transaction, so rows inserted before a
                 ' failure stay.
-                For Each cls_tmp_object As Object In tableSource.Rows
+                For Each userRow As Object In tableSource.Rows
                     For Each dr In tablehome.Rows
                         ' count never returns NULL, so the result can always go through CInt.
                         cmd.CommandText = "select isnull(count(home_id),0) from home where user_id=@user_id AND home_master_id=@home_master_id"
                         ' Clear is needed because the insert adds @home_name and @ol_client_id to
                         ' this same command, and the next check would otherwise carry them over.
                         cmd.Parameters.Clear()
-                        cmd.Parameters.AddWithValue("@user_id", cls_tmp_object("User_id").ToString())
+                        cmd.Parameters.AddWithValue("@user_id", userRow("User_id").ToString())
                         cmd.Parameters.AddWithValue("@home_master_id", dr("home_master_id").ToString())
                         If CInt(cmd.ExecuteScalar()) = 0 Then
                             ' flag_system is 1 only for home_master rows whose form_name, in upper
