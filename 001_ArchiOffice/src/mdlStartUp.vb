@@ -79,7 +79,7 @@ Module mdlStartUp
 
                 If Current.Session("cnGlobal") IsNot Nothing Then
                     If CType(Current.Session("cnGlobal"), System.Data.SqlClient.SqlConnection).ConnectionString = Current.Session("gs_ConnectStringWithoutPassword") Then
-                        If CType(Current.Session("cnGlobal"), System.Data.SqlClient.SqlConnection).State = 0 Then
+                        If CType(Current.Session("cnGlobal"), System.Data.SqlClient.SqlConnection).State = ConnectionState.Closed Then
                             Try
                                 CType(Current.Session("cnGlobal"), System.Data.SqlClient.SqlConnection).Open()
                             Catch ex As Exception
@@ -227,7 +227,7 @@ Module mdlStartUp
             Else
 
                 If Not (Current.Session("cnGlobal") Is Nothing) Then
-                    If CType(Current.Session("cnGlobal"), SqlClient.SqlConnection).State = 0 Then
+                    If CType(Current.Session("cnGlobal"), SqlClient.SqlConnection).State = ConnectionState.Closed Then
                         CType(Current.Session("cnGlobal"), SqlClient.SqlConnection).Open()
                     End If
                 Else
