@@ -455,11 +455,9 @@ Public Class _Default
             Dim ls_Section As String = "UPDATES_IN_PROGRESS"
 
             If gf_GetSettings(ls_Val, ls_Section, "0", "String") = "1" Then
-                Dim i As Integer
-                i = DateInterval.Minute
                 ls_Val = ""
                 ls_Section = "SP2_Update_DateTime"
-                If DateDiff(CType(i, DateInterval), CType(gf_GetSettings(ls_Val, ls_Section, CStr(DateAdd(DateInterval.Minute, 20, System.DateTime.UtcNow)), "String"), Date), System.DateTime.UtcNow) > 15 Then
+                If DateDiff(DateInterval.Minute, CType(gf_GetSettings(ls_Val, ls_Section, CStr(DateAdd(DateInterval.Minute, 20, System.DateTime.UtcNow)), "String"), Date), System.DateTime.UtcNow) > 15 Then
                     gf_WriteSettings("", "UPDATES_IN_PROGRESS", "0")
                     ls_Message = "It seems that the recent updates were not applied to your database. Please contact our customer care."
                     lblStatus.Visible = True
