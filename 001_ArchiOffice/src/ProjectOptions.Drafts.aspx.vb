@@ -7,7 +7,6 @@ Partial Public Class ProjectOptions
     Inherits System.Web.UI.Page
 
 
-    '-----------24812
 
     Private Sub ProjectPhaseGrd_RowDataBound(sender As Object, e As GridViewRowEventArgs) _
     Handles ProjectPhaseGrd.RowDataBound
@@ -157,9 +156,7 @@ Partial Public Class ProjectOptions
                 ' id returned in the row.
                 OProject.Update_project(Guid.Parse(Session("pid")), False)
             End If
-            '-----29599-----
             Contact.gf_BillingColor(Session("clientid").ToString())
-            '-----29599-----
             hdnDraftExists.Value = 0
             ' No draft remains, so every draft and retainer action is hidden.
             btnactionFinalize.Visible = False
@@ -249,7 +246,6 @@ Partial Public Class ProjectOptions
                 ' exact text depending on culture.
                 txtannualrate.Text = (Single.Parse(txtannualrate.Text) / 100).ToString("P")
             End If
-            '-------28666
 
             If Session("ProjectSec")(77) = "0" Then
 
@@ -257,7 +253,6 @@ Partial Public Class ProjectOptions
                 lnkViewDraft.Attributes.Add("onclick", "javascript: ShowSecurityMessage('Preview and Print Invoices','Billing & Payments');return false;")
 
             End If
-            '-------28666
         Catch ex As Exception
 
         End Try
@@ -571,7 +566,7 @@ Partial Public Class ProjectOptions
                     "WHERE TI.invoice_id='" & Replace(strInvoiceid, "'", "''") & "' AND invoice_id_on IS NULL"
             gf_ExecuteQuery(Session("cnGlobal"), sqlQ)
 
-            'Prepare 42111-44389
+            'Prepare
             Invoice.gf_PreviewInvoice(strInvoiceNumber, False, "", False, False)
             If Session("AbortTemplateLoad") = True Then
                 Session("AbortTemplateLoad") = False

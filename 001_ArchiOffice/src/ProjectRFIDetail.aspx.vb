@@ -132,9 +132,6 @@ Public Class ProjectRFIDetail
             End If
             If (Page.IsPostBack = True AndAlso Not IsNothing(Request.Form(postEventSourceID))) Then
 				Dim uniqueidin As Object = Request.Form(postEventSourceID).Trim
-				'
-				'20621 PATCH APPLIED
-				'
 				If (uniqueidin = "fp_AssignProject()" Or uniqueidin = "fp_AssignContacts()" Or uniqueidin = "fp_AssignDocuments()") Then
 					fp_Update_Existing_Record(uniqueidin)
 				Else

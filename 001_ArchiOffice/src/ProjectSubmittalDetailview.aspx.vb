@@ -70,12 +70,12 @@ Partial Public Class ProjectSubmittalDetailview
                     fp_fillCombo()
                     If Session("ClientDate") IsNot Nothing Then
                         Me.txtCreatedDate.Text = Session("ClientDate").Date
-                    Else        'clc-4110
+                    Else
                         Me.txtCreatedDate.Text = System.DateTime.Now.ToString("MM/dd/yyyy")
                     End If
                     If Session("ClientDate") IsNot Nothing Then
                         txtReceived.Text = Session("ClientDate").Date
-                    Else        'clc-4110
+                    Else
                         txtReceived.Text = System.DateTime.Now.ToString("MM/dd/yyyy")
                     End If
                     If Session("ClientDate") IsNot Nothing Then
@@ -396,7 +396,6 @@ Partial Public Class ProjectSubmittalDetailview
             'Other Event types also point to submittal id
             'Previously, existing Tasks from former ModuleS PM were checked for if To Do was
             'already created
-            'clc-3461
 
 
             strExec = gf_ExecuteQueryScalar(strExec, clsEvents.Connection)
@@ -625,7 +624,7 @@ Partial Public Class ProjectSubmittalDetailview
                 End If
                 If Session("ClientDate") IsNot Nothing Then
                     txtCreatedDate.Text = Session("ClientDate").Date
-                Else        'clc-4110
+                Else
                     txtCreatedDate.Text = System.DateTime.Now.ToString("MM/dd/yyyy")
                 End If
 
