@@ -33,7 +33,7 @@ Partial Class ProjectAddress
 
                         Dim strMaxQty As String
 
-                        strMaxQty = gf_ExecuteQueryScalar("SELECT max(sort_order) FROM project_phase WHERE ol_client_id = 1 AND project_id='" & CType(oProjectPhase.project_id, Guid).ToString & "';", CType(Context.Current.Session("cnGlobal"), SqlClient.SqlConnection))
+                        strMaxQty = gf_ExecuteQueryScalar("SELECT max(sort_order) FROM project_phase WHERE ol_client_id = 1 AND project_id='" & oProjectPhase.project_id.ToString & "';", CType(Context.Current.Session("cnGlobal"), SqlClient.SqlConnection))
                         If strMaxQty = "" Then
                             oProjectPhase.sort_order = 1
                         Else
@@ -194,7 +194,7 @@ Partial Class ProjectAddress
 
             Dim strMaxQty As String
 
-            strMaxQty = gf_ExecuteQueryScalar("SELECT max(sort_order) FROM project_phase WHERE ol_client_id = 1 AND project_id='" & CType(oProjectPhase.project_id, Guid).ToString & "';", CType(Context.Current.Session("cnGlobal"), SqlClient.SqlConnection))
+            strMaxQty = gf_ExecuteQueryScalar("SELECT max(sort_order) FROM project_phase WHERE ol_client_id = 1 AND project_id='" & oProjectPhase.project_id.ToString & "';", CType(Context.Current.Session("cnGlobal"), SqlClient.SqlConnection))
 
             If strMaxQty = "" Then
                 oProjectPhase.sort_order = 1
@@ -284,7 +284,7 @@ Partial Class ProjectAddress
 
                         Dim strMaxQty As String
 
-                        strMaxQty = gf_ExecuteQueryScalar("SELECT max(sort_order) FROM project_job_code WHERE ol_client_id = 1 AND project_id='" & CType(oprojectJobcode.project_id, Guid).ToString & "';", CType(Context.Current.Session("cnGlobal"), SqlClient.SqlConnection))
+                        strMaxQty = gf_ExecuteQueryScalar("SELECT max(sort_order) FROM project_job_code WHERE ol_client_id = 1 AND project_id='" & oprojectJobcode.project_id.ToString & "';", CType(Context.Current.Session("cnGlobal"), SqlClient.SqlConnection))
 
                         If strMaxQty = "" Then
                             oprojectJobcode.sort_order = 1
@@ -293,7 +293,7 @@ Partial Class ProjectAddress
                         End If
 
                         oprojectJobcode.Insert_project_job_code()
-                        fp_findSubJobcodes(CType(oprojectJobcode.pref_job_code_id, Guid).ToString, CType(oprojectJobcode.project_job_code_id, Guid).ToString)
+                        fp_findSubJobcodes(oprojectJobcode.pref_job_code_id.ToString, oprojectJobcode.project_job_code_id.ToString)
                     Next
                 End If
 
@@ -319,7 +319,7 @@ Partial Class ProjectAddress
 
                     Dim strMaxQty As String
 
-                    strMaxQty = gf_ExecuteQueryScalar("SELECT max(sort_order) FROM project_job_code WHERE ol_client_id = 1 AND project_id='" & CType(oprojectJobcode.project_id, Guid).ToString & "';", CType(Context.Current.Session("cnGlobal"), SqlClient.SqlConnection))
+                    strMaxQty = gf_ExecuteQueryScalar("SELECT max(sort_order) FROM project_job_code WHERE ol_client_id = 1 AND project_id='" & oprojectJobcode.project_id.ToString & "';", CType(Context.Current.Session("cnGlobal"), SqlClient.SqlConnection))
 
                     If strMaxQty = "" Then
                         oprojectJobcode.sort_order = 1
@@ -328,7 +328,7 @@ Partial Class ProjectAddress
                     End If
 
                     oprojectJobcode.Insert_project_job_code()
-                    fp_findSubJobcodes(CType(oprojectJobcode.pref_job_code_id, Guid).ToString, CType(oprojectJobcode.project_job_code_id, Guid).ToString)
+                    fp_findSubJobcodes(oprojectJobcode.pref_job_code_id.ToString, oprojectJobcode.project_job_code_id.ToString)
                 End If
 
             End If
@@ -375,7 +375,7 @@ Partial Class ProjectAddress
 
                     Dim strMaxQty As String
 
-                    strMaxQty = gf_ExecuteQueryScalar("SELECT max(sort_order) FROM project_job_code WHERE ol_client_id = 1 AND project_id='" & CType(oprojectjobCode.project_id, Guid).ToString & "';", CType(Context.Current.Session("cnGlobal"), SqlClient.SqlConnection))
+                    strMaxQty = gf_ExecuteQueryScalar("SELECT max(sort_order) FROM project_job_code WHERE ol_client_id = 1 AND project_id='" & oprojectjobCode.project_id.ToString & "';", CType(Context.Current.Session("cnGlobal"), SqlClient.SqlConnection))
 
                     If strMaxQty = "" Then
                         oprojectjobCode.sort_order = 1
@@ -383,7 +383,7 @@ Partial Class ProjectAddress
                         oprojectjobCode.sort_order = CInt(strMaxQty) + 1
                     End If
                     oprojectjobCode.Insert_project_job_code()
-                    fp_findSubchildJobcodes(CType(oprojectjobCode.pref_job_code_id, Guid).ToString, CType(oprojectjobCode.project_job_code_id, Guid).ToString)
+                    fp_findSubchildJobcodes(oprojectjobCode.pref_job_code_id.ToString, oprojectjobCode.project_job_code_id.ToString)
 
                     strSql = "UPDATE project_job_code SET node_has_children=1 WHERE project_job_code_id = '" & parentid & "';"
                     gf_ExecuteQuery(CType(Context.Current.Session("cnGlobal"), SqlClient.SqlConnection), strSql)

@@ -118,13 +118,13 @@ Public Class ProjectBugdets
         End If
 
         ' Job Codes
-        pdt = project_job_code.gf_GetProjectDetailJobCodes(Guid.Parse(CType(hdnProjectId.Value, String)))
+        pdt = project_job_code.gf_GetProjectDetailJobCodes(Guid.Parse(hdnProjectId.Value))
         If Not pdt Is Nothing Then
             ViewState.Add("JobCodeTable", pdt)
             GrdjobCodes.DataSource = ff_GridSource("parent_id IS NULL", 1)
             GrdjobCodes.DataBind()
         End If
-        pdt = Project.gf_getProjectInfo(Guid.Parse(CType(hdnProjectId.Value, String)))
+        pdt = Project.gf_getProjectInfo(Guid.Parse(hdnProjectId.Value))
         If Not pdt Is Nothing Then
             If pdt.Rows.Count > 0 Then
                 Session("flag_set_budget_by_percent") = pdt(0)("flag_set_budget_by_percent")
@@ -227,7 +227,7 @@ Public Class ProjectBugdets
             End If
         End If
         projectdata.user_total_budget_fees = lf_getValue(hiddenusertotalbugdetfee.Value)
-        projectdata.Update_project(Guid.Parse(CType(hdnProjectId.Value, String)), False)
+        projectdata.Update_project(Guid.Parse(hdnProjectId.Value), False)
 
         Dim poc_fees_clc_var As Decimal
         Dim poc_percent_var As Decimal

@@ -572,7 +572,7 @@ Partial Public Class ProjectCheckListsFilters
                 End If
                 sVal = DirectCast(r.FindControl("hdntaskid"), HiddenField).Value
                 pTask.Update_project_task(Guid.Parse(sVal))
-                ID = CType(pGrid.ID, String)
+                ID = pGrid.ID
                 'Get the number encapsulated in the name of the grid
                 If IsNumeric(ID.Substring(ID.Length - 1, 1)) Then
                     sVal = ID.Substring(ID.Length - 1, 1)

@@ -409,7 +409,7 @@ Public Class ProjectTransaction
             trans.flag_payment_from_retainer = 0
             trans.create_date = Now.Date
             trans.Modify_date = Now.Date
-            trans.clc_account_balance = CType(CDec(totalexp - amntToapply) * -1, Double)
+            trans.clc_account_balance = CType((totalexp - amntToapply) * -1, Double)
             Dim objtransitem As Object = New Object()
             objtransitem = New TransactionItem
             objtransitem.ol_client_id = 1 '    ol_client_id

@@ -438,7 +438,7 @@ Public Class Project_Documents
 
                     For Each node In tvDocuments.SelectedNode.ChildNodes
                         node.Selected = True
-                        fp_DeleteDocTemplateNode(CType(node.Value, String).Split("^")(2).Replace("/", "\"))
+                        fp_DeleteDocTemplateNode(node.Value.Split("^")(2).Replace("/", "\"))
                         fp_FindChildren()
                     Next
                 End If
@@ -726,7 +726,7 @@ Public Class Project_Documents
                 Exit Sub
             End If
 
-            If Not CheckNodeIsSaved(tvDocuments.SelectedNode, CType(CType(tvDocuments.SelectedNode.Value, String).Split("^")(2), String).Replace("/", "\"), dtDocumentIds) Then
+            If Not CheckNodeIsSaved(tvDocuments.SelectedNode, tvDocuments.SelectedNode.Value.Split("^")(2).Replace("/", "\"), dtDocumentIds) Then
                 Lnewdoc = True
             Else
                 Lnewdoc = False
@@ -739,7 +739,7 @@ Public Class Project_Documents
             Dim ls_isLink As String
             pid = Session("pid").ToString      'session uid
             Dim pmid As String
-            pmid = CType(CType(tvDocuments.SelectedNode.Value, String).Split("^")(2), String).ToString.Replace("/", "\")
+            pmid = tvDocuments.SelectedNode.Value.Split("^")(2).ToString.Replace("/", "\")
             ls_SQL = "SELECT document_id,is_link FROM document WHERE Replace(file_unc_path,'/','\')='" + pmid.Replace("'", "''") + "' AND clc_project_id='" & pid & "';"
 
             Dim dt As New DataTable
@@ -762,7 +762,7 @@ Public Class Project_Documents
 
             If tvDocuments.SelectedNode.Parent.Value <> "Project Documents" Then
                 If Not tvDocuments.SelectedNode.Parent Is Nothing Then
-                    ls_ParentId = CType(CType(tvDocuments.SelectedNode.Parent.Value, String).Split("^")(2), String).ToString.Replace("/", "\")
+                    ls_ParentId = tvDocuments.SelectedNode.Parent.Value.Split("^")(2).ToString.Replace("/", "\")
 
                     ls_ParentId = ls_ParentId.Replace("'", "''")
                     ls_SQL = "SELECT document_id FROM document WHERE Replace(file_unc_path,'/','\')='" + ls_ParentId + "' AND clc_project_id='" & pid & "';"
@@ -1481,14 +1481,14 @@ Public Class Project_Documents
             End If
             Dim strSql As String
             Dim ls_cust As String
-            Dim ls_FolderPath As String = CType(CType(tvDocuments.SelectedNode.Value, String).Split("^")(2), String) & "/" & hdnNewFolder.Value.Trim
+            Dim ls_FolderPath As String = tvDocuments.SelectedNode.Value.Split("^")(2) & "/" & hdnNewFolder.Value.Trim
 
             If IO.Directory.Exists(ls_FolderPath) Then
                 Exit Sub
             End If
 
             Dim ls_ParentId As String
-            ls_ParentId = Document.gf_GetIdFromPath(CType(CType(tvDocuments.SelectedNode.Value, String).Split("^")(2), String), "")
+            ls_ParentId = Document.gf_GetIdFromPath(tvDocuments.SelectedNode.Value.Split("^")(2), "")
 
             ls_FolderPath = ls_FolderPath.Replace("/", "\")
             pFolder = ls_FolderPath.Substring(ls_FolderPath.LastIndexOf("/") + 1, ls_FolderPath.Length - ls_FolderPath.LastIndexOf("/") - 1)
@@ -1597,7 +1597,7 @@ Public Class Project_Documents
 
                 End If
 
-                If Not CheckNodeIsSaved(tvDocuments.SelectedNode, CType(CType(tvDocuments.SelectedNode.Value, String).Split("^")(2), String).Replace("/", "\"), dtDocumentIds) Then 'Check if parent is saved if not send Message
+                If Not CheckNodeIsSaved(tvDocuments.SelectedNode, tvDocuments.SelectedNode.Value.Split("^")(2).Replace("/", "\"), dtDocumentIds) Then 'Check if parent is saved if not send Message
                     ScriptManager.RegisterStartupScript(Me, Me.GetType(), "ShowMsg", "alert('Selected document cannot be saved. Save its parent in left side first');", True)
                     Exit Sub
                 End If
@@ -1638,7 +1638,7 @@ Public Class Project_Documents
                     .clc_project_number = CType(Session("pnum"), String)
                     .clc_project_name = CType(Session("pname"), String)
                     .clc_project_id = Guid.Parse(CType(Session("pid"), String))
-                    ls_Sql = "SELECT  document_id from document where file_unc_path='" + CType(CType(tvDocuments.SelectedNode.Value, String).Split("^")(2), String).Replace("/", "\").Replace("'", "''") + "' AND clc_project_id='" & Session("pid") & "';"
+                    ls_Sql = "SELECT  document_id from document where file_unc_path='" + tvDocuments.SelectedNode.Value.Split("^")(2).Replace("/", "\").Replace("'", "''") + "' AND clc_project_id='" & Session("pid") & "';"
                     .Parent_Id = Guid.Parse(gf_ExecuteQueryScalar(ls_Sql, HttpContext.Current.Session("cnGlobal")).ToString)
                     .clc_project_name_full = .clc_project_number & ": " & .clc_project_name
                     .document_status = "Active"
@@ -1737,7 +1737,7 @@ Public Class Project_Documents
             clDocument.clc_project_name = CType(Session("pname"), String)
             clDocument.clc_project_id = Guid.Parse(CType(Session("pid"), String))
 
-            ls_Sql = "SELECT  document_id from document where file_unc_path='" + CType(CType(tvDocuments.SelectedNode.Value, String).Split("^")(2), String).Replace("/", "\").Replace("'", "''") + "';"
+            ls_Sql = "SELECT  document_id from document where file_unc_path='" + tvDocuments.SelectedNode.Value.Split("^")(2).Replace("/", "\").Replace("'", "''") + "';"
             ls_Sql = gf_ExecuteQueryScalar(ls_Sql, HttpContext.Current.Session("cnGlobal"))
             If ls_Sql <> "" Then
                 clDocument.Parent_Id = Guid.Parse(ls_Sql)
@@ -1745,13 +1745,13 @@ Public Class Project_Documents
 
             clDocument.clc_project_name_full = clDocument.clc_project_number & ": " & clDocument.clc_project_name
             clDocument.document_status = "Active"
-            clDocument.doc_path = CType(CType(tvDocuments.SelectedNode.Value, String).Split("^")(2), String).Replace("/", "\")
+            clDocument.doc_path = tvDocuments.SelectedNode.Value.Split("^")(2).Replace("/", "\")
             clDocument.file_name = clDocument.title
 
             ls_Sql = "SELECT  folder from project where project_id='" & Session("pid") & "';"
             clDocument.clc_project_folder = gf_ExecuteQueryScalar(ls_Sql, HttpContext.Current.Session("cnGlobal"))
-            clDocument.file_storage_structure = CType(CType(tvDocuments.SelectedNode.Value, String).Split("^")(2), String).Replace("/", "\")
-            clDocument.file_unc_path = CType(CType(tvDocuments.SelectedNode.Value, String).Split("^")(2), String).Replace("/", "\")
+            clDocument.file_storage_structure = tvDocuments.SelectedNode.Value.Split("^")(2).Replace("/", "\")
+            clDocument.file_unc_path = tvDocuments.SelectedNode.Value.Split("^")(2).Replace("/", "\")
             clDocument.Insert_document()
 
             Dim projDocObj As New document_project
@@ -1774,7 +1774,7 @@ Public Class Project_Documents
                 If tvDocuments.SelectedNode.Text = "Project Documents" Then
                     Exit Sub
                 End If
-                If CheckNodeIsSaved(tvDocuments.SelectedNode, CType(CType(tvDocuments.SelectedNode.Value, String).Split("^")(2), String).Replace("/", "\"), dtDocumentIds) = False Then
+                If CheckNodeIsSaved(tvDocuments.SelectedNode, tvDocuments.SelectedNode.Value.Split("^")(2).Replace("/", "\"), dtDocumentIds) = False Then
                     InsertUnsavedNode()
                     tvDocuments.SelectedNode.Text = tvDocuments.SelectedNode.Text.Replace("<FONT COLOR='green'>", "")
                     tvDocuments.SelectedNode.Text = tvDocuments.SelectedNode.Text.Replace("</FONT>", "")
@@ -2216,7 +2216,7 @@ Public Class Project_Documents
                 .Insert_document_project()
 
             End With
-            ls_Guid = CType(clDocument.document_id, Guid)
+            ls_Guid = clDocument.document_id
             ff_AddTemplatesDocs = ls_Guid.ToString
 
         Catch ex As Exception
