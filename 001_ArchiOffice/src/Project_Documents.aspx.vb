@@ -1066,7 +1066,7 @@ Public Class Project_Documents
             Dim ls_ProjId As String = ""
             Dim str_SQL As String
             Dim docSize As Decimal
-            Dim guidopId As String
+            Dim ls_FilePath As String
             Dim ls_DocTypeId As String
 
             ls_ProjId = CStr(Session("pid"))
@@ -1088,7 +1088,7 @@ Public Class Project_Documents
                 Dim lsCustomName As String = ""
 
 
-                guidopId = fileUncPath
+                ls_FilePath = fileUncPath
                 If ls_ProjId <> "" Then
                     str_SQL = "SELECT d.document_id  FROM document d INNER JOIN document_project dp on d.document_id=dp.document_id WHERE dp.project_id='" & ls_ProjId & "' AND d.file_unc_path='" & parentPath.Replace("/", "\").Replace("'", "''") & "';"
                     str_SQL = gf_ExecuteQueryScalar(str_SQL, HttpContext.Current.Session("cnGlobal"))
@@ -1109,9 +1109,9 @@ Public Class Project_Documents
                 .created_by_id = Guid.Parse(Session("gs_user_id"))
                 .modified_by_id = Guid.Parse(Session("gs_user_id"))
                 .document_status = "Active"
-                .doc_path = guidopId.Replace("/", "\").Replace("'", "''")
+                .doc_path = ls_FilePath.Replace("/", "\").Replace("'", "''")
                 .file_name = docName
-                .file_unc_path = guidopId.Replace("/", "\").Replace("'", "''")
+                .file_unc_path = ls_FilePath.Replace("/", "\").Replace("'", "''")
                 .is_link = 1
                 Dim extName As String
                 If docType = "Folder" Then
@@ -2336,7 +2336,7 @@ Public Class Project_Documents
             Dim str_SQL As String
             Dim docSize As Decimal
 
-            Dim guidopId As String
+            Dim ls_FilePath As String
             Dim ls_DocTypeId As String
 
             ls_ProjId = CStr(Session("pid"))
@@ -2363,7 +2363,7 @@ Public Class Project_Documents
                 Dim lsCustomName As String = ""
 
 
-                guidopId = fileUncPath
+                ls_FilePath = fileUncPath
                 If ls_ProjId <> "" Then
                     str_SQL = "SELECT d.document_id  FROM document d INNER JOIN document_project dp on d.document_id=dp.document_id WHERE dp.project_id='" & ls_ProjId & "' AND d.file_unc_path='" & parentPath.Replace("/", "\").Replace("'", "''") & "';"
                     str_SQL = gf_ExecuteQueryScalar(str_SQL, HttpContext.Current.Session("cnGlobal"))
@@ -2384,10 +2384,10 @@ Public Class Project_Documents
                 .created_by_id = Guid.Parse(Session("gs_user_id"))
                 .modified_by_id = Guid.Parse(Session("gs_user_id"))
                 .document_status = "Active"
-                .doc_path = guidopId.Replace("/", "\")
+                .doc_path = ls_FilePath.Replace("/", "\")
 
                 .file_name = docName
-                .file_unc_path = guidopId.Replace("/", "\")
+                .file_unc_path = ls_FilePath.Replace("/", "\")
                 .is_link = False
                 Dim extName As String
                 If docType = "Folder" Then
