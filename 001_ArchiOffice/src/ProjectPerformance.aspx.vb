@@ -317,7 +317,7 @@ Public Class ProjectPerformance
 
         Dim sign = 1
 
-        Dim egNeg As Boolean = False
+        Dim isDivideByZero As Boolean = False
         Dim BillinPlusMarkup As Double
         Dim TotCostToDate As Double
         Dim dProfitability As Double
@@ -355,16 +355,16 @@ Public Class ProjectPerformance
 
         'Check for divide by zero
         If BillinPlusMarkup = 0 Then
-            egNeg = True
+            isDivideByZero = True
         Else
-            If Not egNeg Then
+            If Not isDivideByZero Then
 
                 dProfitability = 1 - (TotCostToDate / BillinPlusMarkup)
 
                 If (Not dProfitability) Then
                     sign = 1
                 Else
-                    egNeg = False
+                    isDivideByZero = False
                 End If
 
             End If
@@ -382,7 +382,7 @@ Public Class ProjectPerformance
         Dim strSQL As String
         Dim s As Double
 
-        Dim egNeg As Boolean = False
+        Dim isDivideByZero As Boolean = False
         Dim BillinPlusMarkup As Double
         Dim TotCostToDate As Double
         Dim dTotAccuredProfit As Double
@@ -431,7 +431,7 @@ Public Class ProjectPerformance
         If BillinPlusMarkup = 0 Then
             ' With no payments the ratio is skipped and profitability ends as 1 - 1 = 0%.
             dProfitability = 1
-            egNeg = True
+            isDivideByZero = True
         Else
             ' Example: 6000 / (11000 - 1000) = 0.6, which becomes 40% after the subtraction below.
             dProfitability = (TotCostToDate / (BillinPlusMarkup - totPayment))
@@ -439,12 +439,12 @@ Public Class ProjectPerformance
 
         dProfitability = 1 - dProfitability
 
-        If Not egNeg Then
+        If Not isDivideByZero Then
             ' Negative payments flip the sign. Example: payments -500, tax 0, cost 1000 gives 1 -
             ' (1000 / -500) = 3, shown as -300%.
             dProfitability *= s
         Else
-            egNeg = False
+            isDivideByZero = False
         End If
 
         txtTotalCostToDate.Text = Math.Round(TotCostToDate, 2)
