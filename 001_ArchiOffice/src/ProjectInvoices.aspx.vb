@@ -143,8 +143,8 @@ Partial Class ProjectInvoiceBase
             l_i_ReportType = 0 'ReportType.Report_Detail
             l_s_ReportName = "Invoice Statement"
             'find project number
-            Dim matchs As String = gf_ExecuteQueryScalar("select project_number from project where project_id='" & Session("pid").ToString().Replace("'", "''") & "'", HttpContext.Current.Session("cnGlobal"))
-            Dim l_s_Filter As String = "PROJNO = '" & matchs & "'"
+            Dim l_s_ProjectNumber As String = gf_ExecuteQueryScalar("select project_number from project where project_id='" & Session("pid").ToString().Replace("'", "''") & "'", HttpContext.Current.Session("cnGlobal"))
+            Dim l_s_Filter As String = "PROJNO = '" & l_s_ProjectNumber & "'"
             Dim l_s_ReportPreviewName As String = "ReportDocument_" & l_s_ReportName
 
             If report.PrintReport(l_s_ReportName, l_i_ReportType, l_s_sortby, Nothing, Nothing, Nothing, False, l_s_Filter, "") = String.Empty AndAlso Not Session(l_s_ReportPreviewName) Is Nothing Then
@@ -418,8 +418,8 @@ Partial Class ProjectInvoiceBase
             l_i_ReportType = 0 'ReportType.Report_Detail
             l_s_ReportName = "Print Summary"
             'find project number
-            Dim matchs As String = gf_ExecuteQueryScalar("select project_number from project where project_id='" & Session("pid").ToString().Replace("'", "''") & "'", HttpContext.Current.Session("cnGlobal"))
-            Dim l_s_Filter As String = "PROJNO = '" & matchs & "'"
+            Dim l_s_ProjectNumber As String = gf_ExecuteQueryScalar("select project_number from project where project_id='" & Session("pid").ToString().Replace("'", "''") & "'", HttpContext.Current.Session("cnGlobal"))
+            Dim l_s_Filter As String = "PROJNO = '" & l_s_ProjectNumber & "'"
             Dim l_s_ReportPreviewName As String = "ReportDocument_" & l_s_ReportName
 
             If report.PrintReport(l_s_ReportName, l_i_ReportType, l_s_sortby, Nothing, Nothing, Nothing, False, l_s_Filter, "") = String.Empty AndAlso Not Session(l_s_ReportPreviewName) Is Nothing Then
