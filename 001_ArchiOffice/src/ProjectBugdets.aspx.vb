@@ -594,8 +594,8 @@ Public Class ProjectBugdets
 
     Private Function fp_FinalizeDraft() As Boolean
         Dim draftInvId As String = Guid.Parse(CType(Session("pid"), String)).ToString
-        Dim isItFinB4 As String = ""
-        If Invoice.finalizeInvoice(draftInvId, isItFinB4) = True Then
+        Dim invNumber As String = ""
+        If Invoice.finalizeInvoice(draftInvId, invNumber) = True Then
             Dim dt As New DataTable
             dt = Project.gf_GetClientProjects(Guid.Parse(Session("clientid").ToString), 1, Session("pid").ToString)
             If Not dt Is Nothing Then
