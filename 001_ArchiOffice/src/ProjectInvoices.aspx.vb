@@ -691,10 +691,10 @@ Partial Class ProjectInvoiceBase
                 'get subject line content 
                 If pToEmailOrToPDF = "EMAIL" Then
                     rsP.Close()
-                    Dim txt1 As String = CStr(Session("gs_CoName"))
+                    Dim companyName As String = CStr(Session("gs_CoName"))
                     client_email = client_email & "|."
                     strSQL = "SELECT Project_Name FROM Project WHERE Project_ID='" + strProjectID + "';"
-                    client_email += " Invoice No. " + invoic_no + " from " + txt1 + " for " + gf_ExecuteQueryScalar(strSQL, Session("cnGlobal"))
+                    client_email += " Invoice No. " + invoic_no + " from " + companyName + " for " + gf_ExecuteQueryScalar(strSQL, Session("cnGlobal"))
                     strInvoiceNoList_SubFolder = strInvoiceNoList_SubFolder & client_email & ".|"
                 End If
 
