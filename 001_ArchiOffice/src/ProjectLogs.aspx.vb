@@ -761,8 +761,8 @@ Public Class ProjectLogs
                 objSubmittalProj.Delete_submittal_project(Guid.Parse(sqlText))
             End If
 
-            Dim objSubmittal_Status_hargint As New submittal_status_history
-            objSubmittal_Status_hargint.Delete_submittal_status_history(_SubmittalID)
+            Dim objSubmittal_Status_History As New submittal_status_history
+            objSubmittal_Status_History.Delete_submittal_status_history(_SubmittalID)
             Dim objsubmittal_contact As New submittal_contact
             objsubmittal_contact.Delete_submittal_contact_By_SubmittalID(_SubmittalID)
 
