@@ -27,8 +27,8 @@ Partial Public Class ProjectAddress
             ' Expected order: 0 member id, 1 role description, 2 rate, 3 set-hours flag, 4
             ' set-expense flag, 5 user id, 6 approve, 7 active.
             Dim strParam As Array = strValues.Split(",")
-            Dim EID As String = strParam(1)
-            Dim sqlSelect As String = "Select vl_values_id FROM [value_lists_values] WHERE vl_id=4 and description = '" & Replace(EID, "'", "''") & "'"
+            Dim strRoleDescription As String = strParam(1)
+            Dim sqlSelect As String = "Select vl_values_id FROM [value_lists_values] WHERE vl_id=4 and description = '" & Replace(strRoleDescription, "'", "''") & "'"
             Dim strRoleID As String = gf_ExecuteQueryScalar(sqlSelect, Session("cnGlobal"))
             Dim strUserId As String = strParam(5)
             fnUpdateProjectMember(strRoleID)
@@ -46,7 +46,7 @@ Partial Public Class ProjectAddress
                 End If
                 ' Rate type 1 bills per hour, for example 150 * 2.5 hours = 375. Rate type 2 bills
                 ' the flat rate. Any other type gets a NULL total, because the CASE has no ELSE.
-                sqlSelect = "update time_expense set bill_rate ='" & decRate.ToString(System.Globalization.CultureInfo.InvariantCulture) & "',total = Case rate_type_id When 1 then  " & decRate.ToString(System.Globalization.CultureInfo.InvariantCulture) & " * hours When 2 then  " & decRate.ToString(System.Globalization.CultureInfo.InvariantCulture) & " End	,role_id = '" & Replace(strRoleID, "'", "''") & "',employee_role = '" & Replace(EID, "'", "''") & "' where slip_type_id = 1 and (completion_image not like '%slip_billed%' and completion_image not like '%slip_draft%') " & _
+                sqlSelect = "update time_expense set bill_rate ='" & decRate.ToString(System.Globalization.CultureInfo.InvariantCulture) & "',total = Case rate_type_id When 1 then  " & decRate.ToString(System.Globalization.CultureInfo.InvariantCulture) & " * hours When 2 then  " & decRate.ToString(System.Globalization.CultureInfo.InvariantCulture) & " End	,role_id = '" & Replace(strRoleID, "'", "''") & "',employee_role = '" & Replace(strRoleDescription, "'", "''") & "' where slip_type_id = 1 and (completion_image not like '%slip_billed%' and completion_image not like '%slip_draft%') " & _
                     "  and project_id = '" & Replace(strProjectId, "'", "''") & "' and user_id = '" & Replace(strUserId, "'", "''") & "'"
                 gf_ExecuteQuery(Session("cnGlobal"), sqlSelect)
                 ' Must run after the total update, since it reads the new total. With tax1 0.08, a
@@ -65,7 +65,7 @@ Partial Public Class ProjectAddress
                 If String.IsNullOrEmpty(strRoleID) Then
                     strRoleID = Guid.Empty.ToString
                 End If
-                sqlSelect = "update time_expense set role_id ='" & Replace(strRoleID, "'", "''") & "',employee_role = '" & Replace(EID, "'", "''") & "' where slip_type_id = 1 and (completion_image not like '%slip_billed%' and completion_image not like '%slip_draft%') " & _
+                sqlSelect = "update time_expense set role_id ='" & Replace(strRoleID, "'", "''") & "',employee_role = '" & Replace(strRoleDescription, "'", "''") & "' where slip_type_id = 1 and (completion_image not like '%slip_billed%' and completion_image not like '%slip_draft%') " & _
                     "and project_id = '" & Replace(strProjectId, "'", "''") & "' and user_id = '" & Replace(strUserId, "'", "''") & "'"
                 gf_ExecuteQuery(Session("cnGlobal"), sqlSelect)
             End If
@@ -78,8 +78,8 @@ Partial Public Class ProjectAddress
     Protected Sub btnDialogNone_Click(sender As Object, e As EventArgs) Handles btnDialogNone.Click
         If Not strValues Is Nothing Then
             Dim strParam As Array = strValues.Split(",")
-            Dim EID As String = strParam(1)
-            Dim sqlSelect As String = "Select vl_values_id FROM [value_lists_values] WHERE vl_id=4 and description = '" & Replace(EID, "'", "''") & "'"
+            Dim strRoleDescription As String = strParam(1)
+            Dim sqlSelect As String = "Select vl_values_id FROM [value_lists_values] WHERE vl_id=4 and description = '" & Replace(strRoleDescription, "'", "''") & "'"
             Dim strRoleID As String = gf_ExecuteQueryScalar(sqlSelect, Session("cnGlobal"))
 
             fnUpdateProjectMember(strRoleID)
