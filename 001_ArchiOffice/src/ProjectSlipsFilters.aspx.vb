@@ -57,7 +57,7 @@ Public Class ProjectSlipsFilters
             Dim uid As String = String.Empty
             Dim nid As String = String.Empty
             Dim pid As String = String.Empty
-            Dim Sid As String = String.Empty
+            Dim phaseId As String = String.Empty
             Dim iSlipType As Int32  '-- 1 for Time , 2 for Expense 
             pid = Session("pid").ToString()
             If Not Request.QueryString("uid") Is Nothing AndAlso Not Request.QueryString("uid").ToString() = "" Then
@@ -67,7 +67,7 @@ Public Class ProjectSlipsFilters
                 nid = Request.QueryString("parentID").ToString().Replace("'", "''")
             End If
             If Not Request.QueryString("Pid") Is Nothing AndAlso Not Request.QueryString("Pid").ToString() = "" Then
-                Sid = Request.QueryString("Pid").ToString().Replace("'", "''")
+                phaseId = Request.QueryString("Pid").ToString().Replace("'", "''")
                 Me.lbldisplayPhaseName.Text = gf_ExecuteQueryScalar("select phase_name from project_phase where project_phase_id='" & Request.QueryString("Pid").ToString().Replace("'", "''") & "';", Session("cnGlobal"))
             End If
             If Request.QueryString("stype") IsNot Nothing Then
@@ -117,9 +117,9 @@ Public Class ProjectSlipsFilters
             If nid <> Nothing = True Then
                 sSql &= " AND T.phase_id  in( select project_phase.project_phase_id from project_phase where parent_id= "
                 sSql &= "'" & nid & "') "
-            ElseIf Sid <> Nothing = True Then
+            ElseIf phaseId <> Nothing = True Then
                 sSql &= " AND T.phase_id= "
-                sSql &= "'" & Sid & "'"
+                sSql &= "'" & phaseId & "'"
             End If
             If radBasic.Checked = True Then
                 sSql &= " AND	pjc.flag_cap =1"
