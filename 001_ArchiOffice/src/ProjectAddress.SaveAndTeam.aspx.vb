@@ -232,7 +232,7 @@ Partial Public Class ProjectAddress
             End If
             objProject.folder = projectFolder & txtPrjNo.Text.Trim
 
-            DocumentPath = Document.DocumentPath(Session("pid"), 0)
+            DocumentPath = Document.DocumentPath(Session("pid"), DocumentType.Project)
 
             If oldpPath <> "" Then DocumentPath = DocumentPath.Replace(oldpPath, objProject.folder)
             If oldpPath <> "" AndAlso Directory.Exists(ViewState("pDocPath")) Then
