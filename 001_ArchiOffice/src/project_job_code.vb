@@ -411,7 +411,7 @@ Public Class project_job_code
     ''' sort_order and then by name.
     ''' </summary>
     Public Shared Function gf_getProjectJobCode(ByVal project_phase_id As Guid, Optional ByVal getsubjobcode As Boolean = False, Optional ByVal parent_id As Nullable(Of Guid) = Nothing) As DataTable
-        Using cn As New SqlConnection(DirectCast(New SQLNative(), SQLNative).ConnectionString)
+        Using cn As New SqlConnection(New SQLNative().ConnectionString)
             If cn.State <> System.Data.ConnectionState.Open Then cn.Open()
             Dim cm As SqlCommand = cn.CreateCommand
 
@@ -464,7 +464,7 @@ Public Class project_job_code
     ''' Reads one code's bill rate as a Decimal.
     ''' </summary>
     Public Shared Function gf_GetBillRate(ByVal project_job_code_id As Guid) As Decimal
-        Using cn As New SqlConnection(DirectCast(New SQLNative(), SQLNative).ConnectionString)
+        Using cn As New SqlConnection(New SQLNative().ConnectionString)
             If cn.State <> System.Data.ConnectionState.Open Then cn.Open()
             Dim cm As SqlCommand = cn.CreateCommand
 
@@ -774,7 +774,7 @@ Public Class project_job_code
     ''' </summary>
     Public Shared Function gf_GetProjectDetailJobCodes(ByVal project_id As Guid) As DataTable
         Try
-            Using cn As New SqlConnection(DirectCast(New SQLNative(), SQLNative).ConnectionString)
+            Using cn As New SqlConnection(New SQLNative().ConnectionString)
                 If cn.State <> System.Data.ConnectionState.Open Then cn.Open()
                 Dim cm As SqlCommand = cn.CreateCommand
 
