@@ -56,7 +56,7 @@ Partial Public Class SubmittalsList
             End If
         End If
 
-        Dim avgAnswer As Single
+        Dim totalRecords As Single
 
         If _findAll Then
             Search.gf_BindGrid(Me, GridSubmittalsList, "submittal", True, gs_SQL & " submittal " & gs_JoinClaus, 15)
@@ -79,10 +79,10 @@ Partial Public Class SubmittalsList
         If Not (GridSubmittalsList.DataSource Is Nothing) Then
             Dim dt As New DataTable
             dt = GridSubmittalsList.DataSource
-            avgAnswer = dt.Rows.Count
+            totalRecords = dt.Rows.Count
 
         End If
-        ScriptManager.RegisterStartupScript(Me, Me.GetType, "Tot", "gf_SetGridTotalRecords('GridSubmittalsList', " & avgAnswer & ", 25)", True)
+        ScriptManager.RegisterStartupScript(Me, Me.GetType, "Tot", "gf_SetGridTotalRecords('GridSubmittalsList', " & totalRecords & ", 25)", True)
     End Sub
 
     Private Sub GridSubmittalsList_DataBinding(ByVal sender As Object, ByVal e As System.EventArgs) Handles GridSubmittalsList.DataBinding
