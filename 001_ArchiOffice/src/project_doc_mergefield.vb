@@ -333,13 +333,13 @@ Public Class project_doc_mergefield
     ''' tables named "Table" plus the slot index.
     ''' </summary>
     Private Function sqlQueries(ByRef arrPlaceholders() As String) As DataSet
-        Dim arrocode() As String
+        Dim arrFieldNames() As String
         Dim intIndex As Integer
         ' There are 19 query slots. A slot's index becomes the suffix of its DataSet table name,
         ' and each slot is filled at most once, however many placeholders map to it.
         Dim arrsqlStatement() As String = {"", "", "", "", "", "", "", "", "", "", "", "", "", "", "", "", "", "", ""}
         Dim strPlaceholder As String
-        Dim strocodeString As String
+        Dim strFieldNameParams As String
         Dim sqlstring As String
         Dim sqlda As SqlDataAdapter
         Dim i As Integer
@@ -357,20 +357,20 @@ Public Class project_doc_mergefield
         For Each myPlaceholder As String In arrPlaceholders
             ' This skips the empty trailing slot and any other unset entries.
             If myPlaceholder = Nothing Then Continue For
-            ReDim Preserve arrocode(intIndex)
-            arrocode(intIndex) = If(myPlaceholder.Split("|.").Length > 2, myPlaceholder.Split("|.")(2), myPlaceholder)
+            ReDim Preserve arrFieldNames(intIndex)
+            arrFieldNames(intIndex) = If(myPlaceholder.Split("|.").Length > 2, myPlaceholder.Split("|.")(2), myPlaceholder)
             intIndex += 1
         Next
         ' Every placeholder name is bound as its own parameter, so template text is never spliced
         ' into the SQL. For example, three names give "@FieldName0,@FieldName1,@FieldName2".
-        Dim arrocodeParams(arrocode.Length - 1) As String
-        For n As Integer = 0 To arrocode.Length - 1
-            arrocodeParams(n) = "@FieldName" & n
+        Dim arrFieldNameParams(arrFieldNames.Length - 1) As String
+        For n As Integer = 0 To arrFieldNames.Length - 1
+            arrFieldNameParams(n) = "@FieldName" & n
         Next
-        strocodeString = String.Join(",", arrocodeParams)
+        strFieldNameParams = String.Join(",", arrFieldNameParams)
         ' Custom fields are looked up by the names that appear in the template, limited to the
         ' current project.
-        sqlstring = "SELECT PPC.field_name,PC.field_value from pref_project_custom_field PPC inner join project_custom_field PC on PPC.pref_project_custom_field_id=PC.pref_project_custom_field_id where PPC.field_name in(" & strocodeString & ") and  project_id=@ProjID"
+        sqlstring = "SELECT PPC.field_name,PC.field_value from pref_project_custom_field PPC inner join project_custom_field PC on PPC.pref_project_custom_field_id=PC.pref_project_custom_field_id where PPC.field_name in(" & strFieldNameParams & ") and  project_id=@ProjID"
         Dim strCustomField = sqlstring
         ' This overwrites the spare trailing slot left by parseMyTextUsingRegEx. The array is
         ' passed ByRef, so the caller's array holds this entry too.
@@ -532,8 +532,8 @@ Public Class project_doc_mergefield
         ' The parameter falls back to an empty string so it never carries Nothing.
         sqlda.SelectCommand.Parameters.AddWithValue("@ContactID", If(pContactID, String.Empty))
         sqlda.SelectCommand.Parameters.AddWithValue("@TabIndex", pTabIndex)
-        For n As Integer = 0 To arrocode.Length - 1
-            sqlda.SelectCommand.Parameters.AddWithValue("@FieldName" & n, arrocode(n))
+        For n As Integer = 0 To arrFieldNames.Length - 1
+            sqlda.SelectCommand.Parameters.AddWithValue("@FieldName" & n, arrFieldNames(n))
         Next
         ' Empty slots are skipped, but each filled slot keeps its index in the table name. The set
         ' of table names can therefore have gaps, and the caller matches on "Table18" by name.
