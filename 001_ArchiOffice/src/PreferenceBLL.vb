@@ -9,7 +9,7 @@ Public Class PreferenceBLL
     Public Shared Sub fp_RecalcTasks(ByVal id As String)
         Dim strsql As String
         Dim dt As New DataTable
-        Dim col As pref_task
+        Dim prefTask As pref_task
         Dim cn As SqlClient.SqlConnection
 
 
@@ -32,16 +32,16 @@ Public Class PreferenceBLL
             End If
 
             For Each row As DataRow In dt.Rows
-                col = New pref_task
+                prefTask = New pref_task
 
                 ' A parent whose children all have null hours gets DBNull from Compute and is
                 ' saved as 0.
                 If IsNumeric(row("budget_hours").ToString) Then
-                    col.budget_hours = row("budget_hours")
+                    prefTask.budget_hours = row("budget_hours")
                 Else
-                    col.budget_hours = 0
+                    prefTask.budget_hours = 0
                 End If
-                col.Update_pref_task(row("pref_task_id"))
+                prefTask.Update_pref_task(row("pref_task_id"))
             Next
 
 
