@@ -50,7 +50,6 @@ Public Class project_phase
         End Try
     End Function
     Public Shared Function Get_Project_phases(ByVal sSQL As String) As DataTable
-        Dim cmd As SqlCommand
         Dim da As SqlDataAdapter
         Dim dt As New DataTable("project_phase")
 
@@ -129,7 +128,6 @@ Public Class project_phase
             If cn.State <> ConnectionState.Open Then
                 cn.Open()
             End If
-            Dim sSQL As String
             Dim cmd As SqlCommand = cn.CreateCommand()
             With cmd
                 .CommandText = "SELECT distinct phase_name as text, project_phase_id as value,node_has_children as haschild,sort_order" +
@@ -243,7 +241,6 @@ Public Class project_phase
     Public Shared Function fp_CalcProgress(ByVal pPhaseId As String) As Boolean
         Dim sSql As String
         Dim dt As New DataTable
-        Dim sd As Decimal
         Dim sTotalPCE As Decimal
         Dim sResult As String
         Dim sTotalHours As Decimal
@@ -1267,8 +1264,6 @@ Public Class project_phase
         If Me.flag_hourly_cap IsNot Nothing Then _myRow("flag_hourly_cap") = Me.flag_hourly_cap
         If Me.flag_hourly_fee IsNot Nothing Then _myRow("flag_hourly_fee") = Me.flag_hourly_fee
         If Me.phase_name IsNot Nothing Then
-            Dim s As String = _myRow("phase_name").ToString
-            Dim s2 As String = Me.phase_name
             _myRow("phase_name") = Me.phase_name
         End If
         If Me.project_id <> System.Guid.Empty Then _myRow("project_id") = Me.project_id
