@@ -77,7 +77,7 @@ Public Class pref_User_functions
             Else
                 With cmdA
                     .Parameters.Clear()
-                    If UsersyncType = 0 Then
+                    If UsersyncType = UserSync.contact Then
                         .CommandText = "insert into user_sync_contact(user_sync_contact_id,user_id,contact_id,flag_for_search) values(@user_sync_contact_id,@user_id,@contact_id,@flag_for_search)"
                         .Parameters.Add(New System.Data.SqlClient.SqlParameter("@user_sync_contact_id", SqlDbType.UniqueIdentifier)).Value = Guid.NewGuid
                         .Parameters.Add(New System.Data.SqlClient.SqlParameter("@contact_id", SqlDbType.UniqueIdentifier)).Value = Guid.Parse(syncid)
