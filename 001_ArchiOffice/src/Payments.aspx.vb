@@ -21,9 +21,9 @@ Public Class Payments
         Dim sqlDR_retainers As SqlDataReader = Nothing
         sqlNative = New SQLNative
 
-        Dim fp_Filters As chartRTFilters
+        Dim _chartFilters As chartRTFilters
         Dim dashboardID As String = "C369D719-AC6D-4004-96A3-5DE1B76E67B6"
-        fp_Filters = (New ChartFilters).LoadFilterData(dashboardID)
+        _chartFilters = (New ChartFilters).LoadFilterData(dashboardID)
 
         Try
             'SQL to retreive the Data
@@ -54,22 +54,22 @@ Public Class Payments
             ViewState("Unionquery") = f_dt.Select("series_label='UnionQuery'")(0).ItemArray(2).ToString
 
 
-            If Request(postEventSourceID) IsNot Nothing AndAlso Request(postEventSourceID).Equals("btnSaveFilters") OrElse fp_Filters.hasFilters Then
-                If Not fp_Filters.fromDate Is Nothing AndAlso Not fp_Filters.toDate Is Nothing AndAlso Not fp_Filters.fromDate.ToString = "" AndAlso Not fp_Filters.toDate.ToString = "" Then
-                    ViewState("FullQuery_Payments") = ViewState("FullQuery_Payments").ToString.Replace("WHERE", "WHERE T.transaction_date BETWEEN '" & gf_ConvertToSystemDate(fp_Filters.fromDate) & "' AND '" & gf_ConvertToSystemDate(fp_Filters.toDate) & "' AND ")
-                    ViewState("FullQuery_Retainer") = ViewState("FullQuery_Retainer").ToString.Replace("WHERE", "WHERE T.transaction_date BETWEEN '" & gf_ConvertToSystemDate(fp_Filters.fromDate) & "' AND '" & gf_ConvertToSystemDate(fp_Filters.toDate) & "' AND ")
-                    ViewState("Unionquery") = ViewState("Unionquery").ToString.Replace("WHERE", "WHERE T.transaction_date BETWEEN '" & gf_ConvertToSystemDate(fp_Filters.fromDate) & "' AND '" & gf_ConvertToSystemDate(fp_Filters.toDate) & "' AND ")
+            If Request(postEventSourceID) IsNot Nothing AndAlso Request(postEventSourceID).Equals("btnSaveFilters") OrElse _chartFilters.hasFilters Then
+                If Not _chartFilters.fromDate Is Nothing AndAlso Not _chartFilters.toDate Is Nothing AndAlso Not _chartFilters.fromDate.ToString = "" AndAlso Not _chartFilters.toDate.ToString = "" Then
+                    ViewState("FullQuery_Payments") = ViewState("FullQuery_Payments").ToString.Replace("WHERE", "WHERE T.transaction_date BETWEEN '" & gf_ConvertToSystemDate(_chartFilters.fromDate) & "' AND '" & gf_ConvertToSystemDate(_chartFilters.toDate) & "' AND ")
+                    ViewState("FullQuery_Retainer") = ViewState("FullQuery_Retainer").ToString.Replace("WHERE", "WHERE T.transaction_date BETWEEN '" & gf_ConvertToSystemDate(_chartFilters.fromDate) & "' AND '" & gf_ConvertToSystemDate(_chartFilters.toDate) & "' AND ")
+                    ViewState("Unionquery") = ViewState("Unionquery").ToString.Replace("WHERE", "WHERE T.transaction_date BETWEEN '" & gf_ConvertToSystemDate(_chartFilters.fromDate) & "' AND '" & gf_ConvertToSystemDate(_chartFilters.toDate) & "' AND ")
                 End If
 
-                If fp_Filters.excludeCurrMonth Then
+                If _chartFilters.excludeCurrMonth Then
                     ViewState("FullQuery_Payments") = ViewState("FullQuery_Payments").ToString.Replace("WHERE", "WHERE CONVERT(varchar(100), MONTH(T.transaction_date))+'-'+  Convert(varchar(100),YEAR(T.transaction_date))  <> '" & DateTime.Now.Month & "-" & DateTime.Now.Year & "' AND ")
                     ViewState("FullQuery_Retainer") = ViewState("FullQuery_Retainer").ToString.Replace("WHERE", "WHERE CONVERT(varchar(100), MONTH(T.transaction_date))+'-'+  Convert(varchar(100),YEAR(T.transaction_date))  <> '" & DateTime.Now.Month & "-" & DateTime.Now.Year & "' AND ")
                     ViewState("Unionquery") = ViewState("Unionquery").ToString.Replace("WHERE", "WHERE CONVERT(varchar(100), MONTH(T.transaction_date))+'-'+  Convert(varchar(100),YEAR(T.transaction_date))  <> '" & DateTime.Now.Month & "-" & DateTime.Now.Year & "' AND ")
                 End If
 
-                If Not fp_Filters.listPrincipal Is Nothing Then
+                If Not _chartFilters.listPrincipal Is Nothing Then
                     Dim p_principals As String = ""
-                    For Each item In fp_Filters.listPrincipal
+                    For Each item In _chartFilters.listPrincipal
                         If p_principals = "" Then
                             p_principals = p_principals & "'" & Replace(item, "'", "''") & "'"
                         Else
@@ -83,9 +83,9 @@ Public Class Payments
 
                 End If
 
-                If Not fp_Filters.listDepartment Is Nothing Then
+                If Not _chartFilters.listDepartment Is Nothing Then
                     Dim p_department As String = ""
-                    For Each itm In fp_Filters.listDepartment
+                    For Each itm In _chartFilters.listDepartment
                         If p_department = "" Then
                             p_department = p_department & "'" & Replace(itm, "'", "''") & "'"
                         Else
@@ -99,7 +99,7 @@ Public Class Payments
 
                 End If
 
-                If fp_Filters.activeProjects Then
+                If _chartFilters.activeProjects Then
                     ViewState("FullQuery_Payments") = ViewState("FullQuery_Payments").ToString.Replace("WHERE", " INNER JOIN PROJECT_MEMBER PM ON PM.user_ID='" & Session("gs_user_id") & "' AND PM.Project_ID=P.Project_ID  WHERE P.Status = 'Active' AND ")
                     ViewState("FullQuery_Retainer") = ViewState("FullQuery_Retainer").ToString.Replace("WHERE", " INNER JOIN PROJECT_MEMBER PM ON PM.user_ID='" & Session("gs_user_id") & "' AND PM.Project_ID=P.Project_ID  WHERE P.Status = 'Active' AND ")
                     ViewState("Unionquery") = ViewState("Unionquery").ToString.Replace("WHERE", " INNER JOIN PROJECT_MEMBER PM ON PM.user_ID='" & Session("gs_user_id") & "' AND PM.Project_ID=P.Project_ID  WHERE P.Status = 'Active' AND ")
