@@ -319,10 +319,10 @@ Partial Class TEList
             Dim loNewparamValue As Time_Expense.UpdateParamValue
             loNewparamValue = New Time_Expense.UpdateParamValue
             Dim lstrCoseRate As String = txtCostRate.Text
-            Dim lDecLshingperoid As Decimal = 0
-            If Decimal.TryParse(lstrCoseRate, lDecLshingperoid) Then
+            Dim lDecCostRate As Decimal = 0
+            If Decimal.TryParse(lstrCoseRate, lDecCostRate) Then
                 Dim strSql As String
-                Dim lsCostRateSql As String = lDecLshingperoid.ToString(System.Globalization.CultureInfo.InvariantCulture)
+                Dim lsCostRateSql As String = lDecCostRate.ToString(System.Globalization.CultureInfo.InvariantCulture)
 
                 loNewparamValue.NewValue = txtCostRate.Text
                 strSql = "Update Time_Expense set Cost_Rate=" & lsCostRateSql & " Where 1=1 "
