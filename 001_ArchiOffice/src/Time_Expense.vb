@@ -1079,9 +1079,9 @@ Public Class Time_Expense
                         End If
                     Case UpdateType.APPROVE
                         If r.Item("charge_status_id").ToString = "-1" OrElse Not taskUpdate Then Continue For
-                        Dim projectid21 As String = r.Item("project_id").ToString
-                        Dim projectuid21 As Guid
-                        If Guid.TryParse(projectid21, projectuid21) Then
+                        Dim sProjectID As String = r.Item("project_id").ToString
+                        Dim projectGuid As Guid
+                        If Guid.TryParse(sProjectID, projectGuid) Then
                             If String.IsNullOrEmpty(gf_ExecuteQueryScalar("select isnull(flag_approve_slips,0) as flag_approve_slips  from project_member where project_id='" & r.Item("project_id").ToString() & "' and user_id='" & sender.Session("gs_user_id").ToString() & "'", sender.Session("cnGlobal"))) OrElse gf_ExecuteQueryScalar("select isnull(flag_approve_slips,0) as flag_approve_slips  from project_member where project_id='" & r.Item("project_id").ToString() & "' and user_id='" & sender.Session("gs_user_id").ToString() & "'", sender.Session("cnGlobal")) = "0" Then
                                 Continue For
                             End If
@@ -1095,11 +1095,11 @@ Public Class Time_Expense
                         End If
                     Case UpdateType.UNAPPROVE
                         If r.Item("charge_status_id").ToString = "-1" Then Continue For
-                        Dim projectid21 As String = r.Item("project_id").ToString
-                        Dim projectuid21 As Guid
+                        Dim sProjectID As String = r.Item("project_id").ToString
+                        Dim projectGuid As Guid
                         Dim team As String
 
-                        If Guid.TryParse(projectid21, projectuid21) Then
+                        If Guid.TryParse(sProjectID, projectGuid) Then
                             team = gf_ExecuteQueryScalar("select isnull(flag_approve_slips,0) as flag_approve_slips  from project_member where project_id='" & r.Item("project_id").ToString() & "' and user_id='" & sender.Session("gs_user_id").ToString() & "'", sender.Session("cnGlobal"))
                             If String.IsNullOrEmpty(team) OrElse team = "0" Then
                                 Continue For
