@@ -1786,22 +1786,22 @@ Public Class Time_Expense
     End Function
 
     Public Shared Function gf_GetProjectInvoicesForTEUpdate(projectID As Guid) As DataTable
-        Dim ocb As DataTable
+        Dim dtInvoices As DataTable
         Try
-            ocb = TypeHelper.gf_GetDataTable("SELECT invoice.invoice_id, invoice.invoice_number,invoice_date, invoice.invoice_amount, invoice.invoice_id " & _
+            dtInvoices = TypeHelper.gf_GetDataTable("SELECT invoice.invoice_id, invoice.invoice_number,invoice_date, invoice.invoice_amount, invoice.invoice_id " & _
                                              " FROM Invoice WHERE invoice.project_id = '" & projectID.ToString & "' AND invoice.flag_finalized = 1 " & _
                                              " ORDER BY invoice.invoice_date DESC")
 
-            ocb.Columns.Add(New DataColumn("InvoiceDtl", GetType(String)))
+            dtInvoices.Columns.Add(New DataColumn("InvoiceDtl", GetType(String)))
 
-            For Each r In ocb.Rows
+            For Each r In dtInvoices.Rows
                 r.Item("InvoiceDtl") = "[" & AOCulture.gf_ApplyDateFormat(r.Item("invoice_date").ToString) & "]:" & _
                                             "[" & r.Item("invoice_number").ToString & "];" & _
                                             "[" & AOCulture.gf_ApplyCurrencyFormat(r.Item("invoice_amount").ToString, 2) & "]"
             Next
 
 
-            Return ocb
+            Return dtInvoices
         Catch ex As Exception
             Return Nothing
         End Try
@@ -1810,11 +1810,11 @@ Public Class Time_Expense
 
 
     Public Shared Function gf_GetProjectForTEUpdate() As DataTable
-        Dim ocb As DataTable
+        Dim dtProjects As DataTable
         Try
-            ocb = TypeHelper.gf_GetDataTable("SELECT DISTINCT(project_id) as project_id, project_number + ': ' + project_name as project_name " & _
+            dtProjects = TypeHelper.gf_GetDataTable("SELECT DISTINCT(project_id) as project_id, project_number + ': ' + project_name as project_name " & _
                                              "FROM project WHERE ol_client_id = 1 AND upper(status) = 'ACTIVE' ORDER BY project_name ASC")
-            Return ocb
+            Return dtProjects
         Catch ex As Exception
             Return Nothing
         End Try
