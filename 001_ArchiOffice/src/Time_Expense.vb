@@ -1561,13 +1561,13 @@ Public Class Time_Expense
             Dim dtJobCode As DataTable = TypeHelper.gf_GetDataTable("SELECT *  FROM project_job_code WHERE ol_client_id = 1 AND project_job_code_id  = '" & project_job_code_id.ToString & "'")
             Dim tempstring As String = String.Empty
             Dim queryScalar As Object = Nothing
-            Dim normal As Guid
+            Dim parsedGuid As Guid
             For Each r As DataRow In dtJobCode.Rows
 
                 tempstring = gf_ExecuteQueryScalar("SELECT project_job_code_id FROM project_job_code WHERE rtrim(ltrim(upper(job_code_name))) =  '" & r.Item("job_code_name").ToString.ToUpper.Trim.Replace("'", "''") & "' AND project_id = '" & NewProjectID.ToString & "'", sender.Session("cnGlobal"))
                 queryScalar = tempstring
-                If Guid.TryParse(tempstring, normal) Then
-                    If Guid.TryParse(r.Item("Parent_id").ToString(), normal) Then
+                If Guid.TryParse(tempstring, parsedGuid) Then
+                    If Guid.TryParse(r.Item("Parent_id").ToString(), parsedGuid) Then
                         checkjobCodeParent(sender, Guid.Parse(r.Item("Parent_id").ToString()), r.Item("job_code_name").ToString(), NewProjectID, jobcodelist)
                     End If
                 End If
@@ -1580,7 +1580,7 @@ Public Class Time_Expense
                 TRow.Item("clc_display_jobcodename") = jobcode.job_code_name
                 Return jobcode.project_job_code_id
             Else
-                If Guid.TryParse(tempstring, normal) AndAlso Not jobcodelist.Contains(New Guid(tempstring)) Then
+                If Guid.TryParse(tempstring, parsedGuid) AndAlso Not jobcodelist.Contains(New Guid(tempstring)) Then
                     jobcodelist.Add(Guid.Parse(tempstring))
                 End If
 
@@ -1598,17 +1598,17 @@ Public Class Time_Expense
             Dim tempstring As String = String.Empty
             For Each r As DataRow In dtJobCode.Rows
                 tempstring = gf_ExecuteQueryScalar("SELECT project_job_code_id FROM project_job_code WHERE node_has_children=1 and rtrim(ltrim(upper(job_code_name))) =  '" & r.Item("job_code_name").ToString.ToUpper.Trim.Replace("'", "''") & "' AND project_id = '" & projectid.ToString & "'", sender.Session("cnGlobal"))
-                Dim norm As Guid
-                If Guid.TryParse(tempstring, norm) Then
+                Dim parsedGuid As Guid
+                If Guid.TryParse(tempstring, parsedGuid) Then
                     Dim newtempid = gf_ExecuteQueryScalar("SELECT project_job_code_id FROM project_job_code WHERE Parent_ID='" & tempstring & "' and rtrim(ltrim(upper(job_code_name))) =  '" & codeName.ToUpper.Trim.Replace("'", "''") & "' AND project_id = '" & projectid.ToString & "'", sender.Session("cnGlobal"))
-                    If Not Guid.TryParse(newtempid, norm) Then
+                    If Not Guid.TryParse(newtempid, parsedGuid) Then
                         Return createJobCodeWithParent(project_job_code_id, projectid, False, jobcodelist).project_job_code_id
                     Else
                         If Not jobcodelist.Contains(New Guid(tempstring)) Then
                             jobcodelist.Add(New Guid(tempstring))
                         End If
                         Dim tParentId = r.Item("parent_id").ToString()
-                        If Guid.TryParse(tParentId, norm) Then
+                        If Guid.TryParse(tParentId, parsedGuid) Then
                             Return checkjobCodeParent(sender, Guid.Parse(r.Item("parent_id").ToString()), r.Item("job_code_name").ToString(), projectid, jobcodelist)
                         End If
 
@@ -1829,11 +1829,11 @@ Public Class Time_Expense
                 Dim fillRow = Function(r As DataRow, filllists As Boolean, ByRef ProjectList1 As List(Of String), ByRef PhaseList1 As List(Of String)) As String
                                   If filllists Then
                                       Dim sProjectID As String = r.Item("project_id").ToString()
-                                      Dim norm As Guid = Guid.Empty
-                                      If Guid.TryParse(sProjectID, norm) AndAlso Not ProjectList1.Contains(r.Item("project_id").ToString()) Then ProjectList1.Add(r.Item("project_id").ToString().Trim())
+                                      Dim parsedGuid As Guid = Guid.Empty
+                                      If Guid.TryParse(sProjectID, parsedGuid) AndAlso Not ProjectList1.Contains(r.Item("project_id").ToString()) Then ProjectList1.Add(r.Item("project_id").ToString().Trim())
                                       Dim sPhaseID As String = r.Item("phase_id").ToString()
-                                      norm = Guid.Empty
-                                      If Guid.TryParse(sPhaseID, norm) AndAlso Not PhaseList1.Contains(r.Item("phase_id").ToString()) Then PhaseList1.Add(r.Item("phase_id").ToString().Trim())
+                                      parsedGuid = Guid.Empty
+                                      If Guid.TryParse(sPhaseID, parsedGuid) AndAlso Not PhaseList1.Contains(r.Item("phase_id").ToString()) Then PhaseList1.Add(r.Item("phase_id").ToString().Trim())
                                   End If
                                   Return "'" & r.Field(Of Guid?)(PK).ToString & "'"
                               End Function
