@@ -384,19 +384,19 @@ Public Class UsersTimeExpense
             hdngridUserUpdated.Value = False
         End If
 
-        Dim BR As user_hr
-        BR = New user_hr
-        BR.time_expense_slip_date_option = ddDate.SelectedValue
-        BR.time_expense_slip_proj_option = ddProject.SelectedValue
-        BR.time_expense_slip_emp_option = ddEmployee.SelectedValue
-        BR.time_expense_slip_type_option = ddType.SelectedValue
-        BR.req_hours1 = If(IsNumeric(txtSunHours.Text.Trim) = False, 0, (CType(txtSunHours.Text.Trim, Double)))
-        BR.req_hours2 = If(IsNumeric(txtMonHours.Text.Trim) = False, 0, (CType(txtMonHours.Text.Trim, Double)))
-        BR.req_hours3 = If(IsNumeric(txtTueHours.Text.Trim) = False, 0, (CType(txtTueHours.Text.Trim, Double)))
-        BR.req_hours4 = If(IsNumeric(txtWedHours.Text.Trim) = False, 0, (CType(txtWedHours.Text.Trim, Double)))
-        BR.req_hours5 = If(IsNumeric(txtThuHours.Text.Trim) = False, 0, (CType(txtThuHours.Text.Trim, Double)))
-        BR.req_hours6 = If(IsNumeric(txtFriHours.Text.Trim) = False, 0, (CType(txtFriHours.Text.Trim, Double)))
-        BR.req_hours7 = If(IsNumeric(txtSatHours.Text.Trim) = False, 0, (CType(txtSatHours.Text.Trim, Double)))
+        Dim objUserHR As user_hr
+        objUserHR = New user_hr
+        objUserHR.time_expense_slip_date_option = ddDate.SelectedValue
+        objUserHR.time_expense_slip_proj_option = ddProject.SelectedValue
+        objUserHR.time_expense_slip_emp_option = ddEmployee.SelectedValue
+        objUserHR.time_expense_slip_type_option = ddType.SelectedValue
+        objUserHR.req_hours1 = If(IsNumeric(txtSunHours.Text.Trim) = False, 0, (CType(txtSunHours.Text.Trim, Double)))
+        objUserHR.req_hours2 = If(IsNumeric(txtMonHours.Text.Trim) = False, 0, (CType(txtMonHours.Text.Trim, Double)))
+        objUserHR.req_hours3 = If(IsNumeric(txtTueHours.Text.Trim) = False, 0, (CType(txtTueHours.Text.Trim, Double)))
+        objUserHR.req_hours4 = If(IsNumeric(txtWedHours.Text.Trim) = False, 0, (CType(txtWedHours.Text.Trim, Double)))
+        objUserHR.req_hours5 = If(IsNumeric(txtThuHours.Text.Trim) = False, 0, (CType(txtThuHours.Text.Trim, Double)))
+        objUserHR.req_hours6 = If(IsNumeric(txtFriHours.Text.Trim) = False, 0, (CType(txtFriHours.Text.Trim, Double)))
+        objUserHR.req_hours7 = If(IsNumeric(txtSatHours.Text.Trim) = False, 0, (CType(txtSatHours.Text.Trim, Double)))
 
         txtTotalHours.Text = Val(If(txtSunHours.Text.Trim = "", 0, txtSunHours.Text.Trim)) + _
             Val(If(txtMonHours.Text.Trim = "", 0, txtMonHours.Text.Trim)) + _
@@ -406,33 +406,33 @@ Public Class UsersTimeExpense
             Val(If(txtFriHours.Text.Trim = "", 0, txtFriHours.Text.Trim)) + _
             Val(If(txtSatHours.Text.Trim = "", 0, txtSatHours.Text.Trim))
 
-        BR.dse_salary = 0D
-        BR.dpe_salary = 0D
-        BR.bill_rate = 0D
-        BR.cost_rate = 0D
+        objUserHR.dse_salary = 0D
+        objUserHR.dpe_salary = 0D
+        objUserHR.bill_rate = 0D
+        objUserHR.cost_rate = 0D
 
 
-        Decimal.TryParse(txtDSESalary.Text, BR.dse_salary)
-        Decimal.TryParse(txtDPESalary.Text, BR.dpe_salary)
+        Decimal.TryParse(txtDSESalary.Text, objUserHR.dse_salary)
+        Decimal.TryParse(txtDPESalary.Text, objUserHR.dpe_salary)
 
         If txtChargeRate.Text.Trim = String.Empty Then
-            BR.bill_rate = 0D
+            objUserHR.bill_rate = 0D
         Else
-            Decimal.TryParse(txtChargeRate.Text, BR.bill_rate)
+            Decimal.TryParse(txtChargeRate.Text, objUserHR.bill_rate)
         End If
 
         If txtCostRate.Text.Trim = String.Empty Then
-            BR.cost_rate = 0D
+            objUserHR.cost_rate = 0D
         Else
-            Decimal.TryParse(txtCostRate.Text, BR.cost_rate)
+            Decimal.TryParse(txtCostRate.Text, objUserHR.cost_rate)
         End If
 
-        BR.is_hourly = Abs(CInt(chkHourly.Checked))
-        BR.is_te_prefilled = Abs(CInt(chkprefilledte.Checked))
+        objUserHR.is_hourly = Abs(CInt(chkHourly.Checked))
+        objUserHR.is_te_prefilled = Abs(CInt(chkprefilledte.Checked))
         If TimeLockRegLic.gs_ProdFlavorFullName.ToUpper = "BASIC" Then
-            BR.is_te_prefilled = 0
+            objUserHR.is_te_prefilled = 0
         End If
-        BR.overhead_tag = Abs(CInt(chkOverhead.Checked))
+        objUserHR.overhead_tag = Abs(CInt(chkOverhead.Checked))
 
         Dim strTempKey As String
 
@@ -440,12 +440,12 @@ Public Class UsersTimeExpense
 
         strTempKey = gf_ExecuteQueryScalar(strTempKey, CType(HttpContext.Current.Session("cnGlobal"), SqlConnection))
         If strTempKey = "" Then
-            BR.user_id = System.Guid.Parse(gridUser.SelectedItem.Cells(0).Text)
-            BR.ol_client_id = Session("gs_ol_client")
-            BR.user_hr_id = System.Guid.NewGuid
-            BR.Insert_user_hr()
+            objUserHR.user_id = System.Guid.Parse(gridUser.SelectedItem.Cells(0).Text)
+            objUserHR.ol_client_id = Session("gs_ol_client")
+            objUserHR.user_hr_id = System.Guid.NewGuid
+            objUserHR.Insert_user_hr()
         Else
-            BR.Update_user_hr((System.Guid.Parse(strTempKey)))
+            objUserHR.Update_user_hr((System.Guid.Parse(strTempKey)))
         End If
 
         'Call another object
