@@ -390,7 +390,7 @@ Partial Public Class TEDetail
     Private Sub lf_SetTaxCustomLable()
         On Error Resume Next
         Dim strsql As String = "SELECT tax_label1, tax_label2 FROM tax"
-        Dim dtblTaxLbl As DataTable = CType(TypeHelper.gf_GetDataTable(strsql), DataTable)
+        Dim dtblTaxLbl As DataTable = TypeHelper.gf_GetDataTable(strsql)
         If Not dtblTaxLbl Is Nothing AndAlso dtblTaxLbl.Rows.Count > 0 Then
             lblCstmTaxPST.Text = dtblTaxLbl.Rows(0).Item("tax_label1")
             lblCstmTaxGST.Text = dtblTaxLbl.Rows(0).Item("tax_label2")

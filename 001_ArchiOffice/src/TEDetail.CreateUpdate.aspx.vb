@@ -311,7 +311,7 @@ Partial Class TEDetail
           ParamFieldList.Add("cost_rate")
         Else
           If Not Bolistime AndAlso ParamDB_Obj.account_code_id <> Guid.Empty Then
-            Dim ex_cost_rate = gf_ExecuteQueryScalar("SELECT isnull(cost_rate,0) as cost_rate From account_code WHERE account_code_id = '" & DirectCast(ParamDB_Obj.account_code_id, Guid).ToString & "'", Session("cnGlobal"))
+            Dim ex_cost_rate = gf_ExecuteQueryScalar("SELECT isnull(cost_rate,0) as cost_rate From account_code WHERE account_code_id = '" & ParamDB_Obj.account_code_id.ToString & "'", Session("cnGlobal"))
             If ex_cost_rate IsNot Nothing AndAlso ex_cost_rate.ToString <> "0" AndAlso IsNumeric(ex_cost_rate.ToString) Then
               Decimal.TryParse(ex_cost_rate.ToString, ParamDB_Obj.cost_rate)
             Else

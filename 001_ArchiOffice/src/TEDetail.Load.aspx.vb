@@ -241,7 +241,7 @@ Partial Public Class TEDetail
                 If ddlteemployee.Items.FindByValue(empIDStr.ToString()) IsNot Nothing Then
                     ddlteemployee.Items.FindByValue(empIDStr.ToString()).Selected = True
                     txtEmpName.Text = ddlteemployee.SelectedItem.Text
-                    HiddenEmpName.Value = CStr(ddlteemployee.SelectedValue)
+                    HiddenEmpName.Value = ddlteemployee.SelectedValue
                     ' If the preferred employee is not in the list, empIDStr keeps the preference
                     ' value.
                     empIDStr = Guid.Parse(HiddenEmpName.Value.Trim())

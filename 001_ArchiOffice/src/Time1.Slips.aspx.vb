@@ -27,7 +27,7 @@ Partial Public Class Time1
                 fp_FillTE_grid(mDate)
                 Dim mWeekDivSelected = mDate
                 fp_ColorCodeWeeKDays(mWeekDivSelected)
-                mDate = CType(mWeekDivSelected, Date)
+                mDate = mWeekDivSelected
             Else
                 'WE ARE Selecting the Weekday for Displaying all time slips of all weekdays for clicked emplyee from BOTTOM GRID
                 'So Fill the Bottom grid
