@@ -546,7 +546,7 @@ Public Class TransactionDetailInvoiceList
             End If
             Dim _ctr As Object
             Dim _transAmount As Decimal = _transaction.amounttoapply
-            Dim _TransRemaingino As Decimal = 0
+            Dim _itemAmount As Decimal = 0
             Dim _transactionAmountApply As Decimal = _transaction.amounttoapply
             ' Drawing from a retainer proceeds even when the amount to apply is 0.
             If _transactionAmountApply > 0 OrElse _transaction.flag_payment_from_retainer <> 0 Then
@@ -624,7 +624,7 @@ Public Class TransactionDetailInvoiceList
                                 If _invc.invoice_remaining >= _transAmount Then
                                     _invc.invoice_remaining -= _transAmount
                                     _invc.invoice_paid += _transAmount
-                                    _TransRemaingino = _transAmount
+                                    _itemAmount = _transAmount
                                     _transAmount = Nothing
                                     _invc.modified_by_id = New Guid(Session("gs_user_id").ToString)
                                     _invc.State = BoState.Dirty
@@ -634,7 +634,7 @@ Public Class TransactionDetailInvoiceList
                                         Continue Do
                                     End If
                                     _invc.invoice_paid += _invc.invoice_remaining
-                                    _TransRemaingino = CType(_invc.invoice_remaining, Decimal)
+                                    _itemAmount = CType(_invc.invoice_remaining, Decimal)
                                     _transAmount -= CType(_invc.invoice_remaining, Decimal)
                                     _invc.invoice_remaining = 0
 
@@ -672,7 +672,7 @@ Public Class TransactionDetailInvoiceList
                                 _transitem.tran_item_date = _transaction.transaction_date
                                 _transitem.account_code = _transaction.account_code
                                 _transitem.account_text = _transaction.account_name
-                                _transitem.amount = _TransRemaingino
+                                _transitem.amount = _itemAmount
                                 _transitem.flag_payment = _transaction.flag_payment
                                 _transitem.flag_credit = _transaction.flag_credit
                                 _transitem.flag_refund = _transaction.flag_refund
