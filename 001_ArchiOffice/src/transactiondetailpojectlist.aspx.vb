@@ -395,9 +395,9 @@ Partial Public Class TransactionDetailPojectList
     Protected Sub transItemDetailGrd_SelectedIndexChanged(sender As Object, e As EventArgs) Handles transItemDetailGrd.SelectedIndexChanged
         Try
             Dim _tran As Guid = New Guid(transItemDetailGrd.SelectedDataKey.Value.ToString())
-            Dim _resulTblt As DataTable = _transaction.HelperTable
-            TransactionDetail.deleteTransactionItem(_transaction, _tran, _transaction.TransactionItems, _transaction.InvoiceCollection, _resulTblt)
-            TransactionDetail.gf_setProjectAmount(New Guid(Session("pid").ToString()), _resulTblt, _hiddenprojectbalance, _hiddenretainerbalance)
+            Dim _helperTable As DataTable = _transaction.HelperTable
+            TransactionDetail.deleteTransactionItem(_transaction, _tran, _transaction.TransactionItems, _transaction.InvoiceCollection, _helperTable)
+            TransactionDetail.gf_setProjectAmount(New Guid(Session("pid").ToString()), _helperTable, _hiddenprojectbalance, _hiddenretainerbalance)
             ff_FillGrd()
         Catch ex As Exception
             Trace.TraceMode = TraceMode.SortByTime
