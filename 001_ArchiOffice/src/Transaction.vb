@@ -389,8 +389,8 @@ Public Class Transaction
                                 ' or unparseable value leaves that invoice untouched.
                                 comm.CommandText = "select  top(1) * from Invoice where project_id='" & i.project_id.ToString & "' and create_date>'" & gf_GetMeDate(i.create_date.Value) & "'and invoice_id<>'" & i.invoice_id.ToString & "' order by create_date "
 
-                                Dim dt_ As New SqlClient.SqlDataAdapter(comm)
-                                dt_.Fill(dt)
+                                Dim da As New SqlClient.SqlDataAdapter(comm)
+                                da.Fill(dt)
                                 If dt Is Nothing OrElse dt.Rows.Count <= 0 Then
                                 Else
 
@@ -546,8 +546,8 @@ Public Class Transaction
         comm.Transaction = _trn
         comm.CommandText = "select  top(1) * from Invoice where Invoice_id='" & invocieid.ToString & "' "
 
-        Dim dt_ As New SqlClient.SqlDataAdapter(comm)
-        dt_.Fill(dt)
+        Dim da As New SqlClient.SqlDataAdapter(comm)
+        da.Fill(dt)
         Dim projectinvoice As New Invoice
         For Each dr_ In dt.Rows
             projectinvoice = New Invoice
