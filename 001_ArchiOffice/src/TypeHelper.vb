@@ -13,19 +13,19 @@ Public Class TypeHelper
     ''' Copies each non-null column into the public property with the same name. Columns with no
     ''' matching property are skipped, and a DBNull column leaves the property at its current value.
     ''' </summary>
-    Public Shared Sub gf_FillObjectProperties(ByRef _Objtype As Object, _datarow As DataRow)
+    Public Shared Sub gf_FillObjectProperties(ByRef _obj As Object, _datarow As DataRow)
         ' Any assignment that fails, such as a type mismatch, is skipped and the loop moves on to
         ' the next column.
         On Error Resume Next
-        Dim _typo As Type = _Objtype.GetType
+        Dim _objType As Type = _obj.GetType
 
-        Dim props As PropertyInfo() = _typo.GetProperties()
+        Dim props As PropertyInfo() = _objType.GetProperties()
         For Each _col As DataColumn In _datarow.Table.Columns
             If (_datarow(_col) Is DBNull.Value) Then Continue For
             Dim cName As String = _col.ColumnName
-            Dim pi As PropertyInfo = _typo.GetProperty(cName)
+            Dim pi As PropertyInfo = _objType.GetProperty(cName)
             If pi IsNot Nothing Then
-                pi.SetValue(_Objtype, _datarow(_col))
+                pi.SetValue(_obj, _datarow(_col))
             End If
         Next
     End Sub
