@@ -185,7 +185,7 @@ Partial Public Class Reports
             End If
             ' Converting True to Integer in VB gives -1, so Abs is what turns it into 1. False
             ' gives 0.
-            odf.foundset_use = CType(Math.Abs(CType(chkUseCurrentFoundSet.Checked, Integer)), Integer)
+            odf.foundset_use = Math.Abs(CType(chkUseCurrentFoundSet.Checked, Integer))
 
             ' The position of the selection is stored, not its value, so reordering the list
             ' changes what a saved setting means.

@@ -394,7 +394,7 @@ Partial Public Class Reports
                         Dim accountList() As String = sIDList.Replace("'", "").ToUpper.Replace(colName.ToUpper, "").Replace("(", "").Replace(")", "").Replace("IN", "").Replace(" ", "").Split(",")
 
                         Dim query1 = From contact In dtpReport_datatable Where accountList.Contains(contact(colName).ToString().ToUpper())
-                        reportDataView = CType(If(query1.Any, query1.CopyToDataTable, dtpReport_datatable.Clone).DefaultView, DataView)
+                        reportDataView = If(query1.Any, query1.CopyToDataTable, dtpReport_datatable.Clone).DefaultView
                     Else
                         reportDataView = New DataView(DirectCast(Session("ReportDS"), DataSet).Tables(0))
                     End If
