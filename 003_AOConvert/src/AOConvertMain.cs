@@ -3261,13 +3261,13 @@ namespace AOConvert
             }
             //To insert New reports
             sSQL = "SELECT report_id from report";
-            DataTable ReportId1 = gf_GetDataTable(cnSource, sSQL, 0, 2000, 500000, false);
-            DataTable ReportId2 = gf_GetDataTable(cnDestination, sSQL, 0, 2000, 500000, false);
+            DataTable SourceReportId = gf_GetDataTable(cnSource, sSQL, 0, 2000, 500000, false);
+            DataTable DestinationReportId = gf_GetDataTable(cnDestination, sSQL, 0, 2000, 500000, false);
             EnumerableRowCollection<Guid> newReports = 
-                from c in ReportId1.AsEnumerable() 
+                from c in SourceReportId.AsEnumerable() 
                 select c.Field<Guid>("report_id"); 
             EnumerableRowCollection<Guid> existingReports =
-                from c in ReportId2.AsEnumerable()
+                from c in DestinationReportId.AsEnumerable()
                 select c.Field<Guid>("report_id");
             IEnumerable<Guid> differences = existingReports.Except(newReports);
             foreach (Guid id in differences)
