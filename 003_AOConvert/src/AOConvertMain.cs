@@ -2195,8 +2195,7 @@ namespace AOConvert
             DataTable tbl = new DataTable();
             dadap.Fill(tbl);
             cmd.Connection = cnDestination;
-            Guid _gSecWork = System.Guid.NewGuid();
-            strSecurityID = _gSecWork.ToString();
+            strSecurityID = System.Guid.NewGuid().ToString();
             sSQL = "INSERT INTO security_privilege VALUES ('" + strSecurityID + "', '" + pCategoryID + "' , '" + pName + "', '" + pCode + "');";
             cmd.CommandText = sSQL;
             cmd.ExecuteNonQuery();
