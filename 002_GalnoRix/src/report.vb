@@ -246,14 +246,14 @@ Partial Public Class report
         Dim subRptDoc As New CrystalDecisions.CrystalReports.Engine.ReportDocument()
         Dim subRptDocTables As CrystalDecisions.CrystalReports.Engine.Tables
         Dim ls_Letter As String
-        Dim FromDateValue As String
+        Dim InvoiceSelection As String
         If pIsInvoice = True Then
             If ls_SelectionFormula <> Nothing And ls_SelectionFormula <> String.Empty Then
-                FromDateValue = ls_SelectionFormula
+                InvoiceSelection = ls_SelectionFormula
             Else
-                FromDateValue = "{invoice.invoice_number}='" & HttpContext.Current.Session("IR_InvNum") & "'"
+                InvoiceSelection = "{invoice.invoice_number}='" & HttpContext.Current.Session("IR_InvNum") & "'"
             End If
-            _rptDoc_view_report.RecordSelectionFormula = FromDateValue
+            _rptDoc_view_report.RecordSelectionFormula = InvoiceSelection
             For intTable = 0 To _rptDoc_view_report.Database.Tables.Count - 1
                 _rptDoc_view_report.Database.Tables(intTable).ApplyLogOnInfo(trnSetMainRpt)
             Next
