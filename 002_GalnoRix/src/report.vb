@@ -240,7 +240,7 @@ Partial Public Class report
         trnSetMainRpt.ConnectionInfo.UserID = HttpContext.Current.Session("gs_saUID")
         trnSetMainRpt.ConnectionInfo.Password = HttpContext.Current.Session("gs_saPWD")
         Dim intTable As Integer
-        Dim intTable1 As Integer
+        Dim intObject As Integer
         Dim intSection As Integer
         Dim subObject As CrystalDecisions.CrystalReports.Engine.SubreportObject
         Dim subRptDoc As New CrystalDecisions.CrystalReports.Engine.ReportDocument()
@@ -295,10 +295,10 @@ Partial Public Class report
             End If
         End If
         For intSection = 0 To _rptDoc_view_report.ReportDefinition.Sections.Count - 1
-            For intTable1 = 0 To _rptDoc_view_report.ReportDefinition.Sections(intSection).ReportObjects.Count - 1
+            For intObject = 0 To _rptDoc_view_report.ReportDefinition.Sections(intSection).ReportObjects.Count - 1
                 Dim MySection As CrystalDecisions.CrystalReports.Engine.Section = _rptDoc_view_report.ReportDefinition.Sections(intSection)
-                If (MySection.ReportObjects(intTable1).Kind = CrystalDecisions.Shared.ReportObjectKind.SubreportObject) Then
-                    subObject = MySection.ReportObjects(intTable1)
+                If (MySection.ReportObjects(intObject).Kind = CrystalDecisions.Shared.ReportObjectKind.SubreportObject) Then
+                    subObject = MySection.ReportObjects(intObject)
                     subRptDoc = subObject.OpenSubreport(subObject.SubreportName)
                     subRptDocTables = subRptDoc.Database.Tables
                     For intTable = 0 To subRptDoc.Database.Tables.Count - 1
