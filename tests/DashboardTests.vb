@@ -46,7 +46,7 @@ Public Class DashboardTests
 
     <Fact>
     Public Sub DashboardShowsTheUsersSlipsEventsToDosProjectsAndContacts()
-        Dim tag = "h09-" & Guid.NewGuid().ToString("N").Substring(0, 8)
+        Dim tag = "dash-" & Guid.NewGuid().ToString("N").Substring(0, 8)
         Dim today = Date.Today
         Dim project = NewProject(tag)
         Exec("INSERT INTO time_expense (time_expense_id, project_id, user_id, ol_client_id, slip_date, slip_type_id, hours, total) VALUES (@p0, @p1, @p2, 1, @p3, 1, 7.5, 0)",
@@ -75,7 +75,7 @@ Public Class DashboardTests
     <Fact>
     Public Sub ProjectPerformanceShowsItsTotalsToAUserWhoSavedNoFilters()
         ' a project without payments; no saved filter row for the performance chart (id 0)
-        NewProject("h09-" & Guid.NewGuid().ToString("N").Substring(0, 8))
+        NewProject("dash-" & Guid.NewGuid().ToString("N").Substring(0, 8))
         Exec("DELETE FROM chartfilters WHERE user_id = @p0 AND chart_id = @p1", New Guid(AdminId), Guid.Empty)
         Dim user As New WebUser()
         user.LogIn()
@@ -84,7 +84,7 @@ Public Class DashboardTests
 
     <Fact>
     Public Sub CompletingAToDoMarksItDoneAndTakesItOffTheList()
-        Dim tag = "h09-" & Guid.NewGuid().ToString("N").Substring(0, 8)
+        Dim tag = "dash-" & Guid.NewGuid().ToString("N").Substring(0, 8)
         Dim project = NewProject(tag)
         Dim todo = NewEvent("Todo " & tag, ToDoType, Date.Today, project)
         Dim user As New WebUser()
@@ -149,8 +149,8 @@ Public Class DashboardTests
 
     <Fact>
     Public Sub SortingAGridSavesTheOrderAndASecondClickReversesIt()
-        Dim a = "h09-a" & Guid.NewGuid().ToString("N").Substring(0, 6)
-        Dim z = "h09-z" & Guid.NewGuid().ToString("N").Substring(0, 6)
+        Dim a = "dash-a" & Guid.NewGuid().ToString("N").Substring(0, 6)
+        Dim z = "dash-z" & Guid.NewGuid().ToString("N").Substring(0, 6)
         NewProject(a)
         NewProject(z)
         Dim key = AdminId & "_grid_Projects"
@@ -173,7 +173,7 @@ Public Class DashboardTests
 
     <Fact>
     Public Sub ToDosOfInactiveProjectsAndBeyondTheLookAheadAreNotListed()
-        Dim tag = "h09-" & Guid.NewGuid().ToString("N").Substring(0, 8)
+        Dim tag = "dash-" & Guid.NewGuid().ToString("N").Substring(0, 8)
         Dim active = NewProject(tag)
         Dim inactive = NewProject(tag & "i", "Inactive")
         NewEvent("Near " & tag, ToDoType, Date.Today, active)
@@ -192,7 +192,7 @@ Public Class DashboardTests
 
     <Fact>
     Public Sub AnAppointmentLaterInTheDayIsListedOnItsDay()
-        Dim tag = "h09-" & Guid.NewGuid().ToString("N").Substring(0, 8)
+        Dim tag = "dash-" & Guid.NewGuid().ToString("N").Substring(0, 8)
         NewEvent("Meeting " & tag, AppointmentType, Date.Today.AddHours(10), NewProject(tag))
         Dim user As New WebUser()
         user.LogIn()
@@ -259,7 +259,7 @@ Public Class DashboardTests
 
     <Fact>
     Public Sub EachChartPageDrawsItsSeriesFromTheDataEntered()
-        Dim tag = "h09-" & Guid.NewGuid().ToString("N").Substring(0, 8)
+        Dim tag = "dash-" & Guid.NewGuid().ToString("N").Substring(0, 8)
         Dim project = NewProject(tag)
         Dim today = Date.Today
         ' big amounts, so that these bars stand out whatever else the shared database holds
