@@ -25,7 +25,7 @@ Public Module mdlReports
     Public Sub Use_in_proc_RAS(ByRef m_crNetDoc As ReportDocument, ByRef fs_ArchiveConnectString As String)
         Dim pISCReportClientDocument As ISCDReportClientDocument
         Dim pdmPTbl As Fields
-        Dim losTabla As ConnectionInfos
+        Dim docConnections As ConnectionInfos
         Dim logonCI As ConnectionInfos
         Dim pCI As ConnectionInfo
         Dim protoCI As ConnectionInfo
@@ -42,15 +42,15 @@ Public Module mdlReports
         pISCReportClientDocument = m_crNetDoc.ReportClientDocument
         ' Passing Nothing returns every connection. A report with none leaves the loop unrun
         ' and the report unchanged.
-        losTabla = pISCReportClientDocument.DatabaseController.GetConnectionInfos(Nothing)
+        docConnections = pISCReportClientDocument.DatabaseController.GetConnectionInfos(Nothing)
 
         Dim CurrentConnection As Int16
-        For CurrentConnection = 0 To losTabla.Count - 1
-            pCI = losTabla.Item(CurrentConnection)
+        For CurrentConnection = 0 To docConnections.Count - 1
+            pCI = docConnections.Item(CurrentConnection)
             ' protoCI keeps a copy of the connection as it was before the edits below.
             ' ReplaceConnection uses that copy as the old connection to look up and pCI as the
             ' new one.
-            CType(losTabla.Item(CurrentConnection), ISCRConnectionInfo).CopyTo(protoCI, True)
+            CType(docConnections.Item(CurrentConnection), ISCRConnectionInfo).CopyTo(protoCI, True)
 
             props = pCI.Attributes.Item("QE_LogonProperties")
 
@@ -109,8 +109,8 @@ Public Module mdlReports
             ' User name and password are set only for SQL Server login. With integrated
             ' security the process's Windows identity connects.
             If HttpContext.Current.Session("UseWinAuth") = 0 Then
-                losTabla.Item(CurrentConnection).UserName = CStr(HttpContext.Current.Session("gs_saUID"))
-                losTabla.Item(CurrentConnection).Password = CStr(HttpContext.Current.Session("gs_saPWD"))
+                docConnections.Item(CurrentConnection).UserName = CStr(HttpContext.Current.Session("gs_saUID"))
+                docConnections.Item(CurrentConnection).Password = CStr(HttpContext.Current.Session("gs_saPWD"))
             End If
             ' Writes the edited bag back so the new logon properties are stored on the
             ' connection.
@@ -120,7 +120,7 @@ Public Module mdlReports
             logonCI.Add(pCI)
             logonCI.Item(CurrentConnection) = pCI
 
-            logonCI = losTabla
+            logonCI = docConnections
             pCI = logonCI.Item(CurrentConnection)
             ' The report's parameter fields go along so the replacement keeps them bound.
             pdmPTbl = pISCReportClientDocument.DataDefController.DataDefinition.ParameterFields
