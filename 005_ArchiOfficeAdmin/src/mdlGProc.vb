@@ -843,7 +843,7 @@ Public Module mdlGProc
     Dim lMasterDBPath As String = HttpContext.Current.Server.MapPath("Database_SQLScripts/MasterDB.cdb")
     Dim lOC As OleDb.OleDbConnection = Nothing
     Dim ds As System.Data.DataSet = Nothing
-    Dim dada As SqlClient.SqlDataAdapter = Nothing
+    Dim da As SqlClient.SqlDataAdapter = Nothing
     Dim dcmd As SqlClient.SqlCommandBuilder = Nothing
     Dim pConString As String = "Provider=Microsoft.ACE.OLEDB.12.0;Data Source=" & lMasterDBPath & ""
 
@@ -868,9 +868,9 @@ Public Module mdlGProc
       'Create a empty dataset and adapter for our front end db
       sql = "SELECT * FROM " & sTableName & " WHERE 1=2;"
       ds = New System.Data.DataSet
-      dada = New SqlClient.SqlDataAdapter(sql, pCN_SQL)
-      dcmd = New SqlClient.SqlCommandBuilder(dada)
-      dada.Fill(ds, sTableName)
+      da = New SqlClient.SqlDataAdapter(sql, pCN_SQL)
+      dcmd = New SqlClient.SqlCommandBuilder(da)
+      da.Fill(ds, sTableName)
 
       Dim itm As Integer
       For itm = 0 To dtbl.Rows.Count - 1
@@ -880,7 +880,7 @@ Public Module mdlGProc
       Next
 
       Try
-        dada.Update(ds, sTableName)
+        da.Update(ds, sTableName)
       Catch ex As Exception
       End Try
     Catch ex As Exception
@@ -890,7 +890,7 @@ Public Module mdlGProc
 
       If Not pCmd_SQL Is Nothing Then pCmd_SQL.Dispose()
       If Not lOC Is Nothing Then lOC.Close()
-      If Not dada Is Nothing Then dada.Dispose()
+      If Not da Is Nothing Then da.Dispose()
       If Not dcmd Is Nothing Then dcmd.Dispose()
       If Not pCN_SQL Is Nothing Then
         pCN_SQL.Close()
@@ -902,7 +902,7 @@ Public Module mdlGProc
 
   Public Function gf_GetDataTableOLEDB(ByVal SQL As String, ByRef pcnGlobal As OleDb.OleDbConnection) As DataTable
 
-    Dim dada As New OleDb.OleDbDataAdapter(SQL, pcnGlobal)
+    Dim da As New OleDb.OleDbDataAdapter(SQL, pcnGlobal)
     Dim ds As New DataSet
     Dim dtbl As New DataTable
 
@@ -910,10 +910,10 @@ Public Module mdlGProc
 
     Try
       Try
-        dada.Fill(ds, "AO")
+        da.Fill(ds, "AO")
       Catch ex As Exception
         Threading.Thread.Sleep(2000)
-        dada.Fill(ds, "AO")
+        da.Fill(ds, "AO")
       End Try
 
       dtbl = ds.Tables("AO")
@@ -924,7 +924,7 @@ Public Module mdlGProc
     Finally
       Call dtbl.Dispose()
       Call ds.Dispose()
-      Call dada.Dispose()
+      Call da.Dispose()
     End Try
 
   End Function
