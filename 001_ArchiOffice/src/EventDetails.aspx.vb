@@ -175,12 +175,12 @@ Partial Public Class EventDetails
 
         End Try
     End Sub
-    Public Function TruncateString(ByVal strText As String, ByVal truncteove As Integer) As String
+    Public Function TruncateString(ByVal strText As String, ByVal maxLength As Integer) As String
 
         Dim strOutput As String
 
-        If strText.Length > truncteove Then
-            strOutput = strText.Substring(0, truncteove - 3) + " ..."
+        If strText.Length > maxLength Then
+            strOutput = strText.Substring(0, maxLength - 3) + " ..."
         Else
             strOutput = strText
 

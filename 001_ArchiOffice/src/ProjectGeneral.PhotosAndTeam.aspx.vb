@@ -305,9 +305,9 @@ Partial Public Class ProjectGeneral
             End If
         End If
     End Sub
-    Public Function TruncateString(ByVal strText As String, ByVal truncteove As Integer) As String
-        If strText.Length > truncteove Then
-            TruncateString = Mid(strText, 1, truncteove - 3) + " ..."
+    Public Function TruncateString(ByVal strText As String, ByVal maxLength As Integer) As String
+        If strText.Length > maxLength Then
+            TruncateString = Mid(strText, 1, maxLength - 3) + " ..."
         Else
             TruncateString = strText
         End If

@@ -73,13 +73,13 @@ Partial Public Class ProjectOptions
         gf_AddDateFormatAndCurrencyInfo(Me)
     End Sub
     ''' <summary>
-    ''' Keeps truncteove - 3 characters and appends " ...". For example, 20 characters with a limit
+    ''' Keeps maxLength - 3 characters and appends " ...". For example, 20 characters with a limit
     ''' of 10 give 7 characters plus " ...", which is 11 characters. A limit below 3 makes Substring
     ''' throw.
     ''' </summary>
-    Function TruncateString(strText As String, truncteove As Integer) As String
-        If strText.Length > truncteove Then
-            TruncateString = strText.Substring(0, truncteove - 3) & " ..."
+    Function TruncateString(strText As String, maxLength As Integer) As String
+        If strText.Length > maxLength Then
+            TruncateString = strText.Substring(0, maxLength - 3) & " ..."
         Else
             TruncateString = strText
         End If

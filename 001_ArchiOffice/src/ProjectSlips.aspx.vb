@@ -346,13 +346,13 @@ Partial Public Class ProjectSlips
         System.Web.UI.ScriptManager.RegisterStartupScript(Me, Me.GetType, "go", "RefreshbottomGrid()", True)
     End Sub
     ''' <summary>
-    ''' The result is truncteove + 1 characters long: truncteove - 3 characters plus " ...". For
+    ''' The result is maxLength + 1 characters long: maxLength - 3 characters plus " ...". For
     ''' example, a 22-character name with a limit of 10 gives 7 characters plus " ...", 11 in all. A
     ''' limit below 3 throws.
     ''' </summary>
-    Public Function TruncateString(strText As String, truncteove As Integer) As String
-        If strText.Length > truncteove Then
-            Return strText.Substring(0, truncteove - 3) + " ..."
+    Public Function TruncateString(strText As String, maxLength As Integer) As String
+        If strText.Length > maxLength Then
+            Return strText.Substring(0, maxLength - 3) + " ..."
         Else
             Return strText
         End If

@@ -109,9 +109,9 @@ Public Class ProjectSummary
         End Try
         AOCulture.gf_AddDateFormatAndCurrencyInfo(Me)
     End Sub
-    Function TruncateString(ByVal strText As String, ByVal truncteove As Integer) As String
-        If strText.Length > truncteove Then
-            Return strText.Substring(0, truncteove - 3) + " ..."
+    Function TruncateString(ByVal strText As String, ByVal maxLength As Integer) As String
+        If strText.Length > maxLength Then
+            Return strText.Substring(0, maxLength - 3) + " ..."
         Else
             Return strText
         End If

@@ -103,17 +103,17 @@ Public Class TypeHelper
     End Sub
 
     ''' <summary>
-    ''' With the trail, the result keeps truncteove - 3 characters plus " ...", so 20 gives 17 + 4 =
-    ''' 21 characters. truncteove must be at least 3 when appendtrail is True. Nothing and DBNull
+    ''' With the trail, the result keeps maxLength - 3 characters plus " ...", so 20 gives 17 + 4 =
+    ''' 21 characters. maxLength must be at least 3 when appendtrail is True. Nothing and DBNull
     ''' return "".
     ''' </summary>
-    Public Shared Function TruncateString(ByVal strText As Object, ByVal truncteove As Integer, Optional ByVal appendtrail As Boolean = True) As String
+    Public Shared Function TruncateString(ByVal strText As Object, ByVal maxLength As Integer, Optional ByVal appendtrail As Boolean = True) As String
         If IsDBNull(strText) OrElse strText Is Nothing Then Return ""
         If String.IsNullOrEmpty(strText) Then Return strText.ToString
-        If strText.ToString.Length > truncteove AndAlso appendtrail <> False Then
-            Return strText.ToString.Substring(0, truncteove - 3) & " ..."
-        ElseIf strText.ToString.Length > truncteove AndAlso appendtrail = False Then
-            Return strText.ToString.Substring(0, truncteove)
+        If strText.ToString.Length > maxLength AndAlso appendtrail <> False Then
+            Return strText.ToString.Substring(0, maxLength - 3) & " ..."
+        ElseIf strText.ToString.Length > maxLength AndAlso appendtrail = False Then
+            Return strText.ToString.Substring(0, maxLength)
         Else
             Return strText
         End If
