@@ -60,9 +60,9 @@ Partial Public Class Invoice
     Public Property fixedFeeTotalBillPer As String                ' 6/19/14
     Public Property fixedFeeTotalBill As String                    ' 6/18/14
     Public Property fixedFeeTotalRemain As String               ' 6/18/14
-    Public Property fixedFeeTax1 As String       '1.1a
-    Public Property fixedFeeTax2 As String       '1.1a
-    Public Property fixedFeeTotal_withTax As String          '1.1e
+    Public Property fixedFeeTax1 As String
+    Public Property fixedFeeTax2 As String
+    Public Property fixedFeeTotal_withTax As String
     Public Property ds_fixedFees As DataSet    '1/18/12
 
     '-- Time & Basic Svc -------------------------------------------------------------------
@@ -80,11 +80,11 @@ Partial Public Class Invoice
     Public Property expenseTotal As Double
 
     'retainer from
-    Public Property retainerFromForInvoice As Double         '1.1e
+    Public Property retainerFromForInvoice As Double
     Public Property showRetainer As String           '4/11/13
     Public Property retainerFrom As Double           '3/31/13
     'credits
-    Public Property creditsForInvoice As Double         '1.1e
+    Public Property creditsForInvoice As Double
     Public Property credits As Double                '3/31/13
 
     'Expense
@@ -92,51 +92,51 @@ Partial Public Class Invoice
     Public Property expenseTax2 As Double
 
     'Time
-    Public Property hourlyBasicSvcTax1 As Double            '1.1a
-    Public Property hourlyBasicSvcTax2 As Double            '1.1a
-    Public Property hourlyBasicSvcTotal_withTax As Double   '1.1e
-    Public Property hourlyBasicSvcTaxTotal As Double        '1.1a
+    Public Property hourlyBasicSvcTax1 As Double
+    Public Property hourlyBasicSvcTax2 As Double
+    Public Property hourlyBasicSvcTotal_withTax As Double
+    Public Property hourlyBasicSvcTaxTotal As Double
 
-    Public Property tax1 As Double                  '1.1d
-    Public Property tax2 As Double                  '1.1d
+    Public Property tax1 As Double
+    Public Property tax2 As Double
 
-    Public Property additionalTotal As Double       '1.1e
+    Public Property additionalTotal As Double
 
-    Public Property timeTotal_withTax As Double     '1.1g
-    Public Property timeAdjustment As Double        '1.1g
+    Public Property timeTotal_withTax As Double
+    Public Property timeAdjustment As Double
 
     'Adjustment
-    Public Property adjustmentApplyTo As Integer    '1.1e
-    Public Property adjustmentMethod As Integer     '1.1e
-    Public Property adjustmentValue As Double       '1.1e
-    Public Property adjustmentBy As String          '0.4
+    Public Property adjustmentApplyTo As Integer
+    Public Property adjustmentMethod As Integer
+    Public Property adjustmentValue As Double
+    Public Property adjustmentBy As String
 
     'Expense
     Public Property expenseShow As Boolean
     Public Property expenseSQLQuery As String
     Public Property expenseAdjustment As Double
     Public Property expenseMarkup As Double
-    Public Property expenseTaxTotal As Double       '1.1a
-    Public Property expenseTotal_withTax As Double  '1.1e
+    Public Property expenseTaxTotal As Double
+    Public Property expenseTotal_withTax As Double
     Public Property expense_markup_by As Short      '5/1/12
     'Unpaid Invoices - includes payment and credits
-    Public Property dtUnpaidInvs As DataTable             '1.1a
-    Public Property payments As Double              '1.1c
+    Public Property dtUnpaidInvs As DataTable
+    Public Property payments As Double
     'Retainer
-    Public Property retainerTo As Double  '1.1e
-    Public Property retainerRefund As Double    '1.1a 1.1g
-    Public Property retainerBalance As Double   '1.1a 1.1g
+    Public Property retainerTo As Double
+    Public Property retainerRefund As Double
+    Public Property retainerBalance As Double
     'Credits
-    Public Property refunds As Double              '1.1c
+    Public Property refunds As Double
     'Taxes
     Public Property tax1Total As Double           '5/13/11
     Public Property tax2Total As Double            '5/13/11
     Public Property taxLabel1 As String        '3/10/11
     Public Property taxLabel2 As String        '3/10/11
     'Adjustments
-    Public Property dueDate As Date                '1.1e
-    Public Property totalAdjustment As Double     '1.1e
-    Public Property previousBalance As Double       '1.0
+    Public Property dueDate As Date
+    Public Property totalAdjustment As Double
+    Public Property previousBalance As Double
     Public Property invoiceBalanceDue As String
     Public Property total As Double
 
@@ -145,7 +145,7 @@ Partial Public Class Invoice
     Public Property slipAdjustment As Double
     Public Property slipAdjustmentBasic As Double
     Public Property slipAdjustmentAdditional As Double
-    Public Property showFeeCalc As Boolean    '1.1h
+    Public Property showFeeCalc As Boolean
 
     Public Property invoice_message As String
     Public Property timeSQLQuery As String
