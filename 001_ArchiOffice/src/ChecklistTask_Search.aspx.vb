@@ -35,7 +35,7 @@ Public Class ChecklistTaskSearch
                 pnlmain.Controls.Add(txthidden)
             End If
         Catch ex As Exception
-            'Responding to a Browser Back Error on Search -96903
+            'Responding to a Browser Back Error on Search
         End Try
 
         AOCulture.gf_AddDateFormatInfo(Me)
@@ -201,7 +201,7 @@ Public Class ChecklistTaskSearch
                 Server.Transfer(URLSearchQuery)
             End If
         Catch ex As Exception
-            'Responding to a Browser Back Error on Search -96903
+            'Responding to a Browser Back Error on Search
         End Try
 
     End Sub
