@@ -62,7 +62,14 @@ Partial Public Class AOAjax
             Case "TABLELOOKUP"
                 Dim oNative As New SQLNative
                 oNative.AddParameter("@q", SqlDbType.NVarChar, (q("q") & "") & "%")
-                Dim ldt As DataTable = oNative.ExecuteSqlDatatable(lf_buildSQL(context) & " WHERE " & q("textFld") & " LIKE @q")
+                Dim lsSql As String = lf_buildSQL(context)
+                If lsSql = "" Then Exit Sub
+                If q("projectId") IsNot Nothing Then
+                    Dim lProjectId As Guid
+                    Guid.TryParse(q("projectId"), lProjectId)
+                    oNative.AddParameter("@project_id", SqlDbType.UniqueIdentifier, lProjectId)
+                End If
+                Dim ldt As DataTable = oNative.ExecuteSqlDatatable(lsSql & " WHERE " & q("textFld") & " LIKE @q")
                 If ldt Is Nothing Then Exit Sub
                 For Each lRow As DataRow In ldt.Rows
                     context.Response.Write(lRow("text").ToString & " |. " & lRow("value").ToString & vbLf)
@@ -393,9 +400,19 @@ Partial Public Class AOAjax
         Dim tableName As String = context.Request.QueryString("tableName").ToString
         Dim textFld As String = context.Request.QueryString("textFld").ToString
         Dim valueFld As String = context.Request.QueryString("valueFld").ToString
+        ' Only the tables and columns the slip boxes look up (fp_SlipLookup); anything else gives "".
+        Select Case tableName & "|" & textFld & "|" & valueFld
+            Case "user_table|clc_user_name|user_id", "project|project_name|project_id", "project_phase|phase_name|project_phase_id", "project_job_code|job_code_name|project_job_code_id"
+            Case Else
+                Return ""
+        End Select
         Dim maxRowDisplayCount As String
         If Not context.Request.QueryString("maxRowDisplayCount") Is Nothing Then
-            maxRowDisplayCount = "TOP " & context.Request.QueryString("maxRowDisplayCount") & " "
+            maxRowDisplayCount = "TOP " & CInt(Val(context.Request.QueryString("maxRowDisplayCount"))) & " "
+        End If
+        ' With a projectId, the rows of that project alone (@project_id, which the caller adds).
+        If Not context.Request.QueryString("projectId") Is Nothing Then
+            tableName = "(SELECT * FROM " & tableName & " WHERE project_id = @project_id) t"
         End If
         Return "SELECT distinct " & maxRowDisplayCount & textFld & " as text ," & valueFld & "  as value From " & tableName
 

@@ -555,10 +555,9 @@ function fp_ChartFilters(chartId, chart) {
 var gs_SlipLookups = { employee: ['user_table', 'clc_user_name', 'user_id'], project: ['project', 'project_name', 'project_id'],
     phase: ['project_phase', 'phase_name', 'project_phase_id'], code: ['project_job_code', 'job_code_name', 'project_job_code_id'] };
 function fp_SlipLookup(box, evt, kind, hiddenId, projectId) {
-    var t = gs_SlipLookups[kind], table = t[0];
-    if (projectId) table = "(SELECT * FROM " + table + " WHERE project_id = '" + fp_Value(projectId).replace(/[^0-9a-f-]/gi, '') + "') t";
+    var t = gs_SlipLookups[kind], project = projectId ? '&projectId=' + encodeURIComponent(fp_Value(projectId)) : '';
     box.setAttribute('data-hidden', hiddenId);
-    box.setAttribute('data-lookup', 'action=TABLELOOKUP&tableName=' + encodeURIComponent(table) + '&textFld=' + t[1] + '&valueFld=' + t[2]);
+    box.setAttribute('data-lookup', 'action=TABLELOOKUP&tableName=' + t[0] + '&textFld=' + t[1] + '&valueFld=' + t[2] + project);
     GetItems(box, evt, '', false);
 }
 
