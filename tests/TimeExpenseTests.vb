@@ -655,9 +655,8 @@ Public Class TimeExpenseTests
     ''' <summary>What a slip box's lookup answers as the page's script asks it (AOAjax TABLELOOKUP: the
     ''' rows of table, or of one project's rows where projectId is given, whose text begins with q).</summary>
     Private Shared Function Lookup(user As WebUser, table As String, textFld As String, valueFld As String, q As String, Optional projectId As Object = Nothing) As String
-        If projectId IsNot Nothing Then table = "(SELECT * FROM " & table & " WHERE project_id = '" & projectId.ToString() & "') t"
-        Return user.Client.GetStringAsync(Stack.WebBase & "/Ajax/AOAjax.ashx?action=TABLELOOKUP&tableName=" & Uri.EscapeDataString(table) &
-                                          "&textFld=" & textFld & "&valueFld=" & valueFld & "&q=" & Uri.EscapeDataString(q)).Result
+        Return user.Client.GetStringAsync(Stack.WebBase & "/Ajax/AOAjax.ashx?action=TABLELOOKUP&tableName=" & table & "&textFld=" & textFld & "&valueFld=" & valueFld &
+                                          If(projectId Is Nothing, "", "&projectId=" & projectId.ToString()) & "&q=" & Uri.EscapeDataString(q)).Result
     End Function
 
     ''' <summary>The id of the lookup's entry whose text is text.</summary>
