@@ -168,6 +168,8 @@ Public Class ContactTests
         Dim count = user.Client.GetStringAsync(Stack.WebBase & "/Contact/ContactAjax.ashx?operation=SHOWTOTALRECORDS&hdnShowTotalRecordsSQL=" & sql).Result
         Assert.Equal(Stack.Exec("SELECT COUNT(*) FROM (" & Net.WebUtility.UrlDecode(sql) & ") AO").ToString(), count)
         Assert.NotEqual("0", count)
+        ' the list's script asks without the query: the page kept it in the session
+        Assert.Equal(count, user.Client.GetStringAsync(Stack.WebBase & "/Contact/ContactAjax.ashx?operation=SHOWTOTALRECORDS").Result)
         ' a search's list (Server.Transfer) writes its count in a block of its own
         user.Get("/Search/NotesSearch.aspx")
         user.Post(Fields(), button:="btnsearch")

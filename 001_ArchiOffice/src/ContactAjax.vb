@@ -84,7 +84,7 @@ Public Class ContactAjax
 
         Try
 
-            Dim SQL As String = HttpUtility.HtmlDecode(context.Request.QueryString("hdnShowTotalRecordsSQL")).ToUpper
+            Dim SQL As String = (context.Session("ShowTotalRecordsSQL") & "").ToUpper
             If (SQL.Contains("SELECT")) Then
                 SQL = "Select count(*) from ( " & SQL & " ) AO "
                 context.Response.Write(gf_ExecuteQueryScalar(SQL, HttpContext.Current.Session("cnGlobl")))

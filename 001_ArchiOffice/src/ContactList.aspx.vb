@@ -137,6 +137,7 @@ Partial Public Class ContactList
             End If
 
             hdnShowTotalRecordsSQL.Value = ls_strSQL
+            Session("ShowTotalRecordsSQL") = ls_strSQL
 
             hdnShowTotalRecordsSQL.Value = HttpUtility.UrlEncode(hdnShowTotalRecordsSQL.Value)
 

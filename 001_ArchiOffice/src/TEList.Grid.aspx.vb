@@ -162,6 +162,7 @@ Partial Public Class TEList
                 hdnShowTotalRecordsSQL.Value = HttpUtility.UrlEncode(hdnShowTotalRecordsSQL.Value)
             Else
                 hdnShowTotalRecordsSQL.Value = sSQL.Substring(0, sSQL.ToUpper().IndexOf(" ORDER "))
+                Session("ShowTotalRecordsSQL") = hdnShowTotalRecordsSQL.Value
                 hdnShowTotalRecordsSQL.Value = HttpUtility.UrlEncode(hdnShowTotalRecordsSQL.Value)
             End If
             hndslipCount.Value = If(Me.ViewState.Item("TotalRecordsFromDataTable") = True, CType(gridTE.DataSource(), DataTable).Rows.Count, 0)

@@ -492,14 +492,14 @@ function _openAssignedWindows(url, width, height) {
 }
 
 // A list's count under its grid (an empty grid shows none: at the form's end): the total the code gives, or, given 0, the count or query that
-// the page left in hdnShowTotalRecordsSQL (counted by ContactAjax's SHOWTOTALRECORDS).
+// the page left in hdnShowTotalRecordsSQL (a query is counted by ContactAjax's SHOWTOTALRECORDS, from the copy the page kept in the session).
 function gf_SetGridTotalRecords(gridId, total, pageSize) {
     var grid = document.getElementById(gridId), sql = document.getElementById('hdnShowTotalRecordsSQL');
     if (!total && sql && sql.value) {
         total = decodeURIComponent(sql.value.replace(/\+/g, ' '));
         if (isNaN(total)) {
             var xhr = new XMLHttpRequest();
-            xhr.open('GET', gs_AppRoot + 'Contact/ContactAjax.ashx?operation=SHOWTOTALRECORDS&hdnShowTotalRecordsSQL=' + sql.value, false);
+            xhr.open('GET', gs_AppRoot + 'Contact/ContactAjax.ashx?operation=SHOWTOTALRECORDS', false);
             xhr.send();
             total = xhr.responseText;
         }
