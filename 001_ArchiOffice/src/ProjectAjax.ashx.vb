@@ -16,7 +16,10 @@ Public Class ProjectAjax
         End If
         If (context.Request.QueryString("LaungFunction") = "CheckDocIsAvailable") Then
             Dim file As String = context.Request.QueryString("FileLocation")
-            If (IO.File.Exists(file) = False) Then
+            ' Only a file inside the session project's document folder is looked for.
+            Dim folder As String = Document.get_DocumentPath(context.Session("pid") & "", DocumentType.Project)
+            If (folder = "" OrElse IO.File.Exists(file) = False OrElse
+                Not IO.Path.GetFullPath(file.Replace("\", "/")).StartsWith(IO.Path.GetFullPath(folder.Replace("\", "/")), StringComparison.OrdinalIgnoreCase)) Then
                 context.Response.Write("false")
                 Return
             Else
