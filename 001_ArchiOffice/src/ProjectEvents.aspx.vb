@@ -209,7 +209,10 @@ Partial Public Class ProjectEvents
     'Grid Delete Command
     Private Sub grid_event_DeleteCommand(ByVal source As Object, ByVal e As System.Web.UI.WebControls.DataGridCommandEventArgs) Handles grid_event.DeleteCommand
         Try
-            'Delete record
+            'Delete record, if the user's Calendar rights allow it (as ItemDataBound shows them)
+            Dim lg_userid As New Guid
+            If e.Item.Cells(12).Text <> "" And e.Item.Cells(12).Text <> "&nbsp;" Then lg_userid = Guid.Parse(e.Item.Cells(12).Text)
+            If ((Session("CalenderSec")(1) = "0") And (lg_userid.ToString = Session("gs_user_id").ToString)) Or ((Session("CalenderSec")(2) = "0") And (lg_userid.ToString <> Session("gs_user_id").ToString)) Then Exit Sub
             Dim obj_event As New clsEvents
             obj_event.DeleteEntry(e.Item.Cells(2).Text)
             'Rebinf Grid
