@@ -85,6 +85,7 @@ Partial Public Class ProjectDocumentInfoView
     End Sub
 
     Private Sub fp_DeleteDocument(ByVal DocType As String)
+        If Session("DOCSec")(0) = 0 Then Exit Sub ' no Documents delete right (hdnDocDel false)
         Dim QP_DocId As String = Request.QueryString("docId")
         Dim docPath As String = Document.getdocFileUNCPath(QP_DocId, False, "")
         If QP_DocId <> "" Then
