@@ -84,6 +84,7 @@ Public Class contact_documents
             Dim document_project As New document_project
             Dim document_contact As New document_contact
 
+            If Session("SecContact")(5).ToString <> "1" Then Exit Sub ' no Documents delete right, as ItemDataBound shows it
             Dim doc_Id As String = hdnDocumentId.Value.Split("^")(0)
             Dim docFileUNCpath As String = Document.getdocFileUNCPath(doc_Id, False, "")
             If DocType.ToUpper() = "LINK" Then
