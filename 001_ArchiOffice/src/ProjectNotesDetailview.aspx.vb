@@ -807,7 +807,7 @@ Public Class ProjectNotesDetailview_aspx
 
         If ViewState("Project_ID") IsNot Nothing AndAlso Not ViewState("Project_ID").ToString().Trim() = "" Then
             Dim str As String = "window.close(); window.opener.parent.location = '../Project/ProjectDetailView.aspx?"
-            str += "pid=" & ViewState("Project_ID").ToString & "&Page=Project';"
+            str += "pid=" & HttpUtility.JavaScriptStringEncode(ViewState("Project_ID").ToString) & "&Page=Project';"
             ScriptManager.RegisterStartupScript(Me, Me.GetType(), "cls", str, True)
         End If
     End Sub

@@ -1166,7 +1166,7 @@ Partial Public Class ProjectSubmittalDetailview
         If Me.ViewState("Project_ID").ToString <> "" Then
             Dim sJS As String = _
                 "window.close(); window.opener.parent.location = '../Project/ProjectDetailView.aspx?"
-            sJS += "pid=" & Me.ViewState("Project_ID").ToString & "&Page=Project';"
+            sJS += "pid=" & HttpUtility.JavaScriptStringEncode(Me.ViewState("Project_ID").ToString) & "&Page=Project';"
             ScriptManager.RegisterStartupScript(Me, Me.GetType(), "cls", sJS, True)
         End If
     End Sub
