@@ -375,6 +375,31 @@ Public Class PreferencesTests
     End Sub
 
     <Fact>
+    Public Sub AnInvoiceTemplateShowsAndSavesItsOwnTitleAndDescription()
+        Dim name = "Invoice " & Unique()
+        Dim folder = CStr(Exec("SELECT TOP 1 doc_link_path_win FROM preferences")).Replace("\", "/").TrimEnd("/"c) & "/Storage/Templates/" & name
+        Dim id = Guid.NewGuid()
+        Directory.CreateDirectory(folder)
+        Exec("INSERT INTO pref_document_template (pref_document_template_id, file_title, file_description, file_unc_path, is_invoice, ol_client_id) VALUES (@p0, @p1, @p2, @p3, 1, 1)", id, name, "About " & name, folder)
+        Try
+            Dim user = Admin()
+            user.Get("/Preference/DocumentsTemplate.aspx")
+            ClickNode(user, "tvTemplate", name)
+            Assert.Contains("display:block", Regex.Match(user.Html, "<div[^>]*id=""pnlInvoices""[^>]*>").Value)
+            Assert.Contains("display:none", Regex.Match(user.Html, "<div[^>]*id=""pnlTopControls""[^>]*>").Value)
+
+            ' the browser posts the invoice boxes as shown, the title changed
+            user.Post(Fields("txtTitle3", name & " renamed", "txtInvDescription", "About " & name), imageButton:="cmdSaveAs")
+
+            Assert.Equal(name & " renamed", Exec("SELECT file_title FROM pref_document_template WHERE pref_document_template_id = @p0", id))
+            Assert.Equal("About " & name, Exec("SELECT file_description FROM pref_document_template WHERE pref_document_template_id = @p0", id))
+        Finally
+            Exec("DELETE FROM pref_document_template WHERE pref_document_template_id = @p0", id)
+            Directory.Delete(folder)
+        End Try
+    End Sub
+
+    <Fact>
     Public Sub AWorkgroupsReportRightReachesItsUsers()
         Dim name = Unique()
         Dim userId = Guid.Parse(NewUser("Rights " & name, "r" & name, "pw"))

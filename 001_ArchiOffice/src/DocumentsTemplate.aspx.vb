@@ -123,7 +123,7 @@ Partial Public Class DocumentsTemplate
                 End If
 
                 If (dr("is_invoice") & "") = "1" Then
-                    fp_HideShowControls(1)
+                    fp_HideShowControls(3)
                     txtTitle3.Text = (dr("file_title") & "")
                     txtInvDescription.Text = (dr("file_description") & "")
 
@@ -333,7 +333,7 @@ Partial Public Class DocumentsTemplate
                     Case pnlInvoices.Style("display") = "block"
                         'base/root/invkey
                         doTemplate.file_title = txtTitle3.Text
-                        doTemplate.file_description = txtDescription.Text
+                        doTemplate.file_description = txtInvDescription.Text
                         doTemplate.is_invoice = 1
                         doTemplate.is_system_folder = 0
                         doTemplate.file_unc_path = tvTemplate.SelectedNode.Value.Split("^"c)(2)
