@@ -168,6 +168,21 @@ Public Class DocumentSearchTests
         Assert.Contains("gf_SetGridTotalRecords('grid_RFIList', 2, 25)", html)
     End Sub
 
+    <Fact>
+    Public Sub DrawingListSortedAfterAFindKeepsTheDrawingsFound()
+        Dim tag As String = "W" & Guid.NewGuid().ToString("N").Substring(0, 8)
+        LogRows("Drawing", tag)
+        Dim user As New WebUser()
+        user.LogIn()
+        user.Get("/ListForms/DrawingList.aspx")
+        user.Post(New Dictionary(Of String, String) From {{"txtFind", tag & "1"}}, imageButton:="cmdFind")
+
+        Dim html As String = user.Post(New Dictionary(Of String, String) From {{"__EVENTTARGET", "grddring"}, {"__EVENTARGUMENT", "Sort$title"}})
+        Assert.Contains(tag & "1 B", html)
+        Assert.DoesNotContain(tag & "2 C", html)
+        Assert.Contains("gf_SetGridTotalRecords('grddring', 2, 25)", html)
+    End Sub
+
     ''' <summary>
     ''' A drawing found by a search opens from the list: the drawing window that the detail view's
     ''' script loads with the project the view hands it shows the drawing's number and title.
