@@ -56,7 +56,7 @@ Public Class NewContactDocument
                         'to get project name
                         Hidden_Project_Name.Value = CType(Session("pid") & "|." & Session("pid"), String)
                         'Delete Temp Folder if exists
-                        If System.IO.Directory.Exists(hdnDocPath.Value & "_Temp") Then
+                        If System.IO.Directory.Exists(hdnDocPath.Value & "_Temp") AndAlso fp_IsInFolder(hdnDocPath.Value & "_Temp", Document.get_DocumentPath(Hidden_Project_Number.Value, DocumentType.Project)) Then
                             System.IO.Directory.Delete(hdnDocPath.Value & "_Temp", True)
                         End If
                     End If
@@ -234,6 +234,15 @@ Public Class NewContactDocument
         Catch ex As Exception
         End Try
     End Sub
+    ''' <summary>
+    ''' Whether a path posted or typed is the folder given or lies below it (".." resolved); an
+    ''' empty path or folder is not.
+    ''' </summary>
+    Private Function fp_IsInFolder(ByVal pPath As String, ByVal pFolder As String) As Boolean
+        If String.IsNullOrEmpty(pPath) OrElse String.IsNullOrEmpty(pFolder) Then Return False
+        Dim lsFolder As String = Path.GetFullPath(pFolder).TrimEnd("\"c, "/"c) & Path.DirectorySeparatorChar
+        Return (Path.GetFullPath(pPath).TrimEnd("\"c, "/"c) & Path.DirectorySeparatorChar).StartsWith(lsFolder, StringComparison.OrdinalIgnoreCase)
+    End Function
     Private Sub fp_PopulateRootLevel()
         Try
             Dim lsPath, tvname As String
@@ -241,6 +250,7 @@ Public Class NewContactDocument
             'ten folders reflected at ‘New Documents’ in the Project Structure of this form (which does not currently exist). This is a very important step because users work most with the documents that they produce, and the AOv12 productivity comes in here.
             If Request.QueryString("pass_id") <> Nothing Then
                 tvname = Request.QueryString("pass_id").Split("^")(1)
+                If Not fp_IsInFolder(tvname, Document.get_DocumentPath(Session("pid"), 1)) Then Exit Sub
                 Dim di As New System.IO.DirectoryInfo(tvname)
                 Dim parentnode As New TreeNode
                 parentnode.Text = "ArchiOffice Templates"
@@ -411,6 +421,7 @@ Public Class NewContactDocument
                 Dim nodePath As String = hdnNodePath.Value
                 nodePath = nodePath.Replace("*|*", "\")
                 nodePath = Server.UrlDecode(nodePath)
+                If nodePath <> "" AndAlso Not fp_IsInFolder(nodePath, Document.get_DocumentPath(Hidden_Project_Name.Value.Split("|")(0), DocumentType.Project)) Then Exit Sub
                 ViewState("TVProjectNodePath") = nodePath
                 If hdnDocType.Value = "AttachTab" Then
                     Save_AttachmentDocument(rb_attachfolders.SelectedItem.Text)
@@ -641,7 +652,8 @@ Public Class NewContactDocument
                     btn_view.Enabled = True
                 Case "Move Folder"
                     Dim retType As Boolean
-                    retType = fp_SaveAttachDocs(newFldr, False)
+                    Dim lsDocRoot As String = Document.get_DocumentPath(Hidden_Project_Name.Value.Split("|")(0), DocumentType.Project)
+                    retType = fp_IsInFolder(hdnAttachmentDocPath.Value, If(lsDocRoot <> "", lsDocRoot, newFldr)) AndAlso fp_SaveAttachDocs(newFldr, False)
                     If retType Then
                         System.IO.Directory.Delete(hdnAttachmentDocPath.Value, True)
                     End If
