@@ -163,6 +163,29 @@ Public Class ContactCalendarTests
     End Sub
 
     <Fact>
+    Public Sub AFolderMovedIntoTheContactsDocumentsLeavesItsPlaceButTheirFolderDoesNotMoveIntoItself()
+        Dim id = NewContact(Tag("Docs"))
+        Dim folder = Path.Combine(CStr(Exec("SELECT doc_link_path_win FROM preferences")).Replace("\", "/"), "Storage", "Contact Docs", "C" & id.ToString())
+        Directory.CreateDirectory(Path.Combine(folder, "Old", "Plans"))
+        File.WriteAllText(Path.Combine(folder, "Old", "Plans", "plan.txt"), "ground floor")
+        Dim user = OpenContact(id)
+        ' the new-document window's Save with Move Folder ticked: the path typed (hdnAttachmentDocPath) goes to the contact's folder
+        Dim move = Sub(source As String)
+                       user.Get("/DocumentManagement/NewContactDocument.aspx?Page=Contact")
+                       user.Post(New Dictionary(Of String, String) From {
+                           {"__EVENTTARGET", "Save_Attach_Document"}, {"__EVENTARGUMENT", ""}, {"hdnCallFrom", "Contact Document"},
+                           {"hdnDocType", "AttachTab"}, {"rb_attachfolders", "Move Folder"}, {"hdnAttachmentDocPath", source}})
+                   End Sub
+
+        move(Path.Combine(folder, "Old", "Plans"))
+        Assert.Equal("ground floor", File.ReadAllText(Path.Combine(folder, "Plans", "plan.txt")))
+        Assert.False(Directory.Exists(Path.Combine(folder, "Old", "Plans")))
+        ' the contact's folder itself typed: it is not moved into itself, and what it holds stays
+        move(folder)
+        Assert.True(File.Exists(Path.Combine(folder, "Plans", "plan.txt")))
+    End Sub
+
+    <Fact>
     Public Sub ContactMarkedInactiveLeavesTheUsersListAndComesBackWhenActive()
         Dim id = NewContact(Tag("Active"))
         Dim user = OpenContact(id)
