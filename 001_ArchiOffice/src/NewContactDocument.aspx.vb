@@ -652,8 +652,7 @@ Public Class NewContactDocument
                     btn_view.Enabled = True
                 Case "Move Folder"
                     Dim retType As Boolean
-                    Dim lsDocRoot As String = Document.get_DocumentPath(Hidden_Project_Name.Value.Split("|")(0), DocumentType.Project)
-                    retType = fp_IsInFolder(hdnAttachmentDocPath.Value, If(lsDocRoot <> "", lsDocRoot, newFldr)) AndAlso Not fp_IsInFolder(newFldr, hdnAttachmentDocPath.Value) AndAlso fp_SaveAttachDocs(newFldr, False)
+                    retType = Not fp_IsInFolder(newFldr, hdnAttachmentDocPath.Value) AndAlso fp_SaveAttachDocs(newFldr, False)
                     If retType Then
                         System.IO.Directory.Delete(hdnAttachmentDocPath.Value, True)
                     End If
