@@ -50,6 +50,17 @@ Public Class ProjectTests
     End Sub
 
     <Fact>
+    Public Sub DetailsTabLooksUpDepartmentsAndCountriesWithTheirOwnIds()
+        Dim department = Unique("Dept"), country = Unique("Land")
+        Dim departmentId = NewListValue(24, department), countryId = NewListValue(11, country)
+        Dim user = OpenProject(NewProject(Unique("PK")))
+        user.Get("/Project/ProjectDetails.aspx")
+
+        Assert.Equal(department & " |. " & departmentId.ToString(), user.Get("/Ajax/AOAjax.ashx?action=lookup&sn=Project_Department_ajax&q=" & department).Trim(), ignoreCase:=True)
+        Assert.Equal(country & " |. " & countryId.ToString(), user.Get("/Ajax/AOAjax.ashx?action=lookup&sn=Project_Country_ajax&q=" & country).Trim(), ignoreCase:=True)
+    End Sub
+
+    <Fact>
     Public Sub DetailsTabAddsAPhaseAndAJobCodeAndLinksThem()
         Dim number = Unique("PP")
         Dim id = NewProject(number)

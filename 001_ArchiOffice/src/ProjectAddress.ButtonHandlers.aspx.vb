@@ -204,11 +204,11 @@ Partial Public Class ProjectAddress
         Try
             Dim strSQL As String = ""
 
-            strSQL = "SELECT description + ' |. ' +  CAST(vl_id AS VARCHAR(100))  as ID From value_lists_values WHERE vl_id='24';"
+            strSQL = "SELECT description + ' |. ' +  CAST(vl_values_id AS VARCHAR(100))  as ID From value_lists_values WHERE vl_id='24';"
             Session("Project_Department_ajax") = mdlData.gf_GetDataTable(CType(Session("cnGlobal"), SqlConnection), strSQL, 0, 4, Session("MaximumRecords"), True)
 
             strSQL = ""
-            strSQL = "SELECT description + ' |. ' +  CAST(vl_id AS VARCHAR(100))  as ID From value_lists_values WHERE vl_id='11';"
+            strSQL = "SELECT description + ' |. ' +  CAST(vl_values_id AS VARCHAR(100))  as ID From value_lists_values WHERE vl_id='11';"
             Session("Project_Country_ajax") = mdlData.gf_GetDataTable(CType(Session("cnGlobal"), SqlConnection), strSQL, 0, 4, Session("MaximumRecords"), True)
 
             strSQL = ""
