@@ -61,6 +61,27 @@ Public Class ProjectTests
     End Sub
 
     <Fact>
+    Public Sub RenamingTheFolderRewritesOnlyTheProjectsOwnDocumentPaths()
+        Dim number = Unique("RN"), renamed = Unique("RM")
+        Dim id = NewProject(number), other = NewProject(number & "-2")
+        Dim user = OpenProject(other)
+        Dim otherFolder = Find(user.Get("/Project/ProjectDocuments.aspx"), "id=""hdnDocPath""[^>]*value=""([^^""]*)\^")
+        user = OpenProject(id)
+        Dim folder = Find(user.Get("/Project/ProjectDocuments.aspx"), "id=""hdnDocPath""[^>]*value=""([^^""]*)\^")
+        Directory.CreateDirectory(folder)
+        Dim ownDoc = Guid.NewGuid(), otherDoc = Guid.NewGuid()
+        Exec("INSERT INTO document (document_id, file_unc_path, clc_project_id, ol_client_id) VALUES (@p0, @p1, @p2, 1)", ownDoc, Path.Combine(folder, "plan.txt"), id)
+        Exec("INSERT INTO document (document_id, file_unc_path, clc_project_id, ol_client_id) VALUES (@p0, @p1, @p2, 1)", otherDoc, Path.Combine(otherFolder, "plan.txt"), other)
+
+        user.Get("/Project/ProjectDetails.aspx")
+        user.Post(Fields("txtPrjNo", renamed, "txtPrjName", "Project " & number), button:="btnYes")
+
+        Assert.Equal(renamed, Exec("SELECT project_number FROM project WHERE project_id=@p0", id))
+        Assert.Contains(renamed, CStr(Exec("SELECT file_unc_path FROM document WHERE document_id=@p0", ownDoc)))
+        Assert.Equal(Path.Combine(otherFolder, "plan.txt"), Exec("SELECT file_unc_path FROM document WHERE document_id=@p0", otherDoc))
+    End Sub
+
+    <Fact>
     Public Sub DetailsTabAddsAPhaseAndAJobCodeAndLinksThem()
         Dim number = Unique("PP")
         Dim id = NewProject(number)

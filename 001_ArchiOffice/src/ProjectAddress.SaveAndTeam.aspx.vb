@@ -251,8 +251,10 @@ Partial Public Class ProjectAddress
     Private Sub UpdateFileUncPath(ByVal OldpNum As String, ByVal NewpNum As String)
         Try
             Dim query As String
-            query = "UPDATE document SET file_unc_path=REPLACE(file_unc_path,'" & OldpNum.Replace("'", "''") & "','" & NewpNum.Replace("'", "''") & "')"
-            gf_ExecuteQuery(HttpContext.Current.Session("cnGlobal"), query)
+            query = "UPDATE document SET file_unc_path=REPLACE(file_unc_path,'" & OldpNum.Replace("'", "''") & "','" & NewpNum.Replace("'", "''") & "') WHERE clc_project_id = @project_id"
+            Dim oNative As New SQLNative
+            oNative.AddParameter("@project_id", SqlDbType.UniqueIdentifier, Guid.Parse(Session("pid").ToString))
+            oNative.ExecuteSql(query, True)
 
         Catch ex As Exception
 
