@@ -753,6 +753,21 @@ Public Class ProjectTests
     End Sub
 
     <Fact>
+    Public Sub DuplicateUnderTheNextNumberOfLettersAndDigitsMovesThatNumberOn()
+        Dim digits = New Random().Next(100000, 900000), user = OpenProject(NewProject(Unique("PX")))
+        Dim before = Exec("SELECT project_number FROM preferences WHERE ol_client_id=1")
+        Exec("UPDATE preferences SET project_number=@p0 WHERE ol_client_id=1", "PZ" & digits)
+        Try
+            user.Post(Fields("__EVENTTARGET", "lnkCreateDuplicateProject", "__EVENTARGUMENT", "PZ" & digits))
+
+            Assert.Equal("PZ" & (digits + 1), Exec("SELECT project_number FROM preferences WHERE ol_client_id=1"))
+            Assert.EndsWith("/Project/ProjectDetailView.aspx?page=Project", user.Url.PathAndQuery)
+        Finally
+            Exec("UPDATE preferences SET project_number=@p0 WHERE ol_client_id=1", before)
+        End Try
+    End Sub
+
+    <Fact>
     Public Sub PreviousAndNextFollowTheProjectList()
         Dim number = Unique("PL")
         Dim first = NewProject(number & "-1"), second = NewProject(number & "-2")

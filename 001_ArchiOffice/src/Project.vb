@@ -2589,7 +2589,8 @@ Public Class Project
             Else
 
 
-                Dim lDelimIndex As Int16 = tempProjectNumber.LastIndexOf(lDelimiter)
+                ' with no delimiter the number part is the digits at the end, e.g. "AB123" gives "AB124"
+                Dim lDelimIndex As Int16 = If(lDelimiter Is Nothing, tempProjectNumber.TrimEnd("0123456789".ToCharArray).Length - 1, tempProjectNumber.LastIndexOf(lDelimiter))
                 Dim lProjNumStart As String = Left(tempProjectNumber, lDelimIndex + 1)
 
                 Dim lProjNumLastPart As String = Right(tempProjectNumber, tempProjectNumber.Length - 1 - lDelimIndex)
