@@ -251,6 +251,21 @@ Public Class ProjectTests
     End Sub
 
     <Fact>
+    Public Sub GeneralTabSaysSoWhenTheChosenPhotoFolderIsNotAmongTheDocuments()
+        Dim id = NewProject(Unique("GN"))
+        Dim user = OpenProject(id)
+        Dim root = Find(user.Get("/Project/ProjectDocuments.aspx"), "id=""hdnDocPath""[^>]*value=""([^^""]*)\^")
+        Directory.CreateDirectory(root & "Site photos")
+        user.Get("/Project/ProjectGeneral.aspx")
+
+        user.Post(Fields("__EVENTTARGET", "tvProjectStructure", "__EVENTARGUMENT", "sel|0_0"))
+        user.Post(Fields("hdnNodePath", (root & "Site photos").Replace("/", "\").Replace("\", "*|*")), button:="btnOk")
+
+        Assert.Contains("alert('The photo folder could not be saved.');", user.Html)
+        Assert.Contains("name=""tvProjectStructure", user.Html)
+    End Sub
+
+    <Fact>
     Public Sub ChoosingThePhotoFolderKeepsTheSavedMiscData()
         Dim id = NewProject(Unique("GK"))
         Dim user = OpenProject(id)

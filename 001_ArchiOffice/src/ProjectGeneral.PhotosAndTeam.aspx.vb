@@ -219,7 +219,7 @@ Partial Public Class ProjectGeneral
             fp_FillProjectPhotoGrid(nodePath)
 
         Catch ex As Exception
-            Throw
+            ScriptManager.RegisterStartupScript(Me, Me.GetType(), "photoFolderError", "alert('The photo folder could not be saved.');", True)
 
         End Try
 
