@@ -350,6 +350,22 @@ Public Class ProjectTests
     End Sub
 
     <Fact>
+    Public Sub NoteWindowSavesTheTimeOfANoteEdited()
+        Dim id = NewProject(Unique("NE"))
+        Dim type = NewListValue(7, "Meeting " & id.ToString("N"))
+        Dim user = OpenProject(id)
+        user.Get("/Project/ProjectLogs.aspx")
+        user.Get("/Project/ProjectNotesDetailview.aspx?Page=Project&LogPage=Project")
+        user.Post(Fields("ddlNoteType", type.ToString(), "txtComments", "Site meeting", "txtCreatedDate", "12/10/2026", "txtCreateTime", "09:30 AM"), button:="donBtn")
+        Dim note = Exec("SELECT note_id FROM note_project WHERE project_id=@p0", id).ToString()
+
+        user.Get("/Project/ProjectNotesDetailview.aspx?Page=Project&LogPage=Project&noteID=" & note)
+        user.Post(Fields("ddlNoteType", type.ToString(), "txtComments", "Site meeting", "txtCreateTime", "10:15 AM"), button:="donBtn")
+
+        Assert.Equal(New Date(2026, 12, 10, 10, 15, 0), CDate(Exec("SELECT create_date FROM note WHERE note_id=@p0", Guid.Parse(note))))
+    End Sub
+
+    <Fact>
     Public Sub SubmittalWindowSavesASubmittalThatTheLogsTabLists()
         Dim number = Unique("SW")
         Dim id = NewProject(number)

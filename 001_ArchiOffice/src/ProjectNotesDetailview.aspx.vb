@@ -363,7 +363,7 @@ Public Class ProjectNotesDetailview_aspx
             End If
             Dim dt As New DataTable
             dt = gf_GetDataTable2(System.Web.HttpContext.Current.Session("cnGlobal"), sql)
-            txtCreatedDate.Text = CDate(dt.Rows(0).Item("create_date")).ToString() & ""
+            txtCreatedDate.Text = CDate(dt.Rows(0).Item("create_date")).Date & ""
             txtCreateTime.Text = dt.Rows(0).Item("create_Time") & ""
             txtclcprojectnamefull.Text = dt.Rows(0).Item("project_fullname") & ""
             txtComments.Text = dt.Rows(0).Item("note_comment") & ""
