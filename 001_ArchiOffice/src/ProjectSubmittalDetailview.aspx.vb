@@ -10,6 +10,7 @@ Partial Public Class ProjectSubmittalDetailview
     Inherits System.Web.UI.Page
     Public Shared index As Integer
     Public Shared dtDocs As DataTable = Nothing
+    Private mb_UpdateFailed As Boolean
 
     Private Shared Function fp_SqlSafe(ByVal value As String) As String
         If value Is Nothing Then Return Nothing
@@ -920,6 +921,8 @@ Partial Public Class ProjectSubmittalDetailview
             gf_RemoveFormat(Format.AODate, txtCreatedDate, txtReceived)
         Catch ex As Exception
             gf_RemoveFormat(Format.AODate, txtCreatedDate, txtReceived)
+            mb_UpdateFailed = True
+            Alert.Show("The submittal could not be saved.")
         End Try
 
     End Sub
@@ -950,6 +953,7 @@ Partial Public Class ProjectSubmittalDetailview
     Protected Sub donBtn_Click(ByVal sender As Object, ByVal e As System.EventArgs) Handles donBtn.Click
         Session("ActionMode") = Nothing
         fp_Update_Existing_Record()
+        If mb_UpdateFailed Then Exit Sub
         Session("_currwindowLog") = "pnlSubmitals"
         ScriptManager.RegisterStartupScript(Me, Me.GetType(), "closeme", "window.close();try{window.opener.window.refreshPage('Submittal');}catch(e){}", True)
     End Sub
