@@ -468,7 +468,7 @@ Partial Class TEDetail
         hdnBufferState.Value = "0"
       End If
       Dim _prestate = ParamDB_Obj.State
-      ParamDB_Obj.CreateUpdateTimeExpense(_IsUpdate, False)
+      If ParamDB_Obj.CreateUpdateTimeExpense(_IsUpdate, False) = 0 Then Throw New ApplicationException("The slip could not be saved.")
       If ParamDB_Obj.slip_type_id = 2 Then
 
         _istime = False
@@ -502,7 +502,7 @@ Partial Class TEDetail
       End If
 
     Catch ex As Exception
-
+      Page.ClientScript.RegisterClientScriptBlock(GetType(ContactEdit), "Alert Message", "<script language=Javascript> gf_DisplayUpdateAddMessage('Time/Expense could not be saved.','MID'); </script>")
     Finally
 
       gf_SaveUserPageView(Me, SecModules.TimeExpense, "TEDetail", _timeexpenseObj.time_expense_id.ToString)
