@@ -722,6 +722,16 @@ Public Class ProjectTests
     End Sub
 
     <Fact>
+    Public Sub SlipsListTellsTheUserWhenItsSlipsCannotBeLoaded()
+        Dim user = OpenProject(NewProject(Unique("SF")))
+        user.Get("/Project/ProjectSlipsFilters.aspx?stype=T")
+
+        ' opened without requiresApproval, the unapproved filter cannot build its query
+        user.Post(Fields("ddlStatus", "UnApproved", "__EVENTTARGET", "ddlStatus"))
+        Assert.Contains("alert('The slips could not be loaded.');", user.Html)
+    End Sub
+
+    <Fact>
     Public Sub SlipsTabSetsAndClearsSlipApproval()
         Dim id = NewProject(Unique("SA"))
         Dim user = OpenProject(id)

@@ -277,7 +277,7 @@ Public Class ProjectSlipsFilters
             End If
 
         Catch ex As Exception
-
+            Alert.Show("The slips could not be loaded.")
         End Try
 
 
