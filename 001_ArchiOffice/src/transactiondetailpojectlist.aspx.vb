@@ -280,9 +280,9 @@ Partial Public Class TransactionDetailPojectList
             End If
 
             TransactionDetailInvoiceList.setTransactionControlData(_transaction, transFieldspnl)
-            ' transitem is the last item built here: the remainder item if there is one, otherwise
-            ' the last invoice item. Only that amount reaches the project row.
-            updateProjectTable(transitem.amount)
+            ' The whole amount to apply reaches the project row: every invoice item and the
+            ' remainder item together.
+            updateProjectTable(_transamount)
             ' Balances are read for the project in Session("pid"), not the project selected in the
             ' grid.
             TransactionDetail.gf_setProjectAmount(New Guid(Session("pid").ToString()), _transaction.HelperTable, _hiddenprojectbalance, _hiddenretainerbalance)
