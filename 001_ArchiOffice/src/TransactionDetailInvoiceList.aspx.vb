@@ -861,7 +861,8 @@ Public Class TransactionDetailInvoiceList
 
         End If
         ' When the chosen project is not the transaction's own project, the retainer balance on
-        ' the transaction's own project row is also reduced by the full amount to apply.
+        ' the transaction's own project row is also reduced by the full amount to apply, and with
+        ' flag_payment_from_retainer 1 its project balance too.
         If _projectId <> _transaction.project_id Then
             'check for the retainer account info 
             Dim _ResultTable2 = (From pr In _tbl
@@ -883,6 +884,8 @@ Public Class TransactionDetailInvoiceList
                     End If
                     If _transaction.clc_retainer_balance Is Nothing Then _transaction.clc_retainer_balance = 0
                     _transaction.clc_retainer_balance = _ctrValue - Math.Abs(_transaction.amounttoapply)
+                    ' As above, the project balance column follows the retainer update.
+                    idx = "clc_t_project_balance"
                 End If
                 Dim _ctrValue2 As Object
                 _ctrValue2 = _ResultTable2.Item(idx)
