@@ -28,13 +28,13 @@ Public Class ol_client
     Private _ol_client_id As Integer?
     Private _fax As String
     Private _url As String
-    Private _home_logo As System.Web.UI.WebControls.Image
+    Private _home_logo As Byte()
     Private _country As String
     Private _license_count As Integer?
-    Private _report_header As System.Web.UI.WebControls.Image
-    Private _report_footer As System.Web.UI.WebControls.Image
-    Private _invoice_header As System.Web.UI.WebControls.Image
-    Private _invoice_footer As System.Web.UI.WebControls.Image
+    Private _report_header As Byte()
+    Private _report_footer As Byte()
+    Private _invoice_header As Byte()
+    Private _invoice_footer As Byte()
     Private _calcs_run_after_data_load As Integer?
     Private _eff_control_hrs As Integer?
     Private _eff_threshold As Double?
@@ -256,11 +256,11 @@ Public Class ol_client
         End Set
     End Property
 
-    Public Property home_logo() As System.Web.UI.WebControls.Image
+    Public Property home_logo() As Byte()
         Get
             Return _home_logo
         End Get
-        Set(ByVal Value As System.Web.UI.WebControls.Image)
+        Set(ByVal Value As Byte())
             _home_logo = Value
         End Set
     End Property
@@ -283,38 +283,38 @@ Public Class ol_client
         End Set
     End Property
 
-    Public Property report_header() As System.Web.UI.WebControls.Image
+    Public Property report_header() As Byte()
         Get
             Return _report_header
         End Get
-        Set(ByVal Value As System.Web.UI.WebControls.Image)
+        Set(ByVal Value As Byte())
             _report_header = Value
         End Set
     End Property
 
-    Public Property report_footer() As System.Web.UI.WebControls.Image
+    Public Property report_footer() As Byte()
         Get
             Return _report_footer
         End Get
-        Set(ByVal Value As System.Web.UI.WebControls.Image)
+        Set(ByVal Value As Byte())
             _report_footer = Value
         End Set
     End Property
 
-    Public Property invoice_header() As System.Web.UI.WebControls.Image
+    Public Property invoice_header() As Byte()
         Get
             Return _invoice_header
         End Get
-        Set(ByVal Value As System.Web.UI.WebControls.Image)
+        Set(ByVal Value As Byte())
             _invoice_header = Value
         End Set
     End Property
 
-    Public Property invoice_footer() As System.Web.UI.WebControls.Image
+    Public Property invoice_footer() As Byte()
         Get
             Return _invoice_footer
         End Get
-        Set(ByVal Value As System.Web.UI.WebControls.Image)
+        Set(ByVal Value As Byte())
             _invoice_footer = Value
         End Set
     End Property
