@@ -449,7 +449,7 @@ Public Class Security
     ''' </summary>
     Public Shared Function gf_GetReportsSecurity(ByVal userId As String) As String()
         Dim dt As DataTable
-        Const Sql As String = "SELECT  R.report_id, R.code, USR.is_allowed  FROM user_security_report USR INNER JOIN report R ON USR.report_id = R.report_id INNER JOIN  U ON USR.user_id = U.user_id WHERE USR.user_id = '##userId##' AND USR.ol_client_id = 1 ORDER BY USR.report_id ASC"
+        Const Sql As String = "SELECT  R.report_id, R.code, USR.is_allowed  FROM user_security_report USR INNER JOIN report R ON USR.report_id = R.report_id INNER JOIN user_table U ON USR.user_id = U.user_id WHERE USR.user_id = '##userId##' AND USR.ol_client_id = 1 ORDER BY USR.report_id ASC"
         ' Doubling quotes keeps the id inside its SQL literal.
         Dim Sql2 = Sql.Replace("##userId##", Replace(userId, "'", "''"))
         dt = gf_GetDataTable2(HttpContext.Current.Session("cnGlobal"), Sql2)
