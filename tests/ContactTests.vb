@@ -95,6 +95,29 @@ Public Class ContactTests
         Assert.Contains("<td>" & projectId.ToString() & "</td>", OpenContact(contactId).Get("/Contact/contact_projects.aspx"))
     End Sub
 
+    ''' <summary>The documents tab keeps the user's saved sort (here by title) when a filter is changed.</summary>
+    <Fact>
+    Public Sub DocumentsTabKeepsItsSortWhenTheTypeFilterChanges()
+        Dim tag = Unique("CD")
+        Dim contactId = NewContact(tag), typeId = Guid.NewGuid()
+        For Each doc In {({"A " & tag, "2"}), ({"B " & tag, "1"})}
+            Dim docId = Guid.NewGuid()
+            Stack.Exec("INSERT INTO document (document_id, title, description, clc_file_type, clc_file_type_id, ol_client_id) VALUES (@p0, @p1, @p2, 'Document', @p3, 1)", docId, doc(0), doc(1), typeId)
+            Stack.Exec("INSERT INTO document_contact (document_contact_id, contact_id, document_id, ol_client_id) VALUES (@p0, @p1, @p2, 1)", Guid.NewGuid(), contactId, docId)
+        Next
+        Dim setting = "ContactDocumentSortOrder|" & Stack.Exec("SELECT user_id FROM user_table WHERE user_logon = 'Admin'").ToString()
+        Stack.Exec("DELETE FROM AOSTable WHERE ParamName = @p0; INSERT INTO AOSTable (ParamName, ParamValue) VALUES (@p0, '2|gridHeaderSortASC|title ASC')", setting)
+        Try
+            Dim user = OpenContact(contactId)
+            user.Get("/Contact/contact_documents.aspx")
+            Assert.True(user.Html.IndexOf("A " & tag) < user.Html.IndexOf("B " & tag))
+            user.Post(Fields("__EVENTTARGET", "DDType", "__EVENTARGUMENT", "", "DDType", typeId.ToString()))
+            Assert.True(user.Html.IndexOf("A " & tag) > 0 AndAlso user.Html.IndexOf("A " & tag) < user.Html.IndexOf("B " & tag))
+        Finally
+            Stack.Exec("DELETE FROM AOSTable WHERE ParamName = @p0", setting)
+        End Try
+    End Sub
+
     ''' <summary>A new contact of that name opened on its tab (Contact/name.aspx).</summary>
     Private Shared Function OnContactTab(tab As String, name As String) As WebUser
         Dim user = OpenContact(NewContact(name))

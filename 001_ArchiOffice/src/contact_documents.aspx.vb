@@ -34,7 +34,7 @@ Public Class contact_documents
 
 
         'Sort variable
-        Me.ViewState("orderby") = "description ASC"
+        If Not Page.IsPostBack Then Me.ViewState("orderby") = "description ASC"
 
         If Not Page.IsPostBack Then
             Me.ViewState("ShowDocColorScheme") = Document.Show_document_colorScheme(Session("gs_user_id").ToString)
