@@ -229,7 +229,7 @@ Partial Public Class Reports
           Case Else
         End Select
       ' Label reports break ties on ADDRNO, not TABNO as the contact lists do.
-      Case "Avery 5160", "Avery 5161", "Avery 5162", "Avery 5164", "Avery 5960"
+      Case "Avery 5160", "Avery 5161", "Avery 5162", "Avery 5164", "Avery 5660"
         Select Case selectedSort
           Case "COMPANY"
             OrderBy = "Company, CONLAST, CONFIRST, ADDRNO"
