@@ -722,13 +722,19 @@ Public Class ProjectTests
     End Sub
 
     <Fact>
-    Public Sub SlipsListTellsTheUserWhenItsSlipsCannotBeLoaded()
-        Dim user = OpenProject(NewProject(Unique("SF")))
-        user.Get("/Project/ProjectSlipsFilters.aspx?stype=T")
+    Public Sub SlipsListFiltersTheUnapprovedSlipsOfAnEmployee()
+        Dim id = NewProject(Unique("SF")), ann = NewEmployee("Ann " & Unique("SF"), 100D)
+        For Each slip In {"complete", "approved"}
+            Exec("INSERT INTO time_expense (time_expense_id, project_id, user_id, hours, total, slip_type_id, completion_image, description, ol_client_id) VALUES (@p0, @p1, @p2, 1, 100, 1, @p3, @p4, 1)",
+                 Guid.NewGuid(), id, ann, "../AO_Images/slip_" & slip & ".png", "Slip " & slip)
+        Next
+        Dim user = OpenProject(id)
+        user.Get("/Project/ProjectSlipsFilters.aspx?uid=" & ann.ToString() & "&stype=T")
 
-        ' opened without requiresApproval, the unapproved filter cannot build its query
+        ' opened without requiresApproval, as the slips tab opens it
         user.Post(Fields("ddlStatus", "UnApproved", "__EVENTTARGET", "ddlStatus"))
-        Assert.Contains("alert('The slips could not be loaded.');", user.Html)
+        Assert.Contains("Slip complete", user.Html)
+        Assert.DoesNotContain("Slip approved", user.Html)
     End Sub
 
     <Fact>

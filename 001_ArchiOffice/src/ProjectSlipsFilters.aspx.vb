@@ -192,7 +192,7 @@ Public Class ProjectSlipsFilters
                         End If
 
                     Case "UnApproved"
-                        If Request.QueryString("requiresApproval").ToString = "checked" And Not Me.ddInvStatus.Text = "" Then
+                        If Request.QueryString("requiresApproval") = "checked" And Not Me.ddInvStatus.Text = "" Then
                             sSql = sSql & "AND ( T.completion_image IN ('../AO_Images/slip_complete.png','../AO_Images/slip_nocharge.png') "
                         Else
                             sSql = sSql & "AND T.completion_image IN ('../AO_Images/slip_complete.png','../AO_Images/slip_nocharge.png') "
