@@ -30,7 +30,7 @@
   <asp:RadioButton ID="optExpense" runat="server" GroupName="slipType" Text="Expense" />
   <asp:CheckBox ID="chkER" runat="server" Text="Employee reimbursable" />
   <asp:CheckBox ID="chkEPO" runat="server" Text="Employee paid out" />
-  <asp:CheckBox ID="chkClientNR" runat="server" Text="Client reimbursable" />
+  <asp:CheckBox ID="chkClientNR" runat="server" Text="Client non-reimbursable" />
   <asp:CheckBox ID="chkApplymarkup" runat="server" Text="Apply markup" />
   <asp:Label ID="lblRole_Exp_Type" runat="server" />
   <asp:DropDownList ID="ddRole" runat="server" />
