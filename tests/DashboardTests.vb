@@ -292,4 +292,18 @@ Public Class DashboardTests
         Next
     End Sub
 
+    <Fact>
+    Public Sub TheTimeAndExpenseChartCountsAClientNonReimbursableExpenseAsNonReimbursable()
+        Dim project = NewProject("dash-" & Guid.NewGuid().ToString("N").Substring(0, 8))
+        ' the slip page's client non-reimbursable box stores flag_reimbursable 1
+        Exec("INSERT INTO time_expense (time_expense_id, project_id, user_id, ol_client_id, slip_date, slip_type_id, charge_status_id, flag_reimbursable, total) VALUES (@p0, @p1, @p2, 1, @p3, 2, 1, 1, 9000000)",
+             Guid.NewGuid(), project, New Guid(AdminId), Date.Today)
+        Dim user As New WebUser()
+        user.LogIn()
+
+        Dim page = user.Get("/Main/TimeExpense.aspx")
+        Assert.True(PixelsNear(page, "chart_time_expense", &HE46E17) > 300)
+        Assert.True(PixelsNear(page, "chart_time_expense", &HD300) < 300)
+    End Sub
+
 End Class
