@@ -838,6 +838,19 @@ Public Class TimeExpenseTests
     End Sub
 
     <Fact>
+    Public Sub SplittingADraftSlipOnTheListCarriesTheNewAmountToTheInvoicesRemainingAndBalance()
+        Dim t = MakeTeam(), invoice = Guid.NewGuid()
+        Dim user = DraftOnInvoice(t, invoice)
+        FindSlips(user, t.Tag)
+
+        ' the original keeps the hold part, which is empty, so its row goes and the approved copy reads in its place
+        user.Post(SplitHoldKept(t))
+
+        Assert.Equal(100.0, CDbl(Exec("SELECT invoice_remaining FROM invoice WHERE invoice_id = @p0", invoice)))
+        Assert.Equal(100.0, CDbl(Exec("SELECT account_balance FROM invoice WHERE invoice_id = @p0", invoice)))
+    End Sub
+
+    <Fact>
     Public Sub SplittingADraftSlipOnTheFilterPagePutsTheApprovedPartOnItsInvoice()
         Dim t = MakeTeam(), invoice = Guid.NewGuid()
         Dim user = DraftOnInvoice(t, invoice)
@@ -846,6 +859,19 @@ Public Class TimeExpenseTests
         user.Post(SplitHoldKept(t))
 
         Assert.Equal(100.0, CDbl(Exec("SELECT invoice_amount FROM invoice WHERE invoice_id = @p0", invoice)))
+    End Sub
+
+    <Fact>
+    Public Sub SplittingADraftSlipOnTheFilterPageCarriesTheNewAmountToTheInvoicesRemainingAndBalance()
+        Dim t = MakeTeam(), invoice = Guid.NewGuid()
+        Dim user = DraftOnInvoice(t, invoice)
+        FilterOnProject(user, t)
+
+        ' the original keeps the hold part, which is empty, so its row goes and the approved copy reads in its place
+        user.Post(SplitHoldKept(t))
+
+        Assert.Equal(100.0, CDbl(Exec("SELECT invoice_remaining FROM invoice WHERE invoice_id = @p0", invoice)))
+        Assert.Equal(100.0, CDbl(Exec("SELECT account_balance FROM invoice WHERE invoice_id = @p0", invoice)))
     End Sub
 
     <Fact>

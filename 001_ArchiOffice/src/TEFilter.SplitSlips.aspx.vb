@@ -132,6 +132,10 @@ Partial Public Class TEFilter
 
                 gf_ExecuteQuery(System.Web.HttpContext.Current.Session("cnGlobal"), sSql)
 
+                ' The steps below read the slip by its id, so they read the first copy saved
+                ' below in place of the deleted row.
+                If IIf(intSplitType = 1, k, kQuote) > 0 Then strTimeExpenseId = objInvoiceDetailsBill.time_expense_id.ToString Else strTimeExpenseId = objInvoiceDetailsHold.time_expense_id.ToString
+                arrParams(0) = strTimeExpenseId
             End If
 
             If Session("gs_user_id") IsNot Nothing Then

@@ -149,6 +149,10 @@ Partial Public Class TEList
             If (lnAction = 1 And lcInvalue1 = 0) Or (lnAction = 0 And lcInvalue2 = 0) Or (lnAction = -1 And lcInvalue3 = 0) Then
                 lsSql = "Delete from time_expense  where time_expense_id = '" & lsTEID & "'"
                 gf_ExecuteQuery(HttpContext.Current.Session("cnGlobal"), lsSql)
+                ' The steps below read the slip by its id, so they read the first copy saved
+                ' below in place of the deleted row.
+                If IIf(lnAction = 1, lcInvalue2, lcInvalue1) > 0 Then lsTEID = loTE_Original.time_expense_id.ToString Else lsTEID = loTE_ToAdd.time_expense_id.ToString
+                arrParams(0) = lsTEID
             End If
 
             ' Without a session user, the copies keep the creator and modifier ids of the original
@@ -260,7 +264,7 @@ Partial Public Class TEList
             llSourceType = gf_ExecuteQueryScalar(lsSql, Session("cnGlobal"))
 
             ' Expense markup runs only for slip_type_id 2. For action 0 it is applied to
-            ' loTE_Original, and lsTEID is restored to the original id afterwards.
+            ' loTE_Original, and lsTEID is restored to the original id (or its copy) afterwards.
             If llSourceType = 2 Then
 
                 If lnAction = 0 Then
@@ -411,7 +415,7 @@ Partial Public Class TEList
 
 
             ' Tax flags, the cap flag and the line items below are read from the original slip id
-            ' again.
+            ' (or its copy) again.
             If lnAction = 0 Then
                 lsTEID = arrParams(0)
             End If
