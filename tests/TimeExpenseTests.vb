@@ -851,6 +851,20 @@ Public Class TimeExpenseTests
     End Sub
 
     <Fact>
+    Public Sub ASplitOfASlipDeletedMeanwhileOnTheListSaysItCouldNotBeSplit()
+        Dim t = MakeTeam(), invoice = Guid.NewGuid()
+        Dim user = DraftOnInvoice(t, invoice)
+        FindSlips(user, t.Tag)
+        Dim args = SplitHoldKept(t)
+        ' another window deletes the slip before the split is posted
+        Exec("DELETE FROM time_expense WHERE description = @p0", t.Tag & " time")
+
+        user.Post(args)
+
+        Assert.Contains("could not be split", user.Html)
+    End Sub
+
+    <Fact>
     Public Sub SplittingADraftSlipOnTheFilterPagePutsTheApprovedPartOnItsInvoice()
         Dim t = MakeTeam(), invoice = Guid.NewGuid()
         Dim user = DraftOnInvoice(t, invoice)

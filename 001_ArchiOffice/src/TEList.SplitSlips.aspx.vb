@@ -655,7 +655,7 @@ Partial Public Class TEList
             gf_ExecuteQuery(HttpContext.Current.Session("cnGlobal"), lsSql)
 
         Catch ex As Exception
-
+            ScriptManager.RegisterStartupScript(Me, Me.GetType(), "SplitError", "alert('The slip could not be split.');", True)
         Finally
             ' Runs after success or failure, rebinding with the stored filter and sort values
             ' before the session values are cleared.
