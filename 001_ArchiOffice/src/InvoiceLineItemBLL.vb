@@ -29,7 +29,7 @@ Partial Public Class Invoice
         If pAttachIntoSingle Or pOpenMultiWindow Then
 
             '--- Begin call to new GT window ---
-            strSql = "SELECT TOP 1 ParamName FROM AOSTable WHERE ParamName LIKE 'MUL_INV_EMAIL_" & Replace(CStr(HttpContext.Current.Session("gs_UserID")), "'", "''") & "_%' ORDER BY CAST(ParamValue AS NVARCHAR(MAX)) DESC"
+            strSql = "SELECT TOP 1 ParamName FROM AOSTable WHERE ParamName LIKE 'MUL_INV_EMAIL_" & Replace(CStr(HttpContext.Current.Session("gs_UserID")), "'", "''") & "_%' ORDER BY LEN(ParamName) DESC, ParamName DESC"
             strSql = gf_ExecuteQueryScalar(strSql, _
                                             HttpContext.Current.Session("cnGlobal"))
 
@@ -38,9 +38,10 @@ Partial Public Class Invoice
             If strSql = String.Empty Then
                 strSql = 1
             Else
-                ' Only the last character of the found name is read. A name ending in "_4" gives
-                ' suffix 5, and a non-digit ending falls back to 1.
-                strSql = strSql.Substring(strSql.Length - 1)
+                ' The longest name, then the highest, carries the highest suffix. Everything after
+                ' its last "_" is read: a name ending in "_14" gives suffix 15, and a non-numeric
+                ' ending falls back to 1.
+                strSql = strSql.Substring(strSql.LastIndexOf("_") + 1)
                 If IsNumeric(strSql) Then
                     strSql = Val(strSql) + 1
                 Else
@@ -87,16 +88,16 @@ Partial Public Class Invoice
 
         '--- Begin call to new GT window ---
         If pInvNo.Length > 0 Then
-            strSql = "SELECT TOP 1 ParamName FROM AOSTable WHERE ParamName LIKE 'INV_NUMS_" & Replace(CStr(HttpContext.Current.Session("gs_UserID")), "'", "''") & "_%' ORDER BY CAST(ParamValue AS NVARCHAR(MAX)) DESC"
+            strSql = "SELECT TOP 1 ParamName FROM AOSTable WHERE ParamName LIKE 'INV_NUMS_" & Replace(CStr(HttpContext.Current.Session("gs_UserID")), "'", "''") & "_%' ORDER BY LEN(ParamName) DESC, ParamName DESC"
             strSql = gf_ExecuteQueryScalar(strSql, _
                                            HttpContext.Current.Session("cnGlobal"))
 
             If strSql = String.Empty Then
                 strSql = 1
             Else
-                ' Same suffix rule as the single preview: the last character of the found name
-                ' plus one, otherwise 1.
-                strSql = strSql.Substring(strSql.Length - 1)
+                ' Same suffix rule as the single preview: the number after the last "_" of the
+                ' found name plus one, otherwise 1.
+                strSql = strSql.Substring(strSql.LastIndexOf("_") + 1)
                 If IsNumeric(strSql) Then
                     strSql = Val(strSql) + 1
                 Else
