@@ -404,9 +404,9 @@ Partial Public Class Invoice
    End Function
    Private Shared Function calculateRetainerRefund(ByRef objinv As Invoice) As Boolean
       Dim lo_sql, lo_retRefund As String
-      ' Sums the transaction_table amount once for each matching open item row, and negates a
-      ' positive total as in calculateRefunds.
-      lo_sql = "SELECT SUM(T.amount) FROM [transaction_table] T INNER JOIN [transaction_items] TI ON T.trans_id = TI.trans_id" _
+      ' Sums the amounts of the matching open items, and negates a positive total as in
+      ' calculateRefunds.
+      lo_sql = "SELECT SUM(TI.amount) FROM [transaction_table] T INNER JOIN [transaction_items] TI ON T.trans_id = TI.trans_id" _
                    & " WHERE T.ol_client_id  = " & objinv.ol_client_id _
                    & " AND T.project_id = '{" & objinv.project_id.ToString & "}'" _
                    & " AND (T.flag_refund_retainer = 1 OR flag_payment_from_retainer = 2) AND TI.invoice_id_on IS null"
