@@ -409,9 +409,9 @@ Partial Public Class Invoice
             objInv.tax_amount2 = objInv.tax2Total
             objInv.time_amount = objInv.timeTotal
             If objInv.additionalTotal > 0 And objInv.hourlyBasicSvcTotal > 0 Then
-                ' When additionalTotal and hourlyBasicSvcTotal are both positive, timeAdjustment
-                ' is added twice. totalAdjustment 10 and timeAdjustment 5, with the others 0, give
-                ' 20 here instead of 15.
+                ' When additionalTotal and hourlyBasicSvcTotal are both positive, gf_CreateInvoice
+                ' has halved timeAdjustment, so doubling it here counts the adjustment once, as the
+                ' invoice total does. A time adjustment of 10 is held as 5 and gives 10 here.
                 objInv.clc_total_adjustment = objInv.totalAdjustment + (objInv.timeAdjustment * 2) + objInv.expenseAdjustment + objInv.slipAdjustment
             Else
                 objInv.clc_total_adjustment = objInv.totalAdjustment + objInv.timeAdjustment + objInv.expenseAdjustment + objInv.slipAdjustment
