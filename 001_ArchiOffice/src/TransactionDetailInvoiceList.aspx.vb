@@ -794,7 +794,7 @@ Public Class TransactionDetailInvoiceList
                 idx = "clc_project_retainer_balance"
                 Dim _ctrValue As Object
                 _ctrValue = _ResultTable.Item(idx)
-                If Not _ctrValue Is Nothing Then
+                If Not _ctrValue Is Nothing AndAlso _ctrValue IsNot DBNull.Value Then
                     _ctrValue = Math.Round(_ctrValue, 2, MidpointRounding.AwayFromZero)
                 End If
                 If _ctrValue IsNot DBNull.Value OrElse _ctrValue Is Nothing Then
