@@ -902,6 +902,47 @@ Public Class ProjectTests
     End Sub
 
     <Fact>
+    Public Sub DocumentInfoTurnsTheThumbnailLeftAndRight()
+        ' System.Drawing late bound: the tests' project does not reference it
+        Dim drawing = Reflection.Assembly.Load("System.Drawing, Version=4.0.0.0, Culture=neutral, PublicKeyToken=b03f5f7f11d50a3a")
+        Dim bitmap = drawing.GetType("System.Drawing.Bitmap"), color = drawing.GetType("System.Drawing.Color")
+        Dim red As Object = color.GetProperty("Red").GetValue(Nothing), white As Object = color.GetProperty("White").GetValue(Nothing)
+        ' a picture 3 wide and 2 high, white but for its red top left pixel
+        Dim picture As Object = Activator.CreateInstance(bitmap, 3, 2)
+        For x = 0 To 2
+            For y = 0 To 1
+                picture.SetPixel(x, y, If(x = 0 AndAlso y = 0, red, white))
+            Next
+        Next
+        Dim file = Path.Combine(Path.GetTempPath(), Unique("turn") & ".png")
+        picture.Save(file, drawing.GetType("System.Drawing.Imaging.ImageFormat").GetProperty("Png").GetValue(Nothing))
+        picture.Dispose()
+        Dim docId = Guid.NewGuid()
+        Exec("INSERT INTO document (document_id, title, file_name, file_unc_path, clc_file_type, is_folder, ol_client_id) VALUES (@p0, 'turn', 'turn', @p1, 'Image', 0, 1)", docId, file)
+        Dim user As New WebUser()
+        user.LogIn()
+        user.Get("/Project/ProjectDocumentInfoView.aspx?docId=" & docId.ToString())
+        ' where the red pixel lies in the thumbnail the button makes
+        Dim redAt = Function(button As String) As String
+                        user.Post(Fields(), button:=button)
+                        Dim src = Find(user.Html, "<img id=""imgLoadDoc"" src=""([^""]+)""")
+                        Dim bytes = user.Client.GetAsync(New Uri(user.Url, src.Replace("\", "/"))).Result.Content.ReadAsByteArrayAsync().Result
+                        Dim thumb As Object = Activator.CreateInstance(bitmap, New MemoryStream(bytes))
+                        For x = 0 To thumb.Width - 1
+                            For y = 0 To thumb.Height - 1
+                                If thumb.GetPixel(x, y).ToArgb() = red.ToArgb() Then Return x & "," & y
+                            Next
+                        Next
+                        Return ""
+                    End Function
+
+        ' turned left the top left corner goes to the bottom left, turned right to the top right
+        Assert.Equal("0,2", redAt("btnRotateLeft"))
+        Assert.Equal("1,0", redAt("btnRotateRight"))
+        IO.File.Delete(file)
+    End Sub
+
+    <Fact>
     Public Sub AFileChosenInALogWindowIsAttachedToItsRecordAndListed()
         Dim id = NewProject(Unique("LA"))
         Dim user = OpenProject(id)

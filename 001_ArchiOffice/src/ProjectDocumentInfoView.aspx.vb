@@ -383,9 +383,9 @@ Partial Public Class ProjectDocumentInfoView
                     imagethumb = System.Drawing.Image.FromFile(txtdocPath.Text.Trim)
 
                     If (flipval = "Left") Then
-                        imagethumb.RotateFlip(System.Drawing.RotateFlipType.Rotate270FlipX)
+                        imagethumb.RotateFlip(System.Drawing.RotateFlipType.Rotate270FlipNone)
                     ElseIf (flipval = "Right") Then
-                        imagethumb.RotateFlip(System.Drawing.RotateFlipType.Rotate90FlipX)
+                        imagethumb.RotateFlip(System.Drawing.RotateFlipType.Rotate90FlipNone)
                     ElseIf (flipval = "Vertical") Then
                         imagethumb.RotateFlip(System.Drawing.RotateFlipType.Rotate180FlipX)
                     ElseIf (flipval = "Horizontal") Then
