@@ -366,6 +366,19 @@ Public Class ProjectTests
     End Sub
 
     <Fact>
+    Public Sub ANoteWindowOpenedOutsideAProjectMakesItsNoteAndLinksAContact()
+        Dim name = Unique("Noted"), contact = NewContact(name)
+        Dim user As New WebUser()
+        user.LogIn()
+        ' neither a project's nor a contact's window: no project is known
+        user.Get("/Project/ProjectNotesDetailview.aspx")
+        user.Post(Fields("hdn_contact", contact.ToString()), button:="btnAddContact")
+
+        Assert.Equal(1, CInt(Exec("SELECT COUNT(*) FROM note_contact NC INNER JOIN note N ON N.note_id = NC.note_id WHERE NC.contact_id=@p0", contact)))
+        Assert.Contains(name, user.Html)
+    End Sub
+
+    <Fact>
     Public Sub SubmittalWindowSavesASubmittalThatTheLogsTabLists()
         Dim number = Unique("SW")
         Dim id = NewProject(number)

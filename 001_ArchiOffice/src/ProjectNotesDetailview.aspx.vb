@@ -520,11 +520,13 @@ Public Class ProjectNotesDetailview_aspx
                 If Session("pid") <> Nothing Then
                     _ProjectId = Session("pid").ToString
                 End If
-                _note.clc_project_id = Guid.Parse(_ProjectId)
-                _note.clc_project_name = _Projectname
-                _note.clc_project_number = _ProjectNumber
-                _note.clc_project_id = Guid.Parse(_ProjectId)
-                _note.clc_project_name_full = _ProjectNumber & " " & _Projectname
+                If _ProjectId & "" <> "" Then
+                    _note.clc_project_id = Guid.Parse(_ProjectId)
+                    _note.clc_project_name = _Projectname
+                    _note.clc_project_number = _ProjectNumber
+                    _note.clc_project_id = Guid.Parse(_ProjectId)
+                    _note.clc_project_name_full = _ProjectNumber & " " & _Projectname
+                End If
             End If
 
             _note.note_id = Guid.NewGuid
