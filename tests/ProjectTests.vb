@@ -460,6 +460,29 @@ Public Class ProjectTests
     End Sub
 
     <Fact>
+    Public Sub ASubmittalsToDoTakesTheDocumentsOfThatSubmittal()
+        Dim number = Unique("ST")
+        Dim id = NewProject(number), other = NewProject(number & "-2")
+        Dim employee = NewEmployee("Sam " & number, 80D)
+        Exec("INSERT INTO project_member (project_member_id, project_id, user_id, ol_client_id, flag_active) VALUES (@p0, @p1, @p2, 1, 1)", Guid.NewGuid(), id, employee)
+        Dim user = OpenProject(id)
+        user.Get("/Project/ProjectLogs.aspx")
+        user.Get("/Project/ProjectSubmittalDetailview.aspx?Page=Project&LogPage=Project&Project_ID=" & id.ToString())
+        Dim name = Unique("spec") & ".txt"
+        user.PostFile(Fields("__EVENTTARGET", "Attach_Document", "__EVENTARGUMENT", ""), "fileUploaddocument", name, Text.Encoding.UTF8.GetBytes("spec"))
+        ' meanwhile a window of another project's new submittal, with no documents, opens
+        Dim another = OpenProject(other)
+        another.Get("/Project/ProjectLogs.aspx")
+        another.Get("/Project/ProjectSubmittalDetailview.aspx?Page=Project&LogPage=Project&Project_ID=" & other.ToString())
+
+        user.Post(Fields("__EVENTTARGET", "lnkCreateToDo", "__EVENTARGUMENT", "", "txtPlanned", "12/20/2026", "ddlResponsibleuser", employee.ToString()))
+
+        Dim submittal = Exec("SELECT submittal_id FROM submittal_project WHERE project_id=@p0", id)
+        ' the to-do's event, not the submittal's own, has the document
+        Assert.Equal(1, CInt(Exec("SELECT COUNT(*) FROM event_document ED INNER JOIN document D ON D.document_id = ED.document_id INNER JOIN submittal S ON S.submittal_id = @p0 WHERE D.title = @p1 AND ED.event_id <> S.event_id", submittal, name)))
+    End Sub
+
+    <Fact>
     Public Sub EventsTabAddsAnAppointmentAndDeletesIt()
         Dim number = Unique("EV")
         Dim id = NewProject(number)

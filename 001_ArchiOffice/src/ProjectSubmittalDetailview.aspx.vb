@@ -9,7 +9,7 @@ Imports System.IO
 Partial Public Class ProjectSubmittalDetailview
     Inherits System.Web.UI.Page
     Public Shared index As Integer
-    Public Shared dtDocs As DataTable = Nothing
+    Public dtDocs As DataTable = Nothing
     Private mb_UpdateFailed As Boolean
 
     Private Shared Function fp_SqlSafe(ByVal value As String) As String
@@ -487,6 +487,7 @@ Partial Public Class ProjectSubmittalDetailview
             Dim dtTable As New DataTable
             dtTable = gf_GetDataTable2(Session("cnGlobal"), strExec)
             dtDocs = dtTable.Copy
+            Me.ViewState("dtDocs") = dtDocs
             If (dtTable IsNot Nothing) Or (dtTable.Rows.Count > 0) Then
                 gridDocs.DataSource = dtTable
                 gridDocs.DataBind()
@@ -1291,6 +1292,7 @@ Partial Public Class ProjectSubmittalDetailview
             End If
             fp_Update_Existing_Record()
             'Delete logic for self todo record - end
+            dtDocs = Me.ViewState("dtDocs")
             For Each docsRow As Object In dtDocs.Rows
                 'Insert document id into event_document table to link documents
                 Dim sEvent_document As New event_document
