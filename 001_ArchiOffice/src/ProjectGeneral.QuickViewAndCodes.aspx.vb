@@ -142,12 +142,12 @@ Partial Public Class ProjectGeneral
         _sql = "SELECT P.Project_ID,P.Project_Job_Code_ID,MAX(Job_code_Name) AS Job_Code,ROUND(ISNULL(SUM([Hours]),0),0) AS TotalHours, MAX(CONVERT(VARCHAR(36), P.parent_id)) As parent_id,"
         _sql += "MAX(ISNULL(P.node_has_children, 0)) As node_has_children, ROUND(ISNULL(MAX(P.budget_hours),0),0) AS BudgetedHours, ROUND(CASE WHEN ISnull(SUM([Hours]),0)=0 THEN 0 ELSE CASE WHEN ISnull(SUM([Hours]),0) -ISNULL(MAX(P.budget_hours),0) <0 THEN 0 ELSE ISnull(SUM([Hours]),0) -ISNULL(MAX(P.budget_hours),0)  END END,0) AS OverBudgetedHours, "
         _sql += "SUM([Hours]*Cost_Rate) AS clc_qv_cost,ISNULL(MAX(I.Amount),0) AS clc_qv_billed, CASE WHEN ISNULL(MAX(budget_fees),0)=0 THEN 0 Else ISNULL(MAX(budget_fees),0)-ISNULL(MAX(I.Amount),0) END AS clc_qv_remaining  "
-        _sql += "FROM Project_Job_Code P LEFT JOIN  Time_Expense TE ON TE.Job_Code_ID = P.Project_Job_Code_ID LEFT JOIN "
+        _sql += "FROM Project_Job_Code P LEFT JOIN  Time_Expense TE ON TE.Job_Code_ID = P.Project_Job_Code_ID AND TE.Slip_type_ID=1 LEFT JOIN "
         _sql += "(Select Project_JobCode_ID,SUM(Amount) as Amount FROM Invoice_lineitems  Group By Project_jobcode_id) I "
         _sql += " ON I.Project_JobCode_ID=P.Project_Job_Code_ID "
-        ' Keeping rows with no time entry lets job codes with no recorded time still appear, with
-        ' zero hours.
-        _sql += " WHERE P.Flag_Cap = 0 AND P.project_id = '" & lf_SqlQuote(Session("pid")) & "'  AND (TE.Slip_type_ID=1  or TE.time_Expense_id is null) GROUP BY P.Project_ID, P.Project_Job_Code_ID "
+        ' Slip type 1 is matched in the join, so job codes with no time entry of that type still
+        ' appear, with zero hours.
+        _sql += " WHERE P.Flag_Cap = 0 AND P.project_id = '" & lf_SqlQuote(Session("pid")) & "' GROUP BY P.Project_ID, P.Project_Job_Code_ID "
         dtAddl = gf_GetDataTable2(CType(HttpContext.Current.Session("cnGlobal"), SqlConnection), _sql)
         Call lf_fillBasicServices(dtAddl, False)
 
