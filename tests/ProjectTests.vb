@@ -483,6 +483,43 @@ Public Class ProjectTests
     End Sub
 
     <Fact>
+    Public Sub ARefusedStatusChangeKeepsTheSubmittalsOwnStatus()
+        Dim number = Unique("SS")
+        Dim id = NewProject(number), other = NewProject(number & "-2")
+        Dim pending = New Guid("0003d61b-0000-0000-0000-000000000000"), approved = NewListValue(17, "Approved " & number)
+        Dim admin As WebUser = Nothing
+        For Each project In {id, other}
+            admin = OpenProject(project)
+            admin.Get("/Project/ProjectLogs.aspx")
+            admin.Get("/Project/ProjectSubmittalDetailview.aspx?Page=Project&LogPage=Project&Project_ID=" & project.ToString())
+        Next
+        Dim submittal = Exec("SELECT submittal_id FROM submittal_project WHERE project_id=@p0", id), approvedOne = Exec("SELECT submittal_id FROM submittal_project WHERE project_id=@p0", other)
+        Exec("UPDATE submittal SET status_id=@p0 WHERE submittal_id=@p1", approved, approvedOne)
+        ' a user whose privileges deny changing a submittal's status
+        Dim logon = Unique("s")
+        admin.Get("/Preference/Preference.aspx")
+        admin.Get("/Preference/UsersDetails.aspx")
+        admin.Post(Fields("hdnUserDetails", "User " & logon & "^US^" & logon & "^pw"), button:="btnDone")
+        Exec("UPDATE user_table SET is_licensed = 1 WHERE user_logon = @p0", logon)
+        Exec("UPDATE user_security_privilege SET is_allowed = 0 WHERE user_id = (SELECT user_id FROM user_table WHERE user_logon = @p0) AND security_privilege_id IN " &
+             "(SELECT p.security_privilege_id FROM security_privilege p JOIN security_privilege_category c ON c.security_privilege_category_id = p.security_privilege_category_id WHERE c.name = 'Submittals' AND p.code = 'change_status')", logon)
+        Dim user As New WebUser()
+        user.LogIn(logon, "pw")
+        user.Get("/Project/ProjectSubmittalDetailview.aspx?Page=Project&LogPage=Project&submittalID=" & submittal.ToString())
+        ' meanwhile the approved one opens in another window
+        Dim another As New WebUser()
+        another.LogIn(logon, "pw")
+        another.Get("/Project/ProjectSubmittalDetailview.aspx?Page=Project&LogPage=Project&submittalID=" & approvedOne.ToString())
+
+        ' the change is refused and the list goes back to the submittal's own status, which Done saves
+        user.Post(Fields("__EVENTTARGET", "ddlStatus", "__EVENTARGUMENT", "", "ddlStatus", approved.ToString()))
+        Dim shown = Find(user.Html, "(?s)<select name=""ddlStatus""[^>]*>.*?<option selected=""selected"" value=""([^""]*)""")
+        user.Post(Fields("ddlStatus", shown), button:="donBtn")
+
+        Assert.Equal(pending, Exec("SELECT status_id FROM submittal WHERE submittal_id=@p0", submittal))
+    End Sub
+
+    <Fact>
     Public Sub EventsTabAddsAnAppointmentAndDeletesIt()
         Dim number = Unique("EV")
         Dim id = NewProject(number)

@@ -8,7 +8,7 @@ Imports System.IO
 
 Partial Public Class ProjectSubmittalDetailview
     Inherits System.Web.UI.Page
-    Public Shared index As Integer
+    Public index As Integer
     Public dtDocs As DataTable = Nothing
     Private mb_UpdateFailed As Boolean
 
@@ -144,6 +144,7 @@ Partial Public Class ProjectSubmittalDetailview
 
                 If Session("Submittal")(2) = "0" Then
                     index = ddlStatus.SelectedIndex
+                    Me.ViewState("index") = index
                     hdnsecurity.Value = hdnsecurity.Value & "&0"
                 Else
                     hdnsecurity.Value = hdnsecurity.Value & "&1"
@@ -1105,6 +1106,7 @@ Partial Public Class ProjectSubmittalDetailview
     Protected Sub ddlStatus_SelectedIndexChanged(ByVal sender As Object, ByVal e As System.EventArgs) Handles ddlStatus.SelectedIndexChanged
         If Session("Submittal")(2) = 0 And (Session("ActionMode") Is Nothing Or Session("ActionMode") = "") Then
             ScriptManager.RegisterStartupScript(Me, Me.GetType(), "SecurityCheck", "javascript:SecurityStatus();", True)
+            index = Me.ViewState("index")
             ddlStatus.SelectedIndex = index
             Exit Sub
         End If
