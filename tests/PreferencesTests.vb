@@ -335,6 +335,25 @@ Public Class PreferencesTests
     End Sub
 
     <Fact>
+    Public Sub ANewFolderUnderASelectedFolderIsSavedUnderIt()
+        Dim name = "Folder " & Unique()
+        Dim user = Admin()
+        user.Get("/Preference/DocumentsTemplate.aspx")
+        user.Post(New Dictionary(Of String, String) From {{"hdnNewFolder", name}}, imageButton:="cmdAddRoot")
+        Dim folder = CStr(Exec("SELECT file_unc_path FROM pref_document_template WHERE file_title = @p0", name))
+        Try
+            ' the page's script posts the new folder's name with the folder selected
+            ClickNode(user, "tvTemplate", name)
+            user.Post(New Dictionary(Of String, String) From {{"__EVENTTARGET", "fp_AddNewRootFolder"}, {"__EVENTARGUMENT", "Sub " & name}})
+
+            Assert.Equal(name, Exec("SELECT p.file_title FROM pref_document_template t JOIN pref_document_template p ON p.pref_document_template_id = t.parent_id WHERE t.file_title = @p0 AND t.root_level_id = p.pref_document_template_id", "Sub " & name))
+        Finally
+            Exec("DELETE FROM pref_document_template WHERE file_title IN (@p0, @p1)", name, "Sub " & name)
+            Directory.Delete(folder.Replace("\", "/"))
+        End Try
+    End Sub
+
+    <Fact>
     Public Sub EachUploadedTemplateIsOneRow()
         Dim name = "Folder " & Unique()
         Dim user = Admin()

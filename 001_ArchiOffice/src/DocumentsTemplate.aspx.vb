@@ -738,18 +738,18 @@ Partial Public Class DocumentsTemplate
                 If tvTemplate.SelectedNode Is Nothing Then Exit Sub
                 If pnlTopControls.Style("display") = "block" Or (pnlInvoices.Style("display") = "block" And pnlInvoicesLower.Style("display") = "none") Then
                     'base/root/parentfolder
-                    lsParentId = tvTemplate.SelectedNode.Value
+                    lsParentId = pref_document_template.gf_GetIdFromPath(tvTemplate.SelectedNode.Value.Split("^"c)(2).Replace("/", "\"))
                     strpath = tvTemplate.SelectedNode.ValuePath
                 ElseIf divDetails.Style("display") = "block" Or pnlInvoicesLower.Style("display") = "block" Then
-                    lsParentId = tvTemplate.SelectedNode.Parent.Value
+                    lsParentId = pref_document_template.gf_GetIdFromPath(tvTemplate.SelectedNode.Parent.Value.Split("^"c)(2).Replace("/", "\"))
                     strpath = tvTemplate.SelectedNode.Parent.ValuePath
                 End If
                 doTemplate.is_top_level = 0
                 Dim node = tvTemplate.SelectedNode
-                While node.Parent IsNot Nothing
+                While node.Parent IsNot Nothing AndAlso node.Parent.Parent IsNot Nothing
                     node = node.Parent
                 End While
-                doTemplate.root_level_id = System.Guid.Parse(node.Value)
+                doTemplate.root_level_id = System.Guid.Parse(pref_document_template.gf_GetIdFromPath(node.Value.Split("^"c)(2).Replace("/", "\")))
             End If
 
 
