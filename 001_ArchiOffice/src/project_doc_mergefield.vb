@@ -121,7 +121,7 @@ Public Class project_doc_mergefield
                                     If strTableName = "DocDate" Then
                                         ' DocDate is reformatted only when it parses as a date.
                                         ' Otherwise the placeholder becomes empty.
-                                        Dim strDocDate As String = ds.Tables(i)(0)(strTableName)
+                                        Dim strDocDate As String = ds.Tables(i)(0)(strTableName).ToString()
 
                                         Dim dtDateTime As DateTime = Nothing
                                         If (DateTime.TryParse(strDocDate, dtDateTime) = True) Then
