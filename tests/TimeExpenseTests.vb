@@ -831,21 +831,11 @@ Public Class TimeExpenseTests
         Dim user = DraftOnInvoice(t, invoice)
         FindSlips(user, t.Tag)
 
+        ' the original keeps the hold part, which is empty, so its row goes and the approved copy reads in its place
         user.Post(SplitHoldKept(t))
 
         Assert.Equal(100.0, CDbl(Exec("SELECT invoice_amount FROM invoice WHERE invoice_id = @p0", invoice)))
         Assert.Equal(2, CInt(Exec("SELECT COUNT(*) FROM time_expense WHERE description = @p0", t.Tag & " time")))
-    End Sub
-
-    <Fact>
-    Public Sub SplittingADraftSlipOnTheListCarriesTheNewAmountToTheInvoicesRemainingAndBalance()
-        Dim t = MakeTeam(), invoice = Guid.NewGuid()
-        Dim user = DraftOnInvoice(t, invoice)
-        FindSlips(user, t.Tag)
-
-        ' the original keeps the hold part, which is empty, so its row goes and the approved copy reads in its place
-        user.Post(SplitHoldKept(t))
-
         Assert.Equal(100.0, CDbl(Exec("SELECT invoice_remaining FROM invoice WHERE invoice_id = @p0", invoice)))
         Assert.Equal(100.0, CDbl(Exec("SELECT account_balance FROM invoice WHERE invoice_id = @p0", invoice)))
     End Sub
@@ -870,20 +860,10 @@ Public Class TimeExpenseTests
         Dim user = DraftOnInvoice(t, invoice)
         FilterOnProject(user, t)
 
-        user.Post(SplitHoldKept(t))
-
-        Assert.Equal(100.0, CDbl(Exec("SELECT invoice_amount FROM invoice WHERE invoice_id = @p0", invoice)))
-    End Sub
-
-    <Fact>
-    Public Sub SplittingADraftSlipOnTheFilterPageCarriesTheNewAmountToTheInvoicesRemainingAndBalance()
-        Dim t = MakeTeam(), invoice = Guid.NewGuid()
-        Dim user = DraftOnInvoice(t, invoice)
-        FilterOnProject(user, t)
-
         ' the original keeps the hold part, which is empty, so its row goes and the approved copy reads in its place
         user.Post(SplitHoldKept(t))
 
+        Assert.Equal(100.0, CDbl(Exec("SELECT invoice_amount FROM invoice WHERE invoice_id = @p0", invoice)))
         Assert.Equal(100.0, CDbl(Exec("SELECT invoice_remaining FROM invoice WHERE invoice_id = @p0", invoice)))
         Assert.Equal(100.0, CDbl(Exec("SELECT account_balance FROM invoice WHERE invoice_id = @p0", invoice)))
     End Sub
