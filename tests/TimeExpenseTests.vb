@@ -408,6 +408,24 @@ Public Class TimeExpenseTests
     End Sub
 
     <Fact>
+    Public Sub UpdateOnTheFilterPageSavesTheOtherTickedSlipsAfterOneWithZeroHours()
+        Dim t = MakeTeam(), invoice = Guid.NewGuid()
+        Dim user = DraftOnInvoice(t, invoice)
+        Dim early = SlipFields(t, "1", "100", t.Tag & " early")
+        early("txtDate") = "12/13/2026"
+        EnterSlip(user, early)
+        Exec("UPDATE time_expense SET invoice_id = @p0, invoiced_amount = 100, completion_image = '../AO_Images/slip_draft.png' WHERE description = @p1", invoice, t.Tag & " early")
+        FilterOnProject(user, t)
+
+        ' 0 h typed on the draft slip the grid lists first, 3 h on the one after it
+        Dim found = Rows(user.Html, "gridTimeExpense", "slipid")
+        Dim drafts = {Slip(t.Tag & " early", "time_expense_id"), Slip(t.Tag & " time", "time_expense_id")}.OrderBy(Function(id) found(id.ToString())).ToArray()
+        TypeHours(user, "gridTimeExpense", "slipid", New Dictionary(Of Object, String) From {{drafts(0), "0"}, {drafts(1), "3"}})
+
+        Assert.Equal(3.0, CDbl(Exec("SELECT hours FROM time_expense WHERE time_expense_id = @p0", drafts(1))))
+    End Sub
+
+    <Fact>
     Public Sub AnApprovedSlipKeepsItsChargeStatusAndASlipOnHoldIsNotApproved()
         Dim t = MakeTeam()
         Dim user = NewUser()

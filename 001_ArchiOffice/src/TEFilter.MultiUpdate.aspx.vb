@@ -183,9 +183,9 @@ Partial Public Class TEFilter
                     decHours = CType(gridTimeExpense.Rows(iCount).FindControl("Hours"), TextBox).Text
                     strTimeHours = CType(gridTimeExpense.Rows(iCount).FindControl("Hours"), TextBox).Text
                     strJobCodeName = CType(gridTimeExpense.Rows(iCount).FindControl("Job_Code"), TextBox).Text
+                    ' A row with no hours is left as it is; the other ticked rows are still updated.
                     If decHours = Nothing Then
-                        fp_FillGrid(0)
-                        Exit Sub
+                        Continue For
                     End If
 
                     If Not String.IsNullOrEmpty(strJobCodeName) Then
