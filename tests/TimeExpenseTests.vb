@@ -408,6 +408,18 @@ Public Class TimeExpenseTests
     End Sub
 
     <Fact>
+    Public Sub UpdateOnTheFilterPageSaysSoWhenATickedSlipsHoursCannotBeRead()
+        Dim t = MakeTeam(), invoice = Guid.NewGuid()
+        Dim user = DraftOnInvoice(t, invoice)
+        FilterOnProject(user, t)
+
+        TypeHours(user, "gridTimeExpense", "slipid", New Dictionary(Of Object, String) From {{Slip(t.Tag & " time", "time_expense_id"), "2h"}})
+
+        Assert.Contains("could not be updated", user.Html)
+        Assert.DoesNotContain("updated successfully", user.Html)
+    End Sub
+
+    <Fact>
     Public Sub UpdateOnTheFilterPageSavesTheOtherTickedSlipsAfterOneWithZeroHours()
         Dim t = MakeTeam(), invoice = Guid.NewGuid()
         Dim user = DraftOnInvoice(t, invoice)

@@ -522,7 +522,8 @@ Partial Public Class TEFilter
                     gf_ExecuteQuery(System.Web.HttpContext.Current.Session("cnGlobal"), strSQL)
 
                 Catch ex As Exception
-
+                    ' Registered under the same key, this keeps the success message below from being shown.
+                    Page.ClientScript.RegisterClientScriptBlock(GetType(ContactEdit), "Alert Message", "<script language=Javascript> gf_DisplayUpdateAddMessage('Time/Expense(s) could not be updated.','TOP'); </script>")
                 End Try
             End If
         Next
@@ -629,7 +630,7 @@ Partial Public Class TEFilter
                 gf_ExecuteQuery(System.Web.HttpContext.Current.Session("cnGlobal"), strSQL)
             Next
         Catch ex As Exception
-
+            Page.ClientScript.RegisterClientScriptBlock(GetType(ContactEdit), "Alert Message", "<script language=Javascript> gf_DisplayUpdateAddMessage('Time/Expense(s) could not be updated.','TOP'); </script>")
         End Try
 
         Page.ClientScript.RegisterClientScriptBlock(GetType(ContactEdit), "Alert Message", "<script language=Javascript> gf_DisplayUpdateAddMessage('Time/Expense(s) updated successfully.','TOP'); </script>")

@@ -394,6 +394,8 @@ Partial Public Class TEList
 
 
                 Catch ex As Exception
+                    ' Registered under the same key, this keeps the success message below from being shown.
+                    Page.ClientScript.RegisterClientScriptBlock(GetType(ContactEdit), "Alert Message", "<script language=Javascript>gf_DisplayUpdateAddMessage('Time/Expense(s) could not be updated.','TOP');</script>")
                 End Try
 
             End If
