@@ -112,7 +112,7 @@ Partial Public Class TEDetail
                         _timeExpObj.ParamList.Add("notes")
                         ' time_expense_id is listed so the update can find the row.
                         _timeExpObj.ParamList.Add("time_expense_id")
-                        _timeExpObj.CreateUpdateTimeExpense(True, False)
+                        If _timeExpObj.CreateUpdateTimeExpense(True, False) = 0 Then Throw New ApplicationException("The slip could not be saved.")
 
                         Page.ClientScript.RegisterClientScriptBlock(GetType(ContactEdit), "Save Alert", "<script language=Javascript> gf_DisplayUpdateAddMessage('Time/Expense Updated Successfully.','MID'); </script>")
                         ' Save and New swaps in a blank record held in session, so the next save
@@ -146,7 +146,9 @@ Partial Public Class TEDetail
                 fp_InitilizeControl()
             End If
         Catch ex As Exception
-            Throw
+            ' fp_CreateUpdate_TimeExpense reports the full save's failures itself; this shows those of the
+            ' restricted save above, whose update returns 0 when it fails.
+            Page.ClientScript.RegisterClientScriptBlock(GetType(ContactEdit), "Save Alert", "<script language=Javascript> gf_DisplayUpdateAddMessage('Time/Expense could not be saved.','MID'); </script>")
         Finally
             ' This runs whether the save succeeded or failed.
             hdnBufferState.Value = "0"
