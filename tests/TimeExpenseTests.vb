@@ -342,6 +342,17 @@ Public Class TimeExpenseTests
         Assert.Equal(240.0, CDbl(Slip(t.Tag & " time", "total")))
     End Sub
 
+    <Fact>
+    Public Sub UpdateOnTheListSavesTheHoursTypedForATickedDraftSlip()
+        Dim t = MakeTeam(), invoice = Guid.NewGuid()
+        Dim user = DraftOnInvoice(t, invoice)
+        FindSlips(user, t.Tag)
+
+        TypeHours(user, "gridTE", "hiddenTEid", New Dictionary(Of Object, String) From {{Slip(t.Tag & " time", "time_expense_id"), "3"}})
+
+        Assert.Equal(3.0, CDbl(Slip(t.Tag & " time", "hours")))
+    End Sub
+
     ''' <summary>Follows the report window the page opened (the report centre on the Time Expense List); returns what it shows.</summary>
     Private Shared Function PrintedList(user As WebUser) As String
         Dim window = Text.RegularExpressions.Regex.Match(user.Html, "window\.open\('\.\.(/Main/ReportCenter\.aspx\?LoadApp=CONTEXTREPORT&SessionName=ReportDocument_Time\+Expense\+List)'")
@@ -405,6 +416,33 @@ Public Class TimeExpenseTests
         Assert.Equal(-1, CInt(Slip(t.Tag & " expense", "charge_status_id")))
         Assert.Contains("slip_hold", Slip(t.Tag & " expense", "completion_image").ToString())
         Assert.Equal(1, CInt(Slip(t.Tag & " expense", "flag_markup")))
+    End Sub
+
+    ''' <summary>Ticks the slip in the grid with the hours typed into its row (its code and description
+    ''' posted as shown) and presses Update.</summary>
+    Private Shared Sub TypeHours(user As WebUser, grid As String, idField As String, hours As Dictionary(Of Object, String))
+        Dim found = Rows(user.Html, grid, idField)
+        Dim fields As New Dictionary(Of String, String) From {{"__EVENTTARGET", "lnkMultiUpdate"}}
+        For Each slipHours In hours
+            Dim row = found(slipHours.Key.ToString())
+            fields(row & "$chkSelect") = "on" : fields(row & "$Hours") = slipHours.Value
+            fields(row & "$Job_Code") = "Drafting"
+            fields(row & "$txtDescription") = Exec("SELECT description FROM time_expense WHERE time_expense_id = @p0", slipHours.Key).ToString()
+        Next
+        user.Post(fields)
+    End Sub
+
+    <Fact>
+    Public Sub UpdateOnTheFilterPageSavesTheHoursTypedForATickedDraftSlip()
+        Dim t = MakeTeam(), invoice = Guid.NewGuid()
+        Dim user = DraftOnInvoice(t, invoice)
+        Dim id = Slip(t.Tag & " time", "time_expense_id")
+        FilterOnProject(user, t)
+
+        TypeHours(user, "gridTimeExpense", "slipid", New Dictionary(Of Object, String) From {{id, "3"}})
+
+        Assert.Equal(3.0, CDbl(Slip(t.Tag & " time", "hours")))
+        Assert.Equal(300.0, CDbl(Exec("SELECT invoice_amount FROM invoice WHERE invoice_id = @p0", invoice)))
     End Sub
 
     <Fact>

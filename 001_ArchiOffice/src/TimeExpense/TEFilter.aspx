@@ -33,7 +33,7 @@
         <asp:HiddenField ID="HiddenHours" runat="server" Value='<%# Eval("Hours") %>' />
         <asp:HiddenField ID="hdnInvoiceID" runat="server" Value='<%# Eval("invoice_id") %>' />
         <asp:HiddenField ID="hdnOldInvoiceAmount" runat="server" Value='<%# Eval("invoiced_amount") %>' />
-        <asp:HiddenField ID="hdnDescriptionChanged" runat="server" />
+        <asp:HiddenField ID="hdnDescriptionChanged" runat="server" Value="False" />
         <asp:HiddenField ID="HiddenPhaseName" runat="server" Value='<%# Eval("phase_id") %>' />
         <asp:HiddenField ID="HiddenJobCodeName" runat="server" Value='<%# Eval("job_code_id") %>' />
         <asp:Label ID="slip_type_id" runat="server" Text='<%# Eval("slip_type_id") %>' />
@@ -44,7 +44,7 @@
       <asp:BoundField HeaderText="Project" DataField="project_name" SortExpression="project_name" />
       <asp:BoundField HeaderText="Phase" DataField="phase_name" SortExpression="phase_name" />
       <asp:TemplateField HeaderText="Code" SortExpression="job_code_name"><ItemTemplate><asp:TextBox ID="Job_Code" runat="server" Text='<%# Eval("job_code_name") %>' /></ItemTemplate></asp:TemplateField>
-      <asp:TemplateField HeaderText="Description" SortExpression="description"><ItemTemplate><asp:TextBox ID="txtDescription" runat="server" Text='<%# Eval("description") %>' /></ItemTemplate></asp:TemplateField>
+      <asp:TemplateField HeaderText="Description" SortExpression="description"><ItemTemplate><asp:TextBox ID="txtDescription" runat="server" Text='<%# Eval("description") %>' onchange="this.parentNode.parentNode.querySelector('input[id*=hdnDescriptionChanged]').value = 'True'" /></ItemTemplate></asp:TemplateField>
       <asp:TemplateField HeaderText="Hours" SortExpression="Hours"><ItemTemplate><asp:TextBox ID="Hours" runat="server" Text='<%# Eval("Hours") %>' /></ItemTemplate></asp:TemplateField>
       <asp:BoundField HeaderText="Ext" DataField="total" SortExpression="total" />
       <asp:BoundField HeaderText="Total with tax" DataField="total_with_tax" SortExpression="total_with_tax" />

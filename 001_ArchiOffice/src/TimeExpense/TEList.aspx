@@ -50,7 +50,7 @@
         <asp:HiddenField ID="hiddenTEid" runat="server" Value='<%# Eval("time_expense_id") %>' />
         <asp:HiddenField ID="hdnInvoiceID" runat="server" Value='<%# Eval("invoice_id") %>' />
         <asp:HiddenField ID="hdnOldInvoiceAmount" runat="server" Value='<%# Eval("invoiced_amount") %>' />
-        <asp:HiddenField ID="hdnDescriptionChanged" runat="server" />
+        <asp:HiddenField ID="hdnDescriptionChanged" runat="server" Value="False" />
         <asp:HiddenField ID="HiddenPhaseName" runat="server" Value='<%# Eval("phase_id") %>' />
         <asp:HiddenField ID="HiddenJobCodeName" runat="server" Value='<%# Eval("job_code_id") %>' />
         <asp:Label ID="slip_type_id" runat="server" Text='<%# Eval("slip_type_id") %>' />
@@ -65,7 +65,7 @@
       </ItemTemplate></asp:TemplateField>
       <asp:BoundField HeaderText="Phase" DataField="clc_display_phasename" SortExpression="clc_display_phasename" />
       <asp:TemplateField HeaderText="Code" SortExpression="job_code_name"><ItemTemplate><asp:TextBox ID="Job_Code" runat="server" Text='<%# Eval("job_code_name") %>' /></ItemTemplate></asp:TemplateField>
-      <asp:TemplateField HeaderText="Description" SortExpression="description"><ItemTemplate><asp:TextBox ID="txtDescription" runat="server" Text='<%# Eval("description") %>' /></ItemTemplate></asp:TemplateField>
+      <asp:TemplateField HeaderText="Description" SortExpression="description"><ItemTemplate><asp:TextBox ID="txtDescription" runat="server" Text='<%# Eval("description") %>' onchange="this.parentNode.parentNode.querySelector('input[id*=hdnDescriptionChanged]').value = 'True'" /></ItemTemplate></asp:TemplateField>
       <asp:TemplateField HeaderText="Hours" SortExpression="hours"><ItemTemplate><asp:TextBox ID="Hours" runat="server" Text='<%# Eval("hours") %>' /></ItemTemplate></asp:TemplateField>
       <asp:TemplateField HeaderText="Rate" SortExpression="bill_rate"><ItemTemplate><asp:Label ID="lbllbillrate" runat="server" Text='<%# Eval("bill_rate") %>' /></ItemTemplate></asp:TemplateField>
       <asp:TemplateField HeaderText="Ext" SortExpression="total"><ItemTemplate><asp:Label ID="lbllexttotal" runat="server" Text='<%# Eval("total") %>' /></ItemTemplate></asp:TemplateField>
