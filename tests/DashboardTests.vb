@@ -73,6 +73,21 @@ Public Class DashboardTests
     End Sub
 
     <Fact>
+    Public Sub TheDashboardOpensWhenTheOfficeHasNoLocaleSettings()
+        ' the office's locale rows are set aside; a new session reads the locale when the dashboard first formats
+        Exec("UPDATE preferences_locale SET ol_client_id = -1 WHERE ol_client_id = 1")
+        Try
+            Dim user As New WebUser()
+            user.Get("/Default.aspx")
+            user.Post(Fields("txtUserName", "Admin", "txtPassword", "Admin"), imageButton:="ibOk")
+            Assert.Equal("/Main/Dashboard.aspx", user.Url.AbsolutePath)
+            Assert.Contains("txt_TodoDate", user.Html)
+        Finally
+            Exec("UPDATE preferences_locale SET ol_client_id = 1 WHERE ol_client_id = -1")
+        End Try
+    End Sub
+
+    <Fact>
     Public Sub ProjectPerformanceShowsItsTotalsToAUserWhoSavedNoFilters()
         ' a project without payments; no saved filter row for the performance chart (id 0)
         NewProject("dash-" & Guid.NewGuid().ToString("N").Substring(0, 8))

@@ -24,7 +24,7 @@ Public Class AOCulture
     End Enum
     Public Property DateFormat() As String
         Get
-            If _dateformat.ToUpper = "DD/MM/YYYY" Then Return "dd/MM/yyyy"
+            If (_dateformat & "").ToUpper = "DD/MM/YYYY" Then Return "dd/MM/yyyy"
             Return "MM/dd/yyyy"
         End Get
         Set(ByVal value As String)
@@ -163,7 +163,7 @@ Public Class AOCulture
             Else : MyCulture.ShowCurrencySymbolOnRight = 0
             End If
         End If
-        MyCulture.Cultrue = MyCulture.Cultrue.Replace("_", "-")
+        MyCulture.Cultrue = (MyCulture.Cultrue & "").Replace("_", "-")
         _aoCultureInfo = New CultureInfo(MyCulture.Cultrue)
         If MyCulture.ShowCurrencySymbolOnRight = 1 Then
             _aoCultureInfo.NumberFormat.CurrencyPositivePattern = 1
