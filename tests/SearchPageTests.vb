@@ -270,6 +270,24 @@ Public Class SearchPageTests
     End Sub
 
     <Fact>
+    Public Sub ASearchWindowOfTheReportCentreInAnotherSessionLeavesAUsersSearchListingItsMatches()
+        Dim tag = Unique("RS")
+        Dim project = NewProject(tag & "-1", tag & " one")
+        ' two people signed in at once, each in a browser of their own
+        Dim other As New WebUser(), user As New WebUser()
+        For Each u In {other, user}
+            u.Get("/Default.aspx")
+            u.Post(Fields("txtUserName", "Admin", "txtPassword", "Admin"), imageButton:="ibOk")
+        Next
+        other.Get("/Search/ProjectSearch.aspx?ReportID=" & Guid.NewGuid().ToString())
+
+        user.Get("/Search/ProjectSearch.aspx?Page=Project")
+        Dim html = user.Post(Fields("txtproject_name", tag), "btnsearch")
+
+        Assert.Contains("ProjectDetailView.aspx?pid=" & project.ToString(), html)
+    End Sub
+
+    <Fact>
     Public Sub MyListShowsTheUsersOwnProjects()
         Dim tag = Unique("ML")
         Dim mine = NewProject(tag & "-M", tag & " mine", AdminId()), others = NewProject(tag & "-O", tag & " others", Guid.NewGuid())

@@ -6,14 +6,43 @@ Imports System.Text
 
 Public Class Search
     Private searchcontrols As New List(Of Object)()
-    Public Shared SearchedDataTable As New Data.DataTable()
-    Public Shared currentTable As String = String.Empty
+    ' Kept in the user's session, so one user's search can't overwrite another's results or mode.
+    Public Shared Property SearchedDataTable As Data.DataTable
+        Get
+            Return HttpContext.Current.Session("Search_SearchedDataTable")
+        End Get
+        Set(value As Data.DataTable)
+            HttpContext.Current.Session("Search_SearchedDataTable") = value
+        End Set
+    End Property
+    Public Shared Property currentTable As String
+        Get
+            Return HttpContext.Current.Session("Search_currentTable") & ""
+        End Get
+        Set(value As String)
+            HttpContext.Current.Session("Search_currentTable") = value
+        End Set
+    End Property
     Public ListOfRelation As New List(Of String)()
     'Used When Generate Report through Report Center '
-    Public Shared gb_RequestFromReportCenter As Boolean = False
+    Public Shared Property gb_RequestFromReportCenter As Boolean
+        Get
+            Return CBool(HttpContext.Current.Session("Search_RequestFromReportCenter"))
+        End Get
+        Set(value As Boolean)
+            HttpContext.Current.Session("Search_RequestFromReportCenter") = value
+        End Set
+    End Property
     Public Shared ReportCenterURL As String = "../reportCenter/reports.aspx"
     Public JoinString As String
-    Public Shared CurrentSession_Search As String = String.Empty
+    Public Shared Property CurrentSession_Search As String
+        Get
+            Return HttpContext.Current.Session("Search_CurrentSession") & ""
+        End Get
+        Set(value As String)
+            HttpContext.Current.Session("Search_CurrentSession") = value
+        End Set
+    End Property
     Public PageControlsWithValues As New Dictionary(Of String, String)
 
     Public PageControlsWithHiddenFields As New Dictionary(Of String, String)
