@@ -103,6 +103,19 @@ Public Class PageMarkupTests
     End Sub
 
     <Fact>
+    Public Sub PerformanceTabListsAJobCodeWithOnlyAnExpenseSlip()
+        Dim id = NewProject(Unique("MJ"))
+        Dim jobCode = Guid.NewGuid()
+        Exec("INSERT INTO project_job_code (project_job_code_id, project_id, job_code_name, flag_cap, ol_client_id, sort_order) VALUES (@p0, @p1, 'Printing', 0, 1, 1)", jobCode, id)
+        Exec("INSERT INTO time_expense (time_expense_id, project_id, job_code_id, hours, total, slip_type_id, completion_image, ol_client_id) VALUES (@p0, @p1, @p2, 0, 50, 2, 'Complete', 1)", Guid.NewGuid(), id, jobCode)
+        Dim user = OpenProject(id)
+
+        user.Get("/Project/ProjectPerformance.aspx")
+
+        Assert.Contains("Printing", Regex.Match(user.Html, "id=""gridAdditionalServices"".*?</table>", RegexOptions.Singleline).Value)
+    End Sub
+
+    <Fact>
     Public Sub SlipsTabListsEverySlipOfAnEmployeeWithTheirTotals()
         Dim id = NewProject(Unique("MS"))
         For i = 1 To 3

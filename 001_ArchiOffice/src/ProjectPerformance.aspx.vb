@@ -155,9 +155,9 @@ Public Class ProjectPerformance
                 " CASE WHEN ISnull(SUM([Hours]),0) -ISNULL(MAX(P.budget_hours),0) <0 THEN 0 ELSE ISnull(SUM([Hours]),0) -ISNULL(MAX(P.budget_hours),0)  END END,0) AS OverBudgetedHours, " +
                 " SUM([Hours]*Cost_Rate) AS clc_qv_cost,ISNULL(MAX(I.Amount),0) AS clc_qv_billed, " +
                 " CASE WHEN ISNULL(MAX(budget_fees),0)=0 THEN 0 Else ISNULL(MAX(budget_fees),0)-ISNULL(MAX(I.Amount),0) END AS clc_qv_remaining " +
-                "  FROM Project_Job_Code P LEFT JOIN  Time_Expense TE ON TE.Job_Code_ID = P.Project_Job_Code_ID LEFT JOIN (Select Project_JobCode_ID,SUM(Amount) as Amount " +
+                "  FROM Project_Job_Code P LEFT JOIN  Time_Expense TE ON TE.Job_Code_ID = P.Project_Job_Code_ID AND TE.Slip_type_ID=1 LEFT JOIN (Select Project_JobCode_ID,SUM(Amount) as Amount " +
                 " FROM Invoice_lineitems  Group By Project_jobcode_id) I  ON I.Project_JobCode_ID=P.Project_Job_Code_ID  WHERE P.Flag_Cap = 0 AND "
-        sqlStr += "  P.project_id = '" & lf_SqlText(Session.Item("pid")) & "' AND (TE.Slip_type_ID=1  or TE.time_Expense_id is null) GROUP BY P.Project_ID, P.Project_Job_Code_ID) Q"
+        sqlStr += "  P.project_id = '" & lf_SqlText(Session.Item("pid")) & "' GROUP BY P.Project_ID, P.Project_Job_Code_ID) Q"
         sqlStr = sqlStr + "  ON Q.project_job_code_id=FindParent.pid  WHERE FindParent.parent_id is not null"
 
         Dim dtTE As DataTable = gf_GetDataTable2(CType(System.Web.HttpContext.Current.Session("cnGlobal"), SqlClient.SqlConnection), sqlStr)
@@ -168,12 +168,12 @@ Public Class ProjectPerformance
         ' Invoice amounts are summed per job code in the subquery, so MAX(I.Amount) yields that
         ' total even though the Time_Expense join repeats it once per slip.
         sqlStr = sqlStr + "SUM([Hours]*Cost_Rate) AS clc_qv_cost,ISNULL(MAX(I.Amount),0) AS clc_qv_billed, CASE WHEN ISNULL(MAX(budget_fees),0)=0 THEN 0 Else ISNULL(MAX(budget_fees),0)-ISNULL(MAX(I.Amount),0) END AS clc_qv_remaining  "
-        sqlStr = sqlStr + "FROM Project_Job_Code P LEFT JOIN  Time_Expense TE ON TE.Job_Code_ID = P.Project_Job_Code_ID LEFT JOIN "
+        sqlStr = sqlStr + "FROM Project_Job_Code P LEFT JOIN  Time_Expense TE ON TE.Job_Code_ID = P.Project_Job_Code_ID AND TE.Slip_type_ID=1 LEFT JOIN "
         sqlStr = sqlStr + "(Select Project_JobCode_ID,SUM(Amount) as Amount FROM Invoice_lineitems  Group By Project_jobcode_id) I "
         sqlStr = sqlStr + " ON I.Project_JobCode_ID=P.Project_Job_Code_ID "
-        ' Job codes with no slips survive the LEFT JOIN through the null time_expense_id test;
-        ' otherwise only slip type 1 is counted.
-        sqlStr += " WHERE P.Flag_Cap = 0 AND P.project_id = '" & lf_SqlText(Session.Item("pid")) & "'  AND (TE.Slip_type_ID=1  or TE.time_Expense_id is null) GROUP BY P.Project_ID, P.Project_Job_Code_ID "
+        ' Slip type 1 is matched in the join, so job codes with no slip of that type still
+        ' appear, with zero hours.
+        sqlStr += " WHERE P.Flag_Cap = 0 AND P.project_id = '" & lf_SqlText(Session.Item("pid")) & "' GROUP BY P.Project_ID, P.Project_Job_Code_ID "
         dtAddl = gf_GetDataTable2(CType(System.Web.HttpContext.Current.Session("cnGlobal"), SqlClient.SqlConnection), sqlStr)
 
         lf_fillBasicServices(dtAddl, False)
