@@ -419,6 +419,57 @@ Public Class PreferencesTests
     End Sub
 
     <Fact>
+    Public Sub DeletingAnInvoiceTemplateDeletesItsLinkedFiles()
+        Dim name = "Invoice " & Unique()
+        Dim folder = CStr(Exec("SELECT TOP 1 doc_link_path_win FROM preferences")).Replace("\", "/").TrimEnd("/"c) & "/Storage/Templates/" & name
+        Dim id = Guid.NewGuid(), join = Guid.NewGuid()
+        Directory.CreateDirectory(folder)
+        Exec("INSERT INTO report_file_join (report_file_join_id) VALUES (@p0)", join)
+        Exec("INSERT INTO report_file (report_file_id, name, is_caller, report_file_join_id) VALUES (@p0, 'invoice.rpt', 1, @p1)", Guid.NewGuid(), join)
+        Exec("INSERT INTO pref_document_template (pref_document_template_id, file_title, file_unc_path, is_invoice, invoice_report_file_join_id, ol_client_id) VALUES (@p0, @p1, @p2, 1, @p3, 1)", id, name, folder.Replace("/", "\"), join)
+        Try
+            Dim user = Admin()
+            user.Get("/Preference/DocumentsTemplate.aspx")
+            ClickNode(user, "tvTemplate", name)
+            ' the delete box's button that removes the template and keeps the folder on disk
+            user.Post(New Dictionary(Of String, String), button:="btnLink")
+
+            Assert.Equal(0, CInt(Exec("SELECT COUNT(*) FROM pref_document_template WHERE pref_document_template_id = @p0", id)))
+            Assert.Equal(0, CInt(Exec("SELECT COUNT(*) FROM report_file WHERE report_file_join_id = @p0", join)))
+        Finally
+            Exec("DELETE FROM pref_document_template WHERE pref_document_template_id = @p0", id)
+            Exec("DELETE FROM report_file WHERE report_file_join_id = @p0", join)
+            Exec("DELETE FROM report_file_join WHERE report_file_join_id = @p0", join)
+            Directory.Delete(folder)
+        End Try
+    End Sub
+
+    <Fact>
+    Public Sub AFileAddedToAnInvoiceTemplateIsLinkedToIt()
+        Dim name = "Invoice " & Unique()
+        Dim folder = CStr(Exec("SELECT TOP 1 doc_link_path_win FROM preferences")).Replace("\", "/").TrimEnd("/"c) & "/Storage/Templates/" & name
+        Dim id = Guid.NewGuid(), join = Guid.NewGuid()
+        Directory.CreateDirectory(folder)
+        Exec("INSERT INTO report_file_join (report_file_join_id) VALUES (@p0)", join)
+        Exec("INSERT INTO report_file (report_file_id, name, is_caller, report_file_join_id) VALUES (@p0, 'invoice.rpt', 1, @p1)", Guid.NewGuid(), join)
+        Exec("INSERT INTO pref_document_template (pref_document_template_id, file_title, file_unc_path, is_invoice, invoice_report_file_join_id, ol_client_id) VALUES (@p0, @p1, @p2, 1, @p3, 1)", id, name, folder.Replace("/", "\"), join)
+        Try
+            Dim user = Admin()
+            user.Get("/Preference/DocumentsTemplate.aspx")
+            ClickNode(user, "tvTemplate", name)
+            ' the invoice panel's add button with a file chosen
+            user.PostFile(Fields("imgAddInvoice.x", "1", "imgAddInvoice.y", "1"), "dlgFileUpload", "detail.rpt", Text.Encoding.ASCII.GetBytes("report"))
+
+            Assert.Equal(1, CInt(Exec("SELECT COUNT(*) FROM report_file WHERE report_file_join_id = @p0 AND name LIKE @p1", join, "%detail.rpt")))
+        Finally
+            Exec("DELETE FROM pref_document_template WHERE file_unc_path LIKE @p0", "%" & name & "%")
+            Exec("DELETE FROM report_file WHERE report_file_join_id = @p0", join)
+            Exec("DELETE FROM report_file_join WHERE report_file_join_id = @p0", join)
+            Directory.Delete(folder, True)
+        End Try
+    End Sub
+
+    <Fact>
     Public Sub AWorkgroupsReportRightReachesItsUsers()
         Dim name = Unique()
         Dim userId = Guid.Parse(NewUser("Rights " & name, "r" & name, "pw"))

@@ -415,7 +415,7 @@ Partial Public Class DocumentsTemplate
                 If pnlInvoices.Style("display") = "block" Then
                     'It is an invoice template with possibly a file linked to it.
                     lsReportFileJoinId = "SELECT invoice_report_file_join_id FROM pref_document_template WHERE " _
-                                    & "pref_document_template_id = '" & tvTemplate.SelectedNode.Value.Replace("'", "''") & "';"
+                                    & "pref_document_template_id = '" & hdnPrefDocID.Value.Replace("'", "''") & "';"
                     lsReportFileJoinId = gf_ExecuteQueryScalar(lsReportFileJoinId, CType(Web.HttpContext.Current.Session.Item("cnGlobal"), SqlClient.SqlConnection))
                 End If
                 Dim pref_doc_template As New pref_document_template
@@ -622,8 +622,10 @@ Partial Public Class DocumentsTemplate
             Dim lsChildFileName As String = lsFileName.Substring(lsFileName.LastIndexOf("/") + 1, lsFileName.Length - lsFileName.LastIndexOf("/") - 1)
 
             Dim lsSQL As String
+            ' fp_SelectFile has selected the uploaded file's node, so its parent, the invoice
+            ' template, is in hdnParentID.
             lsSQL = "SELECT invoice_report_file_join_id FROM pref_document_template WHERE " _
-                    & "pref_document_template_id = '" & tvTemplate.SelectedNode.Value.Replace("'", "''") & "';"
+                    & "pref_document_template_id = '" & hdnParentID.Value.Replace("'", "''") & "';"
             lsSQL = gf_ExecuteQueryScalar(lsSQL, CType(Web.HttpContext.Current.Session.Item("cnGlobal"), SqlClient.SqlConnection))
             Dim report_file As New report_file
             report_file.report_file_id = System.Guid.NewGuid
