@@ -418,8 +418,8 @@ Public Class PreferencesTests
         End Try
     End Sub
 
-    <Fact>
-    Public Sub DeletingAnInvoiceTemplateDeletesItsLinkedFiles()
+    ''' <summary>An invoice template (its folder made on disk) with one report file linked to it; gives its name, folder, id and link id.</summary>
+    Private Shared Function InvoiceTemplateWithAFile() As (name As String, folder As String, id As Guid, join As Guid)
         Dim name = "Invoice " & Unique()
         Dim folder = CStr(Exec("SELECT TOP 1 doc_link_path_win FROM preferences")).Replace("\", "/").TrimEnd("/"c) & "/Storage/Templates/" & name
         Dim id = Guid.NewGuid(), join = Guid.NewGuid()
@@ -427,6 +427,13 @@ Public Class PreferencesTests
         Exec("INSERT INTO report_file_join (report_file_join_id) VALUES (@p0)", join)
         Exec("INSERT INTO report_file (report_file_id, name, is_caller, report_file_join_id) VALUES (@p0, 'invoice.rpt', 1, @p1)", Guid.NewGuid(), join)
         Exec("INSERT INTO pref_document_template (pref_document_template_id, file_title, file_unc_path, is_invoice, invoice_report_file_join_id, ol_client_id) VALUES (@p0, @p1, @p2, 1, @p3, 1)", id, name, folder.Replace("/", "\"), join)
+        Return (name, folder, id, join)
+    End Function
+
+    <Fact>
+    Public Sub DeletingAnInvoiceTemplateDeletesItsLinkedFiles()
+        Dim t = InvoiceTemplateWithAFile()
+        Dim name = t.name, folder = t.folder, id = t.id, join = t.join
         Try
             Dim user = Admin()
             user.Get("/Preference/DocumentsTemplate.aspx")
@@ -446,13 +453,8 @@ Public Class PreferencesTests
 
     <Fact>
     Public Sub AFileAddedToAnInvoiceTemplateIsLinkedToIt()
-        Dim name = "Invoice " & Unique()
-        Dim folder = CStr(Exec("SELECT TOP 1 doc_link_path_win FROM preferences")).Replace("\", "/").TrimEnd("/"c) & "/Storage/Templates/" & name
-        Dim id = Guid.NewGuid(), join = Guid.NewGuid()
-        Directory.CreateDirectory(folder)
-        Exec("INSERT INTO report_file_join (report_file_join_id) VALUES (@p0)", join)
-        Exec("INSERT INTO report_file (report_file_id, name, is_caller, report_file_join_id) VALUES (@p0, 'invoice.rpt', 1, @p1)", Guid.NewGuid(), join)
-        Exec("INSERT INTO pref_document_template (pref_document_template_id, file_title, file_unc_path, is_invoice, invoice_report_file_join_id, ol_client_id) VALUES (@p0, @p1, @p2, 1, @p3, 1)", id, name, folder.Replace("/", "\"), join)
+        Dim t = InvoiceTemplateWithAFile()
+        Dim name = t.name, folder = t.folder, id = t.id, join = t.join
         Try
             Dim user = Admin()
             user.Get("/Preference/DocumentsTemplate.aspx")
