@@ -251,7 +251,7 @@ Partial Public Class TransactionDetailPojectList
                 If _transactionType = TransactionType.Payment Then
                     transitem.trans_type = "Overpayment"
                     transitem.flag_payment = 1
-                    If Not transitem.account_code AndAlso Not transitem.account_text Then
+                    If String.IsNullOrEmpty(transitem.account_code) AndAlso String.IsNullOrEmpty(transitem.account_text) Then
                         ' The name match ignores case. The code found is also written to the
                         ' transaction, so later items use it too.
                         rowaccount = (From ac As DataRow In accountCodetbl Where ac.Field(Of String)("name").ToUpper = "Checking Account".ToUpper Select ac).DefaultIfEmpty.First
