@@ -1013,7 +1013,7 @@ Public Class pref_document_template_filter
 	''' </summary>
 	Public Function Update_pref_document_template_filter(ByVal p_id As System.Guid) As Boolean
 		'Update row in pref_document_template_filter table with Primary Key of 'p_id'
-		_da_pref_document_template_filter = New SqlDataAdapter("SELECT * FROM pref_document_template_filter WHERE pref_document_template_filter_id = '" & p_id.ToString & "';", CType(System.Web.HttpContext.Current.Session("cnGlobal"), SqlConnection))
+		_da_pref_document_template_filter = New SqlDataAdapter("SELECT * FROM pref_document_template_filter WHERE pref_doc_template_filter_id = '" & p_id.ToString & "';", CType(System.Web.HttpContext.Current.Session("cnGlobal"), SqlConnection))
 		_ds_pref_document_template_filter = New DataSet()
 		_da_pref_document_template_filter.Fill(_ds_pref_document_template_filter)
 		_cmdBuilder = New SqlCommandBuilder(_da_pref_document_template_filter)
@@ -1063,7 +1063,7 @@ Public Class pref_document_template_filter
 	''' Deletes the filter row by key. Returns False only when the delete count is 0.
 	''' </summary>
 	Public Function Delete_pref_document_template_filter(ByVal p_id As Guid) As Boolean
-		Dim cmdString As String = "DELETE FROM pref_document_template_filter WHERE pref_document_template_filter_id = '" & p_id.ToString & "';"
+		Dim cmdString As String = "DELETE FROM pref_document_template_filter WHERE pref_doc_template_filter_id = '" & p_id.ToString & "';"
 		Dim mySQLNative As New SQLNative
 		Dim rowsDeleted As Integer = mySQLNative.ExecuteSql(cmdString, False)
 		If rowsDeleted = 0 Then

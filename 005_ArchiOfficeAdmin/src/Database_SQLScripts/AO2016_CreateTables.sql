@@ -978,17 +978,16 @@ CREATE TABLE [dbo].[pref_document_template] (
 )
 GO
 CREATE TABLE [dbo].[pref_document_template_filter] (
-	[pref_document_template_filter_id] uniqueidentifier NOT NULL,
+	[pref_doc_template_filter_id] uniqueidentifier NOT NULL,
 	[is_quick_doc] int NULL,
 	[name_contains] nvarchar(255) NULL,
 	[name_filter_and_or] nvarchar(255) NULL,
 	[name_starts_with] nvarchar(255) NULL,
 	[ol_client_id] int NULL,
-	[pref_doc_template_filter_id] uniqueidentifier NULL,
 	[pref_document_type_id] uniqueidentifier NULL,
 	[use_filter] int NULL,
 	[user_id] uniqueidentifier NULL,
-	CONSTRAINT [PK_pref_document_template_filter] PRIMARY KEY ([pref_document_template_filter_id])
+	CONSTRAINT [PK_pref_document_template_filter] PRIMARY KEY ([pref_doc_template_filter_id])
 )
 GO
 CREATE TABLE [dbo].[pref_document_type] (
